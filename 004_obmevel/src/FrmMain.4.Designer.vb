@@ -1,0 +1,51 @@
+Partial Class FrmMain
+    Inherits System.Windows.Forms.Form
+
+    Public WithEvents TmrRedraw As System.Windows.Forms.Timer
+    Public WithEvents Progress As System.Windows.Forms.ToolStripProgressBar
+    Public WithEvents LstComms As System.Windows.Forms.ListBox
+    Public WithEvents btn_Undo As System.Windows.Forms.ToolStripButton
+    Public WithEvents L_Spec As System.Windows.Forms.Label
+    Public WithEvents Timer1 As System.Windows.Forms.Timer
+    Public WithEvents dTree As System.Windows.Forms.TreeView
+    Public WithEvents TmrIndicate As System.Windows.Forms.Timer
+    Public WithEvents btn_Redo As System.Windows.Forms.ToolStripButton
+    Public WithEvents prof_razrez As System.Windows.Forms.ToolStripButton
+    Public WithEvents SloyPos As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents LHT As System.Windows.Forms.ListBox
+    Public WithEvents PropObj As System.Windows.Forms.PropertyGrid
+    Public WithEvents txtZal As System.Windows.Forms.ToolStripTextBox
+    Public WithEvents multiEdit As System.Windows.Forms.TextBox
+    Public WithEvents ToolStripButton1 As System.Windows.Forms.ToolStripButton
+    Public WithEvents ToolStrip_Peres_2_Exec As System.Windows.Forms.ToolStripButton
+    Public WithEvents ToolStripButton3 As System.Windows.Forms.ToolStripButton
+    Public WithEvents ToolStripButton4 As System.Windows.Forms.ToolStripButton
+    Public WithEvents ToolStripButton5 As System.Windows.Forms.ToolStripButton
+    Public WithEvents ToolPlan As System.Windows.Forms.ToolStrip
+    Public WithEvents commLoadFromAcad As System.Windows.Forms.ToolStripButton
+    Public WithEvents CommMakeTrgMdel_red As System.Windows.Forms.ToolStripButton
+    Public WithEvents Tbtn_deleteAllTrgs As System.Windows.Forms.ToolStripButton
+    Public WithEvents pmnFunc As System.Windows.Forms.ContextMenuStrip
+    Public WithEvents mnuLocalDataUpdate As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents ToolStripButton6 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tb_set_piketH2 As System.Windows.Forms.ToolStripButton
+    Public WithEvents sep1 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents sep2 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents sep3 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents tb_arc_pikets As System.Windows.Forms.ToolStripButton
+    Public WithEvents StBAR As System.Windows.Forms.StatusStrip
+    Public WithEvents btnCommLine As System.Windows.Forms.ToolStripButton
+    Public WithEvents btncommRect As System.Windows.Forms.ToolStripButton
+    Public WithEvents ToolStripButton7 As System.Windows.Forms.ToolStripButton
+    Public WithEvents TmrAutoLoad As System.Windows.Forms.Timer
+    Public WithEvents Splitter1 As System.Windows.Forms.Splitter
+    Public WithEvents Panel4 As System.Windows.Forms.Panel
+    Public WithEvents TreeData As System.Windows.Forms.TreeView
+    Public WithEvents p_profil As System.Windows.Forms.Panel
+    Public WithEvents tabs As System.Windows.Forms.TabControl
+    Public WithEvents tabImage As System.Windows.Forms.TabPage
+    Public WithEvents ToolProfil As System.Windows.Forms.ToolStrip
+    Public WithEvents BF As System.Windows.Forms.Button
+    Public WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents tb_UpDown_Trassa As System.Windows.Forms.ToolStripButton
+End Class

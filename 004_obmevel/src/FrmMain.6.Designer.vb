@@ -1,0 +1,55 @@
+Partial Class FrmMain
+    Inherits System.Windows.Forms.Form
+
+    Public WithEvents mnuCopySec As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents tb_red_trgs2 As System.Windows.Forms.ToolStripButton
+    Public WithEvents sep5 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents addTrg3Points As System.Windows.Forms.ToolStripSplitButton
+    Public WithEvents Pik3AndTRg As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents ToolShow_ServPan As System.Windows.Forms.ToolStripButton
+    Public WithEvents ToolHide_ServPan As System.Windows.Forms.ToolStripButton
+    Public WithEvents Del_Trg_Filter As System.Windows.Forms.ToolStripSplitButton
+    Public WithEvents ToolPlanFilter As System.Windows.Forms.ToolStrip
+    Public WithEvents PLanFilterObj As System.Windows.Forms.ToolStripSplitButton
+    Public WithEvents mnuVisComms As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents planShowPrAxe As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuvisDor As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuVisPov As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuVisTrg As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuVisRedTrg As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents AxeServer As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents Tool_acadprofilOut As System.Windows.Forms.ToolStripSplitButton
+    Public WithEvents Profil_OUTS As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents Panel5 As System.Windows.Forms.Panel
+    Public WithEvents Splitter4 As System.Windows.Forms.Splitter
+    Public WithEvents Splitter3 As System.Windows.Forms.Splitter
+    Public WithEvents Panel3 As System.Windows.Forms.Panel
+    Public WithEvents tabs_Tree As System.Windows.Forms.TabControl
+    Public WithEvents tab_Loaders As System.Windows.Forms.TabPage
+    Public WithEvents ToolFolders As System.Windows.Forms.ToolStripButton
+    Public WithEvents tab_Plans As System.Windows.Forms.TabPage
+    Public WithEvents Tab_PrSec As System.Windows.Forms.TabPage
+    Public WithEvents Tab_settings As System.Windows.Forms.TabPage
+    Public WithEvents ToolTree As System.Windows.Forms.ToolStrip
+    Public WithEvents Cat_Plans As System.Windows.Forms.ToolStripButton
+    Public WithEvents Cat_Shapes As System.Windows.Forms.ToolStripButton
+    Public WithEvents Cat_Secs As System.Windows.Forms.ToolStripButton
+    Public WithEvents Cat_Solutions As System.Windows.Forms.ToolStripButton
+    Public WithEvents Cat_Settings As System.Windows.Forms.ToolStripButton
+    Public WithEvents Cat_loaders As System.Windows.Forms.ToolStripButton
+    Public WithEvents cat_ts1 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents cat_ts2 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents Cat_DataBase As System.Windows.Forms.ToolStripButton
+    Public WithEvents Tab_PrSolutions As TabPage
+    Public WithEvents Panel6 As Panel
+    Public WithEvents Tool_Sec As ToolStrip
+    Public WithEvents sec_bk As ToolStripButton
+    Public WithEvents sec_kan As ToolStripButton
+    Public WithEvents sec_kan_op As ToolStripButton
+    Public WithEvents sec_FBS As ToolStripButton
+    Public WithEvents ToolStripSeparator17 As ToolStripSeparator
+    Public WithEvents Panel7 As Panel
+    Public WithEvents tCount As ToolStripSplitButton
+    Public WithEvents ToolStripMenuItem15 As ToolStripMenuItem
+    Public WithEvents ToolStripMenuItem14 As ToolStripMenuItem
+End Class

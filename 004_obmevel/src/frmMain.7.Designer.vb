@@ -1,0 +1,52 @@
+Partial Class FrmMain
+    Inherits System.Windows.Forms.Form
+
+    Public WithEvents ToolStripMenuItem13 As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents ToolStripMenuItem12 As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents ToolStripMenuItem11 As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents ToolStripMenuItem10 As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents d_Diapazone As System.Windows.Forms.ToolStripButton
+    Public WithEvents SecOK As System.Windows.Forms.ToolStripButton
+    Public WithEvents SecCancel As System.Windows.Forms.ToolStripButton
+    Public WithEvents ToolStripSeparator16 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents GRB_DIA As System.Windows.Forms.GroupBox
+    Public WithEvents tmax As System.Windows.Forms.TextBox
+    Public WithEvents tmin As System.Windows.Forms.TextBox
+    Public WithEvents Label2 As System.Windows.Forms.Label
+    Public WithEvents ЛюбоеToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents FontPlan As System.Windows.Forms.Label
+    Public WithEvents mnuSettLoc As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuAddPlan As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents TmrCalcProfil As System.Windows.Forms.Timer
+    Public WithEvents tbprofil_refresh As System.Windows.Forms.ToolStripButton
+    Public WithEvents mnuLoadShap As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents psmAdd4pnt2trg As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents TxtNumCol As System.Windows.Forms.Label
+    Public WithEvents tbExCommCopy As System.Windows.Forms.ToolStripButton
+    Public WithEvents ExPik As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuAdd_trassa_fromFileDWG As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents addTrgAndGrani As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuTrassaDelete As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuTrassaRename As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents del_comm_select As System.Windows.Forms.ToolStripButton
+    Public WithEvents FN_MARK As System.Windows.Forms.Button
+    Public WithEvents ToolStripSplitButton1 As System.Windows.Forms.ToolStripSplitButton
+    Public WithEvents reload_blk As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents reload_red As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents reload_pr As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents reload_ex As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents reload_dor As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents reload_all As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents Drw_Blk As System.Windows.Forms.CheckBox
+    Public WithEvents Drw_Per As System.Windows.Forms.CheckBox
+    Public WithEvents Drw_Red As System.Windows.Forms.CheckBox
+    Public WithEvents Drw_pro As System.Windows.Forms.CheckBox
+    Public WithEvents Drw_Mark As System.Windows.Forms.CheckBox
+    Public WithEvents Drw_Hol As System.Windows.Forms.CheckBox
+    Public WithEvents ToolStripSeparator18 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents Drw_naPov As System.Windows.Forms.CheckBox
+    Public WithEvents btnLock As System.Windows.Forms.ToolStripButton
+    Public WithEvents tb_Virtual_add_Profil As System.Windows.Forms.ToolStripButton
+    Public WithEvents tb_Virtual_add_peres As System.Windows.Forms.ToolStripButton
+    Public WithEvents Sep7 As System.Windows.Forms.ToolStripSeparator
+End Class

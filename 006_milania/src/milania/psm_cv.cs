@@ -1,0 +1,42 @@
+using System;
+using Autodesk.AutoCAD.EditorInput;
+using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.ApplicationServices;
+using System.IO;
+using Autodesk.AutoCAD.Windows;
+using Autodesk.AutoCAD.Runtime;
+using Autodesk.AutoCAD.PlottingServices;
+using Autodesk.AutoCAD.Colors;
+using Autodesk.AutoCAD.GraphicsSystem;
+using System.Windows;
+using Autodesk.AutoCAD.BoundaryRepresentation;
+using System.Windows.Forms;
+using Autodesk.Civil.DatabaseServices;
+
+namespace milania
+{
+    public class psm_cv
+    {
+        /// <summary>
+        /// создать TIN-поверхность
+        /// </summary>
+        [CommandMethod("PSM_CIVIL_MAKE_TRG")]
+        public void SurfaceBreaklines()
+        {
+            try
+            {
+                // The surface goes into a new in-memory database with no document, not into the
+                // open drawing.
+                Database db = new Database(false, true);
+                TinSurface.Create(db, "test");
+            }
+            catch (System.Exception ex)
+            {
+                // Any failure is only shown to the user and not rethrown, so the command ends
+                // quietly.
+                System.Windows.Forms.MessageBox.Show(ex.Message);
+            }
+        }
+    }
+}

@@ -1,0 +1,6 @@
+/// <summary>
+/// Has no members here.
+/// </summary>
+internal class psm_stamp
+{
+}
