@@ -20,4 +20,8 @@ Public Module psm_acad_Global
     ''' touched.
     ''' </summary>
     Public SRV_LDR As Object = ObjAcCmd.CreateLoaders
+    ''' <summary>The multileaders selected for editing (a host selection set).</summary>
+    Public SELECT_ML As Object
+    ''' <summary>The kernel functions for callers that need an instance.</summary>
+    Public FUNC As New psm_function_system
 End Module

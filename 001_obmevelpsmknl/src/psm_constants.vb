@@ -16,6 +16,12 @@ Public Module psm_constants
         Бездействующая
         Демонтируемая
         Строящаяся
+        Выполнена
+        Текущая
+        Строится
+        Существующая
+        destroyed
+        sEXIST_D
     End Enum
 
     'секции ветки Сервер проектов
@@ -990,6 +996,10 @@ Public Module psm_constants
         PPU_OTVOD = 7
         PPU_OTVOD_VERT = 8
         PPU_STYK_SVARNOY = 9
+        PPU_VOZDUSHNIK = 10
+        PPU_TROINIK_BARABOTKA = 11
+        PPU_TROINIK_KOTEL = 12
+        PPU_TROINIK_OTVOD = 13
     End Enum
 
     ''' <summary>

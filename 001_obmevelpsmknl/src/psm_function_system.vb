@@ -71,7 +71,11 @@ Public Class psm_function_system
         Dim iReturn As String
         Dim iLen As Integer
         iLen = 25
-        Rezult = -GetComputerName(szobjName, iLen)
+        Try
+            Rezult = -GetComputerName(szobjName, iLen)
+        Catch ex As Exception
+            Return Environment.MachineName
+        End Try
         Try
             ' The API leaves the name NUL-terminated in the space-filled buffer. If no NUL is
             ' found, InStr gives 0, Left gets -1 and throws, and the fallback name is used.
@@ -421,42 +425,17 @@ Public Class psm_function_system
         Return MsgBox(StrMsg, mStyle, Title)
     End Function
     Public Shared Function GetAppPath() As String
-        Dim i As Long
-        ' This is the assembly's folder without a trailing backslash, upper-cased.
-        GetAppPath = Reflection.Assembly.GetExecutingAssembly.Location
-        i = GetAppPath.Length - 1
-        While GetAppPath.Substring(i, 1) <> "\"
-            i = i - 1
-        End While
-        GetAppPath = GetAppPath.Substring(0, i).ToUpper
+        ' This is the assembly's folder without a trailing separator, in its own letter case.
+        GetAppPath = Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location)
 
     End Function
     Public Shared Function sys_GetAppPathWork(ByVal ReplText As Boolean) As String
-        Dim i As Long
-        sys_GetAppPathWork = Reflection.Assembly.GetExecutingAssembly.Location
-        i = sys_GetAppPathWork.Length - 1
-        While sys_GetAppPathWork.Substring(i, 1) <> "\"
-            i = i - 1
-        End While
-        sys_GetAppPathWork = sys_GetAppPathWork.Substring(0, i).ToUpper
+        sys_GetAppPathWork = Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location)
         If ReplText Then
-            ' ToUpper runs first because Replace compares case-sensitively by default and the
-            ' markers are upper case. A marker is removed wherever it appears. For example,
-            ' "C:\PSM\MLOCAL\AC" becomes "C:\PSM".
-            sys_GetAppPathWork = Replace(sys_GetAppPathWork, "\MLOCAL\AC", "")
-            sys_GetAppPathWork = Replace(sys_GetAppPathWork, "\MREMOTE\AC", "")
-
-            sys_GetAppPathWork = Replace(sys_GetAppPathWork, "\MLOCAL\OLD", "")
-            sys_GetAppPathWork = Replace(sys_GetAppPathWork, "\MREMOTE\OLD", "")
-
-            sys_GetAppPathWork = Replace(sys_GetAppPathWork, "\MLOCAL\ZW", "")
-            sys_GetAppPathWork = Replace(sys_GetAppPathWork, "\MREMOTE\ZW", "")
-
-
-            sys_GetAppPathWork = Replace(sys_GetAppPathWork, "\MLOCAL\BC", "")
-            sys_GetAppPathWork = Replace(sys_GetAppPathWork, "\MREMOTE\BC", "")
-
-
+            ' A marker is removed wherever it appears, in any letter case and with either
+            ' separator. For example, "C:\PSM\MLOCAL\AC" becomes "C:\PSM".
+            sys_GetAppPathWork = System.Text.RegularExpressions.Regex.Replace(sys_GetAppPathWork, "[\\/]M(LOCAL|REMOTE)[\\/](AC|OLD|ZW|BC)", "",
+                                                                              System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         End If
 
 

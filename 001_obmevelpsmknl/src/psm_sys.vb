@@ -90,7 +90,11 @@ Public Class psm_sys
         Dim sBuffer As New String(" ", 25)
         Dim lResult As Integer
         Dim lSize As Integer = 25
-        lResult = GetUserName(sBuffer, lSize)
+        Try
+            lResult = GetUserName(sBuffer, lSize)
+        Catch ex As Exception
+            Return Environment.UserName
+        End Try
         Try
             ' The name ends at the first null that the API writes. If the buffer has no null, Left
             ' gets -1 and throws, and the fallback name is used.
@@ -98,6 +102,14 @@ Public Class psm_sys
         Catch ex As Exception
             sys_GetUser = "default_user"
         End Try
+    End Function
+    ''' <summary>Functional version of the build; "usb" would mark a build bound to a USB key.</summary>
+    Public Const Functional_ver As String = "net"
+    ''' <summary>True when the text is a number with a dot or a comma as the decimal mark.</summary>
+    Public Shared Function IsNumeric(ByVal val As Object) As Boolean
+        If val Is Nothing Then Return False
+        Dim d As Double
+        Return Double.TryParse(CStr(val).Trim.Replace(",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, d)
     End Function
     Public Shared Function Str_FindSubStr(ByVal Str As String, ByVal SubStr As String, Optional ByVal modeUp As Boolean = True, _
                                           Optional ByVal modeFnd As Integer = 0) As Boolean

@@ -64,7 +64,7 @@ Namespace Sec_Clsses
             Return obj
         End Function
 
-        Protected Function _ToxmlString() As String
+        Public Function _ToxmlString() As String
             Dim serializer As New XmlSerializer(GetType(Libs))
             ' Invariant culture keeps culture-dependent formatting independent of the user's
             ' locale.

@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-Imports psm_atm.obmevel
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_uni_Sec
 Imports obmevel.psm_knl.sys_prFilter

@@ -1,4 +1,4 @@
-Namespace obmevel_A
+Namespace Global.psm_atm.obmevel
 <System.Serializable()> _
 Public Class psmPoint3d
     Inherits psm_point2d

@@ -1,4 +1,4 @@
-Namespace obmevel_A
+Namespace Global.psm_atm.obmevel
 <System.Serializable()> _
 Public Class psm_point2d
     Public Const F_PIK As String = "000.00"

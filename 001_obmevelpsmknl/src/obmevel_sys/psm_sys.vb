@@ -1,7 +1,7 @@
 Imports System.text
 Imports System.IO
 
-Namespace obmevel_sys
+Namespace Global.psm_atm
 
     Public Class psm_sys
         Public Const TC_VDP = "Водопровод"
@@ -78,7 +78,11 @@ Namespace obmevel_sys
             Dim ret As Integer
             Dim user As String = New String(Chr(32), 25)
             Dim bufferSize As Integer = 25
-            ret = GetUserName(user, bufferSize)
+            Try
+                ret = GetUserName(user, bufferSize)
+            Catch ex As Exception
+                Return Environment.UserName
+            End Try
             Try
                 ' GetUserNameA ends the name with Chr(0). If there is no Chr(0) in the
                 ' 25-character buffer, Left gets -1 and throws, and "default_user" is returned.
@@ -86,6 +90,19 @@ Namespace obmevel_sys
             Catch Ex As Exception
                 Return "default_user"
             End Try
+        End Function
+
+        Public Shared Function sys_GetUserA() As String
+            Return CStr(sys_GetUser())
+        End Function
+
+        ''' <summary>Functional version of the build; "usb" would mark a build bound to a USB key.</summary>
+        Public Const Functional_ver As String = "net"
+        ''' <summary>True when the text is a number with a dot or a comma as the decimal mark.</summary>
+        Public Shared Function IsNumeric(ByVal val As Object) As Boolean
+            If val Is Nothing Then Return False
+            Dim d As Double
+            Return Double.TryParse(CStr(val).Trim.Replace(",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, d)
         End Function
 
         Public Shared Function Str_FindSubStr(ByVal Str As String, ByVal SubStr As String, Optional ByVal modeUp As Boolean = True, Optional ByVal modeFnd As Integer = 0) As Boolean

@@ -540,6 +540,21 @@ Public Class Colodec_Izdelie
         Return Forma = 0 Or Forma = 6 Or Forma = 8
     End Function
 
+    ''' <summary>Element of the working chamber (the body elements).</summary>
+    Public Function isBodyKamera() As Boolean
+        Return isBodyElem()
+    End Function
+
+    ''' <summary>Ring of the neck (form 7).</summary>
+    Public Function isGorlRing() As Boolean
+        Return Forma = 7
+    End Function
+
+    ''' <summary>Support and cover element: cover slab (2, 4), support slab (3) or hatch (5).</summary>
+    Public Function isOUE() As Boolean
+        Return Forma = 2 Or Forma = 3 Or Forma = 4 Or Forma = 5
+    End Function
+
     ''' <summary>
     ''' Decodes one size code into millimetres. A plain integer is in centimetres and is multiplied
     ''' by 10 ("45" gives 450). "d" returns the diameter itself. "t+N" adds N*10 to the step from

@@ -751,7 +751,7 @@ Namespace psm_Kernel
                 Fmain_.Project_Selector_Set()
                 If Fmain_.EditorObjs Is Nothing Then
                     ' With no multi-selection, the grid falls back to the active trassa's editor.
-                    Fmain_.PropObj.SelectedObject = ActiveTrassaE()
+                    Fmain_.PropObj.SelectedObject = psm_User.functions.ActiveTrassaE()
                 Else
                     Fmain_.PropObj.SelectedObjects = Fmain_.EditorObjs
                 End If
@@ -781,7 +781,7 @@ Namespace psm_Kernel
             FixatorAutoCalc = value
             If Fmain_ IsNot Nothing Then
                 If Fmain_.EditorObjs Is Nothing Then
-                    Fmain_.PropObj.SelectedObject = ActiveTrassaE()
+                    Fmain_.PropObj.SelectedObject = psm_User.functions.ActiveTrassaE()
                 Else
                     Fmain_.PropObj.SelectedObjects = Fmain_.EditorObjs
                 End If

@@ -75,7 +75,7 @@ Namespace psm_Kernel
                 obmevel.psm_knl.psm_Global.psm_Vars.Fmain.LHT.Items.Clear()
                 For I As Integer = 1 To Items.Count
                     Dim cm As Communics = Items(I)
-                    obmevel.psm_knl.psm_Global.psm_Vars.Fmain.LHT.Items.Add("EDIT(" & I.ToString & ")" & cm(cm.Count - 1).AXE.base.H1.FH())
+                    obmevel.psm_knl.psm_Global.psm_Vars.Fmain.LHT.Items.Add("EDIT(" & I.ToString & ")" & cm(cm.Count - 1).AXE.base.H1.FH(True))
                 Next
             Catch Ex
             End Try

@@ -299,16 +299,16 @@ Partial Public Class Trassa
                             Dim spaceP1 As Point = New Point(sdx + sp * lenSpace, basePnt.Y - ySp - df - ddy)
                             Dim spaceP2 As Point = New Point(sdx + sp * lenSpace, basePnt.Y - ySp + df - ddy)
                             If sp = 0 Then
-                                gr.DrawLine(New Pen(Color.Orange, 2), OffX(spaceP1, 4), OffX(spaceP2, 4))
+                                gr.DrawLine(New Pen(System.Drawing.Color.Orange, 2), OffX(spaceP1, 4), OffX(spaceP2, 4))
                                 If Not Fmain_ Is Nothing Then
                                     ' The label shows Cnt + 2, which counts the extra marks offset
                                     ' 4 px at the first and last spacer.
                                     gr.DrawString((Cnt + 2).ToString + "сп.", Fmain_.Font, Brushes.Black, spaceP1)
                                 End If
                             End If
-                            gr.DrawLine(New Pen(Color.Orange, 2), spaceP1, spaceP2)
+                            gr.DrawLine(New Pen(System.Drawing.Color.Orange, 2), spaceP1, spaceP2)
                             If sp = Cnt - 1 Then
-                                gr.DrawLine(New Pen(Color.Orange, 2), OffX(spaceP1, -4), OffX(spaceP2, -4))
+                                gr.DrawLine(New Pen(System.Drawing.Color.Orange, 2), OffX(spaceP1, -4), OffX(spaceP2, -4))
                             End If
                         Next
                     End If

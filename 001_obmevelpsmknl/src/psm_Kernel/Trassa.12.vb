@@ -162,10 +162,10 @@ Partial Public Class Trassa
                                     End If
                                     If bPLan Then
                                         Dim pn As New Pen(Fore_BW_Color, 2)
-                                        gr.DrawLine(pn, basePnt.X + Plan1_Px * m * MASH, basePnt.Y - Plan1_Py * m * MASHy + Plan_proch * gnbDFutPix, basePnt.X + Plan2_Px * m * MASH, basePnt.Y - Plan2_Py * m * MASHy + Plan_proch * gnbDFutPix)
+                                        gr.DrawLine(pn, CSng(basePnt.X + Plan1_Px * m * MASH), CSng(basePnt.Y - Plan1_Py * m * MASHy + Plan_proch * gnbDFutPix), CSng(basePnt.X + Plan2_Px * m * MASH), CSng(basePnt.Y - Plan2_Py * m * MASHy + Plan_proch * gnbDFutPix))
                                         If Plan_proch = -1 Then
                                             If bCorespond Then
-                                                gr.DrawLine(pn, basePnt.X + X_pros * m * MASH, basePnt.Y - Y_pros * m * MASHy + gnbDFutPix, basePnt.X + X_pros * m * MASH, basePnt.Y - Y_pros * m * MASHy - gnbDFutPix)
+                                                gr.DrawLine(pn, CSng(basePnt.X + X_pros * m * MASH), CSng(basePnt.Y - Y_pros * m * MASHy + gnbDFutPix), CSng(basePnt.X + X_pros * m * MASH), CSng(basePnt.Y - Y_pros * m * MASHy - gnbDFutPix))
                                             End If
                                         End If
                                         pn.Dispose()

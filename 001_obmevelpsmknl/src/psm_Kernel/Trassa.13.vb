@@ -151,7 +151,7 @@ Partial Public Class Trassa
                     End If
                 Next
                 g_path_termoALL.CloseAllFigures()
-                Dim clrBalkAria As New Pen(Color.Black, 1)
+                Dim clrBalkAria As New Pen(System.Drawing.Color.Black, 1)
                 clrBalkAria.DashStyle = DashStyle.DashDot
                 gr.DrawPath(clrBalkAria, g_path_termoALL)
                 g_path_termoALL.Dispose()
@@ -262,7 +262,7 @@ Partial Public Class Trassa
 
 
         Dim clrTermo As New Pen(clr, 2)
-        clrTermoAria = New Pen(Color.Green, 2)
+        clrTermoAria = New Pen(System.Drawing.Color.Green, 2)
         gr.DrawPath(clrTermo, g_path_termo)
         gr.DrawPath(clrTermoAria, g_path_Axe)
 

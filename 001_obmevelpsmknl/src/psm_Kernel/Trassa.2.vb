@@ -91,7 +91,7 @@ Namespace psm_Kernel
 
             If sum_index > 0 Then
 
-                Dim r4 As psm_pos_classes.pos_VData = pos.V_LOC
+                Dim r4 As pos_VData = pos.V_LOC
                 pos.SetV_LOC(r4)
 
             End If
@@ -162,7 +162,7 @@ Namespace psm_Kernel
 
                 ' The argument order differs from the area order of getAreaSec: total, refill,
                 ' excavated, sand base, then S_zry volume.
-                Dim r As New psm_pos_classes.pos_VData(V_zgunt, V_2, V_ryt, V_pesok_osnov, Vry, dKrepl)
+                Dim r As New pos_VData(V_zgunt, V_2, V_ryt, V_pesok_osnov, Vry, dKrepl)
 
                 Dim uch As New psm_pos_classes.POS_UCHASTOK(r, dKrepl)
                 pos_uch.Add(uch)

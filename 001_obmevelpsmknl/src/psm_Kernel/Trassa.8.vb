@@ -44,7 +44,7 @@ Namespace psm_Kernel
                 ' The wall goes left of x1 when yxx1 is higher, otherwise right of x2. Only x is
                 ' scaled by kx.
                 Dim xxx As Double = IIf(yxx1 > yxx2, (x1 - h) * kx, (x2 + h) * kx)
-                Dim pm23 As New Pen(Color.Black, 2)
+                Dim pm23 As New Pen(System.Drawing.Color.Black, 2)
                 For i = 0 To cnt% - 1
                     Dim yyy As Double = yx1 + hw * CDbl(i)
                     If Not Fmain_ Is Nothing Then

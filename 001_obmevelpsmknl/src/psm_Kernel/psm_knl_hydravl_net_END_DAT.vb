@@ -49,6 +49,14 @@ Namespace psm_Kernel
 
 #Region "Public Properties"
 
+            ''' <summary>Mean depth of the section, m.</summary>
+            <System.ComponentModel.Browsable(False)> _
+            Public ReadOnly Property SR_H() As Double
+                Get
+                    Return _hsr
+                End Get
+            End Property
+
             ''' <summary>
             ''' Hidden from the grid; users see Disp_X1 instead.
             ''' </summary>
@@ -431,6 +439,13 @@ Namespace psm_Kernel
                 _V_PS = v_ps
                 _V_OB = v_ob
                 _H_SR = h_sr
+            End Sub
+            ''' <summary>
+            ''' Volumes of one section with its shoring; the mean depth comes from the shoring.
+            ''' </summary>
+            Public Sub New(ByVal v_vg As Double, ByVal v_zp As Double, ByVal v_ze As Double, ByVal v_ps As Double, ByVal v_ob As Double, ByVal _data_uch As POS_TypeUchstok)
+                Me.New(v_vg, v_zp, v_ze, v_ps, v_ob, If(_data_uch Is Nothing, 0, _data_uch.SR_H))
+                Me.data_uch = _data_uch
             End Sub
             <System.ComponentModel.Description("Объем, занимаемый колодцем, м3")> _
             <System.ComponentModel.DisplayName("V колодца")> _

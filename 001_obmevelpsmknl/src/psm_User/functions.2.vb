@@ -164,7 +164,7 @@ Namespace psm_User
             ' This is the preference order, and the first installed family wins. "Arial" is
             ' returned even when it is not installed.
             Dim fntn() As String = {"GOST 2.304 type A", "ISOCPEUR", "Arial"}
-            For Each fn In fntn
+            For Each fn As String In fntn
                 For Each ff In FontFamily.Families
                     If ff.Name = fn Then
                         Return fn

@@ -56,7 +56,7 @@ Namespace psm_User
             ' Returns an empty string until the settings are loaded.
             If psm_Vars.psmSettings Is Nothing = True Then Return ""
 
-            Return obmevel.psm_atm.psm_sys.sys_GetUserA
+            Return Global.psm_atm.psm_sys.sys_GetUserA
 
         End Function
 

@@ -29,49 +29,7 @@ Namespace sys_prFilter
                     fr.ShowDialog()
                     fr = Nothing
                 Case "GNB_SecData"
-                    Dim fr = fExternal.psm_External_function.Load_Class(File_act, "syderia.FrmSec")
-                    ' The loaded form is cast to a WPF Window so that it gets keyboard input when
-                    ' opened from Windows Forms; the cast fails for any other type.
-                    System.Windows.Forms.Integration.ElementHost.EnableModelessKeyboardInterop(CType(fr, System.Windows.Window))
-                    Dim assAll As New List(Of String)
-                    Call psm_User.LOAD_MATERIAL(assAll, False)
-                    fr.initData(assAll, assAll)
-                    fr.ShowDialog()
-                    Dim gnbDatas = psm_Global.psm_Vars.GnbDataSec
-                    With psm_Global.psm_Vars.ActiveTrassa
-                        ' If any of items 0 to 6 is missing or fails to convert, the remaining
-                        ' ones are skipped and gnbFutMater is set to "".
-                        Try
-                            .gnbtCount = gnbDatas(0)
-                            .GNB_DPackTrb = gnbDatas(1)
-                            Try
-                                ' Item 2 has its own fallback of 0, so a failure here does not
-                                ' stop items 3 to 6.
-                                .GNB_DFut = gnbDatas(2)
-                            Catch ex As Exception
-                                .GNB_DFut = 0
-                            End Try
-                            .gnbGlobalDia = gnbDatas(3)
-                            .gnbTrbMater = gnbDatas(4)
-                            .gnbOneTrbDia = gnbDatas(5)
-                            .gnbFutMater = gnbDatas(6)
-                        Catch ex As Exception
-                            .gnbFutMater = ""
-                        End Try
-                        ' Items 7 and 8 are optional and fall back to "0" on their own.
-                        Try
-                            .gnbStenkaTrb = gnbDatas(7)
-                        Catch ex As Exception
-                            .gnbStenkaTrb = "0"
-                        End Try
-                        Try
-                            .gnbStenkaFutl = gnbDatas(8)
-                        Catch ex As Exception
-                            .gnbStenkaFutl = "0"
-                        End Try
-                        ' Saves even when some items fell back to defaults.
-                        Call .SaveLocal_MainData()
-                    End With
+                    EditGnbSecData()
                 Case "GTU"
                     Dim fr = fExternal.psm_External_function.Load_Class(File_intf, "obmevel.FrmEditMtext")
                     Dim SEC = psm_Global.psm_Vars.psm_lib.Secs(psm_Global.psm_Vars.ActiveSecIndex)
@@ -137,5 +95,55 @@ Namespace sys_prFilter
             ' Only the GTU case returns the edited text; every other case returns Nothing.
             Return Nothing
         End Function
+
+        ''' <summary>
+        ''' Opens the GNB section window of syderia.dll. It names WPF types, so it stays in a method of
+        ''' its own: where WPF is missing only this editor fails and the others still open.
+        ''' </summary>
+        Private Sub EditGnbSecData()
+            Dim fr = fExternal.psm_External_function.Load_Class(File_act, "syderia.FrmSec")
+            ' The loaded form is cast to a WPF Window so that it gets keyboard input when
+            ' opened from Windows Forms; the cast fails for any other type.
+            System.Windows.Forms.Integration.ElementHost.EnableModelessKeyboardInterop(CType(fr, System.Windows.Window))
+            Dim assAll As New List(Of String)
+            Call psm_User.functions.LOAD_MATERIAL(assAll, False)
+            fr.initData(assAll, assAll)
+            fr.ShowDialog()
+            Dim gnbDatas = psm_Global.psm_Vars.GnbDataSec
+            With psm_Global.psm_Vars.ActiveTrassa
+                ' If any of items 0 to 6 is missing or fails to convert, the remaining
+                ' ones are skipped and gnbFutMater is set to "".
+                Try
+                    .gnbtCount = gnbDatas(0)
+                    .GNB_DPackTrb = gnbDatas(1)
+                    Try
+                        ' Item 2 has its own fallback of 0, so a failure here does not
+                        ' stop items 3 to 6.
+                        .GNB_DFut = gnbDatas(2)
+                    Catch ex As Exception
+                        .GNB_DFut = 0
+                    End Try
+                    .gnbGlobalDia = gnbDatas(3)
+                    .gnbTrbMater = gnbDatas(4)
+                    .gnbOneTrbDia = gnbDatas(5)
+                    .gnbFutMater = gnbDatas(6)
+                Catch ex As Exception
+                    .gnbFutMater = ""
+                End Try
+                ' Items 7 and 8 are optional and fall back to "0" on their own.
+                Try
+                    .gnbStenkaTrb = gnbDatas(7)
+                Catch ex As Exception
+                    .gnbStenkaTrb = "0"
+                End Try
+                Try
+                    .gnbStenkaFutl = gnbDatas(8)
+                Catch ex As Exception
+                    .gnbStenkaFutl = "0"
+                End Try
+                ' Saves even when some items fell back to defaults.
+                Call .SaveLocal_MainData()
+            End With
+        End Sub
     End Class
 End Namespace

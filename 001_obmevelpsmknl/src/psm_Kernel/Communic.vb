@@ -1,0 +1,602 @@
+Imports System.ComponentModel
+Imports System.Xml.Serialization
+Imports obmevel.psm_knl.psm_uni_Sec
+Imports obmevel.psm_knl.psm_User
+
+Namespace psm_Kernel
+
+    ''' <summary>
+    ''' One segment of a network: a pipe, channel, cable or duct block between two points, a well
+    ''' chamber, or a crossing with another network on a profile. AXE is the profile line of the
+    ''' segment (x = chainage in metres, H1 = elevation of the axis), its PlanSegment the plan line.
+    ''' Segments of a route are kept in order in MyTrassa.Trubs; crossings in Pereses. Diameters and
+    ''' layer heights are in millimetres, elevations and lengths in metres.
+    ''' </summary>
+    <Serializable()>
+    Public Class Communic
+        Inherits sys_filter_propertyBase
+
+#Region "Constructors"
+        Public Sub New()
+            IsProject = True
+        End Sub
+
+        ''' <summary>A segment on the line nAXE; nName is the name of the network it stands for.</summary>
+        Public Sub New(ByVal nAXE As piket, ByVal nName As String)
+            Me.New()
+            AXE = nAXE
+            _FullName = nName
+        End Sub
+
+        Public Sub New(ByVal nAXE As piket, ByVal nIsProject As Boolean, Optional ByVal nTruba As Boolean = False,
+                       Optional ByVal nKanal As Boolean = False, Optional ByVal nKabel As Boolean = False,
+                       Optional ByVal nTelph As Boolean = False)
+            Me.New()
+            AXE = nAXE
+            IsProject = nIsProject
+            isTruba = nTruba
+            isKanal = nKanal
+            isKabel = nKabel
+            isTelph = nTelph
+        End Sub
+#End Region
+
+#Region "Links"
+        Public Property AXE As piket
+
+        ''' <summary>The route that holds the segment. Not written to XML: the route sets it on load.</summary>
+        <XmlIgnore(), Browsable(False)> Public Property MyTrassa As Trassa
+
+        ''' <summary>For a crossing, the pipe of the profiled route it crosses.</summary>
+        <XmlIgnore(), Browsable(False)> Public Property MyTrbProfil As Communic
+
+        ''' <summary>Connection of the left end to another route (a branch point).</summary>
+        <Browsable(False)> Public Property LV_Trb As Communic
+        ''' <summary>Connection of the right end to another route.</summary>
+        <Browsable(False)> Public Property RV_Trb As Communic
+        ''' <summary>The next crossing of the same network, linked on the profile.</summary>
+        <Browsable(False)> Public Property cmmNext As Communic
+
+        <Browsable(False)> Public Property IndexColl As Integer
+
+        ''' <summary>Index of the segment in MyTrassa.Trubs, -1 when it is in none.</summary>
+        Private Function MyIndex() As Integer
+            If MyTrassa Is Nothing OrElse MyTrassa.Trubs Is Nothing Then Return -1
+            With MyTrassa.Trubs
+                For i As Integer = 0 To .Count - 1
+                    If .Item(i) Is Me Then Return i
+                Next
+            End With
+            Return -1
+        End Function
+
+        Private Function TrbAt(ByVal i As Integer) As Communic
+            If MyTrassa Is Nothing OrElse MyTrassa.Trubs Is Nothing Then Return Nothing
+            If i < 0 Or i > MyTrassa.Trubs.Count - 1 Then Return Nothing
+            Return MyTrassa.Trubs.Item(i)
+        End Function
+
+        ''' <summary>The segment n places further along the route, Nothing past its end.</summary>
+        Public Function GetNextTrb(Optional ByVal n As Integer = 1) As Communic
+            Dim i As Integer = MyIndex()
+            If i = -1 Then Return Nothing
+            Return TrbAt(i + n)
+        End Function
+
+        ''' <summary>The segment n places back along the route, Nothing before its start.</summary>
+        Public Function GetPrevTrb(Optional ByVal n As Integer = 1) As Communic
+            Dim i As Integer = MyIndex()
+            If i = -1 Then Return Nothing
+            Return TrbAt(i - n)
+        End Function
+#End Region
+
+#Region "Kind"
+        <Browsable(False)> Public Property IsProject As Boolean
+        <Browsable(False)> Public Property isTruba As Boolean
+        <Browsable(False)> Public Property isKanal As Boolean
+        <Browsable(False)> Public Property isKabel As Boolean
+        <Browsable(False)> Public Property isTelph As Boolean
+        <Browsable(False)> Public Property isRect As Boolean
+        ''' <summary>A well chamber: AXE.H2 is its bottom, Dia_project its height.</summary>
+        <Browsable(False)> Public Property IsKamera As Boolean
+
+        <Browsable(False)> Public ReadOnly Property isProjectKabel As Boolean
+            Get
+                Return IsProject And isKabel
+            End Get
+        End Property
+        <Browsable(False)> Public ReadOnly Property isProjectKanal As Boolean
+            Get
+                Return IsProject And isKanal
+            End Get
+        End Property
+
+        ''' <summary>Clears the kind flags before they are set again.</summary>
+        Public Sub ResetCommIS()
+            isTruba = False
+            isKanal = False
+            isKabel = False
+            isTelph = False
+            isRect = False
+        End Sub
+#End Region
+
+#Region "Pipe"
+        <Browsable(False)> Public Property Dia_project As Integer
+        ''' <summary>Wall thickness, mm.</summary>
+        <Browsable(False)> Public Property sw As Double
+        <Browsable(False)> Public Property wTrb As Double
+        <Browsable(False)> Public Property wSDR As Double
+        <Browsable(False)> Public Property Mater As String = ""
+        <Browsable(False)> Public Property Presentation_Dia As String = ""
+        <Browsable(False)> Public Property TrbTypeProkl As String = ""
+        ''' <summary>Sand bed under the segment, mm.</summary>
+        <Browsable(False)> Public Property Podsypka As Integer
+        ''' <summary>Concrete bed under the segment, mm.</summary>
+        <Browsable(False)> Public Property Betonka As Integer
+        <Browsable(False)> Public Property ShowPipe As Boolean = True
+        <Browsable(False)> Public Property Piket_String As String = ""
+        ''' <summary>Distances between the pipes of the segment, mm, as typed.</summary>
+        <DisplayName("Между трубами"), Description("Расстояния между осями труб, мм")>
+        Public Property sDists As String = ""
+        <Browsable(False)> Public Property dists As New List(Of Integer)
+        <Browsable(False)> Public Property pos_Ugol_otkosa As Integer
+        <Browsable(False)> Public Property pos_width_trashei As Integer
+        <Browsable(False)> Public Property TEL_H_BLOCK As Integer
+        <Browsable(False)> Public Property TEL_H_BLOCK_ZAZOR As Integer
+        <Browsable(False)> Public Property Tel_Proj_HCount As Integer
+        <Browsable(False)> Public Property Tel_Exist_HCount As Integer
+        <Browsable(False)> Public Property tel_Count_trub_gorizontal As Integer = 1
+        <Browsable(False)> Public Property tel_Count_trub_ALL As Integer = 1
+        ''' <summary>Diameter drawn for a heat network pipe pair; -1 draws the project diameter.</summary>
+        <Browsable(False)> Public Property DrawDia As Integer = -1
+
+        ''' <summary>Outer diameter, mm; with withFutlar the casing when there is one.</summary>
+        Public Function GetProjectDia(Optional ByVal withFutlar As Boolean = False) As Integer
+            If withFutlar AndAlso GetFUTLARDia() > 0 Then Return GetFUTLARDia()
+            Return Dia_project
+        End Function
+
+        ''' <summary>Outer radius, m.</summary>
+        Public Function GetProjectRadius() As Double
+            Return GetProjectDia() / 2000
+        End Function
+
+        ''' <summary>Inner diameter, mm: the outer one less both walls.</summary>
+        <Browsable(False)> Public ReadOnly Property innerDia As Double
+            Get
+                Return Dia_project - 2 * sw
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Wall thickness, mm, for gravity networks, whose elevations are given at the tray; 0 for
+        ''' the others.
+        ''' </summary>
+        Public Function SelectSW() As Double
+            If MyTrassa IsNot Nothing AndAlso MyTrassa.IsSamotek Then Return sw
+            Return 0
+        End Function
+        Public Function SelectSWmetrs() As Double
+            Return SelectSW() / 1000
+        End Function
+
+        Public Function GetFUTLARDia() As Integer
+            If prFut Is Nothing Then Return 0
+            Return prFut.GetDF
+        End Function
+
+        ''' <summary>
+        ''' Keeps the tray of a gravity segment where it is when the wall changes: value is the new
+        ''' "diameter:wall" text, the stored axis moves by the old wall less the new one.
+        ''' </summary>
+        Public Sub Correction_Lotok(ByVal value As String)
+            Dim parts() As String = value.Split(":")
+            If parts.Length < 2 OrElse Not IsNumeric(parts(1)) Then Return
+            Dim d As Double = (sw - _CDBL(parts(1))) / 1000
+            If AXE Is Nothing Then Return
+            If AXE.H1 IsNot Nothing Then AXE.H1.H += d
+            If AXE.base IsNot Nothing AndAlso AXE.base.H1 IsNot Nothing Then AXE.base.H1.H += d
+        End Sub
+
+        ''' <summary>The elevation at the left or right end as the route shows it: top, axis or bottom.</summary>
+        Public Function GetVal_OtmetkaByType(ByVal right As Boolean) As Double
+            Dim h As Double = If(right, AXE.base.H1.H, AXE.H1.H)
+            If MyTrassa Is Nothing Then Return h
+            If MyTrassa.Type_Otm = "низ" Then Return h - GetProjectRadius()
+            If MyTrassa.Type_Otm = "верх" Then Return h + GetProjectRadius()
+            Return h
+        End Function
+#End Region
+
+#Region "Lengths and slopes"
+        ''' <summary>Length along the route, m; fromPlan takes the plan line instead.</summary>
+        Public Function Dist(Optional ByVal fromPlan As Boolean = False) As Double
+            If fromPlan AndAlso AXE.PlanSegment IsNot Nothing Then Return AXE.PlanSegment.Len(Nothing)
+            Return AXE.base.x - AXE.x
+        End Function
+
+        ''' <summary>Length of the plan line, m (the length along the route without one).</summary>
+        <Browsable(False)> Public ReadOnly Property PlanLen As Double
+            Get
+                If AXE.PlanSegment IsNot Nothing AndAlso AXE.PlanSegment.base IsNot Nothing Then Return AXE.PlanSegment.Len(Nothing)
+                Return Dist()
+            End Get
+        End Property
+
+        ''' <summary>Length of the pipe itself, m: along the slope between the two elevations.</summary>
+        <Browsable(False)> Public ReadOnly Property Tech_Len As Double
+            Get
+                Dim dh As Double = AXE.base.H1.H - AXE.H1.H
+                Return Math.Sqrt(PlanLen ^ 2 + dh ^ 2)
+            End Get
+        End Property
+
+        ''' <summary>Slope, rise of the right end over the left one per metre; 0 on a zero length.</summary>
+        Public Function func_Uklon() As Double
+            Dim L As Double = Dist()
+            If L = 0 Then Return 0
+            Return (AXE.base.H1.H - AXE.H1.H) / L
+        End Function
+
+        ''' <summary>Slope of the channel floor.</summary>
+        Public Function Uklon_Kanal() As Double
+            Dim L As Double = Dist()
+            If L = 0 Then Return 0
+            Dim sec As psm_Universal_Sec = GetSecObj()
+            Return (GetOtmPolaKanala(True, sec) - GetOtmPolaKanala(False, sec)) / L
+        End Function
+#End Region
+
+#Region "Sections, channel and trench"
+        ''' <summary>Section at the start and at the end of the segment.</summary>
+        <Browsable(False)> Public Property prSecSt As psm_Universal_Sec
+        <Browsable(False)> Public Property prSecEn As psm_Universal_Sec
+
+        ''' <summary>The segment's section: the start one, else the end one, else the route's default.</summary>
+        Public Function GetSecObj() As psm_Universal_Sec
+            If prSecSt IsNot Nothing Then Return prSecSt
+            If prSecEn IsNot Nothing Then Return prSecEn
+            If MyTrassa IsNot Nothing Then Return MyTrassa.prdefSec
+            Return Nothing
+        End Function
+
+        ''' <summary>Channel floor offsets from the level that follows the pipe, m.</summary>
+        <Browsable(False)> Public Property DHLeft As Double
+        <Browsable(False)> Public Property DHRight As Double
+        ''' <summary>0: the channel follows the pipe; 1: independent; 2: frozen.</summary>
+        <Browsable(False)> Public Property K_FREEZE_ As Integer
+        <Browsable(False)> Public ReadOnly Property K_FREEZE_FULL As Boolean
+            Get
+                Return K_FREEZE_ = 2
+            End Get
+        End Property
+        ''' <summary>Copy of the pipe axis taken when the channel was unbound from the pipe.</summary>
+        <Browsable(False)> Public Property kanalAXE As piket
+        <Browsable(False)> Public Property KANAL_otm_LEFT As Otmetka
+        <Browsable(False)> Public Property KANAL_otm_RIGHT As Otmetka
+
+        ''' <summary>Channel floor elevation at the left or right end for the section sec.</summary>
+        Public Function GetOtmPolaKanala(ByVal right As Boolean, ByVal sec As psm_Universal_Sec) As Double
+            Dim a As piket = If(K_FREEZE_ <> 0 AndAlso kanalAXE IsNot Nothing, kanalAXE, AXE)
+            Dim fn As Double = 0
+            If sec IsNot Nothing Then fn = sec.Fniz / 1000
+            If right Then Return a.base.H1.H - fn - GetProjectRadius() + DHRight
+            Return a.H1.H - fn - GetProjectRadius() + DHLeft
+        End Function
+
+        ''' <summary>Floor elevation of the channel at the left or right end, as text.</summary>
+        Public Function Kanal_GetPol(ByVal right As Boolean) As String
+            Return StdVal_ToString(GetOtmPolaKanala(right, GetSecObj()), psm_Global.psm_Vars.F_PIK_PR)
+        End Function
+
+        ''' <summary>Concrete bed, mm: the segment's own, else the base of its section.</summary>
+        Public Function GetHBeton() As Integer
+            If Betonka > 0 Then Return Betonka
+            Dim sec As psm_Universal_Sec = GetSecObj()
+            If sec Is Nothing OrElse Not IsNumeric(sec.Osnovanie.h) Then Return 0
+            Return CInt(sec.Osnovanie.h)
+        End Function
+        ''' <summary>Gravel bed of the section's base, mm.</summary>
+        Public Function GetHGravel() As Integer
+            Dim sec As psm_Universal_Sec = GetSecObj()
+            If sec Is Nothing Then Return 0
+            Return sec.Osnovanie.hCh
+        End Function
+
+        ''' <summary>Bottom width of the trench, mm: as set, else from the section.</summary>
+        <Browsable(False)> Public ReadOnly Property trnW As Integer
+            Get
+                If pos_width_trashei <> 0 Then Return pos_width_trashei
+                Dim sec As psm_Universal_Sec = GetSecObj()
+                If sec Is Nothing Then Return 0
+                Dim w As Double = sec.GetKanW(0) + 2 * CDbl(sec.Osnovanie.w)
+                If sec.Log_AnyKanal Then w += 2 * CDbl(sec.GKanal.Kw)
+                Return CInt(w)
+            End Get
+        End Property
+
+        ''' <summary>Trench bottom at profile position x.</summary>
+        Public Function NizTrnByX(ByVal x As Double) As piket
+            Return functions.NizTrnByX(Me, x)
+        End Function
+
+        ''' <summary>From the pipe axis down to the trench bottom at the left end, m.</summary>
+        Public Function DH2() As Double
+            Return AXE.H1.H - functions.psm_GetNizTranshei(Me, False, False, False)
+        End Function
+
+        ''' <summary>Ground and sections at the right end of the segment are set from the next one.</summary>
+        <Browsable(False)> Public Property BLK_RED_ZEM As piket
+
+        ''' <summary>
+        ''' Vertical extent of the segment at profile position x (chainage times the route's x scale):
+        ''' H1 bottom, H2 top, of the pipe or, byConstruction, of the whole construction. Nothing
+        ''' outside the segment.
+        ''' </summary>
+        Public Function prHZone(ByVal x As Double, ByVal byConstruction As Boolean) As piket
+            If AXE Is Nothing OrElse AXE.base Is Nothing Then Return Nothing
+            Dim k As Double = 1
+            If MyTrassa IsNot Nothing AndAlso MyTrassa.ms IsNot Nothing AndAlso MyTrassa.ms.x <> 0 Then k = MyTrassa.ms.x
+            Dim xm As Double = x / k
+            If xm < AXE.x Or xm > AXE.base.x Then Return Nothing
+            Dim t As Double = 0
+            If AXE.base.x <> AXE.x Then t = (xm - AXE.x) / (AXE.base.x - AXE.x)
+            Dim lo1, lo2, hi1, hi2 As Double
+            If byConstruction Then
+                lo1 = functions.psm_GetNiz_Truba_Or_Kanal_Or_Kamera(Me, False, False)
+                lo2 = functions.psm_GetNiz_Truba_Or_Kanal_Or_Kamera(Me, True, False)
+                hi1 = functions.psm_GetVerhSeti(Me, False)
+                hi2 = functions.psm_GetVerhSeti(Me, True)
+            Else
+                Dim r As Double = GetProjectRadius()
+                lo1 = AXE.H1.H - r : lo2 = AXE.base.H1.H - r
+                hi1 = AXE.H1.H + r : hi2 = AXE.base.H1.H + r
+            End If
+            Return New piket(x, 0, New descrH(lo1 + (lo2 - lo1) * t, "не определен"), New descrH(hi1 + (hi2 - hi1) * t, "не определен"))
+        End Function
+#End Region
+
+#Region "Wells"
+        <Browsable(False)> Public Property dtColLeft As DataColdec
+        <Browsable(False)> Public Property dtColRight As DataColdec
+        <Browsable(False)> Public Property LColVis As Boolean
+        <Browsable(False)> Public Property RColVis As Boolean
+        ''' <summary>Ground chosen for the well at the left or right end; HErrVAl when none.</summary>
+        <Browsable(False)> Public Property L_SelectZemValForColodec As Double = psm_function_system.HErrVAl()
+        <Browsable(False)> Public Property R_SelectZemValForColodec As Double = psm_function_system.HErrVAl()
+        <Browsable(False)> Public Property IsLeft_Colodec_Change As Boolean
+        <Browsable(False)> Public Property IsRight_Colodec_Change As Boolean
+        ''' <summary>For a well entry of MyTrassa.cols: drawn or not.</summary>
+        <Browsable(False)> Public Property Visible As Boolean = True
+
+        Public Function IsColVis(ByVal right As Boolean) As Boolean
+            Return If(right, RColVis, LColVis)
+        End Function
+
+        ''' <summary>The well at the right end: the next segment's left well when there is one.</summary>
+        Public Function GetRightCol() As DataColdec
+            Dim n As Communic = GetNextTrb(1)
+            If n IsNot Nothing Then Return n.dtColLeft
+            Return dtColRight
+        End Function
+#End Region
+
+#Region "Attached objects"
+        <Browsable(False)> Public Property prFut As psmFutlar = New psmFutlar
+        <Browsable(False)> Public Property prOboyma As psmFutlar = New psmFutlar
+        <Browsable(False)> Public Property prEmk As psmEmkost = New psmEmkost
+        <Browsable(False)> Public Property TpIzo As TeploIzo
+        <Browsable(False)> Public Property Plita As Plit
+        <Browsable(False)> Public Property Troynic As Troinik_otvetvlenie
+
+        ' The owners below are not kept in XML, so the getters hand them this segment again.
+        <Browsable(False)> Public Property TrbControl As ControlTruba
+            Get
+                If _TrbControl Is Nothing Then _TrbControl = New ControlTruba(Me)
+                _TrbControl.SetMyObj(Me)
+                Return _TrbControl
+            End Get
+            Set(ByVal value As ControlTruba)
+                _TrbControl = value
+            End Set
+        End Property
+        Private _TrbControl As ControlTruba
+
+        <Browsable(False)> Public Property Kran As ControlTruba
+            Get
+                If _Kran Is Nothing Then _Kran = New ControlTruba(Me)
+                _Kran.SetMyObj(Me)
+                Return _Kran
+            End Get
+            Set(ByVal value As ControlTruba)
+                _Kran = value
+            End Set
+        End Property
+        Private _Kran As ControlTruba
+
+        <Browsable(False)> Public Property trb_Kran_PPU As Kran_PPU
+            Get
+                If _trb_Kran_PPU Is Nothing Then _trb_Kran_PPU = New Kran_PPU(Me)
+                _trb_Kran_PPU.SetMyObj(Me)
+                Return _trb_Kran_PPU
+            End Get
+            Set(ByVal value As Kran_PPU)
+                _trb_Kran_PPU = value
+            End Set
+        End Property
+        Private _trb_Kran_PPU As Kran_PPU
+
+        ''' <summary>Hydraulics of the segment for its current diameter.</summary>
+        <XmlIgnore(), Browsable(False)> Public ReadOnly Property qDef As Q_definition
+            Get
+                If _qDef Is Nothing Then _qDef = New Q_definition(Dia_project, Me)
+                _qDef.Dia = Dia_project
+                _qDef.EditObj = Me
+                Return _qDef
+            End Get
+        End Property
+        <NonSerialized()> Private _qDef As Q_definition
+#End Region
+
+#Region "Profile and crossings"
+        ''' <summary>Place of a crossing or a well on the profile: x, ground in y, its elevations in H1/H2.</summary>
+        <Browsable(False)> Public Property ProfPos As piket
+        ''' <summary>Crossing point in plan.</summary>
+        <Browsable(False)> Public Property CrossPlan As Point3d
+        ''' <summary>Crossing point on the plan line of the crossed network.</summary>
+        <Browsable(False)> Public Property CrossPik As piket
+        <Browsable(False)> Public Property offData As profil_per_offset
+        ''' <summary>Zone of the profiled pipe at the crossing: H1 bottom, H2 top.</summary>
+        <Browsable(False)> Public Property pH1H2 As piket
+        <Browsable(False)> Public Property autoFutlar As Boolean
+        <Browsable(False)> Public Property autofutlar_len As Double
+        <Browsable(False)> Public Property autoComment As String = ""
+        <Browsable(False)> Public Property FL_IS_REMOTE As Boolean
+        <Browsable(False)> Public Property Selected As Boolean
+        <Browsable(False)> Public Property isLock As Boolean
+        <Browsable(False)> Public Property CommAddProcess As Boolean
+        <Browsable(False)> Public Property IsDwnTp As Boolean
+        <Browsable(False)> Public Property Troynik_Left As Boolean
+        <Browsable(False)> Public Property Troynik_Right As Boolean
+        <Browsable(False)> Public Property typeOtm1 As String = ""
+        <Browsable(False)> Public Property typeOtm2 As String = ""
+
+        ''' <summary>Name of the crossing network as shown.</summary>
+        Public _FullName As String = ""
+        Public _specif As String = ""
+        ''' <summary>Depth of an existing network, m.</summary>
+        Public _Zal As Double
+
+        <DisplayName("Наименование"), Description("Наименование сети")>
+        Public Property Name As String
+            Get
+                Return _FullName
+            End Get
+            Set(ByVal value As String)
+                _FullName = value
+            End Set
+        End Property
+        <DisplayName("Характеристика"), Description("Характеристика сети (диаметры, количество)")>
+        Public Property Specif As String
+            Get
+                Return _specif
+            End Get
+            Set(ByVal value As String)
+                _specif = value
+            End Set
+        End Property
+        <DisplayName("Заложение, м."), Description("Глубина заложения сети, м.")>
+        Public Property Zal As Double
+            Get
+                Return _Zal
+            End Get
+            Set(ByVal value As Double)
+                _Zal = value
+            End Set
+        End Property
+
+        ''' <summary>Diameter of one pipe of the crossing, mm.</summary>
+        <Browsable(False)> Public Property Dia_peres As Integer
+        <DisplayName("Диаметры"), Description("Диаметры труб сети через запятую, мм.")>
+        Public Property DiaS_peres As String = ""
+        <Browsable(False)> Public Property Sec As New descrS
+        <Browsable(False)> Public Property GB As New Gabarit
+        <Browsable(False)> Public Property Shit As SemplGabarit
+        <Browsable(False)> Public Property KabelType As String = ""
+        <Browsable(False)> Public Property LibSec As String = ""
+        <Browsable(False)> Public Property EditPikets As Boolean
+        <Browsable(False)> Public Property CStatus As psm_constants.CStatus
+        ''' <summary>Casing diameters of an existing crossing, mm, comma separated.</summary>
+        <Browsable(False)> Public Property FDia As String = ""
+        ''' <summary>Offset of the casing centre from the axis, mm.</summary>
+        <Browsable(False)> Public Property FDY As Integer
+        <Browsable(False)> Public Property HKabelEditPiket As Boolean
+        <Browsable(False)> Public Property ZalMode As String = "от существующей земли"
+        <Browsable(False)> Public Property acadColor As Integer
+        <Browsable(False)> Public Property trbDist As Integer
+
+        ''' <summary>Largest diameter of the crossing, mm: of DiaS_peres, else Dia_peres.</summary>
+        <Browsable(False)> Public ReadOnly Property maxDia_peres As Integer
+            Get
+                Dim d As Integer = Dia_peres
+                For Each s As String In DiaS_peres.Split({","c, ";"c, " "c}, StringSplitOptions.RemoveEmptyEntries)
+                    If IsNumeric(s) Then d = Math.Max(d, CInt(_CDBL(s)))
+                Next
+                Return d
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Vertical extent of a crossing at its place, from ProfPos.H1: H1 bottom, H2 top. A pipe spans
+        ''' its diameter round the axis (byConstruction: the casing round its centre when wider), a
+        ''' channel rises from the axis, a duct block hangs below it, a box is centred on it.
+        ''' </summary>
+        Public Function ExHZone(ByVal byConstruction As Boolean) As piket
+            If ProfPos Is Nothing OrElse ProfPos.H1 Is Nothing Then Return Nothing
+            Dim h As Double = ProfPos.H1.H
+            Dim lo As Double = h, hi As Double = h
+            If isKanal Then
+                hi = h + _CDBL(GB.h) / 1000
+            ElseIf isTelph Then
+                lo = h - _CDBL(GB.h) / 1000
+            ElseIf isRect Then
+                lo = h - _CDBL(GB.h) / 2000 : hi = h + _CDBL(GB.h) / 2000
+            ElseIf isTruba Then
+                Dim d As Double = If(IsProject And Dia_peres > 0, Dia_peres, maxDia_peres)
+                lo = h - d / 2000 : hi = h + d / 2000
+                If byConstruction Then
+                    Dim f As Double = 0
+                    For Each s As String In FDia.Split({","c, ";"c, " "c}, StringSplitOptions.RemoveEmptyEntries)
+                        If IsNumeric(s) Then f = Math.Max(f, _CDBL(s))
+                    Next
+                    If prFut IsNot Nothing Then f = Math.Max(f, prFut.GetDF)
+                    If f > d Then
+                        Dim c As Double = h + FDY / 1000
+                        lo = Math.Min(lo, c - f / 2000) : hi = Math.Max(hi, c + f / 2000)
+                    End If
+                End If
+            End If
+            Return New piket(ProfPos.x, 0, New descrH(lo, "не определен"), New descrH(hi, "не определен"))
+        End Function
+
+        ''' <summary>
+        ''' Text written at a crossing on the profile: the casing note of an automatic casing mark,
+        ''' else the network name with its characteristic (withDia) and, for an existing network, its
+        ''' depth.
+        ''' </summary>
+        Public Function Profil_Comment(Optional ByVal withDia As Boolean = True, Optional ByVal trs As Trassa = Nothing) As String
+            If autoFutlar Then Return autoComment
+            Dim s As String = _FullName
+            If IsProject AndAlso MyTrassa IsNot Nothing AndAlso s = "" Then s = MyTrassa.TypeComm
+            If withDia AndAlso _specif <> "" Then s = (s & " " & _specif).Trim
+            If Not IsProject AndAlso _Zal <> 0 Then s &= " (заложение " & Format(_Zal, "0.00") & " м)"
+            Return s
+        End Function
+#End Region
+
+#Region "Copy and XML"
+        ''' <summary>A separate segment with copies of its lines; attached objects stay shared.</summary>
+        Public Function Copy() As Communic
+            Dim c As Communic = CType(MemberwiseClone(), Communic)
+            If AXE IsNot Nothing Then c.AXE = AXE.Copy(False)
+            If kanalAXE IsNot Nothing Then c.kanalAXE = kanalAXE.Copy(False)
+            If ProfPos IsNot Nothing Then c.ProfPos = ProfPos.Copy(False)
+            If CrossPik IsNot Nothing Then c.CrossPik = CrossPik.Copy(False)
+            If BLK_RED_ZEM IsNot Nothing Then c.BLK_RED_ZEM = BLK_RED_ZEM.Copy(False)
+            c.dists = New List(Of Integer)(dists)
+            c._qDef = Nothing
+            Return c
+        End Function
+
+        Public Function XmlToString() As String
+            Dim ser As New XmlSerializer(GetType(Communic))
+            Dim sw_ As New IO.StringWriter(New Text.StringBuilder, Globalization.CultureInfo.InvariantCulture)
+            ser.Serialize(sw_, Me)
+            Return sw_.ToString
+        End Function
+#End Region
+
+    End Class
+End Namespace
