@@ -13,6 +13,7 @@ Public Module psm_acad_Global
     Public ObjAcfNet As Object = psm_External_function.Load_Class(File_psm_ac_dll, "psm_ac.acad_function_net")
     Public ObjAcfPPU As Object = psm_External_function.Load_Class(File_psm_ac_dll, "psm_ac.acad_ppu_function")
     Public ObjAcCmd As Object = psm_External_function.Load_Class(File_psm_ac_dll, "psm_ac.psm_Cmd.psm_commads")
+    Public ObjExec As Object = psm_External_function.Load_Class(File_psm_ac_dll, "psm_ac.acad_function_outprofil")
     Public File_intf As String = sys_GetAppPathWork(False) & "\psm_intf.dll"
     Public File_act As String = sys_GetAppPathWork(False) & "\syderia.dll"
     ''' <summary>

@@ -251,7 +251,7 @@ Public Class psm_sys
         End Try
     End Function
     <Serializable()> _
-    Public Class psm_point2d
+    Private Class psm_point2d
         Private px As Double
         Private py As Double
         Public mode As Boolean
@@ -293,7 +293,7 @@ Public Class psm_sys
         End Sub
     End Class
     <Serializable()> _
-    Public Class psmPoint3d : Inherits psm_point2d
+    Private Class psmPoint3d : Inherits psm_point2d
         Private _z As Double
         Public Sub New()
 
@@ -316,7 +316,7 @@ Public Class psm_sys
         End Function
     End Class
     <Serializable()> _
-    Public Class Dict
+    Private Class Dict
         Private _Key As String
         Private _Value As String
         Public Property Key() As String
@@ -344,7 +344,7 @@ Public Class psm_sys
         End Sub
     End Class
     <Serializable()> _
-    Public Class Dicts : Inherits List(Of String)
+    Private Class Dicts : Inherits List(Of String)
         Private _unic As Boolean
         Private _none As Boolean
         Public Function getDict(ByVal index As Integer) As Dict

@@ -65,6 +65,12 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public TransactionManager TransactionManager => Database.TransactionManager;
         internal Document(Database db, string name) { Database = db; Name = name; Editor = new Editor(this); }
         public DocumentLock LockDocument() => new DocumentLock();
+        /// <summary>Closes the document without saving; another one becomes active (a new one if none is left).</summary>
+        public void CloseAndDiscard()
+        {
+            Core.Application.DocumentManager.Close(this);
+            if (Core.Application.DocumentManager.MdiActiveDocument == null) Core.Application.DocumentManager.Add(null);
+        }
         /// <summary>The document's database (null once the document is closed).</summary>
         public Database TryGetDatabase() => Core.Application.DocumentManager.docs.Contains(this) ? Database : null;
         /// <summary>Queued: the host runs the string after the current command returns.</summary>

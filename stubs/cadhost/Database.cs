@@ -9,7 +9,7 @@ using Exception = Autodesk.AutoCAD.Runtime.Exception;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public enum OpenMode { ForRead = 0, ForWrite = 1, ForNotify = 2 }
+    public enum OpenMode { ForRead = 0, ForWrite = 1 }
 
     public struct Handle
     {
@@ -77,7 +77,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId Id => ObjectId;
         public Handle Handle => new Handle(handle);
         public Database Database => db;
-        public ObjectId OwnerId => ownerId;
         public bool IsErased => erased;
         public bool IsWriteEnabled => db == null || openMode != OpenMode.ForRead;
         /// <summary>Throws the host's NotOpenForWrite when a database-resident object open for read is changed.</summary>
@@ -193,12 +192,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
     /// <summary>Parts of an object's state that are copied with it.</summary>
     internal interface ICopyable { object Copy(); }
 
-    public class IdMapping : IDisposable, IEnumerable<IdPair>
+    /// <summary>Source ids and the ids of their copies, from WblockCloneObjects.</summary>
+    public class IdMapping : IDisposable
     {
         internal readonly List<IdPair> pairs = new List<IdPair>();
-        public IdPair this[ObjectId key] => pairs.First(p => p.Key == key);
-        public IEnumerator<IdPair> GetEnumerator() => pairs.GetEnumerator();
-        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
+        public IdPair this[ObjectId key] => pairs.FirstOrDefault(p => p.Key == key) is var p && !p.Key.IsNull ? p : throw new Exception(ErrorStatus.KeyNotFound);
         public void Dispose() { }
     }
 
@@ -206,10 +204,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         public ObjectId Key { get; }
         public ObjectId Value { get; }
-        internal IdPair(ObjectId k, ObjectId v) { Key = k; Value = v; }
+        internal IdPair(ObjectId key, ObjectId value) { Key = key; Value = value; }
     }
 
-    public enum DuplicateRecordCloning { NotApplicable = 0, Ignore = 1, Replace = 2, Xref = 3, MangleName = 4, UnmangleName = 5 }
+    public enum DuplicateRecordCloning { Ignore = 1, Replace = 2 }
 
     public class Transaction : DisposableWrapper
     {
@@ -219,7 +217,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         // objects opened here with their open mode before; state copies of objects first opened for write here
         readonly Dictionary<DBObject, OpenMode?> opened = new Dictionary<DBObject, OpenMode?>();
         internal readonly Dictionary<DBObject, DBObject> saved = new Dictionary<DBObject, DBObject>();
-        internal readonly List<DBObject> created = new List<DBObject>();
+        internal readonly HashSet<DBObject> created = new HashSet<DBObject>();
 
         internal Transaction(TransactionManager tm, Transaction parent) { this.tm = tm; this.parent = parent; }
 
@@ -265,7 +263,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (commit && parent != null)
             {
                 foreach (var kv in saved) if (!parent.saved.ContainsKey(kv.Key)) parent.saved[kv.Key] = kv.Value;
-                parent.created.AddRange(created);
+                parent.created.UnionWith(created);
             }
             if (!commit)
             {
@@ -283,8 +281,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal readonly Database db;
         readonly List<Transaction> stack = new List<Transaction>();
         internal TransactionManager(Database db) { this.db = db; }
-        public Transaction TopTransaction => stack.Count == 0 ? null : stack[stack.Count - 1];
-        public int NumberOfActiveTransactions => stack.Count;
+        internal Transaction TopTransaction => stack.Count == 0 ? null : stack[stack.Count - 1];
         /// <summary>A transaction started inside an open one commits into it.</summary>
         public Transaction StartTransaction()
         {

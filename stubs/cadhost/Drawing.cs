@@ -7,9 +7,9 @@ using Exception = Autodesk.AutoCAD.Runtime.Exception;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public enum FileOpenMode { OpenForReadAndReadShare = 1, OpenForReadAndWriteNoShare = 2, OpenForReadAndAllShare = 3, OpenTryForReadShare = 4 }
-    public enum DwgVersion { AC1014 = 21, AC1015 = 23, AC1027 = 31, AC1032 = 33, Current = 33, MC0To0 = 0 }
-    public enum FindFileHint { Default = 0, FontFile, CompiledShapeFile, TrueTypeFontFile, EmbeddedImageFile, XRefDrawing, PatternFile, ArxApplication, FontMapFile, UnderlayFile }
+    public enum FileOpenMode { OpenForReadAndAllShare = 3 }
+    public enum DwgVersion { AC1014 = 21, AC1015 = 23, AC1027 = 31, AC1032 = 33, Current = 33 }
+    public enum FindFileHint { Default = 0, CompiledShapeFile = 2 }
 
     /// <summary>A drawing: objects by handle, the symbol tables and the named-objects dictionary.</summary>
     public partial class Database : IDisposable
@@ -27,6 +27,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId MLeaderStyleDictionaryId => Nod.GetAt("ACAD_MLEADERSTYLE");
         public string Filename { get; internal set; } = "";
 
+        public Database() : this(true, false) { }
         public Database(bool buildDefaultDrawing, bool noDocument)
         {
             TransactionManager = new TransactionManager(this);
@@ -68,13 +69,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal ObjectId Add(DBObject o, DBObject owner)
         {
             if (o.db != null) throw new Exception(ErrorStatus.InvalidInput, "already in a database");
+            if (RegAppTableId.Obj is RegAppTable apps)
+                foreach (var tv in o.xdata)
+                    if (tv.TypeCode == (short)DxfCode.ExtendedDataRegAppName && !apps.Has((string)tv.Value)) throw new Exception(ErrorStatus.RegappIdNotFound, (string)tv.Value);
             if (o.handle == 0 || objects.ContainsKey(o.handle)) o.handle = nextHandle;
             nextHandle = Math.Max(nextHandle, o.handle + 1);
             o.db = this;
             o.ownerId = owner == null ? ObjectId.Null : owner.ObjectId;
             objects[o.handle] = o;
             TransactionManager.TopTransaction?.Created(o);
-            if (o.xdata.Count > 0) { var x = o.XData; o.xdata.Clear(); o.XData = x; }
             o.OnAdded();
             return o.ObjectId;
         }

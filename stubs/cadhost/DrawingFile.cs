@@ -230,19 +230,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
             var target = id.Obj.db;
             foreach (var src in identifiers)
             {
-                ObjectId copy;
                 if (id.Obj is SymbolTable table && src.Obj is SymbolTableRecord rec)
                 {
-                    copy = table.Find(rec.Name);
+                    var copy = table.Find(rec.Name);
                     if (copy.IsNull) copy = target.Record(table, rec);
                     else if (cloning == DuplicateRecordCloning.Replace && rec is BlockTableRecord sb && copy.Obj is BlockTableRecord tb)
                     {
                         foreach (var e in tb.Entities.ToList()) e.MarkErased();
                         foreach (var e in sb.Entities) tb.AppendEntity((Entity)target.CopyFrom(e));
                     }
+                    mapping.pairs.Add(new IdPair(src, copy));
                 }
-                else copy = ((BlockTableRecord)id.Obj).AppendEntity((Entity)target.CopyFrom((Entity)src.Obj));
-                mapping.pairs.Add(new IdPair(src, copy));
+                else mapping.pairs.Add(new IdPair(src, ((BlockTableRecord)id.Obj).AppendEntity((Entity)target.CopyFrom((Entity)src.Obj))));
             }
         }
 

@@ -13,21 +13,20 @@ namespace Autodesk.AutoCAD.EditorInput
 {
     public enum PromptStatus { OK = 5100, None = 5000, Cancel = -5002, Error = -5001, Keyword = -5005, Other = 5028 }
 
-    public class Keyword
+    internal class Keyword
     {
         public string GlobalName { get; }
         public string LocalName { get; }
         internal Keyword(string g, string l) { GlobalName = g; LocalName = l; }
     }
 
-    public class KeywordCollection : IEnumerable
+    public class KeywordCollection
     {
         readonly List<Keyword> list = new List<Keyword>();
         public string Default { get; set; }
         public void Add(string globalName) => Add(globalName, globalName);
         public void Add(string globalName, string localName) => list.Add(new Keyword(globalName, localName));
         public void Add(string globalName, string localName, string displayName) => Add(globalName, localName);
-        public IEnumerator GetEnumerator() => list.GetEnumerator();
         /// <summary>The keyword an answer names (whole or as a prefix of its local or global name), or null.</summary>
         internal string Match(string answer)
         {
@@ -58,11 +57,7 @@ namespace Autodesk.AutoCAD.EditorInput
     }
     public class PromptEntityOptions : PromptOptions
     {
-        internal string reject = "";
-        internal readonly List<(Type, bool)> allowed = new List<(Type, bool)>();
         public PromptEntityOptions(string message) : base(message) { }
-        public void SetRejectMessage(string message) => reject = message;
-        public void AddAllowedClass(Type type, bool match) => allowed.Add((type, match));
     }
     public class PromptSelectionOptions : PromptOptions
     {
@@ -89,8 +84,7 @@ namespace Autodesk.AutoCAD.EditorInput
     public class PromptEntityResult : PromptResult
     {
         public ObjectId ObjectId { get; }
-        public Point3d PickedPoint { get; }
-        internal PromptEntityResult(PromptStatus s, string str, ObjectId id, Point3d p) : base(s, str) { ObjectId = id; PickedPoint = p; }
+        internal PromptEntityResult(PromptStatus s, string str, ObjectId id) : base(s, str) { ObjectId = id; }
     }
     public class PromptSelectionResult : PromptResult
     {
@@ -229,23 +223,18 @@ namespace Autodesk.AutoCAD.EditorInput
             }
         }
 
-        /// <summary>An answer "handle" or "handle x,y[,z]" (the picked point; else a point of the entity).</summary>
+        /// <summary>An answer names the entity by its hex handle.</summary>
         public PromptEntityResult GetEntity(string message) => GetEntity(new PromptEntityOptions(message));
         public PromptEntityResult GetEntity(PromptEntityOptions options)
         {
             while (true)
             {
                 var a = Ask(options);
-                var r = Common(options, a, (s, k) => new PromptEntityResult(s, k, ObjectId.Null, default(Point3d)));
+                var r = Common(options, a, (s, k) => new PromptEntityResult(s, k, ObjectId.Null));
                 if (r != null) return r;
-                var parts = a.Trim().Split(new[] { ' ' }, 2, StringSplitOptions.RemoveEmptyEntries);
-                var id = Find(parts[0]);
-                if (id.IsNull || !(id.Obj is Entity e)) { WriteMessage("\nNothing selected.\n"); continue; }
-                if (options.allowed.Count > 0 && !options.allowed.Any(t => t.Item2 ? e.GetType() == t.Item1 : t.Item1.IsInstanceOfType(e)))
-                { WriteMessage(options.reject); continue; }
-                Point3d p;
-                if (parts.Length < 2 || !TryPoint(parts[1], out p)) p = e.GeometricExtents.MinPoint;
-                return new PromptEntityResult(PromptStatus.OK, null, id, p);
+                var id = Find(a.Trim());
+                if (!id.IsNull && id.Obj is Entity) return new PromptEntityResult(PromptStatus.OK, null, id);
+                WriteMessage("\nNothing selected.\n");
             }
         }
 

@@ -12,7 +12,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public enum LineWeight
     {
         ByLayer = -1, ByBlock = -2, ByLineWeight = -3,
-        LineWeight000 = 0, LineWeight015 = 15, LineWeight025 = 25, LineWeight030 = 30, LineWeight040 = 40, LineWeight050 = 50, LineWeight070 = 70,
+        LineWeight015 = 15, LineWeight025 = 25, LineWeight030 = 30, LineWeight040 = 40, LineWeight050 = 50, LineWeight070 = 70,
     }
 
     public enum Intersect { OnBothOperands = 0, ExtendThis = 1, ExtendArgument = 2, ExtendBoth = 3 }
@@ -22,12 +22,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Point3d MinPoint { get; private set; }
         public Point3d MaxPoint { get; private set; }
         public Extents3d(Point3d min, Point3d max) { MinPoint = min; MaxPoint = max; }
-        public void AddPoint(Point3d p)
+        internal void AddPoint(Point3d p)
         {
             MinPoint = new Point3d(Math.Min(MinPoint.X, p.X), Math.Min(MinPoint.Y, p.Y), Math.Min(MinPoint.Z, p.Z));
             MaxPoint = new Point3d(Math.Max(MaxPoint.X, p.X), Math.Max(MaxPoint.Y, p.Y), Math.Max(MaxPoint.Z, p.Z));
         }
-        public void AddExtents(Extents3d e) { AddPoint(e.MinPoint); AddPoint(e.MaxPoint); }
         internal static Extents3d Of(IEnumerable<Point3d> pts)
         {
             var l = pts.ToList();
@@ -64,7 +63,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public LineWeight LineWeight { get => lineWeight; set { W(); lineWeight = value; } }
         public Transparency Transparency { get => transparency; set { W(); transparency = value; } }
         public bool Visible { get => visible; set { W(); visible = value; } }
-        public ObjectId BlockId => OwnerId;
+        public ObjectId BlockId => ownerId;
         internal void CopyProps(Entity e) { layer = e.layer; color = e.color; linetype = e.linetype; lineWeight = e.lineWeight; }
 
         /// <summary>Current layer and by-layer properties of the (working) database.</summary>
@@ -133,8 +132,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public double Area => Math.Abs(CurveMath.SignedArea(Segs()) + (Closed ? 0 : ClosingArea()));
         double ClosingArea() { var s = Segs(); return (s.Last().B.X * s[0].A.Y - s[0].A.X * s.Last().B.Y) / 2; }
 
-        // parameter <-> (segment, position): the default is one unit of parameter per segment
-        internal virtual double ParamOf(int seg, double t) => seg + t;
+        /// <summary>Segment and position of a parameter: by default one unit of parameter per segment.</summary>
         internal virtual (int, double) SegOf(double param)
         {
             int n = Segs().Count, i = Math.Max(0, Math.Min(n - 1, (int)Math.Floor(param)));
@@ -169,22 +167,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             var (i, t, _) = CurveMath.Nearest(s, point, Extendable);
             return Derivative(i, t);
         }
-        public Vector3d GetFirstDerivative(double value)
-        {
-            var (i, t) = SegOf(value);
-            return Derivative(i, t);
-        }
         internal virtual Vector3d Derivative(int i, double t) => Segs()[i].Tangent(t);
-        public double GetParameterAtPoint(Point3d point)
-        {
-            var s = Segs();
-            var (i, t, d) = CurveMath.Nearest(s, point, false);
-            if (d > 1e-6) throw new Exception(ErrorStatus.InvalidInput, "point is not on the curve");
-            return ParamOf(i, t);
-        }
-        public Point3d GetPointAtParameter(double value) { var (i, t) = SegOf(value); return Segs()[i].At(t); }
-        public double GetDistanceAtParameter(double value) { var (i, t) = SegOf(value); return CurveMath.DistTo(Segs(), i, t); }
-        public double GetParameterAtDistance(double dist) { var (i, t) = CurveMath.AtDist(Segs(), dist); return ParamOf(i, t); }
 
         /// <summary>Curves at the given distance, to the right of the curve's direction for a positive distance.</summary>
         public virtual DBObjectCollection GetOffsetCurves(double offsetDist)
@@ -244,12 +227,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Vector3d Delta => end - start;
         internal override IList<Seg> Segs() => new[] { new Seg(start, end, 0) };
         internal override bool Extendable => true;
-        internal override double ParamOf(int seg, double t) => t * Length;
         internal override (int, double) SegOf(double param) => (0, Length == 0 ? 0 : param / Length);
         public override double EndParam => Length;
         internal override Vector3d Derivative(int i, double t) => (end - start).GetNormal();
         internal override void Transform(Matrix3d m) { start = m.Apply(start); end = m.Apply(end); }
-        internal override IEnumerable<Entity> ExplodeParts() => new Entity[] { (Entity)Clone() };
         internal override Curve FromSegs(List<Seg> segs, bool closed)
         {
             if (segs.Count != 1 || segs[0].IsArc) return base.FromSegs(segs, closed);
@@ -267,14 +248,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public double Radius { get => radius; set { W(); radius = value; } }
         public Vector3d Normal { get => normal; set { W(); normal = value; } }
         public double Diameter { get => 2 * radius; set { W(); radius = value / 2; } }
-        public double Circumference => 2 * Math.PI * radius;
         public override bool Closed => true;
         internal override IList<Seg> Segs()
         {
             Point3d a = center + new Vector3d(radius, 0, 0), b = center - new Vector3d(radius, 0, 0);
             return new[] { new Seg(a, b, 1), new Seg(b, a, 1) };
         }
-        internal override double ParamOf(int seg, double t) => (seg + t) * Math.PI;
         internal override (int, double) SegOf(double param) { double u = CurveMath.Norm(param) / Math.PI; int i = Math.Min(1, (int)u); return (i, u - i); }
         public override double EndParam => 2 * Math.PI;
         internal override Vector3d Derivative(int i, double t) => Segs()[i].Tangent(t) / Math.PI;
@@ -287,6 +266,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override string DxfName => "CIRCLE";
     }
 
+    /// <summary>An arc counterclockwise about its normal from StartAngle to EndAngle. Angles are measured in the
+    /// normal's plane from its X axis: the world X axis for +Z, the reversed one for -Z (other normals are taken as +Z).</summary>
     public class Arc : Curve
     {
         Point3d center; double radius, startAngle, endAngle; Vector3d normal = Vector3d.ZAxis;
@@ -298,59 +279,57 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Vector3d Normal { get => normal; set { W(); normal = value; } }
         public double StartAngle { get => CurveMath.Norm(startAngle); set { W(); startAngle = value; } }
         public double EndAngle { get => CurveMath.Norm(endAngle); set { W(); endAngle = value; } }
-        /// <summary>Counterclockwise sweep from StartAngle to EndAngle, in (0, 2pi].</summary>
-        public double TotalAngle { get { double s = CurveMath.Norm(endAngle - startAngle); return s < 1e-12 ? 2 * Math.PI : s; } }
+        /// <summary>Sweep from StartAngle to EndAngle, in (0, 2pi].</summary>
+        internal double TotalAngle { get { double s = CurveMath.Norm(endAngle - startAngle); return s < 1e-12 ? 2 * Math.PI : s; } }
         public double Length => radius * TotalAngle;
+        bool Down => normal.Z < 0;
+        Point3d At(double a) => new Point3d(center.X + radius * Math.Cos(a) * (Down ? -1 : 1), center.Y + radius * Math.Sin(a), center.Z);
+        double AngleOf(Point3d p) => Math.Atan2(p.Y - center.Y, (p.X - center.X) * (Down ? -1 : 1));
         internal override IList<Seg> Segs()
         {
-            Point3d At(double a) => new Point3d(center.X + radius * Math.Cos(a), center.Y + radius * Math.Sin(a), center.Z);
-            double sw = TotalAngle;
-            if (sw <= Math.PI + 1e-12) return new[] { new Seg(At(startAngle), At(startAngle + sw), CurveMath.BulgeOf(sw)) };
-            return new[] { new Seg(At(startAngle), At(startAngle + sw / 2), CurveMath.BulgeOf(sw / 2)), new Seg(At(startAngle + sw / 2), At(startAngle + sw), CurveMath.BulgeOf(sw / 2)) };
+            double sw = TotalAngle, k = Down ? -1 : 1;
+            if (sw <= Math.PI + 1e-12) return new[] { new Seg(At(startAngle), At(startAngle + sw), k * CurveMath.BulgeOf(sw)) };
+            return new[] { new Seg(At(startAngle), At(startAngle + sw / 2), k * CurveMath.BulgeOf(sw / 2)), new Seg(At(startAngle + sw / 2), At(startAngle + sw), k * CurveMath.BulgeOf(sw / 2)) };
         }
         internal override bool Extendable => true;
-        internal override double ParamOf(int seg, double t) => StartAngle + TotalAngle * (seg + t) / Segs().Count;
         internal override (int, double) SegOf(double param)
         {
             int n = Segs().Count; double u = CurveMath.Norm(param - StartAngle) / TotalAngle * n;
+            if (u < 1e-9 && Math.Abs(param - EndParam) < 1e-9) u = n;
             int i = Math.Max(0, Math.Min(n - 1, (int)u));
             return (i, u - i);
         }
         public override double StartParam => StartAngle;
         public override double EndParam => StartAngle + TotalAngle;
-        internal override Vector3d Derivative(int i, double t) => Segs()[i].Tangent(t) * (Segs().Count / TotalAngle);
         internal override void Transform(Matrix3d m)
         {
             Point3d s = m.Apply(StartPoint), e = m.Apply(EndPoint);
             center = m.Apply(center); radius *= m.ScaleFactor;
-            if (m.Mirrors) { var t = s; s = e; e = t; }
-            startAngle = Math.Atan2(s.Y - center.Y, s.X - center.X);
-            endAngle = Math.Atan2(e.Y - center.Y, e.X - center.X);
+            if (m.Mirrors) normal = -normal;
+            startAngle = AngleOf(s); endAngle = AngleOf(e);
         }
-        internal override IEnumerable<Entity> ExplodeParts() => new Entity[] { (Entity)Clone() };
         internal override Curve FromSegs(List<Seg> segs, bool closed)
         {
             var a = Join(segs); if (a == null) return base.FromSegs(segs, closed);
             a.CopyProps(this); return a;
         }
-        /// <summary>An arc from arc segments of one circle (counterclockwise), or null.</summary>
+        /// <summary>An arc from arc segments of one circle turning the same way, or null.</summary>
         internal static Arc Join(List<Seg> segs)
         {
-            if (segs.Count == 0 || segs.Any(s => !s.IsArc || s.Bulge < 0)) return null;
-            var c = segs[0].Center; double r = segs[0].Radius;
-            return new Arc(c, r, Math.Atan2(segs[0].A.Y - c.Y, segs[0].A.X - c.X), Math.Atan2(segs.Last().B.Y - c.Y, segs.Last().B.X - c.X));
+            if (segs.Count == 0 || segs.Any(s => !s.IsArc || Math.Sign(s.Bulge) != Math.Sign(segs[0].Bulge))) return null;
+            var a = new Arc(segs[0].Center, segs[0].Bulge > 0 ? Vector3d.ZAxis : -Vector3d.ZAxis, segs[0].Radius, 0, 0);
+            a.startAngle = a.AngleOf(segs[0].A); a.endAngle = a.AngleOf(segs.Last().B);
+            return a;
         }
         internal override string DxfName => "ARC";
     }
-
-    public enum SegmentType { Line = 0, Arc = 1, Coincident = 2, Point = 3, Empty = 4 }
 
     /// <summary>Lightweight polyline: 2D vertices with bulges and widths at an elevation.</summary>
     public class Polyline : Curve
     {
         internal struct Vertex { public Point2d P; public double Bulge, StartWidth, EndWidth; }
         internal List<Vertex> verts = new List<Vertex>();
-        bool closed; double elevation, constantWidth; Vector3d normal = Vector3d.ZAxis;
+        bool closed; double elevation; Vector3d normal = Vector3d.ZAxis;
 
         public Polyline() { }
         public Polyline(int vertices) { }
@@ -358,7 +337,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public override bool Closed { get => closed; set { W(); closed = value; } }
         public double Elevation { get => elevation; set { W(); elevation = value; } }
         public Vector3d Normal { get => normal; set { W(); normal = value; } }
-        public double ConstantWidth { get => constantWidth; set { W(); constantWidth = value; for (int i = 0; i < verts.Count; i++) { var v = verts[i]; v.StartWidth = v.EndWidth = value; verts[i] = v; } } }
         public double Length => CurveMath.Length(Segs());
 
         Vertex V(int i) => i >= 0 && i < verts.Count ? verts[i] : throw new Exception(ErrorStatus.InvalidIndex);
@@ -374,8 +352,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void SetPointAt(int index, Point2d pt) { W(); var v = V(index); v.P = pt; verts[index] = v; }
         public double GetBulgeAt(int index) => V(index).Bulge;
         public void SetBulgeAt(int index, double bulge) { W(); var v = V(index); v.Bulge = bulge; verts[index] = v; }
-        public double GetStartWidthAt(int index) => V(index).StartWidth;
-        public double GetEndWidthAt(int index) => V(index).EndWidth;
         public void SetStartWidthAt(int index, double w) { W(); var v = V(index); v.StartWidth = w; verts[index] = v; }
         public void SetEndWidthAt(int index, double w) { W(); var v = V(index); v.EndWidth = w; verts[index] = v; }
 
@@ -396,14 +372,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return r;
         }
         public override double EndParam => closed ? verts.Count : verts.Count - 1;
-        public SegmentType GetSegmentType(int index)
-        {
-            if (index < 0 || index >= verts.Count) return SegmentType.Empty;
-            if (!closed && index == verts.Count - 1) return SegmentType.Point;
-            var s = SegAt(index);
-            if (s.A.DistanceTo(s.B) < 1e-12) return SegmentType.Coincident;
-            return s.IsArc ? SegmentType.Arc : SegmentType.Line;
-        }
         public LineSegment2d GetLineSegment2dAt(int index)
         {
             var s = SegAt(index);

@@ -17,8 +17,6 @@ namespace Autodesk.AutoCAD.Geometry
         public double[] ToArray() => new[] { X, Y, Z };
         public Point3d TransformBy(Matrix3d m) => m.Apply(this);
         public bool IsEqualTo(Point3d p) => DistanceTo(p) < 1e-10;
-        public bool IsEqualTo(Point3d p, Tolerance t) => DistanceTo(p) <= t.EqualPoint;
-        public Point2d Convert2d(Plane pl) { var v = this - pl.PointOnPlane; return new Point2d(v.DotProduct(pl.U), v.DotProduct(pl.V)); }
         public Point3d Project(Plane pl, Vector3d dir)
         {
             double d = dir.DotProduct(pl.Normal);
@@ -68,7 +66,7 @@ namespace Autodesk.AutoCAD.Geometry
         public static Vector3d YAxis => new Vector3d(0, 1, 0);
         public static Vector3d ZAxis => new Vector3d(0, 0, 1);
         public double Length => Math.Sqrt(X * X + Y * Y + Z * Z);
-        public Vector3d GetNormal() { double l = Length; return l == 0 ? this : this / l; }
+        internal Vector3d GetNormal() { double l = Length; return l == 0 ? this : this / l; }
         public double DotProduct(Vector3d v) => X * v.X + Y * v.Y + Z * v.Z;
         public Vector3d CrossProduct(Vector3d v) => new Vector3d(Y * v.Z - Z * v.Y, Z * v.X - X * v.Z, X * v.Y - Y * v.X);
         public Vector3d GetPerpendicularVector()
@@ -78,7 +76,6 @@ namespace Autodesk.AutoCAD.Geometry
         }
         public Vector3d RotateBy(double angle, Vector3d axis) => Matrix3d.Rotation(angle, axis, Point3d.Origin).Apply(this);
         public Vector3d TransformBy(Matrix3d m) => m.Apply(this);
-        public double GetAngleTo(Vector3d v) => Math.Acos(Math.Max(-1, Math.Min(1, GetNormal().DotProduct(v.GetNormal()))));
         /// <summary>Angle of the vector projected onto the plane, measured from the plane's U axis counterclockwise.</summary>
         public double AngleOnPlane(Plane pl)
         {
@@ -99,12 +96,6 @@ namespace Autodesk.AutoCAD.Geometry
         public double X, Y, Z;
         public Scale3d(double s) { X = Y = Z = s; }
         public Scale3d(double x, double y, double z) { X = x; Y = y; Z = z; }
-    }
-
-    public struct Tolerance
-    {
-        public double EqualPoint, EqualVector;
-        public Tolerance(double equalVector, double equalPoint) { EqualVector = equalVector; EqualPoint = equalPoint; }
     }
 
     /// <summary>Affine transform held as a 4x4 matrix acting on column vectors.</summary>
@@ -141,27 +132,6 @@ namespace Autodesk.AutoCAD.Geometry
                     for (int k = 0; k < 4; k++) m[r * 4 + c] += a[r, k] * b[k, c];
             return new Matrix3d { M = m };
         }
-        public Matrix3d PostMultiplyBy(Matrix3d b) => this * b;
-        public Matrix3d PreMultiplyBy(Matrix3d b) => b * this;
-        public Matrix3d Inverse()
-        {
-            // Gauss-Jordan on the 4x4
-            var a = new double[4, 8];
-            for (int r = 0; r < 4; r++) { for (int c = 0; c < 4; c++) a[r, c] = this[r, c]; a[r, r + 4] = 1; }
-            for (int c = 0; c < 4; c++)
-            {
-                int p = c;
-                for (int r = c + 1; r < 4; r++) if (Math.Abs(a[r, c]) > Math.Abs(a[p, c])) p = r;
-                for (int k = 0; k < 8; k++) { var t = a[c, k]; a[c, k] = a[p, k]; a[p, k] = t; }
-                double d = a[c, c];
-                for (int k = 0; k < 8; k++) a[c, k] /= d;
-                for (int r = 0; r < 4; r++)
-                    if (r != c) { double f = a[r, c]; for (int k = 0; k < 8; k++) a[r, k] -= f * a[c, k]; }
-            }
-            var m = new double[16];
-            for (int r = 0; r < 4; r++) for (int c = 0; c < 4; c++) m[r * 4 + c] = a[r, c + 4];
-            return new Matrix3d { M = m };
-        }
         internal Point3d Apply(Point3d p) => new Point3d(
             this[0, 0] * p.X + this[0, 1] * p.Y + this[0, 2] * p.Z + this[0, 3],
             this[1, 0] * p.X + this[1, 1] * p.Y + this[1, 2] * p.Z + this[1, 3],
@@ -187,7 +157,7 @@ namespace Autodesk.AutoCAD.Geometry
 
     public class Plane : IDisposable
     {
-        public Point3d PointOnPlane { get; }
+        internal Point3d PointOnPlane { get; }
         public Vector3d Normal { get; }
         internal Vector3d U => Math.Abs(Normal.Z - 1) < 1e-12 ? Vector3d.XAxis : Normal.GetPerpendicularVector();
         internal Vector3d V => Normal.GetNormal().CrossProduct(U);
@@ -239,7 +209,7 @@ namespace Autodesk.AutoCAD.Geometry
         public double Radius { get; }
         public double StartAngle { get; }
         public double EndAngle { get; }
-        public bool IsClockWise { get; }
+        internal bool IsClockWise { get; }
         internal CircularArc2d(Point2d c, double r, double a0, double a1, bool cw) { Center = c; Radius = r; StartAngle = a0; EndAngle = a1; IsClockWise = cw; }
         internal override Point2d At(double t)
         {

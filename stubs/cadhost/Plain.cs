@@ -37,7 +37,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
     }
 
-    public enum SweepOptionsAlignOption { NoAlignment = 0, AlignSweepEntityToPath = 1, TranslateSweepEntityToPath = 2, TranslatePathToSweepEntity = 3 }
+    public enum SweepOptionsAlignOption { AlignSweepEntityToPath = 1 }
 
     public class SweepOptions { }
     public class RevolveOptions { }
@@ -185,7 +185,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
     }
 
     public enum HatchLoopTypes { Default = 0, External = 1, Polyline = 2, Outermost = 16 }
-    public enum HatchPatternType { UserDefined = 0, PreDefined = 1, CustomDefined = 2 }
+    public enum HatchPatternType { PreDefined = 1, CustomDefined = 2 }
 
     /// <summary>A hatch: its pattern settings and the outline points of its loops.</summary>
     public class Hatch : BoxEntity
@@ -210,7 +210,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override string DxfName => "HATCH";
     }
 
-    public enum ContentType { NoneContent = 0, BlockContent = 1, MTextContent = 2 }
+    public enum ContentType { MTextContent = 2 }
 
     /// <summary>A multileader: an MText and leader lines of vertices (the first vertex is the arrow point).</summary>
     public class MLeader : Entity
@@ -284,6 +284,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         internal List<Point3d> corners = new List<Point3d> { Point3d.Origin, Point3d.Origin, Point3d.Origin, Point3d.Origin };
         public Face() { }
+        public Face(Point3d pointer1, Point3d pointer2, Point3d pointer3, Point3d pointer4, bool visibilityEdge1, bool visibilityEdge2, bool visibilityEdge3, bool visibilityEdge4)
+        {
+            corners = new List<Point3d> { pointer1, pointer2, pointer3, pointer4 };
+        }
         public Point3d GetVertexAt(short index) => index >= 0 && index < 4 ? corners[index] : throw new Exception(ErrorStatus.InvalidIndex);
         public void SetVertexAt(short index, Point3d point) { W(); GetVertexAt(index); corners[index] = point; }
         internal override IEnumerable<Point3d> ExtentPoints() => corners;

@@ -9,15 +9,14 @@ using Autodesk.AutoCAD.Geometry;
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public enum PlotRotation { Degrees000 = 0, Degrees090 = 1, Degrees180 = 2, Degrees270 = 3 }
-    public enum PlotPaperUnit { Inches = 0, Millimeters = 1, Pixels = 2 }
-    public enum PlotType { Display = 0, Extents = 1, Limits = 2, View = 3, Window = 4, Layout = 5 }
+    public enum PlotPaperUnit { Millimeters = 1 }
+    public enum PlotType { Window = 4 }
     public enum StdScaleType { ScaleToFit = 0 }
 
     public struct CustomScale
     {
-        public double Numerator { get; }
-        public double Denominator { get; }
-        public CustomScale(double numerator, double denominator) { Numerator = numerator; Denominator = denominator; }
+        readonly double numerator, denominator;
+        public CustomScale(double numerator, double denominator) { this.numerator = numerator; this.denominator = denominator; }
     }
 
     /// <summary>Plot settings; the paper size follows the "(W x H MM)" part of the media name.</summary>
@@ -77,9 +76,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
 namespace Autodesk.AutoCAD.PlottingServices
 {
-    public enum ProcessPlotState { NotPlotting = 0, ForegroundPlotting = 1, BackgroundPlotting = 2 }
-    public enum MatchingPolicy { MatchDisabled = 1, MatchEnabled = 2, MatchEnabledCustom = 3, MatchEnabledTmpCustom = 4 }
-    public enum PlotMessageIndex { DialogTitle = 0, CancelJobButtonMessage = 1, CancelSheetButtonMessage = 2, SheetSetProgressCaption = 3, SheetProgressCaption = 4, MessageCount = 5 }
+    public enum ProcessPlotState { NotPlotting = 0 }
+    public enum MatchingPolicy { MatchEnabled = 2 }
+    public enum PlotMessageIndex { DialogTitle = 0, CancelJobButtonMessage = 1, SheetProgressCaption = 4, MessageCount = 5 }
 
     public class PlotInfo : IDisposable
     {

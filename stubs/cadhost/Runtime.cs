@@ -31,7 +31,7 @@ namespace Autodesk.AutoCAD.Runtime
     public enum ErrorStatus
     {
         OK = 0, NotApplicable, InvalidInput, KeyNotFound, DuplicateKey, WasErased, NotOpenForWrite,
-        RegappIdNotFound, NullObjectId, InvalidOpenState, FileNotFound, WasOpenForWrite, NoActiveTransactions, NotInDatabase,
+        RegappIdNotFound, NullObjectId, FileNotFound, NoActiveTransactions, NotInDatabase,
         BadDxfSequence, InvalidIndex, InvalidExtents
     }
 

@@ -9,7 +9,7 @@ using Exception = Autodesk.AutoCAD.Runtime.Exception;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public enum CellAlignment { TopLeft = 1, TopCenter = 2, TopRight = 3, MiddleLeft = 4, MiddleCenter = 5, MiddleRight = 6, BottomLeft = 7, BottomCenter = 8, BottomRight = 9 }
+    public enum CellAlignment { MiddleCenter = 5 }
 
     public class CellContent
     {
@@ -47,11 +47,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public class CellRange
     {
-        public int TopRow { get; }
-        public int LeftColumn { get; }
-        public int BottomRow { get; }
-        public int RightColumn { get; }
-        CellRange(int t, int l, int b, int r) { TopRow = t; LeftColumn = l; BottomRow = b; RightColumn = r; }
+        readonly int top, left, bottom, right;
+        CellRange(int t, int l, int b, int r) { top = t; left = l; bottom = b; right = r; }
         public static CellRange Create(Table table, int topRow, int leftColumn, int bottomRow, int rightColumn) => new CellRange(topRow, leftColumn, bottomRow, rightColumn);
     }
 

@@ -114,10 +114,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public class TextStyleTableRecord : SymbolTableRecord
     {
         string fileName = "txt";
-        double textSize, xScale = 1;
         public string FileName { get => fileName; set { W(); fileName = value; } }
-        public double TextSize { get => textSize; set { W(); textSize = value; } }
-        public double XScale { get => xScale; set { W(); xScale = value; } }
     }
 
 
@@ -125,7 +122,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public class BlockTableRecord : SymbolTableRecord, IEnumerable, IContainer
     {
         public static string ModelSpace => "*Model_Space";
-        public static string PaperSpace => "*Paper_Space";
+        internal static string PaperSpace => "*Paper_Space";
         internal List<ObjectId> entities = new List<ObjectId>();
         Point3d origin;
         string pathName = "", comments = "";

@@ -10,9 +10,9 @@ using Exception = Autodesk.AutoCAD.Runtime.Exception;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public enum TextHorizontalMode { TextLeft = 0, TextCenter = 1, TextRight = 2, TextAlign = 3, TextMid = 4, TextFit = 5 }
+    public enum TextHorizontalMode { TextLeft = 0, TextCenter = 1, TextRight = 2, TextMid = 4 }
     public enum TextVerticalMode { TextBase = 0, TextBottom = 1, TextVerticalMid = 2, TextTop = 3 }
-    public enum AttachmentPoint { TopLeft = 1, TopCenter = 2, TopRight = 3, MiddleLeft = 4, MiddleCenter = 5, MiddleRight = 6, BottomLeft = 7, BottomCenter = 8, BottomRight = 9, BaseAlign = 13 }
+    public enum AttachmentPoint { TopLeft = 1, MiddleCenter = 5, BaseAlign = 13 }
 
     /// <summary>Single-line text. Its box is Height high and Height x characters x WidthFactor wide, placed by the
     /// justification around AlignmentPoint (or from Position when left/base justified).</summary>
@@ -80,11 +80,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public class AttributeDefinition : DBText
     {
         string tag = "", prompt = "";
-        bool constant, invisible;
         public string Tag { get => tag; set { W(); tag = value; } }
         public string Prompt { get => prompt; set { W(); prompt = value; } }
-        public bool Constant { get => constant; set { W(); constant = value; } }
-        public bool Invisible { get => invisible; set { W(); invisible = value; } }
         internal override string DxfName => "ATTDEF";
         internal override string ClassName => "AcDbAttributeDefinition";
     }
@@ -92,16 +89,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public class AttributeReference : DBText
     {
         string tag = "";
-        bool invisible;
         public string Tag { get => tag; set { W(); tag = value; } }
-        public bool Invisible { get => invisible; set { W(); invisible = value; } }
         /// <summary>Takes the definition's tag, text and look, placed by the block reference's transform.</summary>
         public void SetAttributeFromBlock(AttributeDefinition attributeDefinition, Matrix3d transform)
         {
             W();
             var d = (AttributeDefinition)attributeDefinition.Clone();
             d.Transform(transform);
-            tag = d.Tag; invisible = d.Invisible;
+            tag = d.Tag;
             CopyText(d); CopyProps(d);
         }
         internal override string DxfName => "ATTRIB";
@@ -207,7 +202,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override string ClassName => "AcDbPoint";
     }
 
-    public enum Poly3dType { SimplePoly = 0, QuadSplinePoly = 1, CubicSplinePoly = 2 }
+    public enum Poly3dType { SimplePoly = 0 }
 
     public class PolylineVertex3d : DBObject
     {
@@ -232,12 +227,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
         public override bool Closed { get => closed; set { W(); closed = value; } }
         public double Length => CurveMath.Length(Segs());
-        public ObjectId AppendVertex(PolylineVertex3d vertexToAppend)
-        {
-            W();
-            vertices.Add(vertexToAppend);
-            return db == null ? ObjectId.Null : db.Add(vertexToAppend, this);
-        }
         public override object Clone()
         {
             var c = (Polyline3d)base.Clone();

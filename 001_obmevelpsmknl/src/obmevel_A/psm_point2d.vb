@@ -1,5 +1,5 @@
 Namespace Global.psm_atm.obmevel
-<System.Serializable()> _
+<System.Serializable(), System.Xml.Serialization.XmlType("atm_point2d")> _
 Public Class psm_point2d
     Public Const F_PIK As String = "000.00"
     Private px As Double

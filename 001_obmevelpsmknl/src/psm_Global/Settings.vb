@@ -121,8 +121,14 @@ Namespace psm_Global
         Public Property SL_Ellipce As String = ""
         Public Property SL_Arc As String = ""
         Public Property SL_Poly As String = ""
-        ''' <summary>How block names are matched: 0 exact, 1 contains, 2 starts with.</summary>
-        Public Property FilterPiketCode As Integer = 1
+        <TypeConverter(GetType(DynamicPropertyList))>
+        Public Property FILTER_NAME_PIKET As String = "содержит <Ключевое имя блока>"
+        ''' <summary>How block names are matched, as Str_FindSubStr's mode: 0 contains, 1 starts, 2 ends, 3 equals.</summary>
+        Public Function FilterPiketCode() As Integer
+            Dim l As New List(Of String)
+            psm_User.functions.LOAD_FILTERS(l)
+            Return Math.Max(0, l.IndexOf(FILTER_NAME_PIKET))
+        End Function
         Public Property AttColNumColBlk As String = ""
         <TypeConverter(GetType(DynamicPropertyList))>
         Public Property ModeLoadPik As String = "файл AutoCAD"

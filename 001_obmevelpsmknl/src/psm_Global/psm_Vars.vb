@@ -12,10 +12,10 @@ Namespace psm_Global
 #Region "Routes and networks"
         Public ActiveTrassa As Trassa
         Public ActiveTrassaIndex As Integer = -1
-        ''' <summary>Project routes; callers cast it to Trasses.</summary>
-        Public PrTrasses As Object = New Trasses
-        ''' <summary>Routes of the neighbouring plans; callers cast it to Trasses.</summary>
-        Public SvTrasses As Object = New Trasses
+        ''' <summary>Project routes.</summary>
+        Public PrTrasses As New Trasses
+        ''' <summary>Routes of the neighbouring plans.</summary>
+        Public SvTrasses As New Trasses
         Public PrComms As New Communics
         Public SvComms As New Communics
         Public ExComms As New Communics
@@ -186,7 +186,7 @@ Namespace psm_Global
         Public oformlenie_Ramka_Out As Boolean = True
         Public Profil_Multy_Out As Boolean
         Public OutLastLen As Double
-        Public NOT_PLOT_LAYERS As String = "Defpoints"
+        Public NOT_PLOT_LAYERS As String() = {"Defpoints"}
         Public RegionColors As New List(Of RegionColor)
 
         ''' <summary>Format of project heights.</summary>

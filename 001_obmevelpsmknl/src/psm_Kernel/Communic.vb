@@ -444,10 +444,10 @@ Namespace psm_Kernel
         ''' <summary>Place of a crossing or a well on the profile: x, ground in y, its elevations in H1/H2.</summary>
         <Browsable(False)> Public Property ProfPos As piket
         ''' <summary>Crossing point in plan.</summary>
-        <Browsable(False)> Public Property CrossPlan As Point3d
+        <XmlIgnore(), Browsable(False)> Public Property CrossPlan As Point3d
         ''' <summary>Crossing point on the plan line of the crossed network.</summary>
         <Browsable(False)> Public Property CrossPik As piket
-        <Browsable(False)> Public Property offData As profil_per_offset
+        <XmlIgnore(), Browsable(False)> Public Property offData As profil_per_offset
         ''' <summary>Zone of the profiled pipe at the crossing: H1 bottom, H2 top.</summary>
         <Browsable(False)> Public Property pH1H2 As piket
         <Browsable(False)> Public Property autoFutlar As Boolean
@@ -573,6 +573,523 @@ Namespace psm_Kernel
             If withDia AndAlso _specif <> "" Then s = (s & " " & _specif).Trim
             If Not IsProject AndAlso _Zal <> 0 Then s &= " (заложение " & Format(_Zal, "0.00") & " м)"
             Return s
+        End Function
+#End Region
+
+#Region "Angles and names on the route"
+        ''' <summary>The segment turns from the previous one in plan; set when the route numbers its turns.</summary>
+        <Browsable(False)> Public Property IS_ANGEL As Boolean
+        ''' <summary>Turn angle text, e.g. "150°".</summary>
+        <Browsable(False)> Public Property UG_POV As String = ""
+        ''' <summary>Number of the turn.</summary>
+        <Browsable(False)> Public Property UG_POV_NUM As Integer
+        ''' <summary>Labels of the left and right point of the segment as last composed.</summary>
+        <Browsable(False)> Public Property PROJECT_PIKET_LEFT As String = ""
+        <Browsable(False)> Public Property PROJECT_PIKET_RIGHT As String = ""
+        ''' <summary>The segment is a branch taken off another route.</summary>
+        <Browsable(False)> Public Property OTVOD As Boolean
+
+        ''' <summary>Turn angle text with its degree sign.</summary>
+        Public Function UG_POV_F() As String
+            If UG_POV Is Nothing OrElse UG_POV = "" Then Return ""
+            If UG_POV.EndsWith("°") Then Return UG_POV
+            Return UG_POV & "°"
+        End Function
+
+        ''' <summary>Angle in plan between the previous segment and this one, degrees (180 straight); -1 without one.</summary>
+        Private Function PlanAngle() As Double
+            Dim pr As Communic = GetPrevTrb(1)
+            If pr Is Nothing OrElse pr.AXE.PlanSegment Is Nothing OrElse AXE.PlanSegment Is Nothing Then Return -1
+            If pr.AXE.PlanSegment.base Is Nothing OrElse AXE.PlanSegment.base Is Nothing Then Return -1
+            Dim a As piket = pr.AXE.PlanSegment, b As piket = AXE.PlanSegment
+            Dim ax As Double = a.x - a.base.x, ay As Double = a.y - a.base.y
+            Dim bx As Double = b.base.x - b.x, by As Double = b.base.y - b.y
+            Dim la As Double = Math.Sqrt(ax * ax + ay * ay), lb As Double = Math.Sqrt(bx * bx + by * by)
+            If la = 0 Or lb = 0 Then Return -1
+            Dim c As Double = Math.Max(-1, Math.Min(1, (ax * bx + ay * by) / (la * lb)))
+            Return Math.Acos(c) * 180 / Math.PI
+        End Function
+
+        ''' <summary>
+        ''' A standard bend at the start of the segment in plan: its angle (15, 30, 45, 60 or 90), 0
+        ''' when the turn fits none of them within 2°; AngelStd gets the matching angle between the
+        ''' segments.
+        ''' </summary>
+        Public Function Get_Angel_From_Plan_Std(ByRef AngelStd As Integer) As Integer
+            Dim u As Double = PlanAngle()
+            If u < 0 Then Return 0
+            Dim res As Integer = functions.Select_Standard_Otvod_(2, u, {165, 150, 135, 120, 90})
+            If res <> 0 Then AngelStd = 180 - res
+            Return res
+        End Function
+
+        ''' <summary>A standard bend at the start of the segment in the profile, 0 when there is none.</summary>
+        Public Function Get_Angel_From_Profil_Std() As Integer
+            Dim pr As Communic = GetPrevTrb(1)
+            If pr Is Nothing Then Return 0
+            Dim a As Double = Math.Abs(Math.Atan(func_Uklon()) - Math.Atan(pr.func_Uklon())) * 180 / Math.PI
+            Return functions.Select_Standard_Otvod_(2, 180 - a, {165, 150, 135, 120, 90})
+        End Function
+
+        ''' <summary>
+        ''' Text of the plan turn at the start of the segment, "УП n 150°"; n counts the turns and is
+        ''' raised for this one. "" on a straight run.
+        ''' </summary>
+        Public Function str_Plan_Ugol(ByRef n As Integer) As String
+            Dim u As Double = PlanAngle()
+            If u < 0 OrElse u >= 179.5 Then Return ""
+            n += 1
+            Return "УП" & n & " " & Math.Round(u) & "°"
+        End Function
+
+        ''' <summary>Text of a tee where a route of branchDia joins this segment.</summary>
+        Public Function Trassa_Troynik_String(ByVal branchDia As Integer, ByVal mater As String, ByVal trs As Trassa) As String
+            Dim s As String = " тройник " & GetProjectDia() & "x" & branchDia
+            If mater IsNot Nothing AndAlso mater <> "" Then s &= " " & mater
+            Return s
+        End Function
+
+        ''' <summary>Angle of the segment in plan, radians; the well is turned by it.</summary>
+        Public Function GetAngelColodec(ByVal LastCol As Boolean) As Double
+            Dim p As piket = AXE.PlanSegment
+            If p Is Nothing OrElse p.base Is Nothing Then Return 0
+            Return Math.Atan2(p.base.y - p.y, p.base.x - p.x)
+        End Function
+#End Region
+
+#Region "Wells and records"
+        Public Function GET_COLODEC(ByVal right As Boolean) As DataColdec
+            If right Then Return GetRightCol()
+            Return dtColLeft
+        End Function
+
+        ''' <summary>Number of the well at that end, or the name of the point when no well is shown there.</summary>
+        Public Function GET_COLODEC_OR_POINT_NAME(Optional ByVal right As Boolean = False) As String
+            Dim c As DataColdec = GET_COLODEC(right)
+            If c IsNot Nothing AndAlso IsColVis(right) AndAlso c.Col_Number IsNot Nothing AndAlso c.Col_Number <> "" Then Return c.Col_Number
+            Return If(right, AXE.base.Name, AXE.Name)
+        End Function
+
+        ''' <summary>The well at the right end has s in its number.</summary>
+        Public Function IS_PU(ByVal s As String) As Boolean
+            Dim c As DataColdec = GET_COLODEC(True)
+            Return c IsNot Nothing AndAlso c.Col_Number IsNot Nothing AndAlso c.Col_Number.IndexOf(s) <> -1
+        End Function
+
+        ''' <summary>A short segment (up to maxLen in plan) ending at a well built as a typical solution.</summary>
+        Public Function IsResh_UCH(ByVal maxLen As Double) As Boolean
+            Dim c As DataColdec = GET_COLODEC(True)
+            Return PlanLen <= maxLen AndAlso c IsNot Nothing AndAlso c.is_RESH_DK
+        End Function
+
+        ''' <summary>One row of the segment's data: point, plan position, elevation, diameter and material.</summary>
+        Public Function RecDataTrub(ByVal right As Boolean) As String
+            Dim a As piket = If(right, AXE.base, AXE)
+            Dim pl As piket = Nothing
+            If AXE.PlanSegment IsNot Nothing Then pl = If(right, AXE.PlanSegment.base, AXE.PlanSegment)
+            Dim t As String = vbTab
+            Return GET_COLODEC_OR_POINT_NAME(right) & t & If(pl Is Nothing, t, pl.FX("0.00") & t & pl.FY("0.00")) & t &
+                   a.H1.FH(True) & t & GetProjectDia() & t & Mater
+        End Function
+
+        ''' <summary>
+        ''' The fixed cells of the well table row for the well at that end: number, diameters of the
+        ''' pipes meeting there, depth by the profile, full depth, well diameter, working part and
+        ''' neck height (mm), tab separated.
+        ''' </summary>
+        Public Function Create_Record_Data_Col(ByVal right As Boolean) As String
+            Dim c As DataColdec = If(right, dtColRight, dtColLeft)
+            If c Is Nothing Then Return ""
+            Dim other As Communic = If(right, GetNextTrb(1), GetPrevTrb(1))
+            Dim dias As String = GetProjectDia().ToString
+            If other IsNot Nothing Then dias = If(right, dias & "/" & other.GetProjectDia(), other.GetProjectDia() & "/" & dias)
+            Dim t As String = vbTab
+            Return c.Col_Number & t & dias & t & CInt(Math.Round((c.TopZem() - c.cDno) * 1000)) & t & c.GetHFull() & t &
+                   c.cDia & t & c.GetWorkH() & t & c.Hgorlovina
+        End Function
+
+        ''' <summary>
+        ''' The material cells of the well table row: for every group of columns and every grade in
+        ''' it, how many elements of that grade the well has ("-" for none); count cells in all.
+        ''' </summary>
+        Public Function Create_Record_Data_Col_dynamic(ByVal right As Boolean, ByVal groups() As DT_GRP_COL_TAB, ByVal count As Integer) As String
+            Dim c As DataColdec = If(right, dtColRight, dtColLeft)
+            Dim cells As New List(Of String)
+            For Each g As DT_GRP_COL_TAB In groups
+                For Each marka As String In g.hs
+                    cells.Add(If(c Is Nothing, "-", c.GetElementCount(marka)))
+                Next
+            Next
+            Do While cells.Count < count
+                cells.Add("-")
+            Loop
+            Return String.Join(vbTab, cells)
+        End Function
+
+        ''' <summary>Handle of the well drawn in plan at the segment.</summary>
+        <Browsable(False)> Public Property IDObjPlan_elemColodec As String = ""
+#End Region
+
+#Region "Hydraulics of rain sewers"
+        ''' <summary>Handle of the catchment outline drawn in plan.</summary>
+        <Browsable(False)> Public Property Bassein_ID As String = ""
+        ''' <summary>Catchment area of the segment with all upstream ones, ha.</summary>
+        <Browsable(False)> Public Property Bassein_Area As Double
+        ''' <summary>Catchment area of the segment alone, ha.</summary>
+        <Browsable(False)> Public Property Bassein_Area_ONE As Double
+        ''' <summary>Roughness of the pipe wall.</summary>
+        <Browsable(False)> Public Property Sherhov As Double = 0.013
+        ''' <summary>Time of surface concentration at the start of the segment, min.</summary>
+        <Browsable(False)> Public Property tDibega As Double = 5
+        ''' <summary>"Да" when the bedding beam under the pipe is chosen by calculation.</summary>
+        <Browsable(False)> Public Property AutoCalcBeam As String = "Нет"
+        ''' <summary>Data of the bedding beam under the pipe, as milania.Beam reads it.</summary>
+        <Browsable(False)> Public Property psmDataBeam As String = ""
+
+        ''' <summary>
+        ''' Sets the slope (rise per metre, negative downhill) keeping the left end. With resetReport
+        ''' the route's saved segment data are written again at once.
+        ''' </summary>
+        Public Sub SET_UKLON(ByVal u As Double, Optional ByVal resetReport As Boolean = True)
+            AXE.base.H1.H = AXE.H1.H + u * Dist()
+            If resetReport AndAlso MyTrassa IsNot Nothing Then MyTrassa.SaveLocal_Data_Segments(False, False)
+        End Sub
+
+        ''' <summary>The diameters of the segment's material catalogue, "diameter:wall" each.</summary>
+        Private Function CatalogDias() As List(Of String)
+            Dim l As New List(Of String)
+            Try
+                functions.LOAD_LIST_TRUB_DIAMETRS_BYCATOLOGNAME(l, Mater, False)
+            Catch ex As Exception
+            End Try
+            Return l
+        End Function
+
+        ''' <summary>
+        ''' Moves the segment to the next larger diameter of its catalogue and returns that entry; ""
+        ''' when there is no larger one.
+        ''' </summary>
+        Public Function Select_And_SetNextDia() As String
+            Dim best As String = ""
+            Dim bestD As Integer = Integer.MaxValue
+            For Each s As String In CatalogDias()
+                Dim p() As String = s.Split(":")
+                If Not IsNumeric(p(0)) Then Continue For
+                Dim d As Integer = CInt(p(0))
+                If d > Dia_project And d < bestD Then bestD = d : best = s
+            Next
+            If best = "" Then Return ""
+            Dim parts() As String = best.Split(":")
+            Dia_project = bestD
+            If parts.Length > 1 AndAlso IsNumeric(parts(1)) Then sw = _CDBL(parts(1))
+            Return best
+        End Function
+
+        ''' <summary>Takes material, diameter, wall and slope from the sample segment ex.</summary>
+        Public Sub SetDefaultData_DiaAndUklon(ByVal ex As Communic)
+            If ex Is Nothing OrElse ex Is Me Then Return
+            Mater = ex.Mater
+            Dia_project = ex.Dia_project
+            sw = ex.sw
+            SET_UKLON(ex.func_Uklon(), False)
+        End Sub
+
+        ''' <summary>
+        ''' Materials of the tray of a gravity segment: concrete bed and gravel over the trench bottom
+        ''' along the plan length, the tarred top of the concrete, m³ and m².
+        ''' </summary>
+        Public Function LotokMaterial() As DataMareialLotok
+            Dim d As New DataMareialLotok
+            Dim w As Double = trnW / 1000
+            If w = 0 Then w = GetProjectDia() / 1000 + 0.4
+            Dim L As Double = PlanLen
+            d.v_beton = GetHBeton() / 1000 * w * L
+            d.v_sheben = GetHGravel() / 1000 * w * L
+            If d.v_beton > 0 Then d.s_bimtum = w * L
+            Return d
+        End Function
+#End Region
+
+#Region "Buffers of the panel"
+        ''' <summary>Values kept while the panel copies data from one segment to others, to undo it.</summary>
+        <XmlIgnore(), Browsable(False)> Public Property GetBuff As Boolean
+        <XmlIgnore(), Browsable(False)> Public Property BuferDia As Integer
+        <XmlIgnore(), Browsable(False)> Public Property BuferMater As String
+        <XmlIgnore(), Browsable(False)> Public Property BuferSw As Double
+        <XmlIgnore(), Browsable(False)> Public Property BuferSec As psm_Universal_Sec
+        <XmlIgnore(), Browsable(False)> Public Property Buf_TrbTypeProkl As String
+        ''' <summary>The segment is the source of a copy in the panel.</summary>
+        <XmlIgnore(), Browsable(False)> Public Property SourceForCopy As Boolean
+
+        ''' <summary>The grid editor of the segment.</summary>
+        Public Function EditColtrol() As EditorCommunic
+            Return New EditorCommunic(Me)
+        End Function
+
+        ''' <summary>The section sec is laid otherwise than the segment's own one.</summary>
+        Public Function IsChangetypeSec(ByVal sec As psm_Universal_Sec) As Boolean
+            Dim own As psm_Universal_Sec = GetSecObj()
+            If sec Is Nothing Or own Is Nothing Then Return sec IsNot own
+            Return sec.SecType <> own.SecType
+        End Function
+#End Region
+
+#Region "Crossings: drawing and checks"
+        ''' <summary>Elevation editors of an existing network in the grid: ends of H1 and of H2.</summary>
+        <XmlIgnore(), Browsable(False)> Public _EH1 As Otmetka
+        <XmlIgnore(), Browsable(False)> Public _EH2 As Otmetka
+        <XmlIgnore(), Browsable(False)> Public _EHt1 As Otmetka
+        <XmlIgnore(), Browsable(False)> Public _EHt2 As Otmetka
+        ''' <summary>Floor and concrete bed of an existing channel, mm.</summary>
+        <Browsable(False)> Public Property HPol As Integer
+        <Browsable(False)> Public Property HBet As Integer
+        ''' <summary>Kind of bed under the segment for the profile table.</summary>
+        <Browsable(False)> Public Property Osnovanie As String = ""
+        ''' <summary>The crossing breaks the allowed distance and is marked with a cross.</summary>
+        <XmlIgnore(), Browsable(False)> Public Property isStatusCorss As Boolean
+        <XmlIgnore(), Browsable(False)> Public Property IsGreenOK As Boolean
+        ''' <summary>Elevation callout of the crossing (per GOST 21.704-2011).</summary>
+        <XmlIgnore(), Browsable(False)> Public Property vti As Info_V
+        ''' <summary>Tie points of the segment on the profile (x) and the level of their dimensions.</summary>
+        <XmlIgnore(), Browsable(False)> Public Property Privazki As List(Of Double)
+        <XmlIgnore(), Browsable(False)> Public Property HPriv As Double
+
+        ''' <summary>
+        ''' Places the elevation callout of the crossing one unit left of it at its elevation on the
+        ''' active profile, with the elevations of H1 (and H2 when there is one).
+        ''' </summary>
+        Public Sub Calc_vynoska_Peres()
+            vti = Nothing
+            If ProfPos Is Nothing OrElse ProfPos.H1 Is Nothing Then Return
+            Dim ky As Double = 1
+            If psm_Global.psm_Vars.ActiveTrassa IsNot Nothing Then ky = psm_Global.psm_Vars.ActiveTrassa.ms.y
+            Dim t2 As String = ""
+            If ProfPos.H2 IsNot Nothing Then t2 = ProfPos.H2.FH(True)
+            vti = New Info_V(New piket(ProfPos.x - 1, ProfPos.H1.H * ky), True, True, ProfPos.H1.FH(True), t2, True)
+        End Sub
+
+        ''' <summary>Numbers in s separated by commas, semicolons or spaces.</summary>
+        Private Shared Function Numbers(ByVal s As String) As List(Of Integer)
+            Dim l As New List(Of Integer)
+            If s Is Nothing Then Return l
+            For Each p As String In s.Split({","c, ";"c, " "c, "+"c}, StringSplitOptions.RemoveEmptyEntries)
+                If IsNumeric(p) Then l.Add(CInt(_CDBL(p)))
+            Next
+            Return l
+        End Function
+
+        ''' <summary>lst gets the numbers of s; False when s holds none.</summary>
+        Public Function IsListDia(ByVal s As String, ByRef lst As List(Of Integer)) As Boolean
+            lst = Numbers(s)
+            Return lst.Count > 0
+        End Function
+
+        ''' <summary>The segment or crossing is in a casing.</summary>
+        Public Function IsFDia() As Boolean
+            If GetFUTLARDia() > 0 Then Return True
+            Return Numbers(FDia).Exists(Function(d) d > 0)
+        End Function
+
+        ''' <summary>The segment is in a clamp.</summary>
+        Public Function IsHOboyma() As Boolean
+            Return prOboyma IsNot Nothing AndAlso prOboyma.GetDF > 0
+        End Function
+
+        ''' <summary>An existing crossing that lies in its own casing.</summary>
+        Public Function isParentExistFutlar() As Boolean
+            Return Not IsProject AndAlso IsFDia()
+        End Function
+
+        Public Function IsSteelByNameMater() As Boolean
+            If Mater Is Nothing Then Return False
+            Dim m As String = Mater.ToUpper
+            Return m.Contains("СТАЛ") Or m.StartsWith("СТ.")
+        End Function
+
+        ''' <summary>The diameter as written in tables: the presentation text, else Ø diameter (x wall).</summary>
+        Public Function ShowDiam(ByVal withSw As Boolean) As String
+            If Presentation_Dia IsNot Nothing AndAlso Presentation_Dia <> "" Then Return Presentation_Dia
+            If withSw AndAlso sw > 0 Then Return "Ø" & GetProjectDia() & "x" & sw
+            Return "Ø" & GetProjectDia()
+        End Function
+
+        ''' <summary>Name of an existing network: its own name, else its kind.</summary>
+        Public Function GetNameByType() As String
+            If _FullName IsNot Nothing AndAlso _FullName <> "" Then Return _FullName
+            If isKabel Then Return "Кабель"
+            If isTelph Then Return "Телефонная канализация"
+            If isKanal Then Return "Канал"
+            If isRect Then Return "Короб"
+            Return "Трубопровод"
+        End Function
+
+        ''' <summary>Rows of pipes of an existing network read from its diameters and distances.</summary>
+        <XmlIgnore(), Browsable(False)> Public ReadOnly Property SecExist As milania.NetWork_Sec
+            Get
+                If DiaS_peres Is Nothing OrElse DiaS_peres.Trim = "" Then Return Nothing
+                Try
+                    Return milania.Sec_functions.CreateSec(DiaS_peres, If(sDists, ""))
+                Catch ex As Exception
+                    Return Nothing
+                End Try
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Width of the pipes of the crossing side by side, mm: diameters and the gaps between them,
+        ''' or with byAxes between the outer axes. offset gets half the first diameter.
+        ''' </summary>
+        Public Function GetWidthTrubsAxes(ByRef offset As Double, Optional ByVal byAxes As Boolean = True) As Double
+            Dim dias As List(Of Integer), gaps As New List(Of Integer)
+            Dim sec As psm_Universal_Sec = If(IsProject, GetSecObj(), Nothing)
+            If sec IsNot Nothing Then
+                dias = New List(Of Integer)
+                Dim tr() As psm_uni_Sec.SecTruba = sec.GetArrayTrub
+                For i As Integer = 0 To tr.Length - 1
+                    dias.Add(tr(i).trbD(1))
+                    If i < tr.Length - 1 Then gaps.Add(tr(i).DIST.Right)
+                Next
+            Else
+                dias = Numbers(DiaS_peres)
+                If dias.Count = 0 Then dias.Add(If(IsProject, GetProjectDia(), Dia_peres))
+                gaps = Numbers(sDists)
+            End If
+            Dim w As Double = 0
+            For i As Integer = 0 To dias.Count - 1
+                w += dias(i)
+                If i < dias.Count - 1 AndAlso i < gaps.Count Then w += gaps(i)
+            Next
+            offset = dias(0) / 2
+            If byAxes Then w -= (dias(0) + dias(dias.Count - 1)) / 2
+            Return w
+        End Function
+
+        ''' <summary>
+        ''' Least allowed clear distance between this segment and the crossing ps, m: 0.5 where a
+        ''' cable is involved, 0.2 between pipelines and ducts.
+        ''' </summary>
+        Public Function GetDostupMinH(ByVal ps As Communic) As Double
+            If isKabel Or (ps IsNot Nothing AndAlso ps.isKabel) Then Return 0.5
+            If MyTrassa IsNot Nothing AndAlso MyTrassa.IsKabel Then Return 0.5
+            Return 0.2
+        End Function
+
+        ''' <summary>Shifts of the lower and upper sand band in the profile (H1, H2), mm: the casings of the section.</summary>
+        Public Function offsetUPDW() As piket
+            Dim sec As psm_Universal_Sec = GetSecObj()
+            If sec Is Nothing Then Return New piket(0, 0, New descrH(0), New descrH(0))
+            Return sec.GetMinMaxOffsetFut
+        End Function
+
+        ''' <summary>
+        ''' Outline of the construction across the trench. A channel gives its outer contour (mm); pipes
+        ''' give a point with the outer radius (m) in H1 and their number in H2. The areas (m²) of the
+        ''' concrete and sand bed, of the sand round the pipes and of the pipes themselves are returned
+        ''' through the arguments.
+        ''' </summary>
+        Public Function psm_konstruction_getContur(ByRef area_osn_bet As Double, ByRef area_osn_pes As Double,
+                                                   ByRef apes_bk As Double, ByRef atrb_bk As Double) As piket
+            Dim w As Double = trnW / 1000
+            If w = 0 Then w = GetProjectDia() / 1000 + 0.4
+            area_osn_bet = w * GetHBeton() / 1000
+            area_osn_pes = w * Podsypka / 1000
+            Dim r As Double = GetProjectRadius()
+            Dim n As Integer = GetTrbCount()
+            atrb_bk = n * Math.PI * r * r
+            apes_bk = Math.Max(0, w * 2 * r - atrb_bk)
+            Dim sec As psm_Universal_Sec = GetSecObj()
+            If sec IsNot Nothing AndAlso sec.Log_AnyKanal Then
+                Dim kw As Double = CDbl(sec.GKanal.Kw)
+                Dim outW As Double = sec.GetKanW(2 * kw)
+                Dim outH As Double = sec.Fniz + CDbl(sec.GKanal.KHpol) + sec.GetMaxDia + sec.Fverh(False) + sec.GKanal.kHPER.h1
+                Dim c As New piket(0, 0)
+                c.Add(New piket(outW, 0))
+                c.Add(New piket(outW, outH))
+                c.Add(New piket(0, outH))
+                Return c
+            End If
+            Return New piket(0, 0, New descrH(r), New descrH(n))
+        End Function
+#End Region
+
+#Region "Pipes of the section"
+        ''' <summary>Number of pipes laid along the segment: of its section, of a duct block, else 1.</summary>
+        Public Function GetTrbCount() As Integer
+            Dim sec As psm_Universal_Sec = GetSecObj()
+            If sec IsNot Nothing AndAlso IsNumeric(sec.uTCount) Then Return CInt(sec.uTCount)
+            If isTelph Or (MyTrassa IsNot Nothing AndAlso MyTrassa.isBlockKabKanaliz) Then Return Math.Max(1, tel_Count_trub_ALL)
+            Return 1
+        End Function
+        <Browsable(False)> Public ReadOnly Property CountTrb As Integer
+            Get
+                Return GetTrbCount()
+            End Get
+        End Property
+
+        ''' <summary>The pipes of the segment's section from left to right, Nothing without a section.</summary>
+        Public Function Get_project_Trubs() As psm_uni_Sec.SecTruba()
+            Dim sec As psm_Universal_Sec = GetSecObj()
+            If sec Is Nothing Then Return Nothing
+            Return sec.GetArrayTrub
+        End Function
+
+        ''' <summary>Distances between the axes of neighbouring pipes of the section, mm.</summary>
+        Public Function GetTrbDistans() As List(Of Integer)
+            Dim l As New List(Of Integer)
+            Dim tr() As psm_uni_Sec.SecTruba = Get_project_Trubs()
+            If tr Is Nothing Then
+                If trbDist > 0 Then l.Add(trbDist)
+                Return l
+            End If
+            For i As Integer = 0 To tr.Length - 2
+                l.Add(tr(i).DIST_AXE.Right)
+            Next
+            Return l
+        End Function
+
+        ''' <summary>Outer diameters of the section's pipes, mm; withFutlar takes a pipe's casing where it has one.</summary>
+        Public Function Get_project_Diams_Int(ByVal withFutlar As Boolean) As List(Of Integer)
+            Dim l As New List(Of Integer)
+            Dim tr() As psm_uni_Sec.SecTruba = Get_project_Trubs()
+            If tr Is Nothing Then
+                l.Add(GetProjectDia(withFutlar))
+                Return l
+            End If
+            For Each t As psm_uni_Sec.SecTruba In tr
+                l.Add(If(withFutlar AndAlso t.FUT_DIAMETR > 0, t.FUT_DIAMETR, t.trbD(1, True)))
+            Next
+            Return l
+        End Function
+        Public Function Get_project_Diams(ByVal withFutlar As Boolean) As String()
+            Return Get_project_Diams_Int(withFutlar).ConvertAll(Function(d) d.ToString).ToArray
+        End Function
+
+        ''' <summary>Heights of the pipe axes of the section over the main pipe's axis, mm.</summary>
+        Public Function Get_project_OffsetY_Int() As List(Of Integer)
+            Dim l As New List(Of Integer)
+            Dim sec As psm_Universal_Sec = GetSecObj()
+            If sec Is Nothing Then
+                l.Add(0)
+                Return l
+            End If
+            Dim y0 As Double = sec.AxeY(sec.MainTruba())
+            For Each t As psm_uni_Sec.SecTruba In sec.GetArrayTrub
+                l.Add(CInt(sec.AxeY(t) - y0))
+            Next
+            Return l
+        End Function
+
+        ''' <summary>Diameter of the steel pipe by which the pre-insulated (PPU) catalogue is read.</summary>
+        Public Function Get_project_Ppu_Dia() As Integer
+            Return Dia_project
+        End Function
+
+        ''' <summary>Spacers of a pipe in a casing: one per spacing prFut.LenSpace along the casing.</summary>
+        Public Function Get_Spacer_Count() As Integer
+            If GetFUTLARDia() <= 0 OrElse prFut.LenSpace <= 0 Then Return 0
+            Dim L As Double = Dist() - (prFut.LX + prFut.RX) / 1000
+            If L <= 0 Then Return 0
+            Return CInt(Math.Floor(L / (prFut.LenSpace / 1000)))
         End Function
 #End Region
 

@@ -77,6 +77,7 @@ Public Class PamIzdelie
 
 End Class
 
+<Serializable()>
 Public Class Info_V
     Public Sub New(ByVal p As piket, ByVal left As Boolean, ByVal up As Boolean, ByVal t1 As String, ByVal t2 As String, ByVal _uptxt As Boolean)
         Me.Left = left

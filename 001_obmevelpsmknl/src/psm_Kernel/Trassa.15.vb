@@ -7,6 +7,34 @@ Namespace psm_Kernel
     Partial Public Class Trassa
         Inherits sys_filter_propertyBase
 
+        ''' <summary>
+        ''' The GNB offsets start at 0, so a new or read route can be edited and written at once. The
+        ''' POS control lines lie at the depths where the strut step of the shoring changes (3, 3.6
+        ''' and 4.1 m, as POS_TypeUchstok.comm_pos_select_StepTrubs).
+        ''' </summary>
+        Public Sub New()
+            gnbPik = New piket(0, 0)
+            PosContolrH = {3.0, 3.6, 4.1}
+            _pos_zems = New List(Of List(Of piket))
+        End Sub
+
+        ''' <summary>
+        ''' A new route on the plan axis AXE_ with the heights h1 at its start and h2 at its end, no
+        ''' pipes yet, scale 1:1 and no place in the list (ListIndex -1).
+        ''' </summary>
+        Public Sub New(ByVal h1 As Double, ByVal h2 As Double, ByVal AXE_ As piket)
+            Me.New()
+            AXE = AXE_
+            TrassaPiket = New piket(h1, h2)
+            ms = New piket(1, 1)
+            RelefLines = New arrPikets
+            _trbs = New Communics
+            _pereses = New Communics
+            _cols = New Communics
+            _povs = New ObjPoverhs
+            _LstInd = -1
+        End Sub
+
 #Region "Kind of network"
         ''' <summary>Gravity network; the open channel counts only with withLotok.</summary>
         Public Function IsSamotek(Optional ByVal withLotok As Boolean = True) As Boolean
@@ -191,7 +219,7 @@ Namespace psm_Kernel
                                                 ByVal secEn As psm_uni_Sec.psm_Universal_Sec, ByVal alpha As Double, ByVal beta As Double,
                                                 ByVal dhLeft As Double, ByVal dhRight As Double, ByVal isKanal As Boolean, ByVal kanAxe As piket,
                                                 ByVal polaSt As Double, ByVal polaEn As Double, ByVal hUzla As Double, ByVal pn As Pen,
-                                                ByVal drawDia As Boolean)
+                                                ByVal drawDia As Integer)
             If secSt Is Nothing Or secEn Is Nothing Then Return
             Dim ky As Double = ms.y * m
             Dim pFloor1 As New PointF(CSng(x1), CSng(basePnt.Y - polaSt * ky))
@@ -217,14 +245,34 @@ Namespace psm_Kernel
 #Region "Plan"
         ''' <summary>
         ''' Region of the plan within W of the route's axis: a closed polygon chain that runs along
-        ''' the left side of the axis and back along the right side (mitred corners, the mitre
-        ''' kept within 5 W). Nothing for an axis of fewer than two points.
+        ''' the left side of the axis and back along the right side. Nothing for an axis of fewer
+        ''' than two points.
         ''' </summary>
         Public Function GET_REGION_W(ByVal W As Double) As piket
+            Dim leftSide As piket = OffsetAxe(W)
+            Dim rightSide As piket = OffsetAxe(-W)
+            If leftSide Is Nothing Then Return Nothing
+            Dim back As New List(Of piket)
+            Dim p As piket = rightSide
+            Do While p IsNot Nothing
+                back.Insert(0, New piket(p.x, p.y))
+                p = p.base
+            Loop
+            For Each b As piket In back
+                leftSide.Add(b)
+            Next
+            Return leftSide
+        End Function
+
+        ''' <summary>
+        ''' The plan axis shifted by d to its left (d &lt; 0: to its right), as a new chain; corners
+        ''' are mitred, the mitre kept within 5 |d|. Nothing for an axis of fewer than two points.
+        ''' </summary>
+        Private Function OffsetAxe(ByVal d As Double) As piket
             Dim pts As arrPikets = GetAxePlanCoord()
             If pts Is Nothing OrElse pts.Count < 2 Then Return Nothing
             Dim n As Integer = pts.Count
-            Dim leftSide(n - 1) As PointF, rightSide(n - 1) As PointF
+            Dim res As piket = Nothing
             For i As Integer = 0 To n - 1
                 Dim nx As Double = 0, ny As Double = 0
                 For Each j As Integer In {i - 1, i}
@@ -235,20 +283,13 @@ Namespace psm_Kernel
                 Next
                 Dim nl As Double = Math.Sqrt(nx * nx + ny * ny)
                 If nl > 0 Then nx /= nl : ny /= nl
-                ' The mitre length grows as the corner closes: W / cos(half the turn).
-                Dim k As Double = W
-                If i > 0 And i < n - 1 And nl > 0 Then k = Math.Min(W / Math.Max(nl / 2, 0.2), 5 * W)
-                leftSide(i) = New PointF(CSng(pts(i).x + nx * k), CSng(pts(i).y + ny * k))
-                rightSide(i) = New PointF(CSng(pts(i).x - nx * k), CSng(pts(i).y - ny * k))
+                ' The mitre length grows as the corner closes: d / cos(half the turn).
+                Dim k As Double = d
+                If i > 0 And i < n - 1 And nl > 0 Then k = Math.Sign(d) * Math.Min(Math.Abs(d) / Math.Max(nl / 2, 0.2), 5 * Math.Abs(d))
+                Dim p As New piket(pts(i).x + nx * k, pts(i).y + ny * k)
+                If res Is Nothing Then res = p Else res.Add(p)
             Next
-            Dim region As New piket(leftSide(0).X, leftSide(0).Y)
-            For i As Integer = 1 To n - 1
-                region.Add(New piket(leftSide(i).X, leftSide(i).Y))
-            Next
-            For i As Integer = n - 1 To 0 Step -1
-                region.Add(New piket(rightSide(i).X, rightSide(i).Y))
-            Next
-            Return region
+            Return res
         End Function
 #End Region
 

@@ -42,10 +42,10 @@ Partial Public Class Trassa : Inherits sys_filter_propertyBase
         End Set
     End Property
 
-    Public Function SetPublicFile(ByVal LOCAL_ZAK As String, ByVal activeDWGFile As String) As String
+    Public Function SetPublicFile(ByVal LOCAL_ZAK As String, ByVal activeDWGFile As String, Optional ByVal index As String = "") As String
         ' The timestamp runs from year down to second with fixed widths, so names sort
-        ' chronologically. Resolution is one second, so two calls within the same second give the
-        ' same name.
+        ' chronologically. Resolution is one second; calls within the same second get distinct
+        ' names only through index, which follows the timestamp.
         Dim TIME_STAMP As String = Format(Now.Year, "0000") & "_" & Format(Now.Month, "00") & "_" & Format(Now.Day, "00") _
                              & "_" & Format(Now.Hour, "00") & "_" & Format(Now.Minute, "00") & "_" & Format(Now.Second, "00")
 
@@ -56,7 +56,7 @@ Partial Public Class Trassa : Inherits sys_filter_propertyBase
         Dim dwg_name As String = __GetOnlyNameActiveDocument.ToUpper
         Dim dwg_solname As String = dwg_name & ".PSL"
 
-        Dim PUBFILE As String = REMOTE_ZAK & "\PR_" & TIME_STAMP & "_" & dwg_solname
+        Dim PUBFILE As String = REMOTE_ZAK & "\PR_" & TIME_STAMP & index & "_" & dwg_solname
         Return PUBFILE
     End Function
 

@@ -440,7 +440,7 @@ Namespace psm_Kernel
             SaveLocal_Data_Segments(True, True)
         End Sub
 
-        Public Sub GNB_CALC(ByVal index As Integer, ByVal autocalc As Boolean)
+        Public Sub GNB_CALC(ByVal index As Integer, Optional ByVal autocalc As Boolean = False)
             If Not IsGNB Then
                 Exit Sub
             End If

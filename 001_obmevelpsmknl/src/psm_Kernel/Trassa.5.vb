@@ -347,7 +347,8 @@ Namespace psm_Kernel
             Next
         End Sub
 
-        Public Sub SaveLocal_Data_Segments(ByVal WithHistory As Boolean, ByVal WithStatistic As Boolean)
+        Public Sub SaveLocal_Data_Segments(Optional ByVal WithHistory As Boolean = True, Optional ByVal WithStatistic As Boolean = False,
+                                           Optional ByVal WithRecalcColodec As Boolean = True)
             Me.Calc_Zalojenie()
             If Fmain_ IsNot Nothing Then If Fmain_.FromExeLoad Then Exit Sub 'Если из exe то не выполнять
             If Fmain_ IsNot Nothing Then
@@ -362,7 +363,8 @@ Namespace psm_Kernel
                     End If
                 End If
             End If
-            RECALC_COLODEC(Me)
+            ' Callers that have just set the wells themselves leave their necks as they are.
+            If WithRecalcColodec Then RECALC_COLODEC(Me)
 
             ObjAcfNet.acadnet_Project_XRec_Save(Me, WithHistory, WithStatistic)
 

@@ -174,12 +174,15 @@ Partial Class Trassa
             Return Round(Spls, 1)
         End Get
     End Property
-    Function Get_Len_ByPlanPnt(PlanPnt As piket) As Double
+    Function Get_Len_ByPlanPnt(PlanPnt As piket, Optional ByVal strict As Boolean = True) As Double
         AXE.Reset()
         Dim CurrLen As Double = 0
+        ' Without strict the point may lie off the axis by the plan tolerance of the settings.
+        Dim dopusk As Double = 0
+        If Not strict AndAlso psm_Vars.psmSettings IsNot Nothing Then dopusk = psm_Vars.psmSettings.DopuskPlanLen
         While AXE.MoveNext
             Dim seg As piket = AXE.GetCurrentSegment
-            If seg.InLine(PlanPnt, Nothing, 0) Then
+            If seg.InLine(PlanPnt, Nothing, dopusk) Then
                 ' Adds the straight distance from the segment start to the point. Returns -1 when
                 ' the point lies on no segment.
                 Return CurrLen + functions.MakeLine(New piket(seg.x, seg.y, Nothing, Nothing, Nothing, Nothing, ""), New piket(PlanPnt.x, PlanPnt.y, Nothing, Nothing, Nothing, Nothing, "")).Len(Nothing)

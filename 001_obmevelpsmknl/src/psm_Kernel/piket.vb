@@ -52,6 +52,30 @@ Namespace psm_Kernel
         Public ProfLines As arrPikets
         Public RedProfLines As arrPikets
         Public ingProfLines As arrPikets
+        Public GeoProfLines As arrPikets
+        ''' <summary>Plan lines of the right and left pipe of a pipe pair, with their ends.</summary>
+        Public PlanSegment_R As piket
+        Public PlanSegment_L As piket
+        Public PlanStart_R As piket
+        Public PlanStart_L As piket
+        Public PlanEnd_R As piket
+        Public PlanEnd_L As piket
+        ''' <summary>Name of a characteristic point: number, then after a tab its angle text.</summary>
+        Public NameHar As String = ""
+        ''' <summary>The height of the point is still to be found from the ground model.</summary>
+        Public NeedFindH As Boolean
+        ''' <summary>Length along the drawing line from its start to the point.</summary>
+        Public StartLen As Double
+        ''' <summary>Length of the arc that a rounded axis point stands for.</summary>
+        Public ArcLen2 As Double
+        ''' <summary>Colour group of a triangle.</summary>
+        Public GroupeColor As Integer
+        ''' <summary>Number of the point in a loaded point file.</summary>
+        Public intID As Integer
+        ''' <summary>Contour lines found in a triangle.</summary>
+        Public HORIZONTAL As List(Of piket)
+        ''' <summary>The drawing object the point was read from. Not kept in files.</summary>
+        <NonSerialized(), XmlIgnore()> Public AcadObj As Object
 
         Private _base As piket
         <NonSerialized()> Private _cur As piket
@@ -104,6 +128,19 @@ Namespace psm_Kernel
             Name = nName
             selected = nSel
         End Sub
+
+        ''' <summary>The number part of NameHar (before the tab).</summary>
+        Public Function NameHar1() As String
+            If NameHar Is Nothing Then Return ""
+            Return NameHar.Split(vbTab)(0)
+        End Function
+        ''' <summary>The angle part of NameHar (after the tab), "" without one.</summary>
+        Public Function NameHar2() As String
+            If NameHar Is Nothing Then Return ""
+            Dim s() As String = NameHar.Split(vbTab)
+            If s.Length < 2 Then Return ""
+            Return s(1)
+        End Function
 
 #Region "Chain"
         Public Sub Reset()
@@ -182,12 +219,73 @@ Namespace psm_Kernel
             c.isArcPiket = p.isArcPiket : c.ManualAdd = p.ManualAdd : c.FlRemove = p.FlRemove
             c.R_GNB = p.R_GNB : c.Rotate = p.Rotate
             If p.PlanSegment IsNot Nothing Then c.PlanSegment = p.PlanSegment.Copy(False)
-            c.ProfLines = p.ProfLines : c.RedProfLines = p.RedProfLines : c.ingProfLines = p.ingProfLines
+            c.ProfLines = p.ProfLines : c.RedProfLines = p.RedProfLines : c.ingProfLines = p.ingProfLines : c.GeoProfLines = p.GeoProfLines
+            c.PlanSegment_R = p.PlanSegment_R : c.PlanSegment_L = p.PlanSegment_L
+            c.PlanStart_R = p.PlanStart_R : c.PlanStart_L = p.PlanStart_L : c.PlanEnd_R = p.PlanEnd_R : c.PlanEnd_L = p.PlanEnd_L
+            c.NameHar = p.NameHar : c.NeedFindH = p.NeedFindH : c.StartLen = p.StartLen : c.ArcLen2 = p.ArcLen2
+            c.GroupeColor = p.GroupeColor : c.intID = p.intID : c.AcadObj = p.AcadObj
             Return c
         End Function
 #End Region
 
 #Region "Heights"
+        ''' <summary>Planned (H2) less existing (H1) ground, m: the cut or fill at the point; 0 without both.</summary>
+        Public Function DH() As Double
+            If H1 Is Nothing Or H2 Is Nothing Then Return 0
+            Return H2.H - H1.H
+        End Function
+        ''' <summary>DH as signed text, "+0.25" or "-0.30".</summary>
+        Public Function sDH() As String
+            Return Format(DH(), "+0.00;-0.00;0.00")
+        End Function
+
+        ''' <summary>h lies between H1 and H2, ends included.</summary>
+        Public Function InIntervalH_0(ByVal h As Double) As Boolean
+            If H1 Is Nothing Or H2 Is Nothing Then Return False
+            Return h >= Math.Min(H1.H, H2.H) And h <= Math.Max(H1.H, H2.H)
+        End Function
+
+        ''' <summary>A height to use: H1, or H2 too when withH2.</summary>
+        Public Function Is_OK_H1_H2(ByVal withH2 As Boolean) As Boolean
+            Return IsValid_H1() Or (withH2 And IsValid_H2())
+        End Function
+
+        ''' <summary>A vertex of the triangle takes its height from H2 (the planned ground).</summary>
+        Public Function IsTrgAnyH1orH2ref() As Boolean
+            Dim p As piket = Me
+            For i As Integer = 1 To 3
+                If p Is Nothing Then Exit For
+                If p.MasterH = MzemPOINTtype.Red Then Return True
+                p = p._base
+            Next
+            Return False
+        End Function
+
+        ''' <summary>
+        ''' Where the contour at height h crosses the triangle Me, base, base.base (heights in H1):
+        ''' a two-point line, Nothing when h misses the triangle.
+        ''' </summary>
+        Public Function pGetPlanGorizontal(ByVal h As Double) As piket
+            If _base Is Nothing OrElse _base._base Is Nothing Then Return Nothing
+            Dim v() As piket = {Me, _base, _base._base}
+            Dim res As piket = Nothing
+            For k As Integer = 0 To 2
+                Dim a As piket = v(k), b As piket = v((k + 1) Mod 3)
+                If a.H1 Is Nothing Or b.H1 Is Nothing Then Return Nothing
+                Dim ha As Double = a.H1.H, hb As Double = b.H1.H
+                If ha = hb Then Continue For
+                If (h - ha) * (h - hb) > 0 Then Continue For
+                Dim t As Double = (h - ha) / (hb - ha)
+                Dim p As New piket(a.x + (b.x - a.x) * t, a.y + (b.y - a.y) * t, New descrH(h, "не определен"))
+                If res Is Nothing Then
+                    res = p
+                ElseIf Not res.PntEqual2D(p) AndAlso res._base Is Nothing Then
+                    res._base = p
+                End If
+            Next
+            If res Is Nothing OrElse res._base Is Nothing Then Return Nothing
+            Return res
+        End Function
         Public Function IsValid_H1() As Boolean
             Return H1 IsNot Nothing AndAlso H1.H > psm_function_system.HErrVAl()
         End Function
@@ -257,6 +355,52 @@ Namespace psm_Kernel
 #End Region
 
 #Region "Lengths and points"
+        ''' <summary>The middle of p1 and p2; with p1 alone the middle of the box p1 - p1.base.</summary>
+        Public Shared Function Center(ByVal p1 As piket, Optional ByVal p2 As piket = Nothing) As piket
+            If p2 Is Nothing Then p2 = If(p1.base, p1)
+            Return New piket((p1.x + p2.x) / 2, (p1.y + p2.y) / 2)
+        End Function
+
+        ''' <summary>Squared plan distance to p.</summary>
+        Public Function Len2(ByVal p As piket) As Double
+            Return (p.x - x) ^ 2 + (p.y - y) ^ 2
+        End Function
+
+        ''' <summary>x lies between Me.x and base.x, ends included unless strict.</summary>
+        Public Function InIntervalX(ByVal px As Double, Optional ByVal strict As Boolean = False) As Boolean
+            If _base Is Nothing Then Return False
+            Dim x1 As Double = Math.Min(x, _base.x), x2 As Double = Math.Max(x, _base.x)
+            If strict Then Return px > x1 And px < x2
+            Return px >= x1 And px <= x2
+        End Function
+
+        ''' <summary>Profile position px lies on this segment (between x and base.x).</summary>
+        Public Function PntInDist(ByVal px As Double) As Boolean
+            Return InIntervalX(px, False)
+        End Function
+
+        ''' <summary>Foot of the perpendicular from p on the segment Me-base; Nothing when it falls outside.</summary>
+        Public Function Pnt_Perpendicular(ByVal p As piket) As piket
+            If _base Is Nothing Or p Is Nothing Then Return Nothing
+            Dim dx As Double = _base.x - x, dy As Double = _base.y - y
+            Dim l2 As Double = dx * dx + dy * dy
+            If l2 = 0 Then Return Nothing
+            Dim t As Double = ((p.x - x) * dx + (p.y - y) * dy) / l2
+            If t < 0 Or t > 1 Then Return Nothing
+            Return New piket(x + dx * t, y + dy * t)
+        End Function
+
+        ''' <summary>
+        ''' p lies within dopusk of the segment Me-base; Q gets the nearest point of the segment.
+        ''' </summary>
+        Public Function InPolygonInline(ByVal p As piket, ByVal dopusk As Double, ByRef Q As piket) As Boolean
+            If _base Is Nothing Or p Is Nothing Then Return False
+            Dim t As Double = Foot(Me, _base, p)
+            Dim f As New piket(x + (_base.x - x) * t, y + (_base.y - y) * t)
+            If Dist(f, p) > dopusk Then Return False
+            Q = f
+            Return True
+        End Function
         ''' <summary>
         ''' Plan distance to p, or with p Nothing the length of the segment Me-base (0 without base).
         ''' </summary>
@@ -509,6 +653,22 @@ Namespace psm_Kernel
             Return New piket(cx - hx, cy - hy, Nothing, Nothing, New piket(cx + hx, cy + hy))
         End Function
 
+        ''' <summary>The square with side size whose low corner is Me, as a closed chain of four points.</summary>
+        Public Function ToRect(ByVal size As Double) As piket
+            Dim r As New piket(x, y)
+            r.Add(New piket(x + size, y))
+            r.Add(New piket(x + size, y + size))
+            r.Add(New piket(x, y + size))
+            Return r
+        End Function
+
+        ''' <summary>The rectangles Me-base and r-r.base (any two opposite corners) overlap.</summary>
+        Public Function IntersectRect(ByVal r As piket) As Boolean
+            If r Is Nothing OrElse r._base Is Nothing OrElse _base Is Nothing Then Return False
+            Return Math.Max(x, _base.x) >= Math.Min(r.x, r._base.x) And Math.Min(x, _base.x) <= Math.Max(r.x, r._base.x) And
+                   Math.Max(y, _base.y) >= Math.Min(r.y, r._base.y) And Math.Min(y, _base.y) <= Math.Max(r.y, r._base.y)
+        End Function
+
         ''' <summary>p lies in the rectangle Me (low corner) - base (high corner), borders included.</summary>
         Public Function InRect(ByVal p As piket) As Boolean
             If _base Is Nothing Or p Is Nothing Then Return False
@@ -710,6 +870,16 @@ Namespace psm_Kernel
                 p = p._base
             Loop
             Return res
+        End Function
+#End Region
+
+#Region "XML"
+        ''' <summary>The chain from this point as XML.</summary>
+        Public Function XmlToString_Piket() As String
+            Dim ser As New XmlSerializer(GetType(piket))
+            Dim sw As New IO.StringWriter(New Text.StringBuilder, Globalization.CultureInfo.InvariantCulture)
+            ser.Serialize(sw, Me)
+            Return sw.ToString
         End Function
 #End Region
 

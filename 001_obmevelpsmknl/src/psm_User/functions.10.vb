@@ -364,7 +364,7 @@ Partial Public Class functions
 
     Shared Function get_StandartPikNum_ByLen(ByVal trs As Trassa, ByVal defNum As String,
                                 ByVal lenpik As Double, Optional ByVal isGNGGAZ As Boolean = False,
-                                Optional ByVal DobLen As Double = 0) As String
+                                Optional ByVal DobLen As Double = 0, Optional ByVal anyType As Boolean = False) As String
 
         Dim Prefix = "^" + trs.INDEX_PIK.Trim + "^"
         If Not psm_Global.psm_Vars.psmSettings Is Nothing AndAlso psm_Global.psm_Vars.psmSettings.Oforml_piket_index = "перед выражением ПК" Then
@@ -382,7 +382,7 @@ Partial Public Class functions
 
         Try
 
-            If trs.TypeComm = "Водопровод" Or trs.TypeComm = "Напорная канализация" Or trs.TypeComm = "Газопровод" Or isGNGGAZ Then
+            If trs.TypeComm = "Водопровод" Or trs.TypeComm = "Напорная канализация" Or trs.TypeComm = "Газопровод" Or isGNGGAZ Or anyType Then
                 ' Math.Round happens before the division, so the station number comes from whole
                 ' metres. With banker's rounding, 99.6 rounds to 100, giving pkik 1 and a
                 ' remainder of -0.4. That remainder fails the 0.01 test, so the result is plain

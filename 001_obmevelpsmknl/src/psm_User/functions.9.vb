@@ -69,7 +69,7 @@ Namespace psm_User
         ''' items 0→5, 5→9 and 10→12 with index 0 give points 0, 5 and 9, and the third item stays
         ''' separate.
         ''' </summary>
-        Public Shared Function add_Next_Pnt(ByVal index As Integer, ByRef Lns As List(Of piket), ByVal dh As Double) As piket
+        Public Shared Function add_Next_Pnt(ByVal index As Integer, ByRef Lns As List(Of piket), Optional ByVal dh As Double = 0) As piket
             ' An item already absorbed by an earlier call returns Nothing, so each chain is built
             ' only once.
             If (Lns.Item(index).FlRemove = True) Then Return Nothing

@@ -686,7 +686,7 @@ Namespace psm_uni_Sec
         ''' casing is set, unless NotFular is True. A null string, a missing part or a non-numeric
         ''' part gives 0.
         ''' </summary>
-        Public Function trbD(ByVal Izo As Integer, Optional NotFular As Boolean = False) As Integer
+        Public Function trbD(Optional ByVal Izo As Integer = 0, Optional NotFular As Boolean = False) As Integer
 
             Try
 

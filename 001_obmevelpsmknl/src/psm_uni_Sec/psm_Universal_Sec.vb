@@ -244,7 +244,7 @@ Namespace psm_uni_Sec
             Return l
         End Function
 
-        Private Function MainTruba() As SecTruba
+        Friend Function MainTruba() As SecTruba
             Dim n As Integer = MainNumberTrub
             If n < 1 Or n > Count() Then n = 1
             Return TrubaByNum(n)
@@ -285,7 +285,7 @@ Namespace psm_uni_Sec
         End Function
 
         ''' <summary>Height of a pipe's axis above the base of the section, mm.</summary>
-        Private Function AxeY(ByVal t As SecTruba) As Double
+        Friend Function AxeY(ByVal t As SecTruba) As Double
             If Log_KanZapOrGrunt() And Not Log_Pov() Then Return t.trbD(1) / 2
             Return t.DIST_AXE.Bottom
         End Function
@@ -401,6 +401,35 @@ Namespace psm_uni_Sec
             res.Add(New psm_Kernel.piket(xr / km, yTop / km))
             Return res
         End Function
+
+        ''' <summary>Width of the construction in plan, mm: inside, walls and base ledges.</summary>
+        <Browsable(False)> Public ReadOnly Property PLAN_W As Double
+            Get
+                Dim w As Double = GetKanW(0) + 2 * CDbl(Osnovanie.w)
+                If Log_AnyKanal() Then w += 2 * CDbl(GKanal.Kw)
+                Return w
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The drawn section with a margin of 0.5 m, in metres: low corner with the high corner in
+        ''' base. Fits the picture of the main panel.
+        ''' </summary>
+        <Browsable(False)> Public ReadOnly Property Range As psm_Kernel.piket
+            Get
+                Dim kw As Double = If(Log_AnyKanal(), CDbl(GKanal.Kw), 0)
+                Dim left As Double = -(kw + CDbl(Osnovanie.w)) / 1000 - 0.5
+                Dim right As Double = (GetKanW(0) + kw + CDbl(Osnovanie.w)) / 1000 + 0.5
+                Dim kpol As Double = If(Log_AnyKanal(), CDbl(GKanal.KHpol), 0)
+                Dim bottom As Double = -(Fniz() + kpol + Osnovanie.gH) / 1000 - 0.5
+                Dim top As Double = GetverhTRB() + (Fverh(False) + If(Log_AnyKanal(), GKanal.kHPER.h1, 0)) / 1000 + 0.5
+                If Log_Pov() Then bottom = Math.Min(bottom, -(BlockFBS.h1 + BlockFBS.h2) / 1000 - 0.6)
+                Return New psm_Kernel.piket(left, bottom, Nothing, Nothing, New psm_Kernel.piket(right, top))
+            End Get
+        End Property
+
+        ''' <summary>Title written over the section on the drawing.</summary>
+        <Browsable(False), XmlIgnore()> Public Property SHeader As String = ""
 #End Region
 
 #Region "Copy and XML"

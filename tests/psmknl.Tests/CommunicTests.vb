@@ -1,0 +1,75 @@
+''' <summary>Segments of a route: their neighbours, slopes and their XML.</summary>
+Public Class CommunicTests
+
+    ''' <summary>A route of three pipes of 40 m each, falling 0.2 m per pipe.</summary>
+    Private Shared Function Route() As Trassa
+        Dim trs As New Trassa
+        trs.TypeComm = "Водопровод"
+        trs.ms = New piket(1, 1)
+        trs.Trubs = New Communics
+        For i As Integer = 0 To 2
+            Dim ax As New piket(i * 40, 0, New descrH(100 - 0.2 * i), Nothing, New piket(i * 40 + 40, 0, New descrH(100 - 0.2 * (i + 1))))
+            ax.PlanSegment = psm_User.functions.MakeLine(New piket(i * 40, 0), New piket(i * 40 + 40, 0))
+            Dim trb As New Communic(ax, True, True)
+            trb.MyTrassa = trs
+            trb.Dia_project = 160
+            trs.Trubs.Add(trb)
+        Next
+        Return trs
+    End Function
+
+    <Fact>
+    Public Sub Neighbours_follow_the_route_order()
+        Dim trs As Trassa = Route()
+        Dim mid As Communic = trs.Trubs(1)
+        Assert.Same(trs.Trubs(2), mid.GetNextTrb(1))
+        Assert.Same(trs.Trubs(0), mid.GetPrevTrb(1))
+        Assert.Null(mid.GetNextTrb(2))
+        Assert.Null(trs.Trubs(0).GetPrevTrb(1))
+        ' Without a route a segment has no neighbours.
+        Assert.Null(New Communic(New piket(0, 0), "").GetNextTrb(1))
+        ' The right well of a segment is the left well of the next one; the last keeps its own.
+        Dim w As New DataColdec
+        trs.Trubs(2).dtColLeft = w
+        Assert.Same(w, mid.GetRightCol())
+        Dim last As New DataColdec
+        trs.Trubs(2).dtColRight = last
+        Assert.Same(last, trs.Trubs(2).GetRightCol())
+    End Sub
+
+    <Fact>
+    Public Sub Slope_set_and_read_keeps_the_left_end()
+        Dim trb As Communic = Route().Trubs(0)
+        Assert.Equal(-0.005, trb.func_Uklon(), 9)
+        trb.SET_UKLON(-0.01, False)
+        Assert.Equal(100.0, trb.AXE.H1.H, 9)
+        Assert.Equal(99.6, trb.AXE.base.H1.H, 9)
+        ' The pipe's vertical extent at 20 m: axis 99.8 give or take the radius.
+        Dim z As piket = trb.prHZone(20, False)
+        Assert.Equal(99.72, z.H1.H, 9)
+        Assert.Equal(99.88, z.H2.H, 9)
+        Assert.Null(trb.prHZone(41, False))
+    End Sub
+
+    <Fact>
+    Public Sub Segment_xml_read_back()
+        Dim trb As Communic = Route().Trubs(1)
+        trb.Mater = "ПЭ100 SDR17"
+        trb.Podsypka = 150
+        trb.prFut = New psmFutlar(325)
+        trb.prSecSt = New psm_uni_Sec.psm_Universal_Sec("С1")
+        Dim s As String = trb.XmlToString()
+        Dim err As String = ""
+        Dim back As Communic = psm_User.functions.PrComm_xmlFromString(s, err)
+        Assert.True(back IsNot Nothing, err)
+        Assert.Equal(160, back.Dia_project)
+        Assert.Equal("ПЭ100 SDR17", back.Mater)
+        Assert.Equal(150, back.Podsypka)
+        Assert.Equal(325, back.GetFUTLARDia())
+        Assert.Equal("С1", back.prSecSt.Name)
+        Assert.Equal(99.6, back.AXE.base.H1.H, 9)
+        Assert.Equal(40.0, back.AXE.PlanSegment.Len(Nothing), 9)
+        ' The route is not in the XML; it is set again when the route loads its segments.
+        Assert.Null(back.MyTrassa)
+    End Sub
+End Class
