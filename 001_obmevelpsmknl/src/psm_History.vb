@@ -86,8 +86,11 @@ Public Module psm_History
 
         RedoList = psm_Vars.ActiveTrassa.GetMyRedoList
         If RedoList Is Nothing Then
+            ' Seeded like the history with a bottom entry that stays, so the first state undone
+            ' can be redone too.
             RedoList = New Stack
             psm_Vars.PrEditRedoHistory.Add(RedoList)
+            RedoList.Push(TrsToString(psm_Vars.ActiveTrassa))
         End If
 
         RedoList.Push(TrsToString(psm_Vars.ActiveTrassa))

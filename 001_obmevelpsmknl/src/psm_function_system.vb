@@ -706,11 +706,12 @@ Public Class psm_function_system
             Dim IsPsl As Boolean = Not (fileName.ToUpper.IndexOf(".PSL") = -1)
             If IsPsl Then
                 ' Loading a .PSL removes the .XML sibling once parsing succeeds. Loading an .XML
-                ' writes a .PSL copy. IndexOf finds ".PSL" anywhere in the name.
+                ' writes a .PSL copy. IndexOf finds ".PSL" anywhere in the name; the sibling's name
+                ' keeps the folder's letter case.
                 ss = ss.GZipCompress(IO.Compression.CompressionMode.Decompress, System.Text.Encoding.GetEncoding(1251))
                 retSolution = retSolution.FromXmlString(ss)
                 If retSolution IsNot Nothing Then
-                    Dim fss As String = fileName.ToUpper.Replace(".PSL", ".XML")
+                    Dim fss As String = System.Text.RegularExpressions.Regex.Replace(fileName, "\.PSL", ".XML", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     If System.IO.File.Exists(fss) Then System.IO.File.Delete(fss)
                 End If
 
@@ -718,7 +719,7 @@ Public Class psm_function_system
                 retSolution = retSolution.FromXmlString(ss)
 
                 ss = ss.GZipCompress(IO.Compression.CompressionMode.Compress, System.Text.Encoding.GetEncoding(1251))
-                Dim fss As String = fileName.ToUpper.Replace(".XML", ".PSL")
+                Dim fss As String = System.Text.RegularExpressions.Regex.Replace(fileName, "\.XML", ".PSL", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 retSolution.SaveXML(fss, True)
             End If
             Return retSolution

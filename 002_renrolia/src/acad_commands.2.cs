@@ -199,7 +199,7 @@ namespace renrolia
             if (col.ConnectedPipesCount == 1)
             {
                 Point2d[] pd1 = this.Get3HarPnt(col, t1, t2);
-                double a1 = this.MyAng(pd1[1], pd1[0]);
+                double a1 = MyAng(pd1[1], pd1[0]);
                 // One pipe gives the MyAng angle in degrees turned a quarter turn, so 0 rad gives
                 // 90. Any pipe count other than 1 or 2 returns 0.
                 return (a1 * 180 / Math.PI + 90);
@@ -207,8 +207,8 @@ namespace renrolia
             else if (col.ConnectedPipesCount == 2)
             {
                 Point2d[] pd1 = this.Get3HarPnt(col, t1, t2);
-                double a1 = this.MyAng(pd1[1], pd1[0]);
-                double a2 = this.MyAng(pd1[1], pd1[2]);
+                double a1 = MyAng(pd1[1], pd1[0]);
+                double a2 = MyAng(pd1[1], pd1[2]);
                 double b1 = Math.Abs(a1 - a2);
                 // Two pipes give the mid-direction between the two angles, for example 0 and π/2
                 // give π/4, returned as 45.

@@ -14,7 +14,7 @@ using Label = System.Windows.Forms.Label;
 
 namespace renrolia
 {
-    internal partial class acad_commands
+    public partial class acad_commands
     {
         public void COMM_CALC_TYPE(bool WithLabel, bool typeK1,bool isLook,bool vds2)
         {
@@ -494,8 +494,8 @@ namespace renrolia
 
 
 
-             string ssss = "I:\\Объект-01\\_PROJECT_CIVIL\\Автоматизация REVIT\\positions_test_01.txt";
-            if (vds2) ssss = "I:\\Объект-01\\_PROJECT_CIVIL\\Автоматизация REVIT\\positions_test_02.txt";
+             string ssss = psm_folders.REVIT + "\\positions_test_01.txt";
+            if (vds2) ssss = psm_folders.REVIT + "\\positions_test_02.txt";
 
             System.Text.StringBuilder csv = new System.Text.StringBuilder();
             // Lines start with the network and well names, so sorting groups them by network,

@@ -11,7 +11,6 @@ using Autodesk.Civil.DatabaseServices;
 using Autodesk.AutoCAD.DatabaseServices.Filters;
 using Autodesk.AutoCAD.ApplicationServices;
 using obmevel.psm_knl;
-using txt_LIBRARY;
 
 using acadapp = Autodesk.AutoCAD.ApplicationServices.Application;
 using Entity = Autodesk.AutoCAD.DatabaseServices.Entity;
@@ -198,7 +197,7 @@ namespace renrolia
                                 var colpt = Get3HarPnt(item1, prom, prom);
                                 var wa = MakeLine(new psm_Kernel.piket(colpt[0].X, colpt[0].Y, null, null, null, null, ""), new psm_Kernel.piket(colpt[1].X, colpt[1].Y, null, null, null, null, ""));
                                 var wa2 = MakeLine(new psm_Kernel.piket(colpt[1].X, colpt[1].Y, null, null, null, null, ""), new psm_Kernel.piket(colpt[1].X + 10, colpt[1].Y, null, null, null, null, ""));
-                                var wa3 = COMM_GET_ANGEL(wa, wa2);
+                                var wa3 = PSM_COMM_GET_ANGEL(wa, wa2);
                                 angel = wa3;
                             }
                             catch { }

@@ -17,7 +17,7 @@ using Entity = Autodesk.AutoCAD.DatabaseServices.Entity;
 
 namespace renrolia
 {
-    internal partial class acad_commands
+    public partial class acad_commands
     {
         [CommandMethod("PSM_CIVIL_VODA_OTVOD")]
         public void COMM_CIVIL_VODA_OTV()
@@ -85,7 +85,7 @@ namespace renrolia
                                 psm_Kernel.piket l1 = MakeLine(bp1, bp2);
                                 psm_Kernel.piket l2 = MakeLine(bp2, bp3);
 
-                                double ang = COMM_GET_ANGEL(l1, l2);
+                                double ang = PSM_COMM_GET_ANGEL(l1, l2);
                                 // Radians are turned into degrees and rounded to 2 places, so
                                 // 0.5236 becomes 30.00.
                                 double dang = Math.Round((180.0 * ang) / Math.PI, 2);

@@ -5,7 +5,6 @@ using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Runtime;
 using renrolia;
-using obmevel_knl;
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -548,14 +547,14 @@ namespace renrolia
             List<Entity> colTurn = new List<Entity>();
             List<Autodesk.Civil.DatabaseServices.Pipe> pps = get_pipes();
             //Загрузим данные углов блоков. Для этого в коде будет переставлен угол блока(уголь для всех блоков одинаков)
-            if (System.IO.File.Exists("I:\\Объект-Пример\\_PROJECT_CIVIL\\_Канализация\\КОЛОДЦЫ ОТ BIM ПРОЕКТ\\DWG\\3D_ВИДЫ\\BODY_3D\\ROTATE_2D.DWG"))
+            if (System.IO.File.Exists(psm_folders.BODY_3D + "\\ROTATE_2D.DWG"))
             {
                 // Block references in this drawing supply one rotation per 2D block name. If the
                 // file is missing, the command stops before any manhole is read or the drawing is
                 // changed.
-                read_db("I:\\Объект-Пример\\_PROJECT_CIVIL\\_Канализация\\КОЛОДЦЫ ОТ BIM ПРОЕКТ\\DWG\\3D_ВИДЫ\\BODY_3D\\ROTATE_2D.DWG", "*", acad_commands.PSM_BRF, ref colTurn);
+                read_db(psm_folders.BODY_3D + "\\ROTATE_2D.DWG", "*", acad_commands.PSM_BRF, ref colTurn);
             }
-            else { MessageBox.Show("Не найден файл углов поворотов: " + "I:\\Объект-Пример\\_PROJECT_CIVIL\\_Канализация\\КОЛОДЦЫ ОТ BIM ПРОЕКТ\\DWG\\3D_ВИДЫ\\BODY_3D\\ROTATE_2D.DWG"); return; }
+            else { MessageBox.Show("Не найден файл углов поворотов: " + psm_folders.BODY_3D + "\\ROTATE_2D.DWG"); return; }
 
             // Проверим блоки колодцев на их работоспособность
             List<Autodesk.Civil.DatabaseServices.Structure> cols = get_colodecs();
@@ -586,8 +585,8 @@ namespace renrolia
                 // collected in ercol and skipped.
                 if (chek_full)
                 {
-                    string patch_til = "I:\\Объект-Пример\\_PROJECT_CIVIL\\_Канализация\\КОЛОДЦЫ ОТ BIM ПРОЕКТ\\DWG\\3D_ВИДЫ\\BODY_3D\\ТИПОВЫЕ\\";
-                    string patch_cam = "I:\\Объект-Пример\\_PROJECT_CIVIL\\_Канализация\\КОЛОДЦЫ ОТ BIM ПРОЕКТ\\DWG\\3D_ВИДЫ\\BODY_3D\\КАМЕРЫ\\CENTER_2D\\";
+                    string patch_til = psm_folders.BODY_3D + "\\ТИПОВЫЕ\\";
+                    string patch_cam = psm_folders.BODY_3D + "\\КАМЕРЫ\\CENTER_2D\\";
                     string[] cr = new[] { ccbl_t, num_col };
                     // Typical-manhole templates whose names contain "КЖ" or "КР" are excluded,
                     // while chamber files are searched without exclusions.

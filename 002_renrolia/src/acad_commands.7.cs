@@ -65,8 +65,8 @@ namespace renrolia
                 {
                     string[] parms_dir_1 = { num, group, dwgAK };
                     string[] parms_dir_2 = { num, group,dwgKGP, dwgPLAN };
-                    string dirName_1 = find_file("O:\\Петрова\\21-08-18\\DWG_3D\\01\\Камеры\\", parms_dir_1, false, null);
-                    string dirName_2 = find_file("O:\\Петрова\\21-08-18\\DWG_3D\\01\\Камеры\\КЖ\\", parms_dir_2, false, null);
+                    string dirName_1 = find_file(psm_folders.KAMERY + "\\", parms_dir_1, false, null);
+                    string dirName_2 = find_file(psm_folders.KAMERY + "\\КЖ\\", parms_dir_2, false, null);
                     // Counts a structure when at least one of its two files was found, so this
                     // total can exceed the number of placed blocks.
                     if (dirName_1 != "" || dirName_2 != "") count_true++;
@@ -457,8 +457,8 @@ namespace renrolia
         public void COMM_FILES_MONOCHROME()
         {
 
-            string sourceD = "O:\\Иванов\\12_ДЕКАБРЬ\\2018_12_13\\VALNOTEC-0317_50_НВ_01_КАМЕРА ВК-100";
-            string finishD = "O:\\Иванов\\12_ДЕКАБРЬ\\2018_12_13\\FOR_PRINT";
+            string sourceD = psm_folders.SHEETS + "\\VALNOTEC-0317_50_НВ_01_КАМЕРА ВК-100";
+            string finishD = psm_folders.SHEETS + "\\FOR_PRINT";
             if(!Directory.Exists(finishD))Directory.CreateDirectory(finishD);
             int count_good = 0;
             int count_bad = 0;
@@ -577,13 +577,13 @@ namespace renrolia
                 string num = findNum(r, lstNums);
 
                 // Output folder is named after the frame's layer.
-                string foldDwgFile = "C:\\WORK\\" + r.Layer;
+                string foldDwgFile = psm_folders.WORK + "\\" + r.Layer;
                 
                 if (!Directory.Exists(foldDwgFile)) Directory.CreateDirectory(foldDwgFile);
                 
                      if (Directory.Exists(foldDwgFile))
                     {
-                        string sourceFile = "C:\\WORK\\_участки\\LIST_BUFFER.dwg";
+                        string sourceFile = psm_folders.WORK + "\\_участки\\LIST_BUFFER.dwg";
                         
                         // The buffer drawing is read afresh for every frame, so each output starts
                         // from the same unmoved file.
@@ -663,7 +663,7 @@ namespace renrolia
                         // The circle layer is expected as "folder@name"; without '@' the index 1
                         // access throws.
                         string[] p =r.Layer.Split('@');
-                        string foldDwgFile=@"C:\WORK\SKVA\"+p[0]+'\\';
+                        string foldDwgFile=psm_folders.WORK + @"\SKVA\"+p[0]+'\\';
                         
                        
                       

@@ -27,7 +27,7 @@ using Autodesk.Aec;
 
 namespace renrolia
 {
-    internal partial class acad_commands
+    public partial class acad_commands
     {
         public acaddbDbServ.MTextFragmentCallbackStatus
 acadnet_primitive_GetMtextLines(Autodesk.AutoCAD.DatabaseServices.MTextFragment Param, Object myData)
@@ -225,7 +225,7 @@ acadnet_primitive_GetMtextLines(Autodesk.AutoCAD.DatabaseServices.MTextFragment 
 
         public void GenerDWGFile(string folder, string Fn, ref acaddbDbServ.BlockReference blk)
         {
-            string scrdwg = "C:\\WORK\\SKVA\\шаблон.dwg";
+            string scrdwg = psm_folders.WORK + "\\SKVA\\шаблон.dwg";
             // The folder is created when missing and checked again, so the write is skipped if
             // creation did not take effect.
             if (!Directory.Exists(folder)) Directory.CreateDirectory(folder);

@@ -376,6 +376,7 @@ namespace renrolia
                 us_self = new UCH_SUMM(NewName);
                 us.Add(us_self);
                 us[us.Count - 1].AddSumm(typeCol);
+                return;
             }
 
             for (int i = 0; i < us.Count; i++)

@@ -21,7 +21,7 @@ using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.Windows;
 using Autodesk.AutoCAD.BoundaryRepresentation;
 
-using static obmevel.psm_knl.psm_Kernel;
+using obmevel.psm_knl.psm_Kernel;
 
 public static class NetManager
 {

@@ -201,6 +201,7 @@ public partial class psm_connamds_F
         return double.TryParse(txt.Trim(), out v);
     }
 
+#if PSM_REPEAT // repeated in psm_connamds_F.6.cs, whose fuller copy is built
     //checking method intersert rectangle
     [CommandMethod("PSM_TEST_RECT_INTERSECT")]
     public void COMM_TEST_INSERTSECT_RTECT()
@@ -283,6 +284,7 @@ public partial class psm_connamds_F
 
         acad_Func.add_Ents(ents);
     }
+#endif
 
     [CommandMethod("PSM_PZM")]
     public void PSM_CARTOGRAMMA ()
@@ -292,9 +294,10 @@ public partial class psm_connamds_F
         {
             comcarta();
         }
-        catch(Exception e) { MessageBox.Show("Ошибка 193 " + e.Message); }
+        catch(System.Exception e) { MessageBox.Show("Ошибка 193 " + e.Message); }
     }
 
+#if PSM_REPEAT // repeated in psm_connamds_F.6.cs, whose fuller copy is built
     [CommandMethod("PSM_TK_DIA")]
     public void PSM_TK_DIA()
     {
@@ -310,6 +313,7 @@ public partial class psm_connamds_F
 
         frm.ShowDialog();
     }
+#endif
 
 
     public int Max_Connects_Col(List<DataColdec> cols)
@@ -660,7 +664,7 @@ public partial class psm_connamds_F
         {
           cartogrm.acadReport( -angRad, stP);
         }
-        catch(Exception e)
+        catch(System.Exception e)
         {
             MessageBox.Show(e.Message);
         }

@@ -15,7 +15,6 @@ using obmevel.psm_knl.psm_Kernel;
 using obmevel.psm_knl.psm_Global;
 using milevo;
 
-using obmevel.psm_knl.psm_funcsKADR;
 
 using milania;
 

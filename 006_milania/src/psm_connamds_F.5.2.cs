@@ -74,6 +74,7 @@ public partial class psm_connamds_F
 
     }
 
+#if PSM_REPEAT // repeated in psm_connamds_F.5.cs, whose fuller copy is built
     /// <summary>
     /// This is an in-place quicksort on StartLen between indices First and Last inclusive. The
     /// middle element is the pivot. Elements equal to the pivot may end up on either side.
@@ -302,6 +303,7 @@ public partial class psm_connamds_F
         
 
     }
+#endif
 
     [CommandMethod("PSM_KADASTR_POINTS")]
     public void acad_comm_kadastr_pnt()
@@ -499,10 +501,12 @@ public partial class psm_connamds_F
     
     }
 
+#if PSM_REPEAT // repeated in psm_connamds_F.5.cs, whose fuller copy is built
     public void SetCell(Table t, int row, int col, string val)
     {
         t.Cells[row, col].Value = val;
     }
+#endif
 
     public void acadnet_Add_Table(string s, string Header, Point3d pnt, string NameZU)
     {
@@ -591,6 +595,7 @@ public partial class psm_connamds_F
         acad_Func.add_Ent(table);
     }
     
+#if PSM_REPEAT // repeated in psm_connamds_F.5.cs, whose fuller copy is built
     [CommandMethod("PSM_TXT_INC")]
     public void acad_comm_text_increment()
     {
@@ -634,6 +639,7 @@ public partial class psm_connamds_F
         }
 
     }
+#endif
 
     [CommandMethod("PSM_BERG")]
     public void acad_comm_berg()
@@ -786,6 +792,7 @@ public partial class psm_connamds_F
         
     }
 
+#if PSM_REPEAT // repeated in psm_connamds_F.5.cs, whose fuller copy is built
     public bool Get_ControlPoint(Polyline pl,
                        ref Point3d p1,
                        ref Point3d p2,
@@ -873,6 +880,7 @@ public partial class psm_connamds_F
         catch { return null; }
 
     }
+#endif
 
     public void CREATE_BLOCK_ELEMNTS(ref List<Entity> ents, 
         string BlkName, Point3d pos, double scale)

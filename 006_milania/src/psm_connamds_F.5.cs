@@ -19,6 +19,7 @@ using milania;
 
 public partial class psm_connamds_F
 {
+#if PSM_REPEAT // repeated in psm_connamds_F.5.2.cs, whose fuller copy is built
     [CommandMethod("PSM_MAKE_STRUCT_LINE")]
     public void acad_comm_make_str_line()
     {
@@ -68,6 +69,7 @@ public partial class psm_connamds_F
 
 
     }
+#endif
 
      /// <summary>
      /// In-place quicksort by StartLen, ascending, over the inclusive range First..Last. The middle
@@ -281,6 +283,7 @@ public partial class psm_connamds_F
 		{
 			string _kadastrNum = KAD_NUN(ent.Layer);
             DBText txt = new DBText();
+            txt.SetDatabaseDefaults();
             Point3d pnt = acad_Func.get_ent_center(ent);
             txt.Position = pnt ;
 			string _txtstr = _kadastrNum;
@@ -293,7 +296,6 @@ public partial class psm_connamds_F
 			}
 			txt.Layer = ent.Layer;
             txt.TextString = _txtstr;
-            txt.SetDatabaseDefaults();
             acad_Func.add_Ent(txt);
 			aCount += 1;
 		}
@@ -384,6 +386,7 @@ public partial class psm_connamds_F
 
 
     #region PSM_KADASTR_POINTS
+#if PSM_REPEAT // repeated in psm_connamds_F.5.2.cs, whose fuller copy is built
     [CommandMethod("PSM_KADASTR_POINTS")]
     public void acad_comm_kadastr_pnt()
     {
@@ -548,6 +551,7 @@ public partial class psm_connamds_F
 
 
     }
+#endif
 
 
     public void SetCell(Table t,int row, int col, string val)
@@ -555,6 +559,7 @@ public partial class psm_connamds_F
         t.Cells[row, col].Value = val;
      }
 
+#if PSM_REPEAT // repeated in psm_connamds_F.5.2.cs, whose fuller copy is built
     /// <summary>
     /// Each line of s is "name\tY\tX\n", so the split always ends with an empty element, and the
     /// data loop stops at Length-2. Rows 1-3 are fixed: the parcel numbers, the coordinate headings
@@ -624,6 +629,7 @@ public partial class psm_connamds_F
 
         acad_Func.add_Ent(table);
     }
+#endif
 
     #endregion
 
@@ -665,6 +671,7 @@ public partial class psm_connamds_F
 
 	
 	
+#if PSM_REPEAT // repeated in psm_connamds_F.5.2.cs, whose fuller copy is built
 	[CommandMethod("PSM_BERG")]
     public void acad_comm_berg()
 	{
@@ -788,6 +795,7 @@ public partial class psm_connamds_F
 		}
         }
 	}
+#endif
 		
 
     /// <summary>

@@ -95,6 +95,7 @@ public partial class psm_connamds_F
 
         }
 
+#if PSM_REPEAT // repeated in psm_connamds_F.2.cs, whose fuller copy is built
         [Autodesk.AutoCAD.Runtime.CommandMethod("PSM_PZM")]
         public void PSM_CARTOGRAMMA() {
             try {
@@ -103,6 +104,7 @@ public partial class psm_connamds_F
                 System.Windows.Forms.MessageBox.Show("Ошибка 193 " + ex.Message);
             }
         }
+#endif
 
         [Autodesk.AutoCAD.Runtime.CommandMethod("PSM_TK_DIA")]
         public void PSM_TK_DIA() {
@@ -118,6 +120,7 @@ public partial class psm_connamds_F
             ftc.ShowDialog();
         }
 
+#if PSM_REPEAT // repeated in psm_connamds_F.2.cs, whose fuller copy is built
         public void PSM_COL_DRAW_TEBLE(bool isDk, bool isMg) {
             Trasses trasses = (Trasses)psm_Vars.PrTrasses;
             trasses.GET_DATABASE_COLODEC_ALL();
@@ -434,6 +437,7 @@ public partial class psm_connamds_F
             }
 
         }
+#endif
 
 
         [Autodesk.AutoCAD.Runtime.CommandMethod("PSM_TRS_VDS_SHEMA_DIA")]

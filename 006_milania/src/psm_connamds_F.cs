@@ -21,8 +21,6 @@ using obmevel.psm_knl.psm_Global;
 using obmevel.psm_knl.psm_Kernel;
 using psm_data_panshet;
 using milania;
-using ListTrassUpravTrassUpr;
-using ModOboudProf;
 
 
 [assembly: CommandClass(typeof(psm_connamds_F))]
@@ -47,7 +45,7 @@ public partial class psm_connamds_F
 			psm_Vars.psmSettingsUsers = psm_function_system.sys_Load_Settings_Other();
 			psm_Vars.psmSettingsUsers.Insert(0, psm_Vars.psmSettings);
 		}
-		catch (Exception)
+		catch (System.Exception)
 		{
 		}
 	}
@@ -553,7 +551,7 @@ public partial class psm_connamds_F
 			return null;
 		try
 		{
-			piket res = new piket(pos.X, pos.Y, new descrH(n.connts[index - 1].h1.H, ""), new descrH(n.connts[index - 1].sec.x, ""), null, null, "", false);
+			piket res = new piket(pos.X, pos.Y, new psm_Kernel.descrH(n.connts[index - 1].h1.H, ""), new psm_Kernel.descrH(n.connts[index - 1].sec.x, ""), null, null, "", false);
 			string msg = "Принять отметку подключения " + index + "?" + '\n' + n.connts[index - 1].h1.H.ToString();
 			if (MessageBox.Show(msg, "ПС Профиль", MessageBoxButtons.OKCancel) == DialogResult.OK)
 				return res;
@@ -565,7 +563,7 @@ public partial class psm_connamds_F
 		}
 	}
 
-	public bool CONTROL_TRASSA(bool ShowErrMsg)
+	public bool CONTROL_TRASSA(bool ShowErrMsg = true)
 	{
 		try
 		{

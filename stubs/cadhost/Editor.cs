@@ -48,7 +48,6 @@ namespace Autodesk.AutoCAD.EditorInput
 
     public class PromptPointOptions : PromptOptions { public PromptPointOptions(string message) : base(message) { } }
     public class PromptDistanceOptions : PromptOptions { public PromptDistanceOptions(string message) : base(message) { } }
-    public class PromptDoubleOptions : PromptOptions { public PromptDoubleOptions(string message) : base(message) { } }
     public class PromptKeywordOptions : PromptOptions { public PromptKeywordOptions(string message) : base(message) { } }
     public class PromptStringOptions : PromptOptions
     {
@@ -190,8 +189,7 @@ namespace Autodesk.AutoCAD.EditorInput
         }
 
         public PromptDoubleResult GetDistance(PromptDistanceOptions options) => GetNumber(options);
-        public PromptDoubleResult GetDouble(PromptDoubleOptions options) => GetNumber(options);
-        public PromptDoubleResult GetDouble(string message) => GetNumber(new PromptDoubleOptions(message));
+        public PromptDoubleResult GetDouble(string message) => GetNumber(new PromptDistanceOptions(message));
         PromptDoubleResult GetNumber(PromptOptions options)
         {
             while (true)

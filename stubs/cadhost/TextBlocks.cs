@@ -15,7 +15,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public enum AttachmentPoint { TopLeft = 1, MiddleCenter = 5, BaseAlign = 13 }
 
     /// <summary>Single-line text. Its box is Height high and Height x characters x WidthFactor wide, placed by the
-    /// justification around AlignmentPoint (or from Position when left/base justified).</summary>
+    /// justification around AlignmentPoint (or from Position when left/base justified). A justified text's Position
+    /// is computed from AlignmentPoint by AdjustAlignment and when the text is added to a database.</summary>
     public class DBText : Entity
     {
         Point3d position, alignmentPoint;
@@ -25,11 +26,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         ObjectId textStyleId;
 
         bool Justified => hMode != TextHorizontalMode.TextLeft || vMode != TextVerticalMode.TextBase;
-        public Point3d Position
-        {
-            get => Justified ? Box()[0] : position;
-            set { W(); position = value; }
-        }
+        public Point3d Position { get => position; set { W(); position = value; } }
         public Point3d AlignmentPoint { get => alignmentPoint; set { W(); alignmentPoint = value; } }
         public string TextString { get => textString; set { W(); textString = value ?? ""; } }
         public double Height { get => height; set { W(); height = value; } }
@@ -46,6 +43,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             rotation = s.rotation; oblique = s.oblique; hMode = s.hMode; vMode = s.vMode; textStyleId = s.textStyleId;
         }
         public void AdjustAlignment(Database alignmentDb) { if (Justified) position = Box()[0]; }
+        internal override void OnAdded() => AdjustAlignment(db);
 
         double BoxWidth => height * textString.Length * widthFactor;
         /// <summary>Corners of the text box (lower left first), turned by Rotation about the insertion point.</summary>
@@ -65,7 +63,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                            new Point3d(at.X + x0 + w, at.Y + y0 + height, at.Z), new Point3d(at.X + x0, at.Y + y0 + height, at.Z) }
                 .Select(p => m.Apply(p)).ToArray();
         }
-        internal override IEnumerable<Point3d> ExtentPoints() => textString.Length == 0 ? new[] { Position } : Box();
+        internal override IEnumerable<Point3d> ExtentPoints() => textString.Length == 0 ? new[] { position } : Box();
         internal override void Transform(Matrix3d m)
         {
             var dir = m.Apply(new Vector3d(Math.Cos(rotation), Math.Sin(rotation), 0));

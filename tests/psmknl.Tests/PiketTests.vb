@@ -18,8 +18,10 @@ Public Class PiketTests
             starts.Add(a.Current.y)
         Loop
         Assert.Equal({0.0, 40.0}, starts)
-        ' After the walk Current holds the last point, as the callers expect.
+        ' After the walk Current holds the last point; one more step leaves the chain.
         Assert.Same(a.Lastbase, a.Current)
+        Assert.False(a.MoveNext)
+        Assert.Null(a.Current)
         Assert.False(a.MoveNext)
         Assert.Equal(3, a.Count())
         ' A segment is a separate two-point line.
@@ -129,13 +131,20 @@ Public Class PiketTests
         Dim a As piket = LAxis()
         a.base.H1 = New descrH(99.25, "о.тр.")
         a.Name = "ПК1"
+        ' A long ground line: the chain is written flat, so the text grows with its length only.
+        For i As Integer = 1 To 2000
+            a.Add(New piket(30, 70 + i, New descrH(100 + i / 100)))
+        Next
         a.Reset()
         a.MoveNext()
+        Dim xml As String = a.XmlToString_Piket
+        Assert.True(xml.Length < 2000 * 500, xml.Length.ToString)
         Dim ser As New Xml.Serialization.XmlSerializer(GetType(piket))
-        Dim back As piket = CType(ser.Deserialize(New StringReader(a.XmlToString_Piket)), piket)
-        Assert.Equal(3, back.Count())
+        Dim back As piket = CType(ser.Deserialize(New StringReader(xml)), piket)
+        Assert.Equal(2003, back.Count())
         Assert.Equal("ПК1", back.Name)
         Assert.Equal(99.25, back.base.H1.H, 9)
+        Assert.Equal(120.0, back.Lastbase.H1.H, 9)
         Assert.Null(back.Current)
     End Sub
 End Class

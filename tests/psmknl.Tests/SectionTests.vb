@@ -51,9 +51,13 @@ Public Class SectionTests
         Assert.NotNull(sec)
         Assert.Equal(psm_constants.TP_KAN_ZP, sec.SecType)
         Assert.Equal("219:300", sec.Truba2.EDIT_DIAMETR)
-        ' The pipes know their section again after loading.
+        ' The pipes know their section again after loading, so its rules work on them: in a
+        ' symmetric section the outer gap of the leftmost pipe is mirrored on the rightmost one.
         Assert.Same(sec, sec.GetArrayTrub(0).MySec)
         Assert.Equal(1400.0, sec.GetKanW(0), 9)
+        sec.Simetric = "Да"
+        sec.Truba2.DIST.Left = 250
+        Assert.Equal(250, sec.Truba1.DIST.Right)
         ' A copy is a separate section with the same data.
         Dim cp As psm_Universal_Sec = psm_User.functions.Usec_Copy(sec)
         Assert.NotSame(sec, cp)

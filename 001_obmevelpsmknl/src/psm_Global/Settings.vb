@@ -79,7 +79,21 @@ Namespace psm_Global
         Public Property LIC_SERVER As String = "127.0.0.1"
         <TypeConverter(GetType(DynamicPropertyList))>
         Public Property Source_Data_solution As String = "Локальный сервер решений"
-        Public Property GlobalFileNameDataBase As String = ""
+        Private _dbFile As String = ""
+        ''' <summary>
+        ''' File of the materials database; a name without a drive or a leading separator lies in
+        ''' the program folder, and an empty one is RESOURCES\psm_db.xml there.
+        ''' </summary>
+        Public Property GlobalFileNameDataBase As String
+            Get
+                Dim f As String = If(String.IsNullOrEmpty(_dbFile), "RESOURCES\psm_db.xml", _dbFile)
+                If f.Contains(":") OrElse f.StartsWith("\") OrElse f.StartsWith("/") Then Return f
+                Return psm_function_system.sys_GetAppPathWork(True) & "\" & f
+            End Get
+            Set(value As String)
+                _dbFile = value
+            End Set
+        End Property
 
         ''' <summary>Statistics folder of the current user, ROOT_STAT_SERVER\user.</summary>
         Public Function GET_PATH_CURRENT_USER_FOR_STAT() As String

@@ -96,12 +96,13 @@ Namespace psm_Global
         Public psm_lib_remote As Libs
         Public ActiveSecIndex As Integer = -1
         Public uActiveSec As psm_Universal_Sec
-        Public Libs_Shaps As Shaps
+        Public Libs_Shaps As New Shaps
         Public ActiveShapIndex As Integer = -1
         Public oSHT As osnStamps
         Public GlobalDB_ As psm_db
         Public ActiveDBGlobalCatalog As psm_dbCatalog
-        Public cat_cols As New List(Of ColodCatalog)
+        ''' <summary>Well catalogues by network: 0 water, 1 storm sewer and drainage, 2 household sewer.</summary>
+        Public cat_cols As New List(Of ColodCatalog)(New ColodCatalog(2) {})
         Public db_Colodec_catalogTEL As ColodCatalog
         Public db_Colodec_catalogKKN As ColodCatalog
         Public trb_Maters As New List(Of String)

@@ -562,16 +562,18 @@ Namespace psm_Kernel
         End Function
 
         ''' <summary>
-        ''' Text written at a crossing on the profile: the casing note of an automatic casing mark,
-        ''' else the network name with its characteristic (withDia) and, for an existing network, its
-        ''' depth.
+        ''' Text written at a crossing on the profile: the casing note of an automatic casing mark, else
+        ''' the network's name with its characteristic and, withOtm, the crossing's elevation. trs is
+        ''' the profiled route, whose elevations are written with its format.
         ''' </summary>
-        Public Function Profil_Comment(Optional ByVal withDia As Boolean = True, Optional ByVal trs As Trassa = Nothing) As String
+        Public Function Profil_Comment(Optional ByVal withOtm As Boolean = True, Optional ByVal trs As Trassa = Nothing) As String
             If autoFutlar Then Return autoComment
             Dim s As String = _FullName
             If IsProject AndAlso MyTrassa IsNot Nothing AndAlso s = "" Then s = MyTrassa.TypeComm
-            If withDia AndAlso _specif <> "" Then s = (s & " " & _specif).Trim
-            If Not IsProject AndAlso _Zal <> 0 Then s &= " (заложение " & Format(_Zal, "0.00") & " м)"
+            If _specif <> "" Then s = (s & " " & _specif).Trim
+            If withOtm AndAlso ProfPos IsNot Nothing AndAlso ProfPos.H1 IsNot Nothing Then
+                s &= " отм. " & ProfPos.H1.FH(trs IsNot Nothing)
+            End If
             Return s
         End Function
 #End Region
@@ -1011,6 +1013,34 @@ Namespace psm_Kernel
             Return New piket(0, 0, New descrH(r), New descrH(n))
         End Function
 #End Region
+
+        ''' <summary>
+        ''' Earthwork volumes of the segment: the sums over the POS sections of its route that belong
+        ''' to it (excavation, replacement by the network, sand, backfill), empty before POS is
+        ''' calculated.
+        ''' </summary>
+        <XmlIgnore(), Browsable(False)> Public ReadOnly Property POS_V As pos_VData
+            Get
+                Dim vg, zp, ze, ps, ob, h As Double
+                Dim n As Integer = 0
+                If MyTrassa IsNot Nothing AndAlso MyTrassa.pos_uch IsNot Nothing Then
+                    For Each u As psm_pos_classes.POS_UCHASTOK In MyTrassa.pos_uch
+                        If u Is Nothing OrElse u.KREPL Is Nothing OrElse u.KREPL.MyTechTrb IsNot Me OrElse u._pos_v Is Nothing Then Continue For
+                        With u._pos_v
+                            vg += ._V_VG : zp += ._V_ZP : ze += ._V_ZE : ps += ._V_PS : ob += ._V_OB : h += ._H_SR
+                        End With
+                        n += 1
+                    Next
+                End If
+                Return New pos_VData(vg, zp, ze, ps, ob, If(n = 0, 0, h / n))
+            End Get
+        End Property
+
+        ''' <summary>The diameter for specifications after the sign given, e.g. "%%C219x6".</summary>
+        Public Function ProjectSpecif_1(ByVal diaSign As String) As String
+            If sw > 0 Then Return diaSign & GetProjectDia() & "x" & sw
+            Return diaSign & GetProjectDia()
+        End Function
 
 #Region "Pipes of the section"
         ''' <summary>Number of pipes laid along the segment: of its section, of a duct block, else 1.</summary>

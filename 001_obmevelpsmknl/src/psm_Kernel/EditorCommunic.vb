@@ -613,7 +613,7 @@ Namespace psm_Kernel
     Property HLeft() As String
         Get
             Dim l1 = EditObj.GetVal_OtmetkaByType(False)
-            Return StdVal_ToString(l1 + EditObj.SelectSW(), F_PIK_PR)
+            Return StdVal_ToString(l1 + EditObj.SelectSW() / 1000, F_PIK_PR)
         End Get
         Set(ByVal value As String)
             Dim l = EditObj.AXE.H1.H
@@ -649,7 +649,7 @@ Namespace psm_Kernel
     Property HRight() As String
         Get
             Dim l1 = EditObj.GetVal_OtmetkaByType(True)
-            Return StdVal_ToString(l1 + EditObj.SelectSW(), F_PIK_PR)
+            Return StdVal_ToString(l1 + EditObj.SelectSW() / 1000, F_PIK_PR)
         End Get
         Set(ByVal value As String)
             Dim l1 = SetVal_OtmetkaByType(value)

@@ -20,7 +20,8 @@ Namespace psm_Kernel
 
         ''' <summary>
         ''' A new route on the plan axis AXE_ with the heights h1 at its start and h2 at its end, no
-        ''' pipes yet, scale 1:1 and no place in the list (ListIndex -1).
+        ''' pipes yet, empty relief and marker lines (the first profile calculation fills HarPnts and
+        ''' HarPntsZem in place), scale 1:1 and no place in the list (ListIndex -1).
         ''' </summary>
         Public Sub New(ByVal h1 As Double, ByVal h2 As Double, ByVal AXE_ As piket)
             Me.New()
@@ -28,6 +29,8 @@ Namespace psm_Kernel
             TrassaPiket = New piket(h1, h2)
             ms = New piket(1, 1)
             RelefLines = New arrPikets
+            HarPnts = New arrPikets
+            HarPntsZem = New arrPikets
             _trbs = New Communics
             _pereses = New Communics
             _cols = New Communics
@@ -262,6 +265,18 @@ Namespace psm_Kernel
                 leftSide.Add(b)
             Next
             Return leftSide
+        End Function
+
+        ''' <summary>Region of the plan the route takes at its own width: the widest cross-section of its pipes (or its default section); Nothing without one.</summary>
+        Public Function GET_REGION() As piket
+            Dim w As Double = 0
+            For Each trb As Communic In Trubs
+                Dim s As psm_uni_Sec.psm_Universal_Sec = trb.GetSecObj()
+                If s IsNot Nothing Then w = Math.Max(w, s.PLAN_W)
+            Next
+            If w = 0 AndAlso prdefSec IsNot Nothing Then w = prdefSec.PLAN_W
+            If w <= 0 Then Return Nothing
+            Return GET_REGION_W(w / 2000.0)
         End Function
 
         ''' <summary>

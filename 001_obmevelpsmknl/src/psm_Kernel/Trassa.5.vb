@@ -375,7 +375,7 @@ Namespace psm_Kernel
             Try
                 If ziptext Then
                     Dim trsXmlstr_zip = StringExtension.GZipCompress(Me.XmlToString_Trassa, System.IO.Compression.CompressionMode.Compress, System.Text.Encoding.GetEncoding(1251))
-                    Dim fn_psl As String = xmlFileName.ToUpper.Replace(".XML", ".PSL")
+                    Dim fn_psl As String = System.Text.RegularExpressions.Regex.Replace(xmlFileName, "\.XML", ".PSL", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     System.IO.File.WriteAllText(fn_psl, trsXmlstr_zip, System.Text.Encoding.GetEncoding(1251))
                 Else
                     System.IO.File.WriteAllText(xmlFileName, Me.XmlToString_Trassa, System.Text.Encoding.GetEncoding(1251))

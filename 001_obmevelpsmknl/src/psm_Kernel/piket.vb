@@ -1,3 +1,4 @@
+Imports System.ComponentModel
 Imports System.Xml.Serialization
 
 Namespace psm_Kernel
@@ -15,8 +16,8 @@ Namespace psm_Kernel
     ''' A plan or profile point. Through base the points form a singly linked chain: a line is a point
     ''' and its base, a triangle is a point, base and base.base, a rectangle is its low corner with the
     ''' high corner in base, a route axis or a ground line is the whole chain. The chain walks itself:
-    ''' Reset, then each MoveNext puts Current on the next segment start and returns False once Current
-    ''' is the last point.
+    ''' Reset, then each MoveNext puts Current on the next segment start; it returns False once Current
+    ''' is the last point, and a further call leaves the chain (Current Nothing).
     ''' </summary>
     <Serializable()>
     Public Class piket
@@ -24,28 +25,28 @@ Namespace psm_Kernel
 
         Public H1 As descrH
         Public H2 As descrH
-        Public Name As String = ""
+        <DefaultValue("")> Public Name As String = ""
         ''' <summary>Handle of the drawing object the point belongs to.</summary>
-        Public ID As String = ""
+        <DefaultValue("")> Public ID As String = ""
         ''' <summary>Handle of the triangle that the point starts.</summary>
-        Public ID_trg As String = ""
-        Public ID_vector1 As String = ""
-        Public ID_vector2 As String = ""
-        Public IDtext1 As String = ""
-        Public IDtext2 As String = ""
+        <DefaultValue("")> Public ID_trg As String = ""
+        <DefaultValue("")> Public ID_vector1 As String = ""
+        <DefaultValue("")> Public ID_vector2 As String = ""
+        <DefaultValue("")> Public IDtext1 As String = ""
+        <DefaultValue("")> Public IDtext2 As String = ""
         ''' <summary>0 when the point stands for its H1 (black ground), 1 for its H2 (red ground).</summary>
-        Public MasterH As Integer
-        Public selected As Boolean
-        Public DrawColor As Integer
+        <DefaultValue(0)> Public MasterH As Integer
+        <DefaultValue(False)> Public selected As Boolean
+        <DefaultValue(0)> Public DrawColor As Integer
         ''' <summary>The drawing arc a rounded axis point stands on. Neither XML nor binary files keep it.</summary>
         <NonSerialized(), XmlIgnore()> Public ArcData As Object
-        Public isArcPiket As Boolean
-        Public ManualAdd As Boolean
-        Public FlRemove As Boolean
+        <DefaultValue(False)> Public isArcPiket As Boolean
+        <DefaultValue(False)> Public ManualAdd As Boolean
+        <DefaultValue(False)> Public FlRemove As Boolean
         ''' <summary>Bend radius at a GNB control point, -1 when there is none.</summary>
-        Public R_GNB As Double = -1
+        <DefaultValue(-1.0)> Public R_GNB As Double = -1
         ''' <summary>Text angle in radians.</summary>
-        Public Rotate As Double
+        <DefaultValue(0.0)> Public Rotate As Double
         ''' <summary>Plan line of a profile element.</summary>
         Public PlanSegment As piket
         ''' <summary>Ground lines of the axis segment that starts at this point, in profile units.</summary>
@@ -61,17 +62,17 @@ Namespace psm_Kernel
         Public PlanEnd_R As piket
         Public PlanEnd_L As piket
         ''' <summary>Name of a characteristic point: number, then after a tab its angle text.</summary>
-        Public NameHar As String = ""
+        <DefaultValue("")> Public NameHar As String = ""
         ''' <summary>The height of the point is still to be found from the ground model.</summary>
-        Public NeedFindH As Boolean
+        <DefaultValue(False)> Public NeedFindH As Boolean
         ''' <summary>Length along the drawing line from its start to the point.</summary>
-        Public StartLen As Double
+        <DefaultValue(0.0)> Public StartLen As Double
         ''' <summary>Length of the arc that a rounded axis point stands for.</summary>
-        Public ArcLen2 As Double
+        <DefaultValue(0.0)> Public ArcLen2 As Double
         ''' <summary>Colour group of a triangle.</summary>
-        Public GroupeColor As Integer
+        <DefaultValue(0)> Public GroupeColor As Integer
         ''' <summary>Number of the point in a loaded point file.</summary>
-        Public intID As Integer
+        <DefaultValue(0)> Public intID As Integer
         ''' <summary>Contour lines found in a triangle.</summary>
         Public HORIZONTAL As List(Of piket)
         ''' <summary>The drawing object the point was read from. Not kept in files.</summary>
@@ -79,13 +80,42 @@ Namespace psm_Kernel
 
         Private _base As piket
         <NonSerialized()> Private _cur As piket
+        <NonSerialized()> Private _past As Boolean
 
-        Public Property base As piket
+        ''' <summary>The next point of the chain. In XML the chain is written flat, through XmlChain.</summary>
+        <XmlIgnore()> Public Property base As piket
             Get
                 Return _base
             End Get
             Set(value As piket)
                 _base = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' The points after this one, one after another, for XML: a chain written through base would
+        ''' nest one level per point and grow with the square of its length.
+        ''' </summary>
+        <XmlArray("chain"), XmlArrayItem("p"), Browsable(False), EditorBrowsable(EditorBrowsableState.Never)>
+        Public Property XmlChain As piket()
+            Get
+                If _base Is Nothing Then Return Nothing
+                Dim l As New List(Of piket)
+                Dim p As piket = _base
+                Do While p IsNot Nothing
+                    l.Add(CopyPoint(p))
+                    p = p._base
+                Loop
+                Return l.ToArray
+            End Get
+            Set(value As piket())
+                _base = Nothing
+                If value Is Nothing Then Return
+                Dim last As piket = Me
+                For Each p As piket In value
+                    last._base = p
+                    last = p
+                Next
             End Set
         End Property
 
@@ -145,18 +175,23 @@ Namespace psm_Kernel
 #Region "Chain"
         Public Sub Reset()
             _cur = Nothing
+            _past = False
         End Sub
 
         ''' <summary>
         ''' The first call after Reset puts Current on Me, every later one on Current.base. True while
-        ''' Current starts a segment; at the last point it returns False and Current stays there.
+        ''' Current starts a segment: the call that reaches the last point returns False and leaves
+        ''' Current there; one more call moves Current past the end (Nothing), where it stays until Reset.
         ''' </summary>
         Public Function MoveNext() As Boolean
+            If _past Then Return False
             If _cur Is Nothing Then
                 _cur = Me
             ElseIf _cur._base IsNot Nothing Then
                 _cur = _cur._base
             Else
+                _cur = Nothing
+                _past = True
                 Return False
             End If
             Return _cur._base IsNot Nothing

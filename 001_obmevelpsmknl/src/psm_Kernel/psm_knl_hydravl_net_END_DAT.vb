@@ -5,6 +5,7 @@ Namespace psm_Kernel
         ''' <summary>
         ''' Класс описывает крепление участка узла сети водоснабжения
         ''' </summary>
+        <Serializable()> _
         <System.ComponentModel.TypeConverter(GetType(System.ComponentModel.ExpandableObjectConverter))> _
         Public Class POS_TypeUchstok
 

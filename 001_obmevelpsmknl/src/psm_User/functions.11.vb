@@ -42,6 +42,27 @@ Partial Public Class functions
         Return psm_function_system.StdVal_SetHval(txt.Trim, retH, True, False)
     End Function
 
+    ''' <summary>
+    ''' Colours a face of the terrain (a host 3D face) by the whole-metre band of its mean height,
+    ''' as the level colouring of the vertical planning does: colour (|trunc(z)| mod 255) + 1. A
+    ''' face that cannot be read or written keeps its colour.
+    ''' </summary>
+    Public Shared Sub MyMethod(ByRef obj As Object)
+        If obj Is Nothing Then Return
+        Try
+            Dim z As Double = 0
+            For i As Short = 0 To 2
+                z += obj.GetVertexAt(i).Z
+            Next
+            Try
+                obj.UpgradeOpen()
+            Catch ex As Exception
+            End Try
+            obj.ColorIndex = CInt(Math.Abs(Math.Truncate(z / 3)) Mod 255) + 1
+        Catch ex As Exception
+        End Try
+    End Sub
+
 #Region "Crossings copied onto a profile"
     ''' <summary>
     ''' A pipe crossing the route trs, copied onto its profile at the place profPnt: its level is

@@ -7,6 +7,7 @@ Namespace psm_pos_classes
     ''' Shoring of one POS section of a route: the section from X1 to X2 of the profile, its mean
     ''' depth and the pipe MyTechTrb whose cross-section sets the trench.
     ''' </summary>
+    <Serializable()>
     <TypeConverter(GetType(ExpandableObjectConverter))>
     Public Class Data_Kreplenie
         Inherits POS_TypeUchstok

@@ -104,7 +104,7 @@ Namespace psm_uni_Sec
         <Category("Геометрия"), DisplayName("Блоки ФБС")>
         Public Property BlockFBS As FBS = New FBS
 
-        ' The pipe getters bind the pipe to this section: MySec is not kept in XML.
+        ' The pipe getters bind the pipe and its distances to this section: the links are not kept in XML.
         <Category("Трубы"), DisplayName("Труба 1")> Public Property Truba1 As SecTruba
             Get
                 Return Bind(_Truba1)
@@ -156,7 +156,11 @@ Namespace psm_uni_Sec
         Private _Truba1, _Truba2, _Truba3, _Truba4, _Truba5, _Truba6 As SecTruba
 
         Private Function Bind(ByVal t As SecTruba) As SecTruba
-            If t IsNot Nothing AndAlso t.MySec IsNot Me Then t.MySec = Me
+            If t IsNot Nothing AndAlso t.MySec IsNot Me Then
+                t.MySec = Me
+                If t.DIST IsNot Nothing Then t.DIST.SET_PARAM(t, "dst", Me)
+                If t.DIST_AXE IsNot Nothing Then t.DIST_AXE.SET_PARAM(t, "axe", Me)
+            End If
             Return t
         End Function
 

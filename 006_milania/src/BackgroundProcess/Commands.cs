@@ -12,6 +12,7 @@ using System.Threading;
 using System.Windows.Forms;
 using Application = Autodesk.AutoCAD.ApplicationServices.Application;
 
+[assembly: Autodesk.AutoCAD.Runtime.CommandClass(typeof(BackgroundProcess.Commands))]
 namespace BackgroundProcess
 {
     /// <summary>

@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 using obmevel.psm_knl;
-using cartogramma_Earth;
 using milevo;
 
 namespace cartogramma_Earth_AutoCAD { 

@@ -309,9 +309,11 @@ namespace colodec_table
         }
         /// <summary>
         /// Builds the standard well schedule header tree. With cols null, the grade columns under
-        /// the chamber, neck-ring and support-element groups are left empty.
+        /// the chamber, neck-ring and support-element groups are left empty. maxConnect is the
+        /// number of side connections of the busiest well: the side-connection groups get that
+        /// many columns, one to three.
         /// </summary>
-        public TabShapka MOSVODOSTOK(List<DataColdec> cols = null)
+        public TabShapka MOSVODOSTOK(List<DataColdec> cols = null, int maxConnect = 3)
         {
             TabShapka wrong = new TabShapka("Мосводосток");
             // The well number column takes the first variant of the first catalog field, so it
@@ -328,8 +330,8 @@ namespace colodec_table
             TabHeader lotkatrub2 = new TabHeader("2", 0, wrong, tabHeader6.ID, fieldData, null);
             TabHeader lotkatrub1 = new TabHeader("3", 0, wrong, tabHeader6.ID, fieldData, null);
             tabHeader6.Add(ref lotkatrub3);
-            tabHeader6.Add(ref lotkatrub2);
-            tabHeader6.Add(ref lotkatrub1);
+            if (maxConnect > 1) tabHeader6.Add(ref lotkatrub2);
+            if (maxConnect > 2) tabHeader6.Add(ref lotkatrub1);
             tabHeader1.Add(ref tabHeader2);
             tabHeader1.Add(ref tabHeader3);
             tabHeader1.Add(ref tabHeader4);
@@ -343,8 +345,8 @@ namespace colodec_table
             TabHeader trubaPril3 = new TabHeader("3", 0, wrong, tabHeader7.ID, fieldData1, null);
             tabHeader7.Add(ref tabHeader8);
             tabHeader7.Add(ref trubaPril);
-            tabHeader7.Add(ref trubaPril2);
-            tabHeader7.Add(ref trubaPril3);
+            if (maxConnect > 1) tabHeader7.Add(ref trubaPril2);
+            if (maxConnect > 2) tabHeader7.Add(ref trubaPril3);
             // Shared formatting for the tall header cells; its row height is written into the
             // height array during CellUnion.
             Formating hvisors = new Formating(7, true, 2.5);
@@ -356,8 +358,8 @@ namespace colodec_table
             TabHeader hperepada2 = new TabHeader("Н2", 0, wrong, tabHeader9.ID, fieldData2, null);
             TabHeader hperepada3 = new TabHeader("Н3", 0, wrong, tabHeader9.ID, fieldData2, null);
             tabHeader9.Add(ref hperepada);
-            tabHeader9.Add(ref hperepada2);
-            tabHeader9.Add(ref hperepada3);
+            if (maxConnect > 1) tabHeader9.Add(ref hperepada2);
+            if (maxConnect > 2) tabHeader9.Add(ref hperepada3);
             FieldData fieldData3 = this.FindField("2.1");
             FieldData fieldData4 = this.FindField("2.2");
             FieldData fieldData5 = this.FindField("5.1");

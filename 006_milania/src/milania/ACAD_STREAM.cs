@@ -20,6 +20,7 @@ using AcRx = Autodesk.AutoCAD.Runtime;
 /// 3d функции для псм
 /// </summary>
 
+[assembly: Autodesk.AutoCAD.Runtime.CommandClass(typeof(milania.psm_commands))]
 namespace milania
 {
 	public class psm_commands
@@ -50,7 +51,7 @@ namespace milania
 
 				// The first row holds the "РЕШ" gratings with material 0. Each following row
 				// covers one material and kind across all five diss values, spaced 800 apart.
-				Entity curr_Kryshka = psm_cover.sborka("РЕШ", kind_arr[i], 0, dn_arr[i]).Clone() as Entity;
+				Entity curr_Kryshka = cyteria_cover.sborka("РЕШ", kind_arr[i], 0, dn_arr[i]).Clone() as Entity;
 				(curr_Kryshka as BlockReference).Position = new Point3d(x, y, 0);
 				curr.Add(curr_Kryshka);
 				x = x + step;
@@ -66,7 +67,7 @@ namespace milania
 					foreach (string dis in diss)
 					{
 
-						Entity curr_Kryshka = psm_cover.sborka(dis, kind_arr[kind_n], m, dn_arr[kind_n]).Clone() as Entity;
+						Entity curr_Kryshka = cyteria_cover.sborka(dis, kind_arr[kind_n], m, dn_arr[kind_n]).Clone() as Entity;
 						(curr_Kryshka as BlockReference).Position = new Point3d(x_n, y, 0);
 						curr.Add(curr_Kryshka);
 						x_n = x_n + step;

@@ -21,7 +21,7 @@ namespace milania
             string hardwareInfo = "";
             hardwareInfo = GetComponent("Win32_Processor", "ProcessorId");
 
-            var DMN = "update-server.example/updata/index.php";
+            var DMN = obmevel.psm_knl.psm_Global.psm_Vars.psmSettings.LIC_SERVER + "/updata/index.php";
             var CompName = System.Environment.MachineName.ToString();
             string Version = hardwareInfo + "|" + CompName + "|" + idOrg +"|" + LastUpdate + "|" + CAD_SYSTEM.ToString() + "|" + ProgVer;
 

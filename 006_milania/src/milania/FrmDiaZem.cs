@@ -6,7 +6,7 @@ using System.Linq;
 using System.Windows.Forms;
 using obmevel.psm_knl;
 using psm_atm;
-using static obmevel.psm_knl.psm_Kernel;
+using obmevel.psm_knl.psm_Kernel;
 
 
 namespace milania

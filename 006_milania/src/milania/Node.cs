@@ -2,7 +2,6 @@ using System.Collections.Generic;
 using obmevel.psm_knl.psm_Kernel;
 using psm_atm.obmevel;
 using obmevel.psm_knl.psm_Global;
-using obmevel.psm_atm;
 
 namespace milania
 {
@@ -53,4 +52,8 @@ namespace milania
         }
 
     }
+    /// <summary>
+    /// Why walking a flow network stops at a node: it does not, or it branches.
+    /// </summary>
+    public enum whyBreak { none, error }
 }

@@ -1,5 +1,4 @@
 using psm_atm;
-using psm_dc.PPU2;
 using System.Collections.Generic;
 using Form = System.Windows.Forms;
 using winF = System.Windows.Forms;

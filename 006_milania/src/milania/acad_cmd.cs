@@ -10,6 +10,7 @@ using System.IO;
 using milevo;
 
 
+[assembly: Autodesk.AutoCAD.Runtime.CommandClass(typeof(milania.acad_cmd_console))]
 namespace milania
 {
     public class acad_cmd_console

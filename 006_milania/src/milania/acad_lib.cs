@@ -14,7 +14,7 @@ namespace milania
         /// <summary>
         /// Returns null if either step throws. The result of adding the block is not checked.
         /// </summary>
-        public static BlockReference CREATE_BLOCK_ELEMENTS(Entity[] ents, string BlkName, Point3d pos, double scale)
+        public static BlockReference CREATE_BLOCK_ELEMENTS(Entity[] ents, string BlkName, Point3d pos, double scale = 1)
         {
             try
             {

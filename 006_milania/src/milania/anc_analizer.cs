@@ -24,8 +24,8 @@ namespace milania
             double dstart = (start as Communic).GetProjectDia(false) / 1000;
             double dend = (end as Communic).GetProjectDia(false) / 1000;
             double l = trs.Get_Len_Full();
-            Point3d pstart = new Point3d(0, (start as Communic).AXE.H1.H, dstart);
-            Point3d pend = new Point3d(l, (end as Communic).AXE.GetBase().H1.H, dend);
+            psm_Kernel.Point3d pstart = new psm_Kernel.Point3d(0, (start as Communic).AXE.H1.H, dstart);
+            psm_Kernel.Point3d pend = new psm_Kernel.Point3d(l, (end as Communic).AXE.GetBase().H1.H, dend);
             // Lns is shared static state, so two traces processed at once would overwrite each
             // other's segments.
             if (anc_analizer.Lns == null)
@@ -103,11 +103,11 @@ namespace milania
                 int vector=0;
                 if (FindPeres(trb, trs, dh, ref retx, ref Yok, ref vector))
                 {
-                    Point3d pstart = trb.pnt1;
-                    Point3d pend = trb.pnt2;
+                    psm_Kernel.Point3d pstart = trb.pnt1;
+                    psm_Kernel.Point3d pend = trb.pnt2;
                     int vr = trb.vector;
                     anc_analizer.Lns.Remove(trb);
-                    Point3d pok = new Point3d(retx, Yok, 0);
+                    psm_Kernel.Point3d pok = new psm_Kernel.Point3d(retx, Yok, 0);
                     anc_analizer.Lns.Add(new anc_Line(pstart, pok, vr));
                     
                     anc_analizer.Lns.Add(new anc_Line(pok, pend, vector));

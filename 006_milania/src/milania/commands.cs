@@ -14,6 +14,8 @@ using obmevel.psm_knl;
 using System.Windows.Forms;
 
 
+[assembly: Autodesk.AutoCAD.Runtime.CommandClass(typeof(milania.acad_cmd))]
+[assembly: Autodesk.AutoCAD.Runtime.CommandClass(typeof(milania.psm_commands_test))]
 namespace milania
 {
 
@@ -149,6 +151,14 @@ namespace milania
     /// per entry. Last come the groups, each with name, colour, triangle count and three int
     /// indices per triangle.
     /// </summary>
+    /// <summary>
+    /// The surfaces of the existing ground saved in this session.
+    /// </summary>
+    public static class source_data
+    {
+        public static List<psm_surface_model> ExistTrg;
+    }
+
     public class psm_surface_model
     {
         public string AutorName;

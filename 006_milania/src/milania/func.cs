@@ -11,7 +11,6 @@ using System.Windows.Forms;
 using obmevel.psm_knl;
 
 using System.Xml.Serialization;
-using db;
 namespace milania
 {
 

@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using System.Net;
 using System.IO;
 using obmevel.psm_knl;
-using obmevel.psm_dc;
 using System.Security.Cryptography;
 using System.Text.RegularExpressions;
 using Autodesk.AutoCAD.ApplicationServices.Core;
@@ -15,9 +14,9 @@ namespace milania
 {
     public class mgdlc
     {
-        private const string URL_FOR_REG = "http://license.example/change/regsrv.php";      //регистрация
-        private const string URL_FOR_WORK = "http://license.example/change/jobsrv.php";
-        private const string URL_OLD_SRV = "http://license.example/change/echopost.php";    //старый сервер
+        private static string URL_FOR_REG { get { return "http://" + psm_Global.psm_Vars.psmSettings.LIC_SERVER + "/change/regsrv.php"; } }      //регистрация
+        protected static string URL_FOR_WORK { get { return "http://" + psm_Global.psm_Vars.psmSettings.LIC_SERVER + "/change/jobsrv.php"; } }
+        protected static string URL_OLD_SRV { get { return "http://" + psm_Global.psm_Vars.psmSettings.LIC_SERVER + "/change/echopost.php"; } }    //старый сервер
 
         public void SendServer(string hwclass, string syntax, ref string otvet, ref string Hash)
         {
@@ -173,7 +172,7 @@ namespace milania
         }
 
         //отправка информации на сервер
-        private void SubmitData(string dataBuffer, ref string otvet, string ZAPROS)
+        protected void SubmitData(string dataBuffer, ref string otvet, string ZAPROS)
         {
             try
             {
@@ -201,7 +200,7 @@ namespace milania
         }
 
         //отправка информации на сервер для версии 2020
-        private void SubmitData_01(string dataBuffer, string type, ref string otvet, string ZAPROS)
+        protected void SubmitData_01(string dataBuffer, string type, ref string otvet, string ZAPROS)
         {
             try
             {

@@ -12,6 +12,7 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Colors;
 using Autodesk.AutoCAD.ApplicationServices;
 
+[assembly: Autodesk.AutoCAD.Runtime.CommandClass(typeof(milania.panel_commands))]
 namespace milania
 {
     public class panel_commands

@@ -1,4 +1,3 @@
-using psm_knl;
 using Autodesk.AutoCAD.DatabaseServices;
 
 namespace milania

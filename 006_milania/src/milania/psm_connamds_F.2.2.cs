@@ -19,7 +19,7 @@ using System.Collections.Generic;
 using System.Linq;
 
 
-namespace milania {
+using milania;
     
     public partial class psm_connamds_F {
      
@@ -279,7 +279,7 @@ namespace milania {
                     // length, for example 250 gives station 3.
                     int NumPk = (int)Math.Truncate(dob / 100) + 1;
 
-                    acadnet_Add_laeyer("_PSM_TRS_PIKET_100");
+                    acad_Func.acadnet_add_Layer("_PSM_TRS_PIKET_100");
 
                     while (true)
                     {
@@ -756,6 +756,7 @@ namespace milania {
 
 
 
+#if PSM_REPEAT // repeated in milania/psm_connamds_F.cs, whose fuller copy is built
         [CommandMethod("PSM_ADD_FROM_FILE")]
         public void COMM_MAKE_CIRCLE()
         {
@@ -820,6 +821,7 @@ namespace milania {
               
               
           }
+#endif
 
 
 
@@ -850,6 +852,7 @@ namespace milania {
 
 
 
+#if PSM_REPEAT // repeated in milania/psm_connamds_F.cs, whose fuller copy is built
           /// <summary>
           /// Ввывод панели со всеми RX объектами на них
           /// </summary>
@@ -941,6 +944,7 @@ namespace milania {
               acad_comm_import_polyline(true);
 
           }
+#endif
 
 
 
@@ -1003,6 +1007,7 @@ namespace milania {
 
           }
 
+#if PSM_REPEAT // repeated in milania/psm_connamds_F.cs, whose fuller copy is built
           public List<Entity> getMLS()
           {
               bool cancel = false;
@@ -1017,7 +1022,7 @@ namespace milania {
               return rZ;
 
           }
+#endif
 
         }
 
-}

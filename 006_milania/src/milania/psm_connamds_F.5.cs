@@ -15,6 +15,7 @@ using obmevel.psm_knl;
 using obmevel;
 
 using milevo;
+using milania;
 using System.Security.Policy;
 using Autodesk.AutoCAD.BoundaryRepresentation;
 using Autodesk.AutoCAD.Internal;
@@ -204,6 +205,7 @@ namespace milania
         } 
     }
 
+}
     public partial class psm_connamds_F
     {
 
@@ -706,4 +708,3 @@ namespace milania
         }
 
     }
-}

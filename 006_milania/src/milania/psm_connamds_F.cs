@@ -12,8 +12,7 @@ using Autodesk.AutoCAD.Geometry;
 using obmevel.psm_knl.psm_User;
 
 
-namespace milania
-{
+using milania;
      
     public partial class psm_connamds_F
     {
@@ -70,6 +69,7 @@ namespace milania
             double yDiff = p2.Y - p1.Y;
             return Math.Atan2(yDiff, xDiff);
         }
+#if PSM_REPEAT // repeated in milania/psm_connamds_F.2.2.cs, whose fuller copy is built
         [CommandMethod("PSM_CIR_ANG")]
         public void COMM_ANG()
         {
@@ -81,6 +81,7 @@ namespace milania
             double angle = MyAng(acad_Func.Pnt3dToPnt2d((e1 as Circle).Center), acad_Func.Pnt3dToPnt2d((e2 as Circle).Center));
             MessageBox.Show((180 * angle / Math.PI / 2).ToString());
         }
+#endif
 
         
 
@@ -595,4 +596,3 @@ namespace milania
 
 
     }
-}

@@ -14,6 +14,7 @@ using Autodesk.AutoCAD.BoundaryRepresentation;
 using System.Windows.Forms;
 using Autodesk.Civil.DatabaseServices;
 
+[assembly: Autodesk.AutoCAD.Runtime.CommandClass(typeof(milania.psm_cv))]
 namespace milania
 {
     public class psm_cv

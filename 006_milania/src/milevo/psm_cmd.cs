@@ -4,7 +4,6 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.Geometry;
 using System.Windows.Forms;
-using obmevel.psm_atm;
 using System.Collections.Generic;
 using obmevel.psm_knl;
 using System.Runtime.InteropServices;
@@ -14,6 +13,7 @@ using System;
 using System.Globalization;
 using WinForms = System.Windows.Forms;
 
+[assembly: Autodesk.AutoCAD.Runtime.CommandClass(typeof(milevo.psm_cmd))]
 namespace milevo
 {
     public class psm_cmd
@@ -119,7 +119,7 @@ namespace milevo
             left = right;
             return top;
         }
-        public static Polyline CreateRect(double x, double y, double w, double h, double polosa)
+        public static Polyline CreateRect(double x, double y, double w, double h, double polosa = 0)
         {
             var pl = new Polyline();
             // A nonzero width draws a vertical two-vertex segment of that width, centered half a

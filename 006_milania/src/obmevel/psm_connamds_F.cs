@@ -14,10 +14,9 @@ using System.IO;
 using System.Windows.Forms;
 using Color = Autodesk.AutoCAD.Colors.Color;
 
-namespace obmevel
-{
     public partial class psm_connamds_F
     {
+#if PSM_REPEAT // repeated in psm_connamds_F.3.2.cs, whose fuller copy is built
         [CommandMethod("PSM_METALL")]
         public void COMM_METALL()
         {
@@ -101,6 +100,7 @@ namespace obmevel
                 }
             }
         }
+#endif
 
         [CommandMethod("PSM_TEST_10")]
         public void COMM_TEST_SEND()
@@ -112,6 +112,7 @@ namespace obmevel
             MessageBox.Show(crp);
         }
 
+#if PSM_REPEAT // repeated in psm_connamds_F.3.2.cs, whose fuller copy is built
         [CommandMethod("PSM_FROM_IMAGE")]
         public void PMS_ADD_FROM_IMAGE()
         {
@@ -660,5 +661,5 @@ namespace obmevel
             acad_Func.add_Ents(att, false);
           
         }
+#endif
     }
-}

@@ -20,10 +20,11 @@ namespace psm_lic
         public static string GET_OPEN_KEY()
         {
 
-            string s = GET_PROC_ID();
+            string s;
 
             try
             {
+                s = GET_PROC_ID();
                 s = s.Substring(0, 12);
                 s = ReverseString(s);
                 s = ToCode(s);

@@ -4,6 +4,7 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 
 
+[assembly: Autodesk.AutoCAD.Runtime.CommandClass(typeof(psm_ribbon.acad_cmd))]
 namespace psm_ribbon
 {
     //Команды работы с cистемой меню AutoCAD 
