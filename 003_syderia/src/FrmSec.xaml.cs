@@ -16,7 +16,6 @@ namespace syderia
         private List<gnbSec> secs = new List<gnbSec>();
         // Диаметр пучка / диаметр трубы для 1..8 труб: 2*defCoef из gnbSec.AddPipe (1 труба - 1)
         private static readonly double[] PackCoef = { 1, 2, 2.154, 2.414, 3.012, 3.012, 3.012, 3.306 };
-        private const double KRassh = 1.3; //Расширение скважины сверх наружного диаметра пучка (футляра)
 
         public FrmSec()
         {
@@ -56,7 +55,7 @@ namespace syderia
         }
 
         /// <summary>
-        /// Расчет по выбранному сечению: кол-во труб, диаметр пучка, диаметр футляра, диаметр скважины,
+        /// Расчет по выбранному сечению: кол-во труб, диаметр пучка, диаметр футляра, общий диаметр сети (наибольший из пучка и футляра),
         /// материал трубы, диаметр трубы, материал футляра, стенка трубы, стенка футляра
         /// </summary>
         public void GENER_OK()
@@ -66,7 +65,7 @@ namespace syderia
             int dPack = (int)Math.Round(dTrb * PackCoef[cnt - 1]);
             bool isFut = chkFut.IsChecked == true;
             int dFut = isFut ? (int)Math.Round(ToNum(txtFutDia.Text)) : 0;
-            int dGlobal = (int)Math.Round(Math.Max(dPack, dFut) * KRassh);
+            int dGlobal = Math.Max(dPack, dFut);
             string stTrb = txtTrbSt.Text.Trim();
             string stFut = isFut ? txtFutSt.Text.Trim() : "";
             psm_Vars.GnbDataSec = new List<string> {

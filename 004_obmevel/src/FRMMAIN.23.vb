@@ -4,7 +4,6 @@ Imports obmevel.psm_atm.obmevel, obmevel.psm_knl.obmevel, obmevel.psm_dc.obmevel
 Imports obmevel.psm_knl.psm_Kernel, obmevel.psm_knl.psm_function_system, obmevel.psm_knl.psm_acad_Global
 Imports obmevel.psm_knl.psm_uni_Sec, obmevel.psm_knl.psm_Global, obmevel.psm_dc.psm_acad_object, obmevel.psm_dc.psm_dc_Kernel
 Imports psm_dc_functions.obmevel, obmevel.psm_dc.psm_dc_functions_Acad
-Imports psm_atm.psm_sys
 
 Partial Public Class FrmMain
     Inherits System.Windows.Forms.Form
@@ -94,7 +93,7 @@ Partial Public Class FrmMain
         If ActiveTrassa.IsSamotek Then
             'Раскрытие колонок
 
-            kCh = 0
+            Dim kCh As Integer = 0
 
             'Отображать колонку слева
             If pName = "COL_LEFT" Then
@@ -357,9 +356,9 @@ Partial Public Class FrmMain
 
         ' Section-selection commands clear FL_COMMON_COMM, so they are the only commands that
         ' reach the label without saving.
-        callSelectSecForTruba = FlStrartSecSelEditLeft Or FlStrartSecSelEditAll Or FlStrartSecSelEditRight Or FlStrartSecSelExistForDefault Or FlStrartSecSelExistForTruba
+        psm_Vars.callSelectSecForTruba = FlStrartSecSelEditLeft Or FlStrartSecSelEditAll Or FlStrartSecSelEditRight Or FlStrartSecSelExistForDefault Or FlStrartSecSelExistForTruba
 
-        If callSelectSecForTruba Then
+        If psm_Vars.callSelectSecForTruba Then
             Call SetStatusConrol(True)
 
             Call SelectSecFiletr(False)

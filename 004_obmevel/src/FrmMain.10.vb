@@ -1,6 +1,5 @@
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_function_system
-Imports psm_atm.psm_sys
 
 Partial Public Class FrmMain
     Inherits Form

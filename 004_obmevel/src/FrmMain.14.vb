@@ -1,5 +1,4 @@
 Imports obmevel.psm_knl.psm_function_system
-Imports psm_atm.psm_sys
 Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_acad_Global
 Imports obmevel.psm_knl.psm_User

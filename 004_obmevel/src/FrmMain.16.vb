@@ -290,7 +290,7 @@ Partial Public Class FrmMain
        Return ImgNam
    End Function
 
-   Public Sub EditText_Node(ByVal Key As String, ByVal origtext As String, ByVal count As Integer)
+   Public Sub EditText_Node(ByVal Key As String, ByVal origtext As String, ByVal count As Integer, Optional ByVal countErr As Integer = -1)
        Try
            Dim nd As TreeNode
            ' A key lookup on Nodes searches root nodes only and gives Nothing when the key is
@@ -301,6 +301,8 @@ Partial Public Class FrmMain
            End If
            ' For example, "Pikets" with count 12 becomes "Pikets[12]".
            nd.Text = origtext + "[" + count.ToString + "]"
+           ' Points counted with errors follow the count: "Pikets[12/3]".
+           If countErr >= 0 Then nd.Text = origtext + "[" + count.ToString + "/" + countErr.ToString + "]"
        Catch ex As Exception
 
        End Try

@@ -3,7 +3,6 @@ Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_Global.psm_Vars
 Imports obmevel.psm_knl.psm_acad_Global
 Imports obmevel.psm_knl.psm_Kernel
-Imports psm_atm
 Partial Public Class FrmMain
     Inherits System.Windows.Forms.Form
 

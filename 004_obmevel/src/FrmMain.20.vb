@@ -1,4 +1,3 @@
-Imports psm_atm.psm_sys
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Global

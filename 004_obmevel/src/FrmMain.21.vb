@@ -1,5 +1,4 @@
 Imports obmevel.psm_knl
-Imports psm_atm
 
 Partial Public Class FrmMain
     Inherits System.Windows.Forms.Form
@@ -346,8 +345,8 @@ Again_Add_Trasse:
     ''' none. If the cast or a later step fails, Nothing is returned but the items already added
     ''' stay in parent.
     ''' </summary>
-    Private Function Add_MenuItem(ByVal parent, ByVal mName As String, ByVal text As String, ByVal HEve As System.EventHandler,
-                              ByVal en As Boolean, ByVal addsep As Integer, ByVal img, Optional ByVal ch As Boolean = False) As System.Windows.Forms.ToolStripItem
+    Private Function Add_MenuItem(ByVal parent As ToolStrip, ByVal mName As String, ByVal text As String, ByVal HEve As System.EventHandler,
+                              ByVal en As Boolean, ByVal addsep As Integer, ByVal img As Image, Optional ByVal ch As Boolean = False) As System.Windows.Forms.ToolStripItem
         Try
 
             If addsep = -1 Then
@@ -370,8 +369,8 @@ Again_Add_Trasse:
     ''' <summary>
     ''' subcoll is an item collection itself, not its owner. Tag defaults to "".
     ''' </summary>
-    Private Function Add_MenuSubItem(ByVal subcoll, ByVal mName As String, ByVal text As String, ByVal HEve As System.EventHandler,
-                                     ByVal en As Boolean, ByVal addsep As Integer, ByVal img, Optional ByVal TAG As String = "") As System.Windows.Forms.ToolStripMenuItem
+    Private Function Add_MenuSubItem(ByVal subcoll As ToolStripItemCollection, ByVal mName As String, ByVal text As String, ByVal HEve As System.EventHandler,
+                                     ByVal en As Boolean, ByVal addsep As Integer, ByVal img As Image, Optional ByVal TAG As String = "") As System.Windows.Forms.ToolStripMenuItem
         Try
             If addsep = -1 Then
                 subcoll.Add(New System.Windows.Forms.ToolStripSeparator)

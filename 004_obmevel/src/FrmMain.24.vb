@@ -1,5 +1,4 @@
 Imports System.Drawing.Drawing2D
-Imports psm_atm
 Imports psm_atm.obmevel
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Global

@@ -403,7 +403,7 @@ Partial Public Class FrmMain
             ' publish dialog is shown instead.
             If ActiveTrassa.PublicFile.ToUpper.IndexOf("НЕ ВЫБРАН") = -1 Then
 
-                Dim docName As String = WorkDoc.Name
+                Dim docName As String = psm_Vars.__WorkDoc.Name
                 Dim bb2 As Boolean = ObjAcCmd.COMM_AUTO_REPUBLIC(ActiveTrassa.PublicFile, "Обновление данных сети на сервере требованию пользователя", docName)
 
                 If (bb2 = False) Then

@@ -6,8 +6,6 @@ Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Profil_prXML
 Imports obmevel.psm_knl.psm_User
 Imports obmevel.psm_knl.psm_function_system
-Imports psm_atm
-Imports psm_atm.psm_sys
 Partial Public Class FrmMain
     Inherits System.Windows.Forms.Form
 

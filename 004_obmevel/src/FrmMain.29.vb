@@ -303,7 +303,7 @@ Partial Public Class FrmMain
             Dim outData As Boolean = prof_Profil_OUT_toFile
             Dim outPath As String = OUT_ROOT_FOLDER_PROFILES()
 
-            Dim outResult As Integer = ObjAcCmd.COMM_PROFIL_OUT(outPath, outData)
+            Dim outResult As Integer = ObjAcCmd.COMM_PROFIL_OUT(outPath, outData, True)
             If outResult = 0 Then
 
                 ' The list switches to the solution's own subfolder only when output returned 0.
@@ -409,7 +409,7 @@ Partial Public Class FrmMain
         Return False
     End Function
 
-    Public Sub MoveNode(ByRef dest As TreeView, KEY As String, AsFilster As Boolean)
+    Public Sub MoveNode(ByRef dest As TreeView, KEY As String, Optional AsFilster As Boolean = False)
         Try
 
             ' An unknown KEY gives Nothing here. The call below then throws, the catch swallows

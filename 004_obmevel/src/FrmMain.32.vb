@@ -3,7 +3,6 @@ Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_acad_Global
 Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_knl.psm_User.functions
-Imports psm_atm.psm_sys
 
 Partial Public Class FrmMain
     Inherits System.Windows.Forms.Form
@@ -243,8 +242,15 @@ Partial Public Class FrmMain
 
     End Sub
 
-    Private Sub SetWinPos()
-
+    ''' <summary>
+    ''' Places the window by psmSettings.WinPos, "left:top:width:height" as ResizeEnd writes it;
+    ''' the setting's default is "50:50:600:400".
+    ''' </summary>
+    Public Sub SetWinPos()
+        Dim pos() As String = psm_Vars.psmSettings.WinPos.Split(":"c)
+        Me.StartPosition = FormStartPosition.Manual
+        Me.Location = New Point(CInt(pos(0)), CInt(pos(1)))
+        Me.Size = New Size(CInt(pos(2)), CInt(pos(3)))
     End Sub
 
     Private Sub btnLock_Click(sender As Object, e As EventArgs) Handles btnLock.Click

@@ -238,7 +238,7 @@ ResetMoveFlags:
         FrmPS.Show()
         ' The dialog is non-modal, so it is positioned only after it is shown.
         FrmPS.Location = LastLocationForm
-        Dim trs As psm_knl.psm_kernel.Trassa = psm_acad_Global.ObjAcCmd.COMM_GET_TRASSA()
+        Dim trs As psm_knl.psm_kernel.Trassa = psm_acad_Global.ObjAcCmd.COMM_GET_AXE_TRASSA()
         If trs Is Nothing Then
             Call psm_Msg_Box("Ось сети не указана или указанный примитив не является осью проектируемой сети.", , "ПС Профиль")
         Else

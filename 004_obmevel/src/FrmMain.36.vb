@@ -295,7 +295,7 @@ Partial Public Class FrmMain
         ' true.
         TabColActiveDWG.Enabled = False
         If Tabls Is Nothing Then Exit Sub
-        TabColActiveDWG.Enabled = CBool(ObjAcCmd.ACAD_DRAW_TABL_COLODEC(Tabls))
+        TabColActiveDWG.Enabled = CBool(ObjAcCmd.ACAD_DRAW_TABL_COLODEC(Tabls, False, False))
     End Sub
 
     Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabColActiveDWG.Click

@@ -1,5 +1,3 @@
-Imports psm_atm.obmevel
-Imports psm_atm.psm_sys
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_common
 Imports obmevel.psm_knl.psm_function_system

@@ -31,9 +31,8 @@ Partial Public Class FrmMain
 
     Public TextRects As New arrPikets
 
-    '-------дма обработки таблицы Dtree
-    ''' <summary>Описание столбца дерева </summary>
-    Dim Coltrb1 As DataColumn = Nothing, Coltrb2 As DataColumn = Nothing
+    ''' <summary>Колодец (труба) слева от выделенного в профиле объекта; Coltrb2 - справа</summary>
+    Dim Coltrb1 As Communic = Nothing
     ''' <summary> CheckBox  в секторе дерева </summary>
     Dim ch As New CheckBox
     ''' <summary>  Мин срез диаметров по решению </summary>

@@ -216,7 +216,7 @@ Partial Public Class FrmMain
 
             ColodecMenu.Items.Add(mnu_colodec_kolich)
 
-            Dim Golovina_list As List(Of psm_knl.psm_Global.Groupe) = Get_Grupe_Cols(TypeComm)
+            Dim Golovina_list As List(Of Sec_Clsses.psm_Colodec) = Get_Grupe_Cols(TypeComm)
             If Golovina_list IsNot Nothing Then
 
                 ' The set keeps each TypeCol once, so every type gets a single submenu however

@@ -447,6 +447,6 @@ Partial Public Class FrmMain
     End Sub
 
     Private Function MouseInPlanBox() As Boolean
-
+        Return bPlan.Visible AndAlso bPlan.ClientRectangle.Contains(bPlan.PointToClient(Cursor.Position))
     End Function
 End Class

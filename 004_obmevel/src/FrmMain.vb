@@ -292,11 +292,6 @@ Partial Public Class FrmMain
     Dim SL As psm_knl.psm_uni_Sec.psm_Universal_Sec
     Dim SR As psm_knl.psm_uni_Sec.psm_Universal_Sec
 
-    Dim FlStrartSecSelExistForDefault As Boolean
-
-    Dim FlStrartSecSelEditLeft As Boolean
-    Dim FlStrartSecSelEditRight As Boolean
-
 
     Dim SecL As psm_knl.psm_uni_Sec.psm_Universal_Sec
     Dim SecR As psm_knl.psm_uni_Sec.psm_Universal_Sec

@@ -2,7 +2,6 @@ Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Global.psm_Vars
 Imports obmevel.psm_knl.psm_function_system
-Imports psm_atm.obmevel
 
 Partial Public Class FrmMain
 

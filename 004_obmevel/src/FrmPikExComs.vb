@@ -1,6 +1,5 @@
 Imports System
 Imports System.Windows.Forms
-Imports psm_atm.psm_sys
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_function_system
 

@@ -192,7 +192,7 @@ Public Class FrmPublicTrs
 
             Dim DName As Object = __WorkDoc.Name
 
-            ObjAcCmd.COMM_PUBLIC_TO_SERVER(ActiveTrassa, PUB_FILE_NAME, LOCAL_ZAK, LOCAL_AUTOR, DName)
+            ObjAcCmd.COMM_PUBLIC_TO_SERVER(ActiveTrassa, PUB_FILE_NAME, LOCAL_ZAK, LOCAL_AUTOR, DName, "_")
 
         Catch ex As Exception
 

@@ -1,4 +1,3 @@
-Imports psm_atm
 Imports psm_atm.obmevel
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Util
@@ -53,6 +52,35 @@ Partial Public Class FrmPovData
 
         DrawModelComm()
 
+    End Sub
+
+    ''' <summary>
+    ''' Рисует в cBox ось элемента поверхности (x1, y1)-(x2, y2) и две точки выбора покрытия по
+    ''' сторонам от её середины: pLF - слева (Ln_Left), pRT - справа (Ln_Right), залитые цветом
+    ''' выбранного покрытия.
+    ''' </summary>
+    Private Sub DrawModelComm()
+        If Ln Is Nothing Or psm_Vars.LastEditPov Is Nothing Then Exit Sub
+        If Not psm_function_system.CreateOrGetBitmap(BitMaket, New Point(cBox.Width, cBox.Height)) Then Exit Sub
+        Dim gr As Graphics = Graphics.FromImage(BitMaket)
+        gr.Clear(Color.White)
+        gr.DrawLine(Pens.Black, x1, y1, x2, y2)
+        ' The screen y axis runs down, so the model's left side (LnAng - 90 degrees) is at +90 on screen.
+        Dim a As Double = Math.Atan2(y2 - y1, x2 - x1)
+        Dim mid As New PointF((x1 + x2) / 2, (y1 + y2) / 2)
+        pLF = New Point(CInt(mid.X + 3 * pRM * Math.Cos(a + Math.PI / 2)), CInt(mid.Y + 3 * pRM * Math.Sin(a + Math.PI / 2)))
+        pRT = New Point(CInt(mid.X + 3 * pRM * Math.Cos(a - Math.PI / 2)), CInt(mid.Y + 3 * pRM * Math.Sin(a - Math.PI / 2)))
+        Dim sides() As Point = {pLF, pRT}
+        Dim povs() As String = {psm_Vars.LastEditPov.PovLeft, psm_Vars.LastEditPov.PovRight}
+        For i As Integer = 0 To 1
+            Dim r As New Rectangle(sides(i).X - pRM, sides(i).Y - pRM, 2 * pRM, 2 * pRM)
+            gr.FillEllipse(GetColorPov(CStr(povs(i) & "")), r)
+            gr.DrawEllipse(Pens.Black, r)
+            gr.DrawString(CStr(povs(i) & ""), Me.Font, Brushes.Black, sides(i).X + pRM, sides(i).Y - pRM)
+        Next
+        gr.Dispose()
+        cBox.Image = BitMaket
+        cBox.Invalidate()
     End Sub
 
     ''' <summary>
@@ -208,7 +236,7 @@ Partial Public Class FrmPovData
             Dim tstItems As ToolStripItem
             Dim event_1 As EventHandler
             For i = 0 To mas_vals.Count - 1
-                Dim valpov = mas_vals(i).Split(CChr(":"))(0)
+                Dim valpov = mas_vals(i).Split(CChar(":"))(0)
                 event_1 = New System.EventHandler(AddressOf Event_Post)
                 tstItems = psm_povs.Items.Add(valpov, Nothing, event_1)
             Next

@@ -23,7 +23,7 @@ Module psm_sys_funct
             ' Cleared first so that a failed read leaves the list empty.
             destList.Clear()
             Dim proj_list As List(Of String)
-            Dim _proj As New psm_project.ProjMng
+            Dim _proj As New psm_proj.ProjMng
             proj_list = _proj.ProjectListName(psm_Global.psm_Vars.psmSettings.ROOT_PUBLIC_SERVER & "\main.PREG")
             If proj_list IsNot Nothing Then
                 destList.AddRange(proj_list.ToArray)

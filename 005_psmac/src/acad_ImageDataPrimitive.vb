@@ -1,7 +1,7 @@
 Imports obmevel.psm_knl.psm_Kernel
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Runtime
 
 ''' <summary>
 ''' Holds one drawing element with its hatch, colour, and the rotate, move and scale steps applied

@@ -1,13 +1,13 @@
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Global
 Imports System.Reflection
-Imports Teigha.Geometry
-Imports HostMgd.ApplicationServices
-Imports Teigha
-Imports Teigha.DatabaseServices
-Imports Teigha.Colors
-Imports Teigha.Runtime
-Imports Teigha.GraphicsInterface
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.GraphicsInterface
 Imports Teigha.Gs 'для интеропа
 Imports HostMgd
 Imports System.Math
@@ -385,8 +385,8 @@ Partial Public Class acad_function_net
     End Function
 
     Public Shared Function acadnet_primitive_getMtextFragments(ByVal ObjMT As MText, _
-                                    ByVal Count As Integer, _
-                                    ByRef UpStr As List(Of String), Optional ByRef NormStr As List(Of String) = Nothing) As String
+                                    Optional ByVal Count As Integer = -1, _
+                                    Optional ByRef UpStr As List(Of String) = Nothing, Optional ByRef NormStr As List(Of String) = Nothing) As String
 
         ' Both lists and OldLoc must be reset before exploding. Otherwise lines from a previous
         ' text would be mixed in and the first line compared against an old position.
@@ -469,7 +469,7 @@ Partial Public Class acad_function_net
         Return tplVal
     End Function
 
-    Public Shared Function acadnet_primitive_Select(ByVal LayerName As String, ByVal TypesObj As String, ByVal BlockName As String, Optional ByVal AcDoc As Document = Nothing) As HostMgd.EditorInput.SelectionSet
+    Public Shared Function acadnet_primitive_Select(ByVal LayerName As String, ByVal TypesObj As String, Optional ByVal BlockName As String = "", Optional ByVal AcDoc As Document = Nothing) As HostMgd.EditorInput.SelectionSet
         Try
             Dim objFilter As New HostMgd.EditorInput.SelectionFilter(acadnet_filter_SetVals(LayerName, TypesObj, BlockName))
 

@@ -8,14 +8,14 @@ Imports obmevel.psm_knl.psm_acad_Global
 Imports System.Runtime.InteropServices.Marshal
 Imports System.Runtime.InteropServices
 
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 
 Partial Public Class acad_function_net
 
-    Public Shared Function acadnet_Primitive_GetExtents_ByID_or_Ent(ByVal ID As ObjectId, outProfil As Boolean, ByRef aEnt As Entity) As piket
+    Public Shared Function acadnet_Primitive_GetExtents_ByID_or_Ent(ByVal ID As ObjectId, Optional outProfil As Boolean = False, Optional ByRef aEnt As Entity = Nothing) As piket
         Dim ent1 As Entity
 
         ' When aEnt is given, ID is not read.
@@ -393,6 +393,9 @@ Partial Public Class acad_function_net
                         current.posData.Transhea = New pos_Transhea
 
                     End If
+                    ' A route made with New Trassa (a POS section) has no start and end heights
+                    ' yet; they are written as 0 and 0.
+                    If current.TrassaPiket Is Nothing Then current.TrassaPiket = New piket(0, 0)
                     Dim strPosName As String = IIf(x = 0, "ПР.СЕТЬ", "ПР.СЕТЬ2")
                     x += 1
 

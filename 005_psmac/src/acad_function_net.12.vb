@@ -9,16 +9,16 @@ Imports psm_ac.acad_Xdata_net
 
 Imports obmevel.psm_atm.atm_Math
 
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
-Imports Teigha.DatabaseServices
-Imports Teigha.Runtime
-Imports Teigha.Geometry
-Imports Application = HostMgd.ApplicationServices.Application
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Application = Autodesk.AutoCAD.ApplicationServices.Application
+Imports Autodesk.AutoCAD.Colors
 Imports psm_intf
-Imports Teigha.BoundaryRepresentation
-Imports Teigha.GraphicsInterface
+Imports Autodesk.AutoCAD.BoundaryRepresentation
+Imports Autodesk.AutoCAD.GraphicsInterface
 
 Imports System.Windows.Forms
 Imports psm_knl.acal_IO

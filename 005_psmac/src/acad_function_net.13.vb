@@ -1,11 +1,11 @@
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_function_system
-Imports Teigha.Geometry
-Imports Teigha.Colors
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel.psm_knl.psm_Kernel
 Imports System.Windows.Forms
 
@@ -303,7 +303,7 @@ Partial Public Class acad_function_net
     End Function
 
 
-    Public Shared Function acadnet_Create_Text(ByVal pos As piket, ByVal s As String, ByVal H As Double, ByVal rot As Integer, ByVal modeHor As TextHorizontalMode, ByVal modeVer As TextVerticalMode, ByVal aColorIndex As Integer) As Entity
+    Public Shared Function acadnet_Create_Text(ByVal pos As piket, ByVal s As String, ByVal H As Double, Optional ByVal rot As Integer = 0, Optional ByVal modeHor As TextHorizontalMode = TextHorizontalMode.TextLeft, Optional ByVal modeVer As TextVerticalMode = TextVerticalMode.TextBase, Optional ByVal aColorIndex As Integer = 0) As Entity
         Dim txt As New DBText
         txt.Height = H
         txt.Position = New Teigha.Geometry.Point3d(pos.x, pos.y, 0)

@@ -1,12 +1,12 @@
 Imports System.Collections.Generic
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.ApplicationServices
 Imports System.Runtime.InteropServices
-Imports Teigha.Runtime
-Imports Teigha.Geometry
-Imports Teigha.DatabaseServices
-Imports Teigha.DatabaseServices.LineWeight
-Imports Teigha.BoundaryRepresentation
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices.LineWeight
+Imports Autodesk.AutoCAD.BoundaryRepresentation
+Imports Autodesk.AutoCAD.EditorInput
 Imports Microsoft.VisualBasic.ControlChars
 
 Imports obmevel.psm_atm.psm_function
@@ -26,7 +26,7 @@ Imports obmevel.psm_knl.tc_func_lib
 
 Imports System.Linq.Enumerable
 Imports System.Math
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.Colors
 
 Partial Public Class acad_function_net
 
@@ -91,7 +91,7 @@ Partial Public Class acad_function_net
     Public Shared Sub acadnet_Primitive_SetVisible(ByVal ID As ObjectId, ByVal value As Boolean)
     End Sub
 
-    Public Shared Function acadnet_add_RectByCenterX(ByVal pos As piket, ByVal color As Integer, ByVal Size As piket, ByVal blkname As String, ByVal Sloy As String) As String
+    Public Shared Function acadnet_add_RectByCenterX(ByVal pos As piket, ByVal color As Integer, ByVal Size As piket, Optional ByVal blkname As String = "", Optional ByVal Sloy As String = "0") As String
         ' pos is the midpoint of the bottom edge. pos (10,5) with Size (4,2) gives corners (8,5),
         ' (12,5), (12,7), (8,7).
         Dim rect As New piket(pos.x - Size.x / 2, pos.y, Nothing, Nothing, Nothing, Nothing, "", False)

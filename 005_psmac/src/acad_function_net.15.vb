@@ -1,7 +1,7 @@
 Imports Teigha.Core
-Imports Teigha.DatabaseServices
-Imports Teigha.Runtime
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.ApplicationServices
 
 Imports obmevel.psm_dc
 Imports obmevel.psm_knl
@@ -42,7 +42,7 @@ Partial Public Class acad_function_net
     ''' This opens no transaction and no lock. Ent must already be open for write in the caller's
     ''' transaction.
     ''' </summary>
-    Public Shared Sub acadnet_Primitive_move_3D_byEnt(ByRef Ent As Entity, ByVal distxy As piket, ByVal HZ As Double)
+    Public Shared Sub acadnet_Primitive_move_3D_byEnt(ByRef Ent As Entity, ByVal distxy As piket, Optional ByVal HZ As Double = 0)
         Try
             'Смещение линии
             Dim m As Teigha.Geometry.Matrix3d = Teigha.Geometry.Matrix3d.Displacement(New Teigha.Geometry.Vector3d(distxy.x, distxy.y, HZ))
@@ -56,7 +56,7 @@ Partial Public Class acad_function_net
     ''' parameter. A caller reusing that variable takes the second branch on its next call, which
     ''' opens no DocumentLock.
     ''' </summary>
-    Public Shared Sub acadnet_Primitive_move(ByRef Hobj As String, ByVal distxy As piket, ByRef db As Database)
+    Public Shared Sub acadnet_Primitive_move(ByRef Hobj As String, ByVal distxy As piket, Optional ByRef db As Database = Nothing)
         If db Is Nothing Then
             Dim doc As Document = acadnet_document_Get()
             db = doc.Database
@@ -98,7 +98,7 @@ Partial Public Class acad_function_net
         End Using
     End Sub
 
-    Public Shared Sub acadnet_Primitive_move_ByID(ByRef ID As ObjectId, ByVal distxy As piket, ByRef db As Database)
+    Public Shared Sub acadnet_Primitive_move_ByID(ByRef ID As ObjectId, ByVal distxy As piket, Optional ByRef db As Database = Nothing)
         If db Is Nothing Then
             Dim doc As Document = acadnet_document_Get()
             db = doc.Database
@@ -142,7 +142,7 @@ Partial Public Class acad_function_net
 
     End Sub
 
-    Public Shared Sub acadnet_Primitive_SetText(ByRef ID As ObjectId, ByVal s As String, ByRef db As Database)
+    Public Shared Sub acadnet_Primitive_SetText(ByRef ID As ObjectId, ByVal s As String, Optional ByRef db As Database = Nothing)
 
         Dim doc As Document = acadnet_document_Get()
         ' A db passed in is used as given, yet the lock is always taken on the active document.

@@ -3,10 +3,10 @@ Imports System.Drawing
 Imports System.Runtime.InteropServices
 Imports System.Environment
 Imports Microsoft.VisualBasic.FileIO
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Global.psm_Vars
 Imports obmevel.psm_knl.psm_function_system

@@ -4,11 +4,11 @@ Imports System.Runtime.InteropServices
 Imports milania
 Imports milania.c_psm_functions
 Imports obmevel.psm_knl
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Colors
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d, Point2d = Autodesk.AutoCAD.Geometry.Point2d
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel.psm_knl.psm_User
 
 Imports obmevel.psm_knl.psm_Kernel
@@ -18,10 +18,10 @@ Imports obmevel.psm_knl.psm_Units
 
 Imports obmevel.psm_knl.psm_Declars
 
-Imports TDV = Teigha.DatabaseServices
-Imports TR = Teigha.Runtime
-Imports TG = Teigha.Geometry
-Imports TCol = Teigha.Colors
+Imports TDV = Autodesk.AutoCAD.DatabaseServices
+Imports TR = Autodesk.AutoCAD.Runtime
+Imports TG = Autodesk.AutoCAD.Geometry
+Imports TCol = Autodesk.AutoCAD.Colors
 
 Partial Public Class acad_function_net
 

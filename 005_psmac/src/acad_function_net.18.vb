@@ -14,10 +14,10 @@ Imports obmevel.psm_knl.psm_acad_Global
 Imports obmevel.psm_knl.psm_History
 Imports obmevel.milania
 
-Imports HostMgd.ApplicationServices
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Colors
 Imports obmevel.psm_intf
 Imports obmevel.psm_knl.psm_function_system
 Imports psm_ac.psm_Cmd
@@ -27,7 +27,7 @@ Imports obmevel.psm_knl.psm_library_elements
 Imports psm_ac.PanelCommands
 Imports System.Windows.Forms
 Imports HostMgd.UI
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.Runtime
 Imports obmevel.milania.acad_function_net
 Imports System.Drawing
 Imports System.Linq
@@ -399,7 +399,7 @@ Partial Public Class acad_function_net
     ''' <summary>
     ''' Returns Nothing when no point is picked, showing ErrMsg if it is not empty.
     ''' </summary>
-    Public Shared Function acadnet_GetPoint(InfoMsg As String, ErrMsg As String, WithCommMarker As Boolean) As piket
+    Public Shared Function acadnet_GetPoint(InfoMsg As String, Optional ErrMsg As String = "", Optional WithCommMarker As Boolean = False) As piket
         Dim pnt As piket = Nothing
         If COMM_PIKET_SET_POINT2D_FOR_PIKET(InfoMsg, pnt) Then
             Dim pnt_cl = pnt

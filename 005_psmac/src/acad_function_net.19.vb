@@ -1,6 +1,6 @@
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
@@ -422,8 +422,8 @@ Partial Public Class acad_function_net
     Public Shared Function acadnet_Primitive_GetUserEnt( _
                   ByRef H As String, _
                    ByVal InfoMsg As String, _
-                   ByVal ErrMsg As String, _
-                   ByVal WithCANExplode As Boolean, Optional ByRef retIsMtext As Boolean = False) As Boolean
+                   Optional ByVal ErrMsg As String = "", _
+                   Optional ByVal WithCANExplode As Boolean = False, Optional ByRef retIsMtext As Boolean = False) As Boolean
 
         Dim objId As ObjectId
         Try

@@ -1,7 +1,7 @@
-Imports Teigha.Colors
-Imports Teigha.Runtime
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports obmevel.milania.milania_Knl
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.milania.milania_agregatorDC
@@ -101,7 +101,7 @@ Partial Public Class acad_function_net
   End If
  End Function
 
- Public Shared Function acadnet_CreateImage_Troynik_GAZ(ByVal pos As piket, ByVal vector As Integer, ByVal color As Integer, ByVal LayerName As String) As acad_ImageDataPrimitive
+ Public Shared Function acadnet_CreateImage_Troynik_GAZ(ByVal pos As piket, ByVal vector As Integer, ByVal color As Integer, Optional ByVal LayerName As String = "_PSM_TROYNIK") As acad_ImageDataPrimitive
   ' A vector of 0 counts as 1. Its sign sets the side: vector = -2 gives H = -0.8, drawn below
   ' pos.
   Dim H As Double = CInt(IIf(vector <> 0, vector, 1)) * 0.4

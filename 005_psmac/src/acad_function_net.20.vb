@@ -1,12 +1,12 @@
 Imports Teigha.Branding
-Imports Teigha.Colors
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports Teigha.PlottingServices
-Imports Teigha.Runtime
-Imports Teigha.GraphicsInterface
-Imports HostMgd.EditorInput
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.GraphicsInterface
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_atm.psm_ATMObRelease

@@ -1,12 +1,12 @@
-Imports HostMgd.EditorInput
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
-Imports Teigha.Geometry
-Imports Teigha
-Imports Teigha.Colors
-Imports Teigha.GraphicsInterface
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.GraphicsInterface
+Imports Autodesk.AutoCAD.ApplicationServices
 Imports System.Windows.Forms
 Imports psm_ac.psm_acad_function_net
 Imports psm_ac.psm_plan
@@ -18,7 +18,7 @@ Partial Public Class acad_function_net
     ''' is 0 on success, 1 when the entity is not a 2D polyline, and 2 when a too-short segment
     ''' rejects the axis. Nothing is returned for codes 1 and 2.
     ''' </summary>
-    Public Shared Function acad_Primitive_Load_CoordPolyLine2D(ByVal H As String, IgnoreLen As Double, ByRef RetCodeErr As Integer, OutMsg As Boolean, forRedTrg As Boolean, onlyTrg As Boolean, NotLastAdd As Boolean, Optional AsCloseConturs As Boolean = False) As psm_Kernel.piket
+    Public Shared Function acad_Primitive_Load_CoordPolyLine2D(ByVal H As String, Optional IgnoreLen As Double = 0, Optional ByRef RetCodeErr As Integer = 0, Optional OutMsg As Boolean = False, Optional forRedTrg As Boolean = False, Optional onlyTrg As Boolean = False, Optional NotLastAdd As Boolean = False, Optional AsCloseConturs As Boolean = False) As psm_Kernel.piket
         Dim prClose As Boolean = False
         Dim P As Teigha.DatabaseServices.Entity = acadnet_Primitive_GetByHandle(H, New ObjectId, False)
         If acad_Primitive_Is2dPoly(P, "") Then

@@ -4,12 +4,12 @@ Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_User.functions
 Imports psm_ac.psm_Cmd.psm_commads
 
-Imports Teigha.Runtime
-Imports HostMgd
-Imports HostMgd.ApplicationServices
-Imports TG = Teigha
-Imports TM = Teigha.Geometry
-Imports TV = Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports TG = Autodesk.AutoCAD
+Imports TM = Autodesk.AutoCAD.Geometry
+Imports TV = Autodesk.AutoCAD.DatabaseServices
 
 
 Partial Public Class acad_function_net

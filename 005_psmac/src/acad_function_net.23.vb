@@ -1,24 +1,24 @@
 Imports System.Runtime.InteropServices.Marshal
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_Kernel
 
-Imports Teigha
+Imports Autodesk.AutoCAD
 
-Imports Teigha.Geometry
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports Teigha.LayerStandard
-Imports TGE = Teigha.GraphicsSystem
+Imports TGE = Autodesk.AutoCAD.GraphicsSystem
 Imports HostDbMgd.Colors
 Imports HostDbMgd.ApplicationServices
 Imports HostMgd.GraphicsSystem
 Imports HostMgd.Colors
 Imports HostMgd
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.Runtime
 Imports HostDbMgd.Runtime
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.Colors
 Imports Teigha.Units
 Imports obmevel.psm_ac.PsmCStr
 Imports obmevel.psm_ac.Win32

@@ -2,8 +2,8 @@ Imports System.Windows.Forms
 
 Imports System.Math
 
-Imports Teigha
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD
+Imports Autodesk.AutoCAD.DatabaseServices
 
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel

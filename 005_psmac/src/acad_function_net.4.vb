@@ -2,8 +2,8 @@ Imports Microsoft.VisualBasic
 Imports System
 Imports System.Collections.Generic
 Imports System.Runtime.InteropServices
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports System.Windows.Forms
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Global.psm_Vars
@@ -11,8 +11,8 @@ Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_knl.psm_Kernel
 Imports psm_ac.psm_Cmd
 Imports hostdbmgd.ApplicationServices
-Imports HostMgd
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel.psm_knl.psm_User
 Imports obmevel.psm_knl.psm_constants
 Imports obmevel.psm_knl.psm_sys

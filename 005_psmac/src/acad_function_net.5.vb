@@ -1,10 +1,10 @@
 Imports System.Math
 
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Colors
 
 Imports obmevel.psm_knl.psm_Funcs
 Imports obmevel.psm_knl.psm_function_string
@@ -436,7 +436,7 @@ SETH1:
     End Function
 
     '### Entity
-    Public Shared Function acadnet_add_entity(ByVal ent As Entity, ByRef H As String, Optional ByVal LN As String = "") As ObjectId
+    Public Shared Function acadnet_add_entity(ByVal ent As Entity, Optional ByRef H As String = "", Optional ByVal LN As String = "") As ObjectId
         ' A Nothing entity gives a null ObjectId and leaves H untouched.
         If ent Is Nothing Then Return Nothing
 

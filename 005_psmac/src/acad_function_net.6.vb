@@ -1,9 +1,9 @@
 Imports System.IO
 Imports obmevel.psm_knl.psm_Kernel
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Colors
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.ApplicationServices
 Imports obmevel.psm_knl.psm_hostACAD
 Imports obmevel.psm_knl
 

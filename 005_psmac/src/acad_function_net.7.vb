@@ -2,13 +2,13 @@ Imports obmevel.psm_knl.psm_dialog_system
 Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_knl.psm_Kernel
 Imports Teigha.ApplicationServices
-Imports Teigha.Colors
-Imports Teigha.DatabaseServices
-Imports Teigha.GraphicsInterface
-Imports Teigha.Runtime
-Imports Teigha.Geometry
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.GraphicsInterface
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 
 Partial Public Class acad_function_net
 
@@ -236,7 +236,7 @@ Partial Public Class acad_function_net
         Return ret
     End Function
 
-    Shared Function acadnet_add_polyLine2d(c As piket, aClosed As Boolean, modeH As Boolean, BlkName As String, Optional sloy As String = "0", Optional color As Integer = 0, Optional ky As Double = 1, Optional SW As Double = 0, Optional EW As Double = 0) As String
+    Shared Function acadnet_add_polyLine2d(c As piket, Optional aClosed As Boolean = False, Optional modeH As Boolean = False, Optional BlkName As String = "", Optional LayerName As String = "0", Optional AColor As Integer = 0, Optional ky As Double = 1, Optional SW As Double = 0, Optional EW As Double = 0) As String
         Dim ret As arrPikets = acadnet_FillCoord_piket(c, modeH)
         If ret Is Nothing Then Return Nothing
 
@@ -282,7 +282,7 @@ Partial Public Class acad_function_net
 
         ' Layer and colour are set by ID after the transaction has closed; when creation failed,
         ' ID is still a null ObjectId.
-        acadnet_primitive_SetLayerByID(ID, sloy) : acadnet_Primitive_SetColorByID(ID, color)
+        acadnet_primitive_SetLayerByID(ID, LayerName) : acadnet_Primitive_SetColorByID(ID, AColor)
         ' Returns the polyline's handle string, or Nothing when creation failed.
         Return retHobj
     End Function
@@ -309,7 +309,7 @@ Partial Public Class acad_function_net
         Dim db As Database = doc.Database
         Using da As DocumentLock = doc.LockDocument
             Using tr As Transaction = db.TransactionManager.StartTransaction()
-                For Each c In coll
+                For Each c As piket In coll
                     Dim ret As arrPikets = acadnet_FillCoord_piket(c, modeH)
                     ' Exit Sub leaves the shared transaction uncommitted, so disposing it discards
                     ' the polylines already added for earlier chains in coll.

@@ -1,8 +1,8 @@
-Imports Teigha.DatabaseServices
-Imports Teigha.Colors
-Imports Teigha.Geometry
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Placemark
 Imports obmevel.psm_knl.psm_Global.psm_Vars
@@ -20,11 +20,11 @@ Partial Public Class acad_function_net
 
 	' ================================================================================
 	Public Shared Function acadnet_add_polyLine2d_ID(ByVal c As piket,
-													 ByVal aClosed As Boolean,
-													 ByVal modeH As Boolean,
-													 ByVal BlkName As String,
-													 Optional ByVal sloy As String = "0",
-													 Optional ByVal color As Integer = 0) As ObjectId
+													 Optional ByVal aClosed As Boolean = False,
+													 Optional ByVal modeH As Boolean = False,
+													 Optional ByVal BlkName As String = "",
+													 Optional ByVal LayerName As String = "0",
+													 Optional ByVal AColor As Integer = 0) As ObjectId
 		' добавление пикетов в 2D полилинию по заданным координатам
 		Dim res As ObjectId
 		Dim newpicket As arrPikets
@@ -88,9 +88,9 @@ Partial Public Class acad_function_net
 		End Using
 		' Layer and colour are set afterwards in their own transactions, using the id returned by
 		' AppendEntity.
-		acadnet_primitive_SetLayerByID(res, sloy, Nothing)
+		acadnet_primitive_SetLayerByID(res, LayerName, Nothing)
 
-		acadnet_Primitive_SetColorByID(res, color)
+		acadnet_Primitive_SetColorByID(res, AColor)
 
 		Return result
 
@@ -513,7 +513,7 @@ Partial Public Class acad_function_net
 	' ================================================================================
 	Public Shared Sub acadnet_Primitive_Set_Elevation(ByVal H As String,
 													  ByVal eVal As Double,
-													  ByVal db As Database)
+													  Optional ByVal db As Database = Nothing)
 		' задание высоты полилинии
 
 		If H = "" Then

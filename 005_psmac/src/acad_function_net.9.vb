@@ -32,7 +32,7 @@ Partial Public Class acad_function_net
     ''' locked. Any parse or lookup error is swallowed and the transaction still commits with no
     ''' change.
     ''' </summary>
-    Shared Sub acadnet_Primitive_SetColor(ByVal H As String, ByVal cVal As Integer, ByRef db As Database, Optional ByRef Doc1 As Document = Nothing)
+    Shared Sub acadnet_Primitive_SetColor(ByVal H As String, ByVal cVal As Integer, Optional ByRef db As Database = Nothing, Optional ByRef Doc1 As Document = Nothing)
         If H <> "" Then
             If db Is Nothing Then
                 Dim doc As Document = acadnet_document_Get()

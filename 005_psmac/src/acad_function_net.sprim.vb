@@ -1,6 +1,6 @@
-Imports HostMgd.ApplicationServices
-Imports Teigha.DatabaseServices
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Colors
 
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
@@ -8,7 +8,7 @@ Imports obmevel.psm_intf
 Imports obmevel.milania
 
 Imports System.Windows.Forms
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.EditorInput
 
 Partial Public Class acad_function_net
 
@@ -238,7 +238,7 @@ Partial Public Class acad_function_net
     ''' </summary>
     Public Shared Function acadnet_primitive_read_Xdata(ByVal H As String, _
                                                         ByRef data() As Object,
-                                                        ByVal AppName As String, ByVal db As Database) As Boolean
+                                                        ByVal AppName As String, Optional ByVal db As Database = Nothing) As Boolean
         acadnet_primitive_read_Xdata = False
         Dim acEnt As Entity = Nothing
         If db Is Nothing Then
@@ -588,7 +588,7 @@ Partial Public Class acad_function_net
     ''' result is ObjectId.Null and the definition is left untouched. asNew is True only after
     ''' creation.
     ''' </summary>
-    Public Shared Function acadnet_Blocks_AddByName(ByVal bName As String, ByRef asNew As Boolean, _
+    Public Shared Function acadnet_Blocks_AddByName(ByVal bName As String, Optional ByRef asNew As Boolean = False, _
                                                     Optional ByRef Mydb As Database = Nothing) As ObjectId
         ' In this branch asNew keeps the caller's value when the name already exists.
         If Not Mydb Is Nothing Then

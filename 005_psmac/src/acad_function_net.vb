@@ -1,12 +1,12 @@
 Imports System
 Imports System.Collections.Generic
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices, OpenMode = Autodesk.AutoCAD.DatabaseServices.OpenMode
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Runtime
 Imports Microsoft.VisualBasic
 Imports System.Windows.Forms
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 Imports System.Runtime.InteropServices
 
 Imports obmevel.psm_knl.psm_Kernel
@@ -187,7 +187,7 @@ fohg:
         Return img
     End Function
 
-    Public Shared Function acadnet_CreateImage_Ellipse(p As piket, r As Double, color As Integer, Optional ByRef objHndl As String = "", Optional k As Double = 1, Optional ByRef blkName As String = "", Optional LayerName As String = "0", Optional StAng As Double = 0, Optional EndAng As Double = 0, Optional LnW As LineWeight = LineWeight.ByLayer) As acad_ImageDataPrimitive
+    Public Shared Function acadnet_CreateImage_Ellipse(p As piket, r As Double, Optional color As Integer = 0, Optional ByRef objHndl As String = "", Optional k As Double = 1, Optional ByRef blkName As String = "", Optional LayerName As String = "0", Optional StAng As Double = 0, Optional EndAng As Double = 0, Optional LnW As LineWeight = LineWeight.ByLayer) As acad_ImageDataPrimitive
         Dim img As New acad_ImageDataPrimitive
         Dim center As New Point3d(p.x, p.y, 0)
         Dim el As Ellipse = Nothing
@@ -234,7 +234,7 @@ fohg:
         Return id
     End Function
 
-    Public Shared Function acadnet_CreateImage_Mtext(pos As piket, s As String, H As Double, rot As Integer, sloy As String, color As Integer, min As piket, max As piket, Optional attp As AttachmentPoint = AttachmentPoint.BaseAlign, Optional HsubText As String = "0.6", Optional db As Database = Nothing) As acad_ImageDataPrimitive
+    Public Shared Function acadnet_CreateImage_Mtext(pos As piket, s As String, H As Double, rot As Integer, sloy As String, Optional color As Integer = 0, Optional min As piket = Nothing, Optional max As piket = Nothing, Optional attp As AttachmentPoint = AttachmentPoint.BaseAlign, Optional HsubText As String = "0.6", Optional db As Database = Nothing) As acad_ImageDataPrimitive
         Try
             Dim mt As New MText
             mt.Location = New Point3d(pos.x, pos.y, 0)
@@ -264,7 +264,7 @@ fohg:
         End Try
     End Function
 
-    Public Shared Function acadnet_createImage_polyLine2d(c As piket, aClosed As Boolean, modeH As Boolean, Optional LayerName As String = "0", Optional color As Integer = 0, Optional ky As Double = 1, Optional Lw As LineWeight = LineWeight.ByLayer, Optional WVertex1 As Double = 0, Optional WVertex2 As Double = 0, Optional NumSigm As Integer = -1) As acad_ImageDataPrimitive
+    Public Shared Function acadnet_createImage_polyLine2d(c As piket, Optional aClosed As Boolean = False, Optional modeH As Boolean = False, Optional LayerName As String = "0", Optional color As Integer = 0, Optional ky As Double = 1, Optional Lw As LineWeight = LineWeight.ByLayer, Optional WVertex1 As Double = 0, Optional WVertex2 As Double = 0, Optional NumSigm As Integer = -1) As acad_ImageDataPrimitive
         Dim img As New acad_ImageDataPrimitive
         Dim coords As arrPikets = acadnet_FillCoord_piket(c, modeH)
         If coords Is Nothing Then

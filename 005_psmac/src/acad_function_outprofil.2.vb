@@ -5,10 +5,10 @@ Imports System.Runtime.InteropServices
 Imports psm_ac.psm_Cmd
 Imports System.Drawing
 
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Colors
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel.psm_knl.psm_function_system
 Imports System.Math
 Partial Public Class acad_function_outprofil

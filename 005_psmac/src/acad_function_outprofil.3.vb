@@ -728,7 +728,7 @@ Partial Public Class acad_function_outprofil
                                                     pts.Add(New piket(.ProfPos.x + sizes.x / 2, yns))
                                                     Dim ent = psm_out.acadnet_CreateImage_RectByCenterX(New piket(.ProfPos.x, yns - sizes.y), 7, New piket(sizes.x, sizes.y), "_PSM_PERES_TS_OSNOVANIE")
                                                     Dim hatch_um = 0.25
-                                                    acadnet_AddHathToImg(ent, "ANSI35", "_PSM_PERES_TS_OSNOVANIE_STRISH", , hatch_um)
+                                                    psm_out.acadnet_CreateImage_Hatch_obj("ANSI35", "_PSM_PERES_TS_OSNOVANIE_STRISH", ent, , hatch_um)
                                                     ents.Add(ent)
                                                 End If
                                             End If
@@ -847,7 +847,7 @@ Partial Public Class acad_function_outprofil
                                             If X_Obolochka > 0 And Y_Obolochka > 0 Then
                                                 Dim ent = psm_out.acadnet_CreateImage_RectByCenterX(New piket(xpos, yline_pv - Y_Obolochka / 2 + .prOboyma.LY / 1000), 0, New piket(X_Obolochka, Y_Obolochka), "_PSM_PERES_OBOYMA")
                                                 Try
-                                                    acadnet_AddHathToImg(ent, "ANSI35", "_PSM_STRICHOVKA_IZOL", 0, 0.25)
+                                                    psm_out.acadnet_CreateImage_Hatch_obj("ANSI35", "_PSM_STRICHOVKA_IZOL", ent, 0, 0.25)
                                                     ent.OutEntsForHatch = futlaf_out_ents.ToArray
                                                 Catch ex As Exception
 

@@ -1,15 +1,15 @@
-Imports Teigha.Geometry
-Imports Teigha.GraphicsSystem
-Imports Teigha.Runtime
-Imports Teigha.DatabaseServices
-Imports Teigha.BoundaryRepresentation
-Imports Teigha.GraphicsInterface
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.GraphicsSystem
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.BoundaryRepresentation
+Imports Autodesk.AutoCAD.GraphicsInterface
 Imports System.Collections.Generic
 Imports System.Windows.Forms
 Imports Microsoft.VisualBasic
 Imports acad_function_net.acad_function_net
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 Imports HostMgd.Transactionmanager
 Imports System.Runtime.InteropServices
 Imports Teigha.Core

@@ -1,4 +1,4 @@
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports psm_atm
 Imports milania
 Imports obmevel.psm_knl.psm_Global
@@ -111,7 +111,7 @@ Partial Public Class acad_function_outprofil
                             pp1.Add(New piket(cxRight, 0, New descrH(cyLeft, "не определен")))
                             pp1.Add(New piket(cxRight, 0, New descrH(cyLeft - dphBeton, "не определен")))
                             q_beton = acad_function_net.acadnet_createImage_polyLine2d(pp1, True, True, "_PSM_TRASSA_KAMERA_BETON", 0)
-                            acadnet_AddHathToImg(q_beton, "ANSI35", "_PSM_KAMERA_STRIHOVKA_BETON", 0, dphHatch)
+                            psm_out.acadnet_CreateImage_Hatch_obj("ANSI35", "_PSM_KAMERA_STRIHOVKA_BETON", q_beton, 0, dphHatch)
                             ents.Add(q_beton)
 
                         End If
@@ -124,7 +124,7 @@ Partial Public Class acad_function_outprofil
                             pp1.Add(New piket(cxRight, 0, New descrH(cyLeft - dphBeton, "не определен")))
                             pp1.Add(New piket(cxRight, 0, New descrH(cyLeft - dphBeton - dphPesok, "не определен")))
                             q_beton = acad_function_net.acadnet_createImage_polyLine2d(pp1, True, True, "_PSM_TRASSA_KAMERA_PESOK", 7)
-                            acadnet_AddHathToImg(q_beton, "AR-SAND", "_PSM_KAMERA_STRIHOVKA_PESOK", 2, dphPodsip)
+                            psm_out.acadnet_CreateImage_Hatch_obj("AR-SAND", "_PSM_KAMERA_STRIHOVKA_PESOK", q_beton, 2, dphPodsip)
                             ents.Add(q_beton)
 
                         End If

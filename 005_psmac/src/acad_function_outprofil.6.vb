@@ -1,7 +1,7 @@
-Imports Teigha.DatabaseServices
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Colors
 Imports System.Math
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 
 Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_knl.psm_Kernel
@@ -108,7 +108,7 @@ Partial Public Class acad_function_outprofil
                 ' The Add is inside the Try, so if hatching throws, the insulation outline is
                 ' dropped as well and the error is swallowed.
                 Try
-                    acadnet_AddHathToImg(IMG_truba_Izol, "ANGLE", "_PSM_STRICHOVKA_IZOL", 0, 0.1, PI / 4)
+                    psm_out.acadnet_CreateImage_Hatch_obj("ANGLE", "_PSM_STRICHOVKA_IZOL", IMG_truba_Izol, 0, 0.1, PI / 4)
                     ' The pipe circle is attached to the hatched insulation image. That circle is
                     ' already in ents.
                     IMG_truba_Izol.OutEntForHatch = IMG_truba_.Ent
@@ -243,7 +243,7 @@ Partial Public Class acad_function_outprofil
 
                 Dim img = acadnet_createImage_polyLine2d(pt, True, False, "0", 0, 1, LineWeight.ByLayer, 0, 0, -1)
 
-                acadnet_AddHathToImg(img, "AR-SAND", "_PSM_SECHENIE_STRIHOVKA", 0, hatchscale, 0)
+                psm_out.acadnet_CreateImage_Hatch_obj("AR-SAND", "_PSM_SECHENIE_STRIHOVKA", img, 0, hatchscale, 0)
                 ents.Add(img)
 
 
@@ -363,7 +363,7 @@ Partial Public Class acad_function_outprofil
                 ' line is drawn at y = 0.
                 If Log_Futl = False Then
                     Dim img = acadnet_createImage_polyLine2d(pt4, True, False, "0", 0, 1, LineWeight.ByLayer, 0, 0, -1)
-                    acadnet_AddHathToImg(img, "AR-SAND", "_PSM_SECHENIE_STRIHOVKA", 0, hatchscale, 0)
+                    psm_out.acadnet_CreateImage_Hatch_obj("AR-SAND", "_PSM_SECHENIE_STRIHOVKA", img, 0, hatchscale, 0)
                     ents.Add(img)
                 End If
 
@@ -408,7 +408,7 @@ Partial Public Class acad_function_outprofil
 
 
                 img = acadnet_createImage_polyLine2d(pt, True, False, "0", 0, 1, LineWeight.ByLayer, 0, 0, -1)
-                acadnet_AddHathToImg(img, "ANSI35", "_PSM_SECHENIE_KANAL_STRIHOVKA", 0, HtrbAxe, 0)
+                psm_out.acadnet_CreateImage_Hatch_obj("ANSI35", "_PSM_SECHENIE_KANAL_STRIHOVKA", img, 0, HtrbAxe, 0)
                 ents.Add(img)
 
 

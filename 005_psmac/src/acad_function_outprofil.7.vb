@@ -1,16 +1,17 @@
 Imports System.Drawing.Drawing2D
 Imports System.Math
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_User
 Imports obmevel.psm_knl.psm_acad_Global
-Imports psm_project
+Imports psm_proj
+Imports Database = Autodesk.AutoCAD.DatabaseServices.Database
 Imports psm_ac.psm_Cmd.psm_commads
 
 Partial Public Class acad_function_outprofil

@@ -1,6 +1,6 @@
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Colors
 
 Imports obmevel.psm_knl
 Imports obmevel.psm_atm

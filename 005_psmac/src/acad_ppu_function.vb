@@ -7,8 +7,8 @@ Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_knl.psm_User.functions
 Imports psm_ac.acad_function_net
 Imports psm_ac.psm_Cmd.psm_commads
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 
 Public Class acad_ppu_function
 

@@ -1,4 +1,4 @@
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports obmevel.psm_knl.psm_Kernel
 Imports psm_ac.psm_Cmd
 

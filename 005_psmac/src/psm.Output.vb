@@ -1,12 +1,12 @@
 Imports psm_ac.psm_Cmd
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 
-Imports Teigha.Colors
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 
 Imports acad_function_net
 Imports obmevel.psm_knl
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.Runtime
 
 Partial Public Class psm_out
 

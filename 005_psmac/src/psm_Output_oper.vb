@@ -6,9 +6,9 @@ Imports CAD = psm_intf.CModDrw
 Imports psm_atm
 Imports acad_function_net
 Imports obmevel.psm_knl.psm_Kernel
-Imports Teigha.DatabaseServices
-Imports Teigha.Colors
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 
 Partial Public Class psm_out
 

@@ -3,12 +3,13 @@ Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_User
 Imports obmevel.psm_dc.db_Var_DC
-Imports Teigha.Geometry
-Imports Teigha.DatabaseServices
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Runtime
 Imports obmevel.psm_atm.psm_atm_bas.atm_bas
 Imports obmevel.dbmgd
 Imports psm_ac.psm_Cmd.psm_commads
+Imports psm_Vars = obmevel.psm_knl.psm_Global.psm_Vars
 ''' <summary>
 ''' Each CommandMethod registers a drawing command name, and the method body hands the work to a
 ''' COMM_ routine.
@@ -16,7 +17,7 @@ Imports psm_ac.psm_Cmd.psm_commads
 Public Class psm_console
     <CommandMethod("PSM_TRGS_COLOR")>
     Public Sub COM_TEST_SET_COLOR()
-        Dim S() = milania.acad_Loaders.Names.ToArray
+        Dim S() As String = psm_acad_Global.SRV_LDR.Names.ToArray
         Dim C As New obmevel.psm_knl.psm_Kernel.piket
         Dim adc As New milania.acad_cmd_console
         adc.PSM_LOAD_TRGS_FROM_SERVER(S, obmevel.psm_knl.psm_Global.povType_.povType_ELM, C)

@@ -2,8 +2,8 @@ Imports System.Drawing
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_User
 Imports obmevel.psm_knl.psm_Global
-Imports Teigha.Geometry
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports obmevel.psm_atm.psm_atm_bas.atm_bas
 Imports milania.acad_Loaders
 Imports milania.psm_function_functions

@@ -6,10 +6,10 @@ Imports obmevel.psm_knl.psm_User
 Imports obmevel.psm_knl.psm_Korpus_Model_Calc
 Imports obmevel.psm_knl.psm_ValueTypes
 Imports obmevel.psm_dc.psm_DataConnector.psm_DataConnector_Base
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Colors
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.Runtime
 Imports psm_ac.psm_Cmd
 
 Partial Public Class psm_out
@@ -256,9 +256,7 @@ Partial Public Class psm_out
                     trs.redforPLN = New List(Of piket)
                 End If
                 trs.redforPLN.Add(p)
-                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(p, , , _
-                                         "_PSM_GEO_ZEM_RED", , acad_function_net.ps_Cad_Linetype_Name.Red_Lines, _
-                                         ms_k_y))
+                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(p, False, True, "_PSM_GEO_ZEM_RED", 0, ms_k_y))
             End If
         Next
         For i As Integer = 0 To trs.allgeoLines.Count - 1
@@ -268,9 +266,7 @@ Partial Public Class psm_out
                     trs.geoforPLN = New List(Of piket)
                 End If
                 trs.geoforPLN.Add(p)
-                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(p, , , _
-                                          "_PSM_GEO_ZEM_GEO", 141, acad_function_net.ps_Cad_Linetype_Name.Geo_Lines, _
-                                          ms_k_y))
+                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(p, False, True, "_PSM_GEO_ZEM_GEO", 141, ms_k_y))
             End If
         Next
         For i As Integer = 0 To trs.allingLines.Count - 1
@@ -280,9 +276,7 @@ Partial Public Class psm_out
                     trs.ingforPLN = New List(Of piket)
                 End If
                 trs.ingforPLN.Add(p)
-                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(p, , , _
-                          "_PSM_GEO_ZEM_ING", 6, acad_function_net.ps_Cad_Linetype_Name.Geo_Lines, _
-                          ms_k_y))
+                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(p, False, True, "_PSM_GEO_ZEM_ING", 6, ms_k_y))
             End If
         Next
     End Sub

@@ -2,7 +2,7 @@ Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_function_system
 Imports acad_function_net
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports psm_ac.psm_Cmd.psm_commads
 
 Partial Public Class psm_out
@@ -39,7 +39,7 @@ Partial Public Class psm_out
 
         End If
 
-        ents.Add(acadnet_CreateImage_Text(pntH, "Условный горизонт " + StdVal_ToString(trs._UGor * mshtb, psm_Global.psm_Vars.F_PIK_()).Replace(".", ","), DEF_HTXT, 0, TextHorizontalMode.TextLeft, TextVerticalMode.TextBottom, 0, "_PSM_TABL", True, False))
+        ents.Add(acadnet_CreateImage_Text(pntH, "Условный горизонт " + StdVal_ToString(trs._UGor * mshtb, psm_constants.F_PIK_).Replace(".", ","), DEF_HTXT, 0, TextHorizontalMode.TextLeft, TextVerticalMode.TextBottom, 0, "_PSM_TABL", True, False))
 
 
         Dim alighMash As TextHorizontalMode = CType(IIf(todp, TextHorizontalMode.TextRight, TextHorizontalMode.TextLeft), TextHorizontalMode)

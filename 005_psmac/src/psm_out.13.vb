@@ -1,6 +1,6 @@
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.BoundaryRepresentation
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.BoundaryRepresentation
 
 Imports System.Runtime.InteropServices
 Imports obmevel.psm_knl.psm_Global.psm_Vars

@@ -3,9 +3,9 @@ Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_User
 Imports obmevel.psm_knl.psm_uni_Sec
 Imports psm_ac.psm_Cmd
-Imports Teigha.Colors
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 
 
 Partial Public Class psm_out

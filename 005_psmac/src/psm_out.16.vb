@@ -1,7 +1,7 @@
-Imports Teigha.DatabaseServices
-Imports Teigha.Colors
-Imports Teigha.Runtime
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_enums
 Imports acad_function_net.acad_draw

@@ -5,8 +5,8 @@ Imports obmevel.psm_atm
 Imports obmevel.psm_intf
 Imports System.Drawing
 Imports System.Math
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 
 Partial Public Class psm_out
     Public Shared Sub acadnet_Elem_Perehod_NerazSoed_Zaglushka_Zadvizhka(ByVal trs As Trassa, ByVal NizShapka As Double, ByVal pos_rPlan As piket, ByRef ents As System.Collections.Generic.List(Of acad_function_net.acad_ImageDataPrimitive))

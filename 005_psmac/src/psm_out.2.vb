@@ -1,4 +1,4 @@
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports System.Runtime.InteropServices
 Imports System.Collections.Generic
 Imports System.Math
@@ -12,14 +12,15 @@ Imports obmevel.psm_knl.psm_Kernel
 
 Imports obmevel.psm_knl.psm_function_system
 Imports acad_function_net
-Imports acad_function_outprofil
+Imports psm_ac.acad_function_outprofil
 Imports System.Globalization.CultureInfo
 
-Imports HostMgd.ApplicationServices
-Imports Teigha.GraphicsInterface
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.GraphicsInterface
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 
-Imports psm_project
+Imports psm_proj
+Imports Database = Autodesk.AutoCAD.DatabaseServices.Database
 
 
 Partial Public Class psm_out

@@ -1,4 +1,4 @@
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.ApplicationServices
 Imports psm_ac.acad_function_outprofil
 Imports psm_ac.acad_function_net
 
@@ -15,9 +15,9 @@ Imports obmevel.psm_knl.psm_Editor_users
 
 Imports obmevel.psm_knl.psm_acad_Global
 
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Colors
 
 
 Partial Public Class psm_out

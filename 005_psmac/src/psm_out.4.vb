@@ -1,8 +1,8 @@
-Imports Teigha.Colors
-Imports Teigha.Runtime
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.EditorInput
 Imports psm_ac.acad_function_net
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Global.psm_Vars

@@ -1,10 +1,10 @@
 Imports Microsoft.VisualBasic
 Imports System
 Imports System.Collections.Generic
-Imports Teigha.Runtime
-Imports Teigha.Geometry
-Imports Teigha.DatabaseServices
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.Runtime, Exception = Autodesk.AutoCAD.Runtime.Exception
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.DatabaseServices, OpenMode = Autodesk.AutoCAD.DatabaseServices.OpenMode
+Imports Autodesk.AutoCAD.Colors
 Imports acad_function_net
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Global
@@ -299,7 +299,7 @@ Partial Public Class psm_out
     ''' The default LineWeight of -1 is ByLayer.
     ''' </summary>
     Public Shared Function acadnet_CreateImage_line(ByVal p1 As piket, ByVal p2 As piket,
-                                                    ByVal color As Integer,
+                                                    Optional ByVal color As Integer = 0,
                                          Optional ByVal w As LineWeight = -1,
                                          Optional ByVal LayerName As String = "0",
                                          Optional ByVal bName As String = "", Optional ByRef ent As Entity = Nothing) As acad_ImageDataPrimitive
@@ -359,7 +359,7 @@ Partial Public Class psm_out
     End Sub
 
     Public Shared Function acadnet_CreateImage_Text(ByVal pos As piket, ByVal s As String, ByVal H As Double,
-                                                    ByVal rot As Double, ByVal modeHor As TextHorizontalMode, ByVal modeVer As TextVerticalMode, ByVal aColorIndex As Integer, ByVal LayerName As String,
+                                                    ByVal rot As Double, Optional ByVal modeHor As TextHorizontalMode = TextHorizontalMode.TextLeft, Optional ByVal modeVer As TextVerticalMode = TextVerticalMode.TextBase, Optional ByVal aColorIndex As Integer = 0, Optional ByVal LayerName As String = "0",
                                                     Optional ByVal SetQ As Boolean = True, Optional ByVal SetWF As Boolean = True) As acad_ImageDataPrimitive
 
         Try

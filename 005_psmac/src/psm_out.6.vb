@@ -1,7 +1,7 @@
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Colors
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.ApplicationServices
 
 Imports psm_ac.psm_Cmd
 Imports obmevel.psm_knl.psm_Kernel

@@ -1,9 +1,9 @@
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.Colors
 
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 
 Imports obmevel.psm_knl
 Imports obmevel.psm_dc.psm_GlobConstant

@@ -1,5 +1,5 @@
 Imports System.Collections.Generic
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_trb_Axis
@@ -222,7 +222,7 @@ Partial Public Class psm_out
                             Dim hEnt As acad_function_net.acad_ImageDataPrimitive = acad_function_net.acadnet_createImage_polyLine2d(u, True, False, "_PSM_TRASSA_OBOYMA", 0, 1.0#, LineWeight.LineWeight030, 0.0#, 0.0#, -1)
 
                             Dim ZalScale As Double = 0.25
-                            acad_function_outprofil.acadnet_AddHathToImg(hEnt, "ANSI35", "_PSM_TRASSA_OBOYMA", 0, ZalScale, 0.0#)
+                            psm_out.acadnet_CreateImage_Hatch_obj("ANSI35", "_PSM_TRASSA_OBOYMA", hEnt, 0, ZalScale, 0.0#)
 
                             ents.Add(hEnt)
 

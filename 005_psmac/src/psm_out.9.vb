@@ -1,5 +1,5 @@
 Imports brasavex.ideas.intf
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 Partial Public Class psm_out
     Public Shared Function acad_add_Rect_ByAxe(ByVal p1 As obmevel.psm_knl.psm_Kernel.piket, _
                                                ByVal indexSigm As Integer, _

@@ -5,10 +5,10 @@ Imports obmevel.psm_knl.psm_global
 Imports obmevel.psm_knl.psm_User
 Imports obmevel.psm_intf.psm_class_interface_library
 Imports acad_function_net
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Colors
-Imports Teigha.GraphicsInterface
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.GraphicsInterface
 Imports obmevel.psm_knl.psm_function_math
 Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_knl.psm_pos_events

@@ -1,5 +1,5 @@
-Imports Teigha.Colors
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports acad_function_net
 Imports obmevel.psm_knl.psm_user
 Imports obmevel.psm_knl.psm_User.functions
@@ -8,11 +8,12 @@ Imports obmevel.psm_knl.psm_Global.psm_Vars
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_knl
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports milania
 Imports obmevel.psm_knl.psm_uni_Sec
 Imports obmevel.psm_knl.psm_mat
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.EditorInput
+Imports psm_Vars = obmevel.psm_knl.psm_Global.psm_Vars
 
 Partial Public Class psm_out
     Private Shared Sub COMM_Project_Draw_PIKETY(ByVal trs As Trassa, ByRef ents As List(Of acad_ImageDataPrimitive), posPiket As piket)

@@ -5,8 +5,8 @@ Imports psm_ac.psm_Out
 Imports psm_ac.psm_out_pick
 Imports psm_ac.psm_tabl
 Imports psm_ac.psm_text
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports obmevel.milania.psm_CalcFunc
 Imports obmevel.psm_dc.psm_DrawCon
 Imports obmevel.psm_intf.psm_intf_profil

@@ -1,5 +1,5 @@
-Imports Teigha.Geometry
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports acad_function_net
 Imports System.Math
 Imports obmevel.psm_knl.psm_Kernel
@@ -76,7 +76,7 @@ Partial Public Class psm_out
 
                 Dim Text1 As String
                 Text1 = pov.Zd_EtazhCount.ToString & " " & pov.Zd_Mater & "/" & pov.Zd_Type
-                Dim coorText As acad_ImageDataPrimitive = acad_function_net.acadnet_CreateImage_Text(pSred, Text1, 0.25, 0, , , 7, "_PSM_HOME_PROFILE", True)
+                Dim coorText As acad_ImageDataPrimitive = psm_out.acadnet_CreateImage_Text(pSred, Text1, 0.25, 0, , , 7, "_PSM_HOME_PROFILE", True)
                 ents.Add(coorText)
             End If
             Return True

@@ -6,7 +6,7 @@ Imports psm_dc
 Imports obmevel.psm_intf
 Imports obmevel.milaniat
 Imports obmevel.psm_atm
-Imports psm_project
+Imports psm_proj
 
 Imports System.Math
 Imports psm_tec
@@ -15,11 +15,11 @@ Imports obmevel
 Imports system_library
 
 
-Imports Teigha
-Imports Teigha.Runtime
-Imports Teigha.DatabaseServices
-Imports Teigha.Colors
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 
 Namespace PanelCommands
 Partial Public Class Commander

@@ -7,17 +7,17 @@ Imports obmevel.psm_intf.psm_view
 Imports obmevel.psm_intf
 Imports obmevel.psm_dc.psm_Dict
 Imports obmevel.psm_atm
-Imports Teigha.DatabaseServices
-Imports Teigha.Runtime
-Imports HostMgd.ApplicationServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports System.Runtime.InteropServices
 
 
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.EditorInput
 
 Imports obmevel.psm_knl.common_function
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.Colors
 Imports System.Math
 Imports System.Collections.Generic
 

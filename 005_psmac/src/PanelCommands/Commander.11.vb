@@ -1,5 +1,5 @@
 Imports psm_ac.modGlobals
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Global

@@ -1,9 +1,9 @@
-Imports Teigha.Runtime
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports acadApp = HostMgd.ApplicationServices.Application
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports acadApp = Autodesk.AutoCAD.ApplicationServices.Application
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Global

@@ -1,12 +1,12 @@
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl
-Imports Teigha.Geometry
-Imports Teigha.DatabaseServices
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Runtime
 Imports obmevel.psm_knl.psm_acad_Global
 Imports psm_ac.psm_acad_utils
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel.psm_knl.psm_stubs
 Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_knl.psm_acad
@@ -16,7 +16,7 @@ Imports obmevel.psm_knl.psm_Doc
 Imports obmevel.psm_knl.psm_cad
 Imports obmevel.psm_knl.psm_Global
 Imports System.Windows.Forms
-Imports psm_sys = obmevel.psm_knl.psm_sys_Global
+Imports psm_sys = obmevel.psm_knl.psm_sys
 Imports obmevel.psm_knl.psm_Kernel.psm_point2d
 
 Namespace PanelCommands

@@ -2,13 +2,13 @@ Imports obmevel.milania
 Imports obmevel.psm_knl
 Imports obmevel.psm_user
 
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.Runtime
 Imports Teigha.ApplicationServices
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 
 Namespace PanelCommands
 Partial Public Class Commander

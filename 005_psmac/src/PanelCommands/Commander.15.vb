@@ -12,10 +12,10 @@ Imports System.Linq
 Imports System.Collections.Generic
 Imports System.Globalization
 
-Imports Teigha.Runtime
-Imports Teigha.DatabaseServices
-Imports HostMgd.EditorInput
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
 
 Namespace PanelCommands
 Partial Public Class Commander
@@ -133,8 +133,8 @@ Partial Public Class Commander
     ''' </summary>
     <CommandMethod("PSM_REPL_PLUS", CommandFlags.Modal)> _
     Public Shared Sub COMM_REPLACE_TEXT_1()
-        ' Adds 0.1 per call. The step down uses the fixed format "#0.00" instead of F_PIK_().
-        Add_val_to_text(0.1, psm_Vars.F_PIK_(), False)
+        ' Adds 0.1 per call. The step down uses the fixed format "#0.00" instead of F_PIK_.
+        Add_val_to_text(0.1, psm_constants.F_PIK_, False)
     End Sub
 
     ''' <summary>
@@ -386,7 +386,7 @@ Partial Public Class Commander
                                             ' rounded to 242, so 121.0. Math.Round sends a tie
                                             ' such as 240.5 to the even 240.
                                             hVal = Math.Round(hVal * 2) / 2
-                                            acad_function_net.acadnet_add_text(seg, Format(hVal, psm_Vars.F_PIK_()), 1, 0, "PSM_HOR", TextHorizontalMode.TextCenter, TextVerticalMode.TextVerticalMid, 3)
+                                            acad_function_net.acadnet_add_text(seg, Format(hVal, psm_constants.F_PIK_), 1, 0, "PSM_HOR", TextHorizontalMode.TextCenter, TextVerticalMode.TextVerticalMid, 3)
                                             acad_function_net.acadnet_Primitive_Set_Elevation(horLine.ID, hVal, Nothing)
                                             Dim db As Database = Nothing
                                             Dim doc As Document = Nothing

@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 
 Imports obmevel.psm_atm.psm_Atom
 Imports obmevel.psm_atm.psm_AtomFunction
@@ -20,11 +20,11 @@ Imports obmevel.psm_knl.psm_String
 Imports acad_function_net
 
 Imports psm_ac.psm_Cmd.psm_commads
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Runtime
 
-Imports ed = HostMgd.EditorInput
+Imports ed = Autodesk.AutoCAD.EditorInput
 
 Namespace PanelCommands
 Partial Public Class Commander

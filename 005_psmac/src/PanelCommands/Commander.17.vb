@@ -1,9 +1,9 @@
 Imports System.Windows.Forms
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Runtime
 Imports obmevel.psm_knl.psm_Kernel
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_knl.psm_Global
 Imports psm_ac.psm_Cmd.psm_commads

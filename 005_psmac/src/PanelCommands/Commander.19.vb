@@ -1,15 +1,15 @@
-Imports Teigha.Geometry
-Imports Teigha.DatabaseServices
-Imports Teigha.Runtime
-Imports Teigha.Colors
-Imports Teigha
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d, Point2d = Autodesk.AutoCAD.Geometry.Point2d
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Global
 Imports psm_atm
 Imports milania
 Imports psm_ac.psm_Cmd
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.EditorInput
 Imports psm_intf
 
 Namespace PanelCommands

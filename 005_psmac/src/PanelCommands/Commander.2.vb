@@ -1,13 +1,14 @@
 Imports obmevel
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
-Imports psm_project
-Imports HostMgd.EditorInput
-Imports Teigha
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Colors
-Imports CommandMethod = Teigha.Runtime.CommandMethodAttribute
+Imports psm_proj
+Imports Database = Autodesk.AutoCAD.DatabaseServices.Database
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Colors
+Imports CommandMethod = Autodesk.AutoCAD.Runtime.CommandMethodAttribute
 
 Namespace PanelCommands
     Partial Public Class Commander

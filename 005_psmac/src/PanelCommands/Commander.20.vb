@@ -1,8 +1,8 @@
 Imports System
 Imports obmevel.psm_knl
-Imports Teigha.Geometry
-Imports Teigha.DatabaseServices
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.ApplicationServices
 Imports obmevel.psm_intf
 Imports psm_ac.psm_out
 
@@ -84,7 +84,7 @@ Partial Public Class Commander
             acadnet_Primitive_Rotate(prf, -ff, shp_insert)
         End If
 
-        Dim swp As Solid3d = c_psm_functions.Solid_Sweep(prof.ObjectId, ln_id, Nothing, uc.Database)
+        Dim swp As Solid3d = milania.c_psm_functions.Solid_Sweep(prof.ObjectId, ln_id, Nothing, uc.Database, False, 0, Nothing, Nothing)
 
         If swp Is Nothing Then
             Return False

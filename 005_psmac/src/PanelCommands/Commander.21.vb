@@ -3,11 +3,11 @@ Imports System.Runtime.InteropServices
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
 
-Imports Teigha.Runtime
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d, Point2d = Autodesk.AutoCAD.Geometry.Point2d
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 
 Imports acad_function_net
 Imports acad_function

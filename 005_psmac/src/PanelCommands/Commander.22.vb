@@ -5,12 +5,12 @@ Imports System.Collections.Generic
 Imports System.IO.Path
 Imports System.Windows.Forms
 Imports Teigha.Core
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Runtime
 
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 Imports Microsoft.VisualBasic.ApplicationServices
 
 Imports obmevel.psm_knl

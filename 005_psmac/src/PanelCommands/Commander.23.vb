@@ -1,4 +1,4 @@
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.Runtime
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_Kernel

@@ -5,6 +5,7 @@ Imports obmevel
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.fExternal
+Imports psm_Vars = obmevel.psm_knl.psm_Global.psm_Vars
 Namespace PanelCommands
 Partial Public Class Commander
   ''' <summary>
@@ -255,7 +256,7 @@ Partial Public Class Commander
 
       End If
     Else
-      If psm_sys.Functional_ver = "usb" Then
+      If Global.psm_atm.psm_sys.Functional_ver = "usb" Then
         psm_Cmd.psm_commads.FIRST_START(resZ, False)
         LOAD_DB()
         PSM_SHOW_MAIN(True, False, AsExeMode)
@@ -310,7 +311,7 @@ Partial Public Class Commander
           If GLOBAL_AC.Lcm.load = True Then
             Dim Me_ = New Worker(Local_Lic_User_Name)
             If Me_ IsNot Nothing Then
-              If GLOBAL_AC.Lcm.QueryWork(psm_sys.OrgID,
+              If GLOBAL_AC.Lcm.QueryWork(obmevel.psm_knl.psm_sys.OrgID,
                                          Me_,
                                          ServerDBPath) Then
                 Return True
@@ -362,7 +363,7 @@ Partial Public Class Commander
               Try
                 ' Project links are moved before the setting changes. Failures are ignored, so the
                 ' path still switches.
-                acad_Loaders.acad_Save(psm_Vars.psmSettings.ROOT_PROFIL_SERVER, newServerPath)
+                psm_acad_Global.SRV_LDR.acad_Save(psm_Vars.psmSettings.ROOT_PROFIL_SERVER, newServerPath)
 
               Catch ex As Exception
 

@@ -5,10 +5,10 @@ Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_knl.psm_acad_Global
 Imports obmevel.psm_knl.psm_colodec_konstructor
 
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 
 Imports System.Drawing
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.ApplicationServices
 
 
 Namespace PanelCommands

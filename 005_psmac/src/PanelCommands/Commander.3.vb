@@ -1,16 +1,16 @@
 Option Explicit On
 
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 
-Imports Line = Teigha.DatabaseServices.Line
+Imports Line = Autodesk.AutoCAD.DatabaseServices.Line
 Imports PIE = Teigha.PlottingServices
 
 
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.Runtime
 Imports System.Windows.Forms
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_User
@@ -418,7 +418,7 @@ Partial Public Class Commander
     Public Sub COMM_GET_INFO_TC()
 
         Dim tCB As New List(Of String)
-        LOAD_TYPECOMM(tCB, False)
+        psm_u_data.[function].LOAD_TYPECOMM(tCB, False)
         Dim txt As String = "Типы сетей Вашей лицензии:" & vbCrLf & vbCrLf
         Dim cnt As Integer = 1
         For Each Stroka As String In tCB

@@ -1,11 +1,11 @@
-Imports HostMgd.ApplicationServices
-Imports Teigha.Runtime
-Imports Teigha.DatabaseServices
-Imports HostMgd.EditorInput
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports psm_knl_net.acad_geom
 Imports psm_knl_net.dwg
-Imports Teigha.GraphicsInterface
+Imports Autodesk.AutoCAD.GraphicsInterface
 Imports System.Windows.Forms
 
 Imports psm_dc_net.General

@@ -2,11 +2,12 @@ Imports psm_ac.psm_loader
 Imports obmevel.psm_knl.psm_Kernel
 Imports psm_intf
 Imports milania
+Imports milania.c_psm_functions
 Imports obmevel.psm_atm.psm_Atm_static
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Colors
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d, Point2d = Autodesk.AutoCAD.Geometry.Point2d
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.Runtime
 Imports obmevel.psm_atm
 
 Namespace PanelCommands

@@ -1,13 +1,13 @@
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Runtime
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.EditorInput
 Imports System.Globalization
 
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Global
-Imports Teigha.Colors
-Imports Teigha
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD
 Namespace PanelCommands
 Partial Public Class Commander
     Public Function getEnts_criteria(Layer As String) As List(Of Entity)
@@ -112,7 +112,7 @@ Partial Public Class Commander
                             datas.Add(dataLst)
                         Else
                             Dim fnd As Boolean = True
-                            For Each data In datas
+                            For Each data As List(Of String) In datas
                                 Dim find_id As Integer = data.IndexOf(skv)
                                 If find_id <> -1 Then
                                     data.Add(skv)
@@ -132,7 +132,7 @@ Partial Public Class Commander
             Next
         End If
         Dim rez As New List(Of String)
-        For Each data In datas
+        For Each data As List(Of String) In datas
             Dim s As String = data(0).ToString
             If psm_sys.IsNumeric(s) Then
                 ' Single-digit numbers get a leading zero so the string sort below orders them

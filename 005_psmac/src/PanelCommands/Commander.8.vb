@@ -1,17 +1,17 @@
 Imports System.Collections.Generic
 Imports System.IO.Path
 Imports System.Math
-Imports Teigha.Runtime
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports HostMgd.ApplicationServices
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.Colors
 Imports psm_ac.psm_customization
 Imports acad_function_net
 Imports obmevel.psm_knl.psm_Kernel
 Imports milania.fnc
 Imports obmevel.psm_knl.psm_Global
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel.psm_knl.psm_function_system
 Imports psm_ac.psm_Cmd.psm_commads
 

@@ -1,8 +1,8 @@
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Runtime
 Imports System.Math
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Global

@@ -1,11 +1,11 @@
 Imports System.Windows.Forms
-Imports Teigha.Runtime
-Imports Teigha.DatabaseServices
-Imports HostMgd.ApplicationServices
-Imports dbg = HostMgd.ApplicationServices.Application
-Imports HostMgd.EditorInput
-Imports Teigha.Geometry
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports dbg = Autodesk.AutoCAD.ApplicationServices.Application
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Colors
 
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Global

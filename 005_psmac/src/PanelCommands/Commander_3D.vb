@@ -1,10 +1,10 @@
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_uni_Sec
 Imports obmevel.milania.acad_function_net
-Imports Teigha.DatabaseServices
-Imports Teigha.BoundaryRepresentation
-Imports Teigha.Geometry
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.BoundaryRepresentation
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Colors
 Imports System.Math
 
 Namespace PanelCommands

@@ -1,7 +1,7 @@
 Imports System.Text
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports System.Collections.Generic
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports System.Xml, System.Text.RegularExpressions
 Imports psm_intf.psm_interface
 Imports obmevel.psm_knl.psm_function_system
@@ -12,18 +12,18 @@ Imports System.Windows.Forms
 Imports obmevel.psm_knl.psm_presentation
 Imports System.Data.OleDb
 Imports acadnet.acadnet_function
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.Runtime
 Imports obmevel.psm_atm.psm_Auber_Cls
 Imports acadnet
 Imports obmevel.psm_dc.psm_Interface
 Imports psm_ac.psm_Cmd.psm_commads
 Imports obmevel.psm_knl.psm_Shape
 Imports obmevel.milania.psm_Lib_cgm
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.Colors
 Imports obmevel.psm_dc.psm_DB
 Imports psm_ac.PanelCommands.Commander
-Imports HostMgd.EditorInput
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
 
 
 Namespace PanelCommands

@@ -1,16 +1,16 @@
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.GraphicsInterface
-Imports Teigha.GraphicsSystem
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.GraphicsInterface
+Imports Autodesk.AutoCAD.GraphicsSystem
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Kernel.psm_point2d
 
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 
 Imports obmevel.psm_knl
 Imports obmevel.psm_intf
-Imports Teigha.Runtime
+Imports Autodesk.AutoCAD.Runtime
 Imports System.Math
 Imports System.Collections.Generic
 Imports obmevel.psm_knl.psm_Kernel.psm_point3d
@@ -1190,6 +1190,8 @@ nextelemLINE:
         LastSelectGrName = xxx
 
         tr.GrName = xxx
+        ' A new route has no POS data yet; it is created here as the Xdata reader does.
+        If tr.posData Is Nothing Then tr.posData = New pos_Data(tr)
         Dim lastNUM_u As Integer = POS_Last_Num_UchastokByGrName(xxx)
         tr.posData.posName = "Участок " & (lastNUM_u + 1).ToString
         tr.posData.IndexToList = lastNUM_u

@@ -1,4 +1,4 @@
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 
 Namespace psm_Cmd
 

@@ -1,7 +1,7 @@
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports HostMgd.Geometry
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.Colors
 Imports Microsoft.VisualBasic.Information
 Imports Microsoft.VisualBasic
 Imports Microsoft.Win32

@@ -1,7 +1,7 @@
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.ApplicationServices
 Imports obmevel.psm_knl.psm_function_system
-Imports Teigha.DatabaseServices
-Imports TVec = Teigha.Colors.Color
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports TVec = Autodesk.AutoCAD.Colors.Color
 Imports obmevel.psm_ac.psm_acad_frms
 
 Imports obmevel.psm_knl

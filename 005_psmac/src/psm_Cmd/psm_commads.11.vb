@@ -11,7 +11,7 @@ Imports obmevel.psm_knl.psm_pos
 Imports Tools.psm_core.pcVars
 Imports obmevel.psm_knl.KPARAMETR
 Imports obmevel
-Imports Teigha
+Imports Autodesk.AutoCAD
 Imports acad_function_net
 Imports obmevel.psm_knl.psm_User
 Imports obmevel.psm_knl

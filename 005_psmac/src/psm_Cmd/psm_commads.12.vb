@@ -1,4 +1,4 @@
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.ApplicationServices
 
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Global
@@ -19,9 +19,9 @@ Imports psm_atm
 
 Imports psm_Cmd
 
-Imports HostMgd
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports acad_function
 
 

@@ -2,12 +2,12 @@ Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_knl.psm_User.functions
 
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports obmevel.psm_knl.psm_Kernel
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports obmevel.psm_knl.psm_Global.psm_Vars
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 Namespace psm_Cmd
 Partial Public Class psm_commads
 

@@ -1,9 +1,9 @@
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports HostMgd.Colors
-Imports Teigha.Colors
+Imports Autodesk.AutoCAD.Colors
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_acad_Global

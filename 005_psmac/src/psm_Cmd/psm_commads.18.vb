@@ -9,10 +9,10 @@ Imports milevo.psm_ac_common
 Imports psm_ac.psm_ac_function
 Imports psm_ac.PanelCommands
 Imports psm_ac.psm_Cmd.psm_LoadPFtrassa
-Imports hostmgd = HostMgd
-Imports Teigha
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports hostmgd = Autodesk.AutoCAD
+Imports Autodesk.AutoCAD
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports obmevel.psm_knl.psm_User
 
 Namespace psm_Cmd
@@ -78,7 +78,7 @@ Partial Public Class psm_commads
                 End If
             Next
             ' Only pipe data is saved, since the axis is unchanged here.
-            acadnet_Project_XRec_Save(psm_Global.psm_Vars.ActiveTrassa, saveAXE:=False, saveTrub:=True)
+            acadnet_Project_XRec_Save(psm_Global.psm_Vars.ActiveTrassa, False, False)
             CommS = Nothing
         Else
 

@@ -1,6 +1,6 @@
-Imports HostMgd.ApplicationServices
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_acad_Global
 Imports obmevel.psm_knl.psm_Global
@@ -252,9 +252,8 @@ Partial Public Class psm_commads
 
     End Function
 
-    Public Shared Function COMM_GET_AXE_TRASSA() As Trassa
+    Public Shared Function COMM_GET_AXE_TRASSA(Optional ByVal ms As String = "Укажите ось сети (полилинию)") As Trassa
         Dim Handl As String = ""
-        Dim ms As String = "Укажите ось сети (полилинию)"
         Dim mser As String = "Объект не указан"
 
         If Not acadnet_Primitive_GetUserEnt(Handl, ms, mser, False, False) Then Return Nothing

@@ -1,4 +1,4 @@
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports System.Windows.Forms
 Imports obmevel
 Imports obmevel.psm_knl.psm_Kernel
@@ -18,9 +18,9 @@ Imports milania.CollectionsOP
 Imports milania.StringFuntion
 
 
-Imports Oda = Teigha.DatabaseServices
-Imports Acd = HostMgd.ApplicationServices
-Imports Teigha.Colors
+Imports Oda = Autodesk.AutoCAD.DatabaseServices
+Imports Acd = Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.Colors
 
 Namespace psm_Cmd
     Partial Public Class psm_commads
@@ -134,7 +134,7 @@ Namespace psm_Cmd
 
 
                                     Dim tmp_T = New List(Of String)
-                                    For Each str In TablMuft
+                                    For Each str As String In TablMuft
                                         ' Rows containing "ПНД" in any letter case have field 5
                                         ' replaced with "0.0" before both coupling tables and the
                                         ' summary are built.
@@ -403,9 +403,9 @@ Namespace psm_Cmd
 
                 Dim listf = New List(Of arrPikets)
 
-                For i = 0 To milania.acad_Loaders.Names.Count - 1
+                For i = 0 To psm_acad_Global.SRV_LDR.Names.Count - 1
 
-                    Dim name = milania.acad_Loaders.Names(i)
+                    Dim name = psm_acad_Global.SRV_LDR.Names(i)
 
                     If psm_sys.isFileType(name, ".opsm") Then
 

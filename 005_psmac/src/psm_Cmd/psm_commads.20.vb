@@ -1,13 +1,13 @@
-Imports HostMgd.ApplicationServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.Gis.Map
 Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_function_system
 Imports obmevel.psm_atm.Global_Objects
 Imports obmevel.psm_atm.Module_Indexator
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports obmevel.psm_atm.PSM_TimeCalculator
 Imports obmevel.psm_dc.dao
 

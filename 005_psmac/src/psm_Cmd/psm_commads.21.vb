@@ -1,5 +1,5 @@
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Global
@@ -168,7 +168,7 @@ Partial Public Class psm_commads
             'Пытаемся изменить найти ось подключаемой сети.
             Dim s1 As String = "Укажите ось магистральной сети (2d-полилинию)"
             Dim s2 As String = "Укажите ось ответвляемой сети (2d-полилинию)"
-            Dim axe1 As Trassa = COMM_GET_TRASSA(s1)
+            Dim axe1 As Trassa = COMM_GET_AXE_TRASSA(s1)
             If axe1 Is Nothing Then
                 psm_Msg_Box("Ось сети не указана или указанный примитив не является осью проектируемой сети.", MsgBoxStyle.OkOnly, "ПС Профиль")
             Else
@@ -176,7 +176,7 @@ Partial Public Class psm_commads
                 ' Asks again when the branch axis is the same as the main axis. Cancelling leaves
                 ' axe2 as Nothing, and nothing is placed.
                 While True
-                    axe2 = COMM_GET_TRASSA(s2)
+                    axe2 = COMM_GET_AXE_TRASSA(s2)
                     If axe2 Is Nothing Then
                         psm_Msg_Box("Ось сети не указана или указанный примитив не является осью проектируемой сети.", MsgBoxStyle.OkOnly, "ПС Профиль")
                         Exit While

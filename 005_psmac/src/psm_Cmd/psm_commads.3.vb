@@ -2,9 +2,9 @@ Imports obmevel
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_function_system
-Imports HostMgd.ApplicationServices
-Imports Teigha.DatabaseServices
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel.psm_knl
 
 Namespace psm_Cmd

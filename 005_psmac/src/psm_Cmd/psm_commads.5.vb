@@ -1,4 +1,4 @@
-Imports HostMgd.ApplicationServices
+Imports Autodesk.AutoCAD.ApplicationServices
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_acad_Global
 Imports obmevel.psm_knl.psm_Global
@@ -18,7 +18,7 @@ Imports obmevel.FrmChooseTypeObject
 Imports psm_ac.PanelCommands
 Imports obmevel.FrmZoom
 Imports HostMgd.Runtime.Task
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.EditorInput
 Imports commands = obmevel.psm_knl.psm_Commands.commons_command_ribbon
 Imports Section_manag = obmevel.psm_knl.psm_Commands.Psm_Sec_Management
 Imports psm_ac.psm_Cmd.psm_Macro
@@ -52,6 +52,7 @@ Imports ns_NICE
 Imports obmevel.FrmNicePrintSet
 Imports obmevel.psm_knl.psm_User.functions
 Imports System.Windows.Forms
+Imports psm_Vars = obmevel.psm_knl.psm_Global.psm_Vars
 
 Namespace psm_Cmd
     Partial Public Class psm_commads
@@ -101,7 +102,7 @@ Namespace psm_Cmd
                         End Try
 
                     End If
-                    acad_Load()
+                    psm_acad_Global.SRV_LDR.acad_Load()
 
                     Try
                         Fmain_.Forms_CreateOrGetRoot("SYS_SETTINGS", "Общие", "sett.bmp")
@@ -134,7 +135,7 @@ Namespace psm_Cmd
                         ' An error here is reported but does not stop the rest of the reload.
                         If boolMode(0) = True And Str_FindSubStr(psm_Vars.psmSettings.ModeLoadPik, "autocad", True, 0) Then
                             Fmain_.L_Spec.Text = "Пожалуйста, подождите, обновление натуральных отметок"
-                            psm_Loader.psm_load_all_2024()
+                            psm_Loader.Reload_all_pikets(False)
                         End If
                     Catch ex As Exception
                         psm_Msg_Box("Ошибка 10: В загрузке существующих отметок с плана AutoCAD:" & vbNewLine & ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
@@ -185,7 +186,7 @@ Namespace psm_Cmd
                             Try
                                 Sel = acadnet_primitive_Select("", "3DFACE", "", Nothing)
                                 If Sel.Count > 0 Then
-                                    Dim f As New FrmLoadTrg
+                                    Dim f As New obmevel.FrmLoadTrg
                                     ' Show is modeless, so the reload continues while the form is
                                     ' open. If both settings are on, two separate forms can be
                                     ' open at once.
@@ -199,7 +200,7 @@ Namespace psm_Cmd
                             Try
                                 Sel = acadnet_primitive_Select("", "polyline", "", Nothing)
                                 If Sel.Count > 0 Then
-                                    Dim f As New FrmLoadTrg
+                                    Dim f As New obmevel.FrmLoadTrg
                                     f.MySelP = Sel : f.blk_CountAll += Sel.Count : f.Show()
                                 End If
                             Catch ex As Exception
@@ -272,9 +273,9 @@ Namespace psm_Cmd
                     ' sets after it.
                     index_Add_Piket_LocalSpace(psm_Vars.pridefenPiketsAll, 2, isShowInBar)
                     index_Add_Piket_LocalSpace(psm_Vars.RedPiketsAll, 1, isShowInBar)
-                    psm_piket_function.index_Add_Treang_LocalSpace(psm_Vars.Treangles, 0, False)
-                    psm_piket_function.index_Add_Treang_LocalSpace(psm_Vars.RedTreangles, 1, False)
-                    psm_piket_function.index_Add_Treang_LocalSpace(psm_Vars.GEO_Treangles_, 2, False)
+                    psm_User.functions.index_Add_Treang_LocalSpace(psm_Vars.Treangles, 0, False)
+                    psm_User.functions.index_Add_Treang_LocalSpace(psm_Vars.RedTreangles, 1, False)
+                    psm_User.functions.index_Add_Treang_LocalSpace(psm_Vars.GEO_Treangles_, 2, False)
                     psm_User.functions.index_Add_Treang_LocalSpace(psm_Vars.INJ_Treangles, 3, isShowInBar)
 
                     index_Add_AnyComm_LocalSpace(psm_Vars.ExComms, 1, True, isShowInBar)
@@ -296,7 +297,7 @@ Namespace psm_Cmd
             ' This runs even without the panel. Failures are ignored so that the load still
             ' completes.
             Try
-                psm_Vars.PrTrasses.Get_LenAll()
+                psm_Vars.PrTrasses.Get_LenAll("")
             Catch ex As Exception
 
             End Try

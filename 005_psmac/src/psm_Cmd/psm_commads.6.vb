@@ -5,10 +5,10 @@ Imports System.Drawing
 Imports System.Math
 Imports System.Windows.Forms
 
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
-Imports Teigha.Runtime
-Imports Teigha.GraphicsInterface
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.GraphicsInterface
 Imports psm_intf.dwgDatabase.DWGdatabase
 
 Imports obmevel.psm_knl
@@ -20,7 +20,7 @@ Imports obmevel.psm_field_function
 
 Imports obmevel.psm_db.psm_data_function
 
-Imports psm_project
+Imports psm_proj
 
 #End Region
 
@@ -89,7 +89,7 @@ Partial Public Class psm_commads
                     Dim kParam As Troinik_otvetvlenie
                     Dim piket1 As piket = Nothing
                     acadnet_Primitive_GetByID(objID, Nothing, nameID, piket1)
-                    kParam = acadnet_PPU_Troinik_GetXdata(nameID)
+                    kParam = acad_ppu_function.acadnet_PPU_Troinik_GetXdata(nameID)
 
                     TrojOtv.Add(kParam)
                 Catch EX As Exception
@@ -166,7 +166,7 @@ Partial Public Class psm_commads
     End Sub
 
     Public Shared Sub COMM_RELOAD_SERVER_SOLUTION_NEW()
-        If acadnet_Plan_isWorkState() = EnumWorkState.main Then
+        If acadnet_Plan_isWorkState() = eStatePlanWork.Opened_Plan Then
             If psm_Global.psm_Vars.psmSettings IsNot Nothing Then
                 Select Case psm_Global.psm_Vars.psmSettings.Source_Data_solution
                     Case "Облачный сервер решений"
@@ -232,8 +232,9 @@ Partial Public Class psm_commads
             Dim listNode = New List(Of TreeNode)
 
             For Each su In listUser
-                ' CNT_TRS_USER marks where the child count goes later; node keys are new GUIDs.
-                Dim NUser As TreeNode = Fmain_.Forms_CreateOrGetRoot(Guid.NewGuid.ToString, su & "CNT_TRS_USER", "trs (2).bmp", 16)
+                ' CNT_TRS_USER marks where the child count goes later. The node is keyed by the
+                ' author, so the routes below find it, and is added under NodeTrs further down.
+                Dim NUser As New TreeNode(su & "CNT_TRS_USER") With {.Name = su, .ImageKey = "trs (2).bmp", .SelectedImageKey = "trs (2).bmp"}
                 listNode.Add(NUser)
             Next
 

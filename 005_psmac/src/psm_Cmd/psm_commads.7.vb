@@ -3,7 +3,7 @@ Imports obmevel.psm_dc.psm_pskgRedactor
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_Kernel
-Imports Teigha.DatabaseServices
+Imports Autodesk.AutoCAD.DatabaseServices
 
 Namespace psm_Cmd
 

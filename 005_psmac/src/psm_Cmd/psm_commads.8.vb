@@ -1,16 +1,16 @@
 Imports System.Data.OleDb
 Imports System.Linq
-Imports Teigha.Runtime
-Imports HostMgd.ApplicationServices
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports obmevel
 Imports obmevel.psm_knl
 Imports obmevel.psm_knl.psm_Kernel
 Imports obmevel.psm_dc.dc
 Imports obmevel.psm_intf
 Imports obmevel.psm_knl.psm_Global
-Imports HostMgd.EditorInput
+Imports Autodesk.AutoCAD.EditorInput
 Imports obmevel.psm_knl.psm_User
 
 Namespace psm_Cmd

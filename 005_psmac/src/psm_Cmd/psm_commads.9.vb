@@ -209,18 +209,18 @@ Namespace psm_Cmd
         Public Shared Sub COMM_RELOAD_EXCOMMS_REMOTE()
             Dim the_comms As New List(Of Communics)
             psm_Vars.CurrTypeObjLoad = "сущ. сеть"
-            For ind = 0 To milania.acad_Loaders.Names.Count - 1
+            For ind = 0 To psm_acad_Global.SRV_LDR.Names.Count - 1
                 Try
                     ' Progress is reported every 10th file. Errors from the progress display are
                     ' ignored so that loading continues.
                     If (ind Mod 10 = 0) Then
-                        psm_Vars.prog_load.OutCurrent_(ind, milania.acad_Loaders.Names.Count)
+                        psm_Vars.prog_load.OutCurrent_(ind, psm_acad_Global.SRV_LDR.Names.Count)
                     End If
                 Catch ex As Exception
 
                 End Try
 
-                Dim FileName = milania.acad_Loaders.Names(ind)
+                Dim FileName = psm_acad_Global.SRV_LDR.Names(ind)
                 If psm_sys.isFileType(FileName, ".cpsm") Then
                     Dim exComm = sys_Load_ExComms(FileName)
                     ' Files that fail to load as existing networks are skipped without a message.

@@ -1,20 +1,29 @@
 Imports psm_ComConst
 Imports obmevel.psm_knl.psm_acad_Global
 Imports psm_sys
-Imports Teigha.Colors
-Imports Teigha.DatabaseServices
-Imports Teigha.Geometry
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry, Point3d = Autodesk.AutoCAD.Geometry.Point3d
 Imports obmevel.psm_knl.psm_geolog
 Imports obmevel.psm_knl.psm_Global
 Imports obmevel.psm_knl.psm_Kernel
 Imports milania
 Imports obmevel.psm_knl.psm_function_system
+Imports psm_Vars = obmevel.psm_knl.psm_Global.psm_Vars
 
 
 Namespace psm_Cmd
 Partial Public Class psm_commads
 
-    Public Shared _WorkDoc As HostMgd.ApplicationServices.Document
+    ''' <summary>The drawing the program works on: the kernel reads it as psm_Vars.__WorkDoc.</summary>
+    Public Shared Property _WorkDoc As HostMgd.ApplicationServices.Document
+        Get
+            Return psm_Vars.__WorkDoc
+        End Get
+        Set(value As HostMgd.ApplicationServices.Document)
+            psm_Vars.__WorkDoc = value
+        End Set
+    End Property
     Public Shared Frm As FrmSelectPiket
     Public Shared DEF_HTXT As Double
     Public Shared Ent_Tabs_Col As List(Of Entity)
@@ -321,7 +330,7 @@ Partial Public Class psm_commads
                         ' Only group and material columns (index 14 and up) are summed, and only
                         ' numeric fields.
                         If j > a1.Length - 1 Then
-                            If psm_sys.IsNumeric(r(j + addVal)) Then
+                            If obmevel.psm_knl.psm_sys.IsNumeric(r(j + addVal)) Then
                                 RsM(j + addVal) += Double.Parse(r(j + addVal))
                             End If
                         End If

@@ -311,12 +311,14 @@ namespace BackgroundProcess
                 }
             }
             // Ext is cleared before the form is hidden, so the next run does not stop at once.
+            // The forms belong to the thread that runs the message loop, so this worker hides and
+            // shows them through Invoke.
             MyFrm.Ext = false;
-            MyFrm.Hide();
+            MyFrm.Invoke(new MethodInvoker(MyFrm.Hide));
             bool flag4 = obmevel.psm_knl.psm_acad_Global.Fmain_ != null;
             if (flag4)
             {
-                ((Form)obmevel.psm_knl.psm_acad_Global.Fmain_).Visible = true;
+                MyFrm.Invoke(new MethodInvoker(((Form)obmevel.psm_knl.psm_acad_Global.Fmain_).Show));
             }
         }
 
@@ -491,11 +493,11 @@ namespace BackgroundProcess
                 }
             }
             MyFrm.Ext = false;
-            MyFrm.Hide();
+            MyFrm.Invoke(new MethodInvoker(MyFrm.Hide));
             bool flag4 = obmevel.psm_knl.psm_acad_Global.Fmain_ != null;
             if (flag4)
             {
-                ((Form)obmevel.psm_knl.psm_acad_Global.Fmain_).Visible = true;
+                MyFrm.Invoke(new MethodInvoker(((Form)obmevel.psm_knl.psm_acad_Global.Fmain_).Show));
             }
         }
 
@@ -572,11 +574,11 @@ namespace BackgroundProcess
                 }
             }
             MyFrm.Ext = false;
-            MyFrm.Hide();
+            MyFrm.Invoke(new MethodInvoker(MyFrm.Hide));
             bool flag4 = obmevel.psm_knl.psm_acad_Global.Fmain_ != null;
             if (flag4)
             {
-                ((Form)obmevel.psm_knl.psm_acad_Global.Fmain_).Visible = true;
+                MyFrm.Invoke(new MethodInvoker(((Form)obmevel.psm_knl.psm_acad_Global.Fmain_).Show));
             }
         }
 

@@ -12,7 +12,7 @@ namespace milania
     {
         public enum CAD_SYS
         {
-            ACAD, NCAD, ZWCAD, GSTRCAD, BRKSCAD
+            ACAD, NCAD, ZWCAD, GSTRCAD, BRKSCAD, PROFIL
         }
 
         public static string CanUpdate(CAD_SYS CAD_SYSTEM, string idOrg, string ProgVer, string LastUpdate)

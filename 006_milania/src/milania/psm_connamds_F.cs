@@ -17,6 +17,7 @@ using milania;
     public partial class psm_connamds_F
     {
         [CommandMethod("PSM_CIRCLE_FROM_FILE")]
+        [CommandMethod("PSM_ADD_FROM_FILE")]
         public void COMM_MAKE_CIRCLE()
         {
             OpenFileDialog dlg_in = new OpenFileDialog();

@@ -1,0 +1,3 @@
+Public Class FrmEdit
+
+End Class

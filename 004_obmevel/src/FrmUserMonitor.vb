@@ -1,0 +1,3 @@
+Public Class FrmUserMonitor
+
+End Class

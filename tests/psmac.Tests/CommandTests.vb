@@ -1,0 +1,320 @@
+Imports psm_ac
+Imports psm_ac.PanelCommands
+Imports psm_ac.psm_Cmd
+
+''' <summary>
+''' The plug-in's command groups as the host runs them: psm_ac loaded into the host engine
+''' (CadHost.Host), a drawing made for the test, the prompts answered from the test and the
+''' dialogs by <see cref="Dialogs"/>, then the drawing checked. A late-bound job of the panel is
+''' called as the kernel calls it, through psm_acad_Global.ObjAcCmd.
+''' </summary>
+<Collection("psm_ac")>
+Public Class CommandTests
+
+    ''' <summary>A host with a new drawing and psm_ac loaded; with init, the settings read as APP_START reads them.</summary>
+    Private Shared Function Start(Optional ByVal init As Boolean = True) As CadHost.Host
+        Dim h As New CadHost.Host(Path.GetDirectoryName(GetType(CommandTests).Assembly.Location))
+        h.Load("psm_ac")
+        If psm_acad_Global.Fmain_ IsNot Nothing Then CType(psm_acad_Global.Fmain_, Form).Close()
+        psm_acad_Global.Fmain_ = Nothing
+        psm_Vars.mggtPiketsAll.Clear()
+        psm_Vars.RedPiketsAll.Clear()
+        psm_Vars.PrTrasses = New Trasses
+        psm_Vars.ActiveTrassa = Nothing
+        psm_Vars.ActiveTrassaIndex = -1
+        If init Then Commander.APP_INIT()
+        Return h
+    End Function
+
+    Private Shared Function Add(ByVal h As CadHost.Host, ByVal e As Entity, Optional ByVal layer As String = "0") As String
+        Dim db As Database = h.Database
+        Using tr As Transaction = db.TransactionManager.StartTransaction()
+            Dim lt As LayerTable = CType(tr.GetObject(db.LayerTableId, OpenMode.ForWrite), LayerTable)
+            If Not lt.Has(layer) Then
+                Dim ltr As New LayerTableRecord With {.Name = layer}
+                lt.Add(ltr)
+                tr.AddNewlyCreatedDBObject(ltr, True)
+            End If
+            Dim bt As BlockTable = CType(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)
+            Dim ms As BlockTableRecord = CType(tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite), BlockTableRecord)
+            e.Layer = layer
+            Dim id As ObjectId = ms.AppendEntity(e)
+            tr.AddNewlyCreatedDBObject(e, True)
+            tr.Commit()
+            Return id.Handle.ToString()
+        End Using
+    End Function
+
+    ''' <summary>The model space entities, in drawing order.</summary>
+    Private Shared Function Ents(ByVal h As CadHost.Host) As List(Of Entity)
+        Dim l As New List(Of Entity)
+        Dim db As Database = h.Database
+        Using tr As Transaction = db.TransactionManager.StartTransaction()
+            Dim bt As BlockTable = CType(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)
+            Dim ms As BlockTableRecord = CType(tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForRead), BlockTableRecord)
+            For Each id As ObjectId In ms
+                Dim e As Entity = CType(tr.GetObject(id, OpenMode.ForRead), Entity)
+                If Not e.IsErased Then l.Add(e)
+            Next
+            tr.Commit()
+        End Using
+        Return l
+    End Function
+
+    ''' <summary>Tag=text of the attributes of a block reference.</summary>
+    Private Shared Function Attrs(ByVal br As BlockReference) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        Using tr As Transaction = br.Database.TransactionManager.StartTransaction()
+            For Each id As ObjectId In br.AttributeCollection
+                Dim a As AttributeReference = CType(tr.GetObject(id, OpenMode.ForRead), AttributeReference)
+                d(a.Tag) = a.TextString
+            Next
+            tr.Commit()
+        End Using
+        Return d
+    End Function
+
+    Private Shared Function Pl(ByVal ParamArray xy() As Double) As Polyline
+        Dim p As New Polyline
+        For i As Integer = 0 To xy.Length - 1 Step 2
+            p.AddVertexAt(i \ 2, New Point2d(xy(i), xy(i + 1)), 0, 0, 0)
+        Next
+        Return p
+    End Function
+
+    ''' <summary>A water main of two pipes (50 m and 30 m) on a plan axis of three points, active.</summary>
+    Private Shared Function ActiveRoute() As Trassa
+        Dim trs As New Trassa
+        trs.TypeComm = "Водопровод"
+        trs.SolutionName = "В1"
+        trs.ms = New piket(1, 1)
+        trs.AXE = New piket(0, 0, Nothing, Nothing, Nothing, Nothing, "", False)
+        trs.AXE.Add(New piket(30, 40))
+        trs.AXE.Add(New piket(30, 70))
+        trs.Trubs = New Communics
+        Dim x As Double = 0
+        Dim plan As piket = trs.AXE
+        For Each len_h As Double() In {New Double() {50, 98.5, 98.0}, New Double() {30, 98.0, 97.7}}
+            Dim trb As New Communic(New piket(x, 0, New descrH(len_h(1)), Nothing, New piket(x + len_h(0), 0, New descrH(len_h(2)))), True, True)
+            trb.MyTrassa = trs
+            ' the plan segment of the pipe, as the route calculation leaves it
+            trb.AXE.PlanSegment = New piket(plan.x, plan.y)
+            trb.AXE.PlanSegment.Add(New piket(plan.base.x, plan.base.y))
+            plan = plan.base
+            trb.Dia_project = 200
+            trs.Trubs.Add(trb)
+            x += len_h(0)
+        Next
+        trs._UGor = 95
+        CType(psm_Vars.PrTrasses, Trasses).Add(trs)
+        psm_Vars.ActiveTrassa = trs
+        psm_Vars.ActiveTrassaIndex = 0
+        Return trs
+    End Function
+
+    ' ---- start and system ----------------------------------------------------------------------
+
+    <Fact>
+    Public Sub Start_RefusedWithoutLicence_PanelOpensBehindTheChecks()
+        Dim h As CadHost.Host = Start(False)
+        Dim before As String = h.List()
+        Using d As New Dialogs()
+            Assert.True(h.Run("PSM_I"))
+            Assert.Contains(d.Seen, Function(s) s.Contains("Ошибка 19"))
+        End Using
+        Assert.Null(psm_acad_Global.Fmain_)
+        Assert.Equal(before, h.List())
+
+        ' What APP_START does once a licence branch has passed; the drawing is not yet tied to an
+        ' order, so FrmFirstStart asks, and autonomous work is chosen.
+        Using d As New Dialogs(Function(f) Dialogs.Click(f, "Автономный режим"))
+            Commander.APP_INIT()
+            psm_commads.FIRST_START(False, False)
+            Commander.LOAD_DB()
+            Commander.PSM_SHOW_MAIN(True, False, False)
+            ' (the panel also reports the catalogue and section library files this machine lacks)
+            Assert.StartsWith("FrmFirstStart", d.Seen(0))
+            Assert.False(d.Seen.Any(Function(s) s.Contains("Ошибка 159")), String.Join(" // ", d.Seen))
+        End Using
+        Assert.Equal(2, acad_function_net.acadnet_Plan_isWorkState())
+        Dim frm As Form = CType(psm_acad_Global.Fmain_, Form)
+        Assert.NotNull(frm)
+        Assert.True(frm.Visible)
+        frm.Close()
+        psm_acad_Global.Fmain_ = Nothing
+    End Sub
+
+    ' ---- console variants ---------------------------------------------------------------------
+
+    <Fact>
+    Public Sub Console_PiketsBlk_PlacesLevelMarks()
+        Dim h As CadHost.Host = Start()
+        Assert.True(h.Run("PSM_CONSOLE_PIKETS_BLK", "10,20", "123.45", "30,5", "99"))
+        Dim marks As List(Of BlockReference) = Ents(h).OfType(Of BlockReference)().ToList()
+        Assert.Equal(2, marks.Count)
+        Assert.Equal("PSM_PIKET", marks(0).Name)
+        Assert.Equal(New Point3d(10, 20, 0), marks(0).Position)
+        Assert.Contains("123", Attrs(marks(0))("H1"))
+        Assert.Equal(New Point3d(30, 5, 0), marks(1).Position)
+        Assert.Equal(2, psm_Vars.mggtPiketsAll.Count)
+        Assert.Empty(Ents(h).OfType(Of Circle)()) ' the point marker is gone again
+    End Sub
+
+    ' ---- POS trench ---------------------------------------------------------------------------
+
+    <Fact>
+    Public Sub Pos_AxisByPoints_DrawnAndTiedToASection()
+        Dim h As CadHost.Host = Start()
+        Dim group As Func(Of Form, Boolean) =
+            Function(f)
+                Dim cb As ComboBox = Dialogs.All(f).OfType(Of ComboBox)().FirstOrDefault()
+                If cb Is Nothing Then Return False
+                cb.Text = "Котлован 1"
+                Return Dialogs.Click(f, "OK")
+            End Function
+        Using d As New Dialogs(group)
+            Assert.True(h.Run("PSM_POS_ADD_PNT", "0,0", "30,0", "30,40"))
+            Assert.True(d.Seen.Any(Function(s) s.StartsWith("Frm_pos_add_grupa")), String.Join(" // ", d.Seen))
+        End Using
+        Dim axis As Polyline = Assert.Single(Ents(h).OfType(Of Polyline)())
+        Assert.Equal("POS_AXIS", axis.Layer)
+        Assert.Equal(256, axis.ColorIndex) ' the program's colour 192 is ByLayer
+        Assert.Equal(3, axis.NumberOfVertices)
+        Assert.Equal(New Point2d(30, 40), axis.GetPoint2dAt(2))
+        Assert.NotNull(axis.XData) ' the section's data is kept on its axis
+        Dim ids As Collection = Nothing
+        psm_commads.COMM_XREC_LOAD_ID_AXE(ids) ' the drawing's list of route axes names it
+        Assert.NotNull(ids)
+        Assert.Equal(axis.Handle.ToString(), CStr(ids(1)))
+    End Sub
+
+    ' ---- wells --------------------------------------------------------------------------------
+
+    <Fact>
+    Public Sub Wells_DepthLabelsAtTheWells()
+        Dim h As CadHost.Host = Start()
+        Dim trs As Trassa = ActiveRoute()
+        Dim col As New DataColdec()
+        col.Hzem0 = New piket(0, 0, New descrH(152.4), Nothing, Nothing, Nothing, "")
+        col.cDno = 150.15
+        trs.Trubs(0).dtColLeft = col
+        Assert.True(h.Run("PSM_PIKET_GLUBINA"))
+        Dim t As DBText = Assert.Single(Ents(h).OfType(Of DBText)())
+        Assert.Equal(0, t.AlignmentPoint.DistanceTo(New Point3d(0, 0, 0)), 6) ' at the well, the start of the first pipe
+        Assert.Equal(2.25, Double.Parse(t.TextString.Replace(",", "."), Globalization.CultureInfo.InvariantCulture), 6)
+    End Sub
+
+    ' ---- route tables, reports, publishing ----------------------------------------------------
+
+    <Fact>
+    Public Sub RouteTable_CoordinatesTableInserted()
+        Dim h As CadHost.Host = Start()
+        Dim trs As Trassa = ActiveRoute()
+        trs.Trubs(0).AXE.Name = "ПК0"
+        trs.Trubs(1).AXE.Name = "ПК1"
+        trs.Trubs(1).AXE.base.Name = "ПК2"
+        Assert.True(h.Run("PSM_TRS_TABL_NUM_X_Y_ANG_LEN", "100,100"))
+        Dim tb As Table = Assert.Single(Ents(h).OfType(Of Table)())
+        Assert.Equal(5, tb.NumColumns)
+        Assert.Equal(4, tb.NumRows) ' header, the two pipes and the end point
+        Assert.Equal("Пикет", tb.Cells(0, 0).TextString)
+        Assert.Equal("ПК2", tb.Cells(3, 0).TextString)
+    End Sub
+
+    ' ---- pickets and levels -------------------------------------------------------------------
+
+    <Fact>
+    Public Sub Pikets_RedLevelsFrom3dPolyline()
+        Dim h As CadHost.Host = Start()
+        Dim p3 As New Polyline3d(Poly3dType.SimplePoly, New Point3dCollection({New Point3d(0, 0, 100.5), New Point3d(10, 0, 101), New Point3d(10, 10, 102.25)}), False)
+        Dim hp As String = Add(h, p3, "RELIEF")
+        Assert.True(h.Run("PSM_RED_POLY_3D", hp))
+        Dim marks As List(Of BlockReference) = Ents(h).OfType(Of BlockReference)().ToList()
+        Assert.Equal(3, marks.Count)
+        Assert.All(marks, Sub(m) Assert.Equal("PSM_RED_PIKET", m.Name))
+        Assert.Equal(New Point3d(10, 10, 0), marks(2).Position)
+        Assert.Contains("102", Attrs(marks(2))("H1"))
+        Assert.Equal(3, psm_Vars.RedPiketsAll.Count)
+    End Sub
+
+    ' ---- surface triangles, 3DFACE, contours --------------------------------------------------
+
+    <Fact>
+    Public Sub Triangles_MarkWithTriangle_AndFacesInsideABoundary()
+        Dim h As CadHost.Host = Start()
+        Dim txt As New DBText With {.Position = New Point3d(50, 50, 0), .TextString = "101.5", .Height = 1}
+        Dim ht As String = Add(h, txt)
+        Assert.True(h.Run("PSM_TRG", ht, "10,10"))
+        Dim marks As List(Of BlockReference) = Ents(h).OfType(Of BlockReference)().ToList()
+        Assert.Equal(3, marks.Count)
+        Assert.All(marks, Sub(m) Assert.Equal("_PSM_GORIZONTALI", m.Layer))
+        Assert.Contains(marks, Function(m) m.Position.DistanceTo(New Point3d(9.3, 10, 0)) < 0.000001)
+        Assert.Equal(1, psm_Vars.Treangles.Count)
+
+        Dim border As String = Add(h, Pl(0, 0, 100, 0, 100, 100, 0, 100))
+        Dim inside As New Face(New Point3d(20, 20, 1), New Point3d(30, 20, 2), New Point3d(25, 30, 3), New Point3d(25, 30, 3), True, True, True, True)
+        Dim outside As New Face(New Point3d(200, 20, 1), New Point3d(230, 20, 2), New Point3d(225, 30, 3), New Point3d(225, 30, 3), True, True, True, True)
+        Dim fi As String = Add(h, inside), fo As String = Add(h, outside)
+        Assert.True(h.Run("PSM_3DFACE_SEL", border, fi & " " & fo))
+        Assert.Equal(1, inside.ColorIndex)
+        Assert.NotEqual(1, outside.ColorIndex)
+    End Sub
+
+    ' ---- vertical planning --------------------------------------------------------------------
+
+    <Fact>
+    Public Sub Vertical_LevelCopiedToPickedPolylines()
+        Dim h As CadHost.Host = Start()
+        Dim src As Polyline = Pl(0, 0, 10, 0)
+        src.Elevation = 12.5
+        Dim dst As Polyline = Pl(0, 5, 10, 5)
+        Dim hs As String = Add(h, src), hd As String = Add(h, dst)
+        Assert.True(h.Run("PSM_VERT_LEVEL_COPY", hs, hd))
+        Assert.Equal(12.5, dst.Elevation, 6)
+        Assert.Equal(6, dst.ColorIndex)
+    End Sub
+
+    ' ---- drawing, text and layer utilities ----------------------------------------------------
+
+    <Fact>
+    Public Sub Drawing_LineToPolyline_KeepsLayerAndColour()
+        Dim h As CadHost.Host = Start()
+        Dim ln As New Line(New Point3d(1, 2, 7), New Point3d(11, 12, 7)) With {.ColorIndex = 3}
+        Dim hl As String = Add(h, ln, "NETS")
+        Assert.True(h.Run("PSM_LINE_TO_PL", hl))
+        Dim p As Polyline = Assert.Single(Ents(h).OfType(Of Polyline)())
+        Assert.Equal("NETS", p.Layer)
+        Assert.Equal(3, p.ColorIndex)
+        Assert.Equal(New Point2d(1, 2), p.GetPoint2dAt(0))
+        Assert.Equal(New Point2d(11, 12), p.GetPoint2dAt(1))
+        Assert.Equal(7, p.Elevation, 6)
+        Assert.Single(Ents(h).OfType(Of Line)()) ' the source line stays
+    End Sub
+
+    ' ---- the late-bound API the panel calls -----------------------------------------------------
+
+    <Fact>
+    Public Sub LateBound_PlanAxisBecomesAProjectRoute()
+        Dim h As CadHost.Host = Start()
+        Dim axis As String = Add(h, Pl(0, 0, 30, 40, 30, 70))
+        Dim name As String = ""
+        Dim ok As Boolean
+        ' as the panel adds a route: psm_commads through the kernel's late-bound ObjAcCmd
+        Using d As New Dialogs(Function(f) Dialogs.Click(f, "OK"))
+            ok = psm_acad_Global.ObjAcCmd.COMM_ADD_TRASSES_AXE(False, axis, "В1", name, False)
+            Assert.True(d.Seen.Count > 0 AndAlso d.Seen(0).StartsWith("Frm_Add_Trs"), String.Join(" // ", d.Seen))
+        End Using
+        Assert.True(ok)
+        Assert.Equal("В1", name)
+        Dim ids As Collection = Nothing
+        psm_commads.COMM_XREC_LOAD_ID_AXE(ids)
+        Assert.Equal(axis, CStr(ids(1)))
+        ' read back from the drawing as the plan loader reads the project routes
+        Dim back As Trasses = psm_acad_Global.ObjAcfNet.acad_Load_Trasses_FromPrimitive(False, False)
+        Assert.Equal(1, back.Count)
+        Assert.Equal("В1", back(0).SolutionName)
+        Assert.Equal(0, back(0).AXE.x, 6)
+        Assert.Equal(70, back(0).AXE.Lastbase.y, 6)
+    End Sub
+
+End Class
