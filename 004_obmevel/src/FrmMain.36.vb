@@ -495,7 +495,7 @@ Partial Public Class FrmMain
 
         Dim sst() As String = sxt.Split(vbTab)
 
-        Tabl_Colodec.Rows.Add(sst)
+        Tabl_Colodec.Rows.Add(sst.Take(Tabl_Colodec.Columns.Count).ToArray())
 
     End Sub
 

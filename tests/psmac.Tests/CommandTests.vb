@@ -19,6 +19,7 @@ Public Class CommandTests
         psm_acad_Global.Fmain_ = Nothing
         psm_Vars.mggtPiketsAll.Clear()
         psm_Vars.RedPiketsAll.Clear()
+        psm_Vars.Treangles.Clear()
         psm_Vars.PrTrasses = New Trasses
         psm_Vars.ActiveTrassa = Nothing
         psm_Vars.ActiveTrassaIndex = -1

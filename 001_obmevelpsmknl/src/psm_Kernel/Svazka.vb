@@ -2,7 +2,7 @@ Namespace psm_Kernel
 ''' <summary>
 ''' Pairs two Communic objects, stored exactly as passed.
 ''' </summary>
-Public Class Svazka
+<Serializable()> Public Class Svazka
     Public per1 As Communic
     Public per2 As Communic
 

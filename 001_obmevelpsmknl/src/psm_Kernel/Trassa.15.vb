@@ -16,6 +16,7 @@ Namespace psm_Kernel
             gnbPik = New piket(0, 0)
             PosContolrH = {3.0, 3.6, 4.1}
             _pos_zems = New List(Of List(Of piket))
+            SvjazkaPeres = New List(Of Svazka)
         End Sub
 
         ''' <summary>

@@ -197,10 +197,14 @@ Namespace psm_Kernel
             Return _cur._base IsNot Nothing
         End Function
 
-        ''' <summary>Appends p after the last point.</summary>
+        ''' <summary>
+        ''' Appends p after the last point. A p that heads a chain of its own (a corner taken from
+        ''' another outline, as acadnet_CreateImage_RegionW takes them) is appended as a copy of that
+        ''' point alone, so neither chain runs into the other.
+        ''' </summary>
         Public Sub Add(ByVal p As piket)
             If p Is Nothing Then Return
-            Lastbase._base = p
+            Lastbase._base = If(p._base Is Nothing, p, p.Copy(True))
         End Sub
 
         ''' <summary>Number of points from Me to the end of the chain.</summary>

@@ -116,7 +116,7 @@ Namespace psm_Cmd
                 dxBeg = Math.Truncate(ActiveTrassa.Get_Len_Full() / 100)
                 delxend = Math.Truncate(ActiveTrassa.dobavkaLEN / 100) + 1
 
-                functions.SortLineX(retHarPnts, 0, retHarPnts.Count - 1)
+                If retHarPnts.Count > 1 Then functions.SortLineX(retHarPnts, 0, retHarPnts.Count - 1)
 
                 With ActiveTrassa.Ords
 

@@ -41,6 +41,7 @@ Namespace psm_Cmd
                 If Not pnt Is Nothing Then
                     Dim ootst = pnt.y
 
+                    psm_Vars.PrTrasses.GET_DATABASE_COLODEC_ALL()
                     ' The shared DataBaseColodec list is replaced by a sorted copy on every run,
                     ' keyed on Col_Number through Noramlize_Zero_Digit with 5.
                     DataBaseColodec = DataBaseColodec.OrderBy(Function(x) Noramlize_Zero_Digit(x.Col_Number, 5)).ToList

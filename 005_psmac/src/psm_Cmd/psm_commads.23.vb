@@ -142,10 +142,18 @@ Namespace psm_Cmd
         End Function
 
         ''' <summary>
-        ''' Wells listed in the coordinates table of PSM_COMM_TAB, and the coupling rows (tab-separated)
-        ''' of its coupling tables.
+        ''' Wells listed in the coordinates table of PSM_COMM_TAB: those of the project routes, as
+        ''' Trasses.GET_DATABASE_COLODEC_ALL gathers them.
         ''' </summary>
-        Public Shared DataBaseColodec As New List(Of DataColdec)
+        Public Shared Property DataBaseColodec As List(Of DataColdec)
+            Get
+                Return psm_Vars.PrTrasses.DataBaseColodec
+            End Get
+            Set(ByVal value As List(Of DataColdec))
+                psm_Vars.PrTrasses.DataBaseColodec = value
+            End Set
+        End Property
+        ''' <summary>The coupling rows (tab-separated) of the coupling tables of PSM_COMM_TAB.</summary>
         Public Shared TablMuft As List(Of String)
 
         ''' <summary>
