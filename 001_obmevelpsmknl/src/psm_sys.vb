@@ -104,12 +104,10 @@ Public Class psm_sys
         End Try
     End Function
     ''' <summary>Functional version of the build; "usb" would mark a build bound to a USB key.</summary>
-    Public Const Functional_ver As String = "net"
+    Public Const Functional_ver As String = Global.psm_atm.psm_sys.Functional_ver
     ''' <summary>True when the text is a number with a dot or a comma as the decimal mark.</summary>
     Public Shared Function IsNumeric(ByVal val As Object) As Boolean
-        If val Is Nothing Then Return False
-        Dim d As Double
-        Return Double.TryParse(CStr(val).Trim.Replace(",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, d)
+        Return Global.psm_atm.psm_sys.IsNumeric(val)
     End Function
     Public Shared Function Str_FindSubStr(ByVal Str As String, ByVal SubStr As String, Optional ByVal modeUp As Boolean = True, _
                                           Optional ByVal modeFnd As Integer = 0) As Boolean
