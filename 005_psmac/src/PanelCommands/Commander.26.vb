@@ -25,10 +25,15 @@ Partial Public Class Commander
   End Sub
 
   ''' <summary>
-  ''' Reads the catalogue database named in the settings; FrmMain calls it late-bound.
+  ''' Reads the catalogue database named in the settings and the pipe hydraulics table
+  ''' RESOURCES\psm_dwk.txt ("diameter:W:K" lines, # starts a comment); FrmMain calls it late-bound.
   ''' </summary>
   Public Shared Sub LOAD_DB()
     psm_Vars.GlobalDB_ = psm_function_system.sys_Load_DB(psm_Vars.psmSettings.GlobalFileNameDataBase)
+    Dim fDWK As String = psm_function_system.sys_GetAppPathWork(True) & "\RESOURCES\psm_dwk.txt"
+    If File.Exists(fDWK) Then
+      psm_Vars.DWK = File.ReadAllLines(fDWK, System.Text.Encoding.GetEncoding(1251)).Where(Function(s) s.Trim <> "" AndAlso Not s.TrimStart.StartsWith("#")).ToArray
+    End If
   End Sub
 
   ''' <summary>

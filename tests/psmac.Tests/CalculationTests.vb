@@ -1,0 +1,108 @@
+Imports System.Reflection
+Imports psm_ac.PanelCommands
+Imports psm_ac.psm_Cmd
+Imports obmevel
+
+''' <summary>
+''' Calculations of the main panel, opened behind the licence checks (APP_INIT, FIRST_START,
+''' LOAD_DB, PSM_SHOW_MAIN) over a rain sewer route of one 300 mm pipe at 1 %: the hydraulics
+''' of the pipe, the POS layer and the POS volumes of the route.
+''' </summary>
+<Collection("psm_ac")>
+Public Class CalculationTests
+
+    ''' <summary>A control of the panel that FrmMain keeps Friend, by name.</summary>
+    Private Shared Function Ctl(Of T)(ByVal frm As FrmMain, ByVal name As String) As T
+        Return CType(GetType(FrmMain).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm), T)
+    End Function
+
+    ''' <summary>
+    ''' The panel over existing ground of two triangles (100 to 101 m) with a project route added
+    ''' the way the panel adds one: a rain sewer of one 300 mm pipe of 50 m from 98 m down to
+    ''' 97.5 m, the "Грунт" section as the route's default, chosen in the panel's tree.
+    ''' </summary>
+    Private Shared Function OpenPanelWithSewer(ByRef h As CadHost.Host) As FrmMain
+        h = New CadHost.Host(Path.GetDirectoryName(GetType(CalculationTests).Assembly.Location))
+        h.Load("psm_ac")
+        If psm_acad_Global.Fmain_ IsNot Nothing Then CType(psm_acad_Global.Fmain_, Form).Close()
+        Commander.APP_INIT()
+        psm_ac.acad_function_net.acadnet_Plan_SaveMainData(psm_constants.WORK_ONE)
+        psm_commads.FIRST_START(False, False)
+        Commander.LOAD_DB()
+        Commander.PSM_SHOW_MAIN(True, False, False)
+        Dim frm As FrmMain = CType(psm_acad_Global.Fmain_, FrmMain)
+
+        psm_Vars.Treangles.Clear()
+        psm_Vars.mggtPiketsAll.Clear()
+        psm_Vars.PrTrasses.Clear()
+        Dim c() As piket = {New piket(-10, -10, New descrH(100), Nothing, Nothing, Nothing, ""), New piket(60, -10, New descrH(100.5), Nothing, Nothing, Nothing, ""),
+                            New piket(60, 90, New descrH(101), Nothing, Nothing, Nothing, ""), New piket(-10, 90, New descrH(100.5), Nothing, Nothing, Nothing, "")}
+        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(1), c(2)))
+        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(2), c(3)))
+        For Each p As piket In c
+            psm_Vars.mggtPiketsAll.Add(p)
+        Next
+        psm_User.functions.INDEX_ADD_ALL_OBJECTS(False)
+
+        Dim pl As New Polyline
+        pl.AddVertexAt(0, New Point2d(0, 0), 0, 0, 0)
+        pl.AddVertexAt(1, New Point2d(30, 40), 0, 0, 0)
+        Using tr As Transaction = h.Database.TransactionManager.StartTransaction()
+            CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(h.Database), OpenMode.ForWrite), BlockTableRecord).AppendEntity(pl)
+            tr.AddNewlyCreatedDBObject(pl, True)
+            tr.Commit()
+        End Using
+        Dim name As String = ""
+        Using d As New Dialogs(Function(f) Dialogs.Click(f, "OK"))
+            Assert.True(psm_acad_Global.ObjAcCmd.COMM_ADD_TRASSES_AXE(False, pl.Handle.ToString(), "К2", name, False))
+        End Using
+        Dim trs As Trassa = psm_Vars.PrTrasses(0)
+        trs.TypeComm = "Дождевая канализация"
+        Dim trb As New Communic(New piket(0, 0, New descrH(98), Nothing, New piket(50, 0, New descrH(97.5))), True, True)
+        trb.MyTrassa = trs
+        trb.Dia_project = 300
+        trb.prSecSt = New psm_uni_Sec.psm_Universal_Sec("Грунт")
+        trb.prSecEn = New psm_uni_Sec.psm_Universal_Sec("Грунт")
+        trs.Trubs.Add(trb)
+        trs.SaveLocal_MainData()
+        trs.SaveLocal_Data_Segments()
+
+        frm.Cat_Solutions.PerformClick()
+        Using d As New Dialogs()
+            frm.dTree.SelectedNode = frm.dTree.Nodes.Find(pl.Handle.ToString(), True)(0)
+            Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
+        End Using
+        Return frm
+    End Function
+
+    <Fact>
+    Public Sub Hydraulics_OfASewerPipe_FromTheDiameterTable()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelWithSewer(h)
+        Try
+            ' Ctrl+A in the tree selects every pipe of the route into the property grid
+            Dim keyDown As MethodInfo = GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic)
+            keyDown.Invoke(frm.dTree, {New KeyEventArgs(Keys.ControlKey Or Keys.Control)})
+            keyDown.Invoke(frm.dTree, {New KeyEventArgs(Keys.A Or Keys.Control)})
+            Dim ed As EditorCommunic = CType(frm.PropObj.SelectedObjects.Single(), EditorCommunic)
+            Dim q As Q_definition = ed.Q_DEF
+
+            ' the line "300:W:K" of the table shipped with the kernel
+            Dim row() As String = File.ReadAllLines(Path.Combine(psm_function_system.sys_GetAppPathWork(True), "RESOURCES", "psm_dwk.txt")) _
+                .Single(Function(s) s.StartsWith("300:")).Split(":"c)
+            Dim W As Double = Double.Parse(row(1), Globalization.CultureInfo.InvariantCulture)
+            Dim K As Double = Double.Parse(row(2), Globalization.CultureInfo.InvariantCulture)
+            Assert.Equal(W, q.W, 6)
+            Assert.Equal(K, q.K, 6)
+            Dim trb As Communic = psm_Vars.ActiveTrassa.Trubs(0)
+            Dim i As Double = (trb.AXE.H1.H - trb.AXE.base.H1.H) / trb.Dist
+            Assert.Equal(0.01, i, 6)
+            Assert.Equal(Format(K * 0.1, "#0.000"), q.Q)
+            Assert.Equal(Format(W * 0.1, "#0.00"), q.V)
+            Assert.True(CDbl(q.Q) > 0 AndAlso CDbl(q.V) > 0)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+End Class
