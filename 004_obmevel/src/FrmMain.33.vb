@@ -395,9 +395,13 @@ ResetMoveFlags:
     End Sub
 
     ''' <summary>
-    ''' Does nothing, so its check state never changes.
+    ''' The POS layer: the profile calculation then also calculates the POS volumes.
     ''' </summary>
     Private Sub SloyPos_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SloyPos.Click
+        Call Reset_Sloy()
+        SloyPos.Checked = True
+        Call RECALC_PROFIL()
+        Call SetISLOckAll(False)
         '
     End Sub
 

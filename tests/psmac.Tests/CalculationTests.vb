@@ -105,4 +105,52 @@ Public Class CalculationTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub PosLayer_Checks_AndTheProfileCalculatesThePosSegments()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelWithSewer(h)
+        Try
+            ' a POS axis of the route, as the panel's button asks for it in the drawing
+            Dim pl As New Polyline
+            pl.AddVertexAt(0, New Point2d(0, 1), 0, 0, 0)
+            pl.AddVertexAt(1, New Point2d(30, 41), 0, 0, 0)
+            Using tr As Transaction = h.Database.TransactionManager.StartTransaction()
+                CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(h.Database), OpenMode.ForWrite), BlockTableRecord).AppendEntity(pl)
+                tr.AddNewlyCreatedDBObject(pl, True)
+                tr.Commit()
+            End Using
+            Dim answers As New Queue(Of String)({pl.Handle.ToString()})
+            h.Input = Function() If(answers.Count > 0, answers.Dequeue(), Nothing)
+            frm.TbposTrassa_Add.PerformClick()
+            Assert.Equal(pl.Handle.ToString(), psm_Vars.ActiveTrassa.posID)
+
+            ' the "ПОС" item of the layer menu takes the check from the technological layer and
+            ' recalculates the profile with the POS segments of that axis
+            Using d As New Dialogs()
+                frm.SloyPos.PerformClick()
+                Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
+            End Using
+            Assert.True(frm.SloyPos.Checked)
+            Assert.False(frm.SloyTECH.Checked)
+            Assert.Equal("Расчет профиля завершён", frm.L_Spec.Text)
+            Assert.NotEmpty(psm_Vars.ActiveTrassa.posTrs.UCHS)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PosLayer_OnARouteWithoutPosAxis_TheProfileIsStillCalculated()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelWithSewer(h)
+        Try
+            frm.SloyPos.PerformClick()
+            Assert.True(frm.SloyPos.Checked)
+            Assert.Null(psm_Vars.ActiveTrassa.posTrs)
+            Assert.Equal("Расчет профиля завершён", frm.L_Spec.Text)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
 End Class

@@ -249,7 +249,8 @@ Namespace psm_Cmd
                 If psm_acad_Global.Fmain_.SloyPos.Checked Then
                     psm_Vars.ActiveTrassa.posTrs = COMM_LOAD_POS_TRASSA(psm_Vars.ActiveTrassa.posID)
                     COMM_CREATE_DEFAULT_HAR_PNTS_POS(psm_Vars.ActiveTrassa.posTrs)
-                    psm_Vars.ActiveTrassa.posTrs.POS_CALC()
+                    ' A route without a POS axis has no posTrs, and the profile goes on without it.
+                    If psm_Vars.ActiveTrassa.posTrs IsNot Nothing Then psm_Vars.ActiveTrassa.posTrs.POS_CALC()
                 End If
 
                 ' Crossings are computed before the per-pipe levels below.
