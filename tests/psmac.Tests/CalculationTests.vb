@@ -153,4 +153,34 @@ Public Class CalculationTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub PosVolumes_TheRouteShowsSectionAndTotalVolumes()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelWithSewer(h)
+        Try
+            ' the POS panel calculates the route's sections; the first one is shown in its grid
+            Using d As New Dialogs(Function(f) Dialogs.Click(f, "OK"))
+                frm.pos_show_butt.PerformClick()
+            End Using
+            Dim trs As Trassa = psm_Vars.ActiveTrassa
+            Assert.True(trs.pos_uch.Count > 1)
+            Dim zones As ListBox = Ctl(Of ListBox)(frm, "POS_Zones")
+            Assert.Equal(trs.pos_uch.Count, zones.Items.Count)
+            zones.SelectedIndex = 0
+            Dim shown As VMS = CType(frm.POS_Props.SelectedObject, VMS)
+            Assert.True(shown.V_LOC.V_VG > 0)
+            ' "03. Объемы всего, м3": the sums over all sections
+            Assert.NotNull(shown.V_ALL)
+            Assert.Equal(trs.pos_uch.Sum(Function(u) u._pos_v._V_VG), shown.V_ALL._V_VG, 6)
+            Assert.Equal(trs.pos_uch.Sum(Function(u) u._pos_v._V_ZP), shown.V_ALL._V_ZP, 6)
+            Assert.Equal(trs.pos_uch.Sum(Function(u) u._pos_v._V_ZE), shown.V_ALL._V_ZE, 6)
+            Assert.Equal(trs.pos_uch.Sum(Function(u) u._pos_v._V_PS), shown.V_ALL._V_PS, 6)
+            Assert.Equal(trs.pos_uch.Sum(Function(u) u._pos_v._V_OB), shown.V_ALL._V_OB, 6)
+            Assert.True(shown.V_ALL._V_VG > shown.V_LOC._V_VG)
+            Assert.Same(shown.V_ALL, trs.pos_uch(1).V_ALL)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
 End Class

@@ -169,7 +169,23 @@ Namespace psm_Kernel
 
             Next
 
+            ' The totals over all sections (mean depth weighted by length), shown with every section.
+            Dim vAll As New pos_VData(0, 0, 0, 0, 0, 0)
+            Dim lenAll As Double = 0
+            For Each u As psm_pos_classes.POS_UCHASTOK In pos_uch
+                vAll._V_VG += u._pos_v._V_VG
+                vAll._V_ZP += u._pos_v._V_ZP
+                vAll._V_ZE += u._pos_v._V_ZE
+                vAll._V_PS += u._pos_v._V_PS
+                vAll._V_OB += u._pos_v._V_OB
+                vAll._H_SR += u._pos_v._H_SR * u.KREPL.LenUch
+                lenAll += u.KREPL.LenUch
+                u._pos_v_All = vAll
+            Next
+            If lenAll > 0 Then vAll._H_SR /= lenAll
+
             POS_DATA = New psm_pos_classes.POS_UCHASTOK
+            POS_DATA._pos_v_All = vAll
 
             If Not Fmain_ Is Nothing Then
                 Fmain_.POS_UPDATE_LIST_UCHASTOK(Me)
