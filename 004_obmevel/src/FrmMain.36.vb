@@ -439,7 +439,13 @@ Partial Public Class FrmMain
         For jj As Integer = 0 To Tabs.cTabs.Count - 1
             For Each hr As String In Tabs.cTabs(jj).Recs
                 Dim tt As String = hr
-                Dim g1() As String = tt.Split(vbTab)
+                ' The record follows the drawing table: 14 fixed cells, the group cells, a spare
+                ' cell and 4 material cells. The grid takes the cells under its own headers:
+                ' number, pipe diameters (incoming/outgoing), depth to the tray, full depth, well
+                ' diameter, working part and neck height, then the group cells.
+                Dim r() As String = tt.Split(vbTab)
+                Dim dias As String = String.Join("/", {r(5), r(7)}.Where(Function(d) d <> "-"))
+                Dim g1() As String = {r(0), dias, r(9), r(8), r(2), r(10), r(11)}.Concat(r.Skip(14).Take(nsColumnsDynamic)).ToArray
                 Dim idx As Integer = Tabl_Colodec.Rows.Add(g1)
 
                 For jj1 As Integer = 0 To Tabl_Colodec.Columns.Count - 1

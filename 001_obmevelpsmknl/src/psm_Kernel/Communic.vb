@@ -695,24 +695,44 @@ Namespace psm_Kernel
         End Function
 
         ''' <summary>
-        ''' The fixed cells of the well table row for the well at that end: number, diameters of the
-        ''' pipes meeting there, depth by the profile, full depth, well diameter, working part and
-        ''' neck height (mm), tab separated.
+        ''' The fixed cells of the well table row for the well at that end, tab separated, in the
+        ''' order of the drawing table's columns (psm_ac ACAD_DRAW_TABL_COLODEC): number, ground
+        ''' conditions, well diameter, ground level, tray level, diameters of the incoming, connected
+        ''' and outgoing pipes, full depth, depth of the pipe to the tray, working part height, neck
+        ''' height with the slab, tray height (mm) and concrete; "-" where the model holds no such
+        ''' value. The panel's grid picks the cells under its own headers from these.
         ''' </summary>
         Public Function Create_Record_Data_Col(ByVal right As Boolean) As String
             Dim c As DataColdec = If(right, dtColRight, dtColLeft)
             If c Is Nothing Then Return ""
             Dim other As Communic = If(right, GetNextTrb(1), GetPrevTrb(1))
-            Dim dias As String = GetProjectDia().ToString
-            If other IsNot Nothing Then dias = If(right, dias & "/" & other.GetProjectDia(), other.GetProjectDia() & "/" & dias)
+            Dim dOther As String = If(other Is Nothing, "-", other.GetProjectDia().ToString)
+            Dim dConn As String = "-"
+            If AXE.PlanSegment IsNot Nothing Then dConn = GetDiaConn(Me, right, New List(Of InfoConn))
             Dim t As String = vbTab
-            Return c.Col_Number & t & dias & t & CInt(Math.Round((c.TopZem() - c.cDno) * 1000)) & t & c.GetHFull() & t &
-                   c.cDia & t & c.GetWorkH() & t & c.Hgorlovina
+            Return If(c.Col_Number = "", "-", c.Col_Number) & t & "-" & t & c.cDia & t & New descrH(c.TopZem()).FH(True) & t &
+                   New descrH(c.cDno).FH(True) & t & If(right, GetProjectDia().ToString, dOther) & t & dConn & t &
+                   If(right, dOther, GetProjectDia().ToString) & t & c.GetHFull() & t & CInt(Math.Round((c.TopZem() - c.cDno) * 1000)) & t &
+                   c.GetWorkH() & t & c.Hgorlovina & t & TrayHeight(right, c) & t & "-"
         End Function
 
         ''' <summary>
-        ''' The material cells of the well table row: for every group of columns and every grade in
-        ''' it, how many elements of that grade the well has ("-" for none); count cells in all.
+        ''' Height of the tray in the well at that end, mm, as the profile draws it from the well's
+        ''' tray element (form 11); "-" without one.
+        ''' </summary>
+        Private Function TrayHeight(ByVal right As Boolean, ByVal c As DataColdec) As String
+            Dim lot As Colodec_Izdelie = If(c.Materials Is Nothing, Nothing, c.Materials.Find(Function(m) m.Forma = 11))
+            If lot Is Nothing OrElse lot.DataLot Is Nothing OrElse lot.DataLot.IndexOf(";") = -1 Then Return "-"
+            Dim dh As Double = 0, diaNiz As Integer = 0, otm As Double = 0
+            psm_colodec_konstructor.Get_Perepad_Data(Me, right, dh, diaNiz, otm)
+            Return lot.Select_LOT_H1_H2(lot.DataLot, dh, diaNiz).Y.ToString
+        End Function
+
+        ''' <summary>
+        ''' The rest of the well table row: for every group of columns and every grade in it, how
+        ''' many elements of that grade the well has ("-" for none), count cells in all; then the
+        ''' spare cell and the four material cells of the drawing table (concrete and gravel
+        ''' preparation, waterproofing of walls and bottom), "-" as the model holds none of them.
         ''' </summary>
         Public Function Create_Record_Data_Col_dynamic(ByVal right As Boolean, ByVal groups() As DT_GRP_COL_TAB, ByVal count As Integer) As String
             Dim c As DataColdec = If(right, dtColRight, dtColLeft)
@@ -725,6 +745,7 @@ Namespace psm_Kernel
             Do While cells.Count < count
                 cells.Add("-")
             Loop
+            cells.AddRange({"-", "-", "-", "-", "-"})
             Return String.Join(vbTab, cells)
         End Function
 
