@@ -472,7 +472,7 @@ Partial Public Class FrmMain
         For tt = 0 To Tabs.cTabs.Count - 1
             For jj As Integer = i1 To Tabl_Colodec.Columns.Count - 1
                 Dim sum As Integer = 0
-                For d1 As Integer = 1 To Tabl_Colodec.Rows.Count - 1
+                For d1 As Integer = 0 To Tabl_Colodec.Rows.Count - 1
                     Dim c1 As DataGridViewCell = Tabl_Colodec.Item(jj, d1)
                     If c1.Value IsNot Nothing Then
                         Dim sx As String = c1.Value.ToString.Trim

@@ -110,9 +110,9 @@ Public Class WellTableTests
                                           dc.GetHFull().ToString, "1500", dc.GetWorkH().ToString, dc.Hgorlovina.ToString, "1", "1", "1", "1", "1"}
                 Assert.Equal(expect, grid(i))
             Next
-            ' the grid's summary row starts at its first group column
+            ' the grid's summary row starts at its first group column and counts every well
             Assert.All(grid(3).Take(7), Sub(x) Assert.Equal("", x))
-            Assert.All(grid(3).Skip(7), Sub(x) Assert.True(IsNumeric(x)))
+            Assert.Equal({"3", "3", "3", "3", "3"}, grid(3).Skip(7))
             Assert.True(Ctl(Of Button)(frm, "TabColActiveDWG").Enabled)
 
             ' "Таблицу в AutoCAD" on the tab, the table placed at the picked point. The tab is shown
