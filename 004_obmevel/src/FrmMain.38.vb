@@ -444,6 +444,16 @@ Partial Public Class FrmMain
             Exit Sub
         End If
 
+        ' With a well-insert button checked the click inserts a point at the chainage under the
+        ' cursor marker (its red line when an offset is typed), as InsPntPlan does in the plan.
+        If tbInPnt.Checked Or TbInPnt_withoutColod.Checked Then
+            Dim ind As Integer = -1
+            Dim Pplan As piket = psm_Vars.ActiveTrassa.Get_PlanPnt_by_Len(Picture_Sys_PointToPiket(IIf(txtZal.ForeColor = Color.Red, New Point(CInt(X_FIX), e.Y), e.Location), True).x)
+            If Pplan IsNot Nothing Then Pplan = ObjAcCmd.COMM_SELECT_POINT_TRASSA(psm_Vars.ActiveTrassa, ind, Pplan)
+            If Pplan IsNot Nothing Then INSERT_PLAN_PNT(psm_Vars.ActiveTrassa, ind, Pplan, True)
+            Exit Sub
+        End If
+
         If Find_text_Komm(PntMouse) <> "-1" Then
             GetVin = True
             VinDmove = New piket(0, 0, Nothing, Nothing, Nothing, Nothing, "")

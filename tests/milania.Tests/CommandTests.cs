@@ -144,6 +144,7 @@ namespace milania.Tests
             axe.ID = handle;
             Trassa tr = new Trassa(0, 0, axe);
             tr.TypeComm = type;
+            tr.Trubs.Clear(); // the route's own pipe gives way to the test's
             piket plan = new piket(0, 0);
             plan.Add(new piket(x2, 0));
             piket prof = new piket(0, 0);

@@ -70,6 +70,7 @@ Public Class OutputTests
         ' the type as chosen in the property grid, the pipes as the profile editor leaves them
         Dim trs As Trassa = psm_Vars.PrTrasses(0)
         trs.TypeComm = "Водопровод"
+        trs.Trubs.Clear() ' the route's own pipes give way to the test's
         Dim x As Double = 0
         For Each len As Double In {50, 30}
             Dim trb As New Communic(New piket(x, 0, New descrH(98), Nothing, New piket(x + len, 0, New descrH(98))), True, True)

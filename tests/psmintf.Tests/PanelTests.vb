@@ -69,6 +69,7 @@ Public Class PanelTests
         trs.TypeComm = "Водопровод"
         trs.SolutionName = "В1"
         trs.INDEX_PIK = ""
+        trs.Trubs.Clear() ' the route's own pipes give way to the test's
         Dim x As Double = 0
         For Each len As Double In {50, 30}
             Dim trb As New Communic(New piket(x, 0, New descrH(98), Nothing, New piket(x + len, 0, New descrH(98))), True, True)

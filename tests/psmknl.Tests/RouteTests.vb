@@ -34,6 +34,7 @@ Public Class RouteTests
         Dim trs As New Trassa(98.5, 97.7, axe)
         trs.TypeComm = "Водопровод"
         trs.RelefLines.Add(New piket(0, 0, New descrH(100), Nothing, New piket(80, 0, New descrH(100))))
+        trs.Trubs.Clear() ' the route's own pipes give way to the test's
         Dim x As Double = 0
         For Each seg As Double() In {New Double() {50, 98.5, 98.0}, New Double() {30, 98.0, 97.7}}
             Dim ax As New piket(x, 0, New descrH(seg(1)), Nothing, New piket(x + seg(0), 0, New descrH(seg(2))))

@@ -20,9 +20,11 @@ Namespace psm_Kernel
         End Sub
 
         ''' <summary>
-        ''' A new route on the plan axis AXE_ with the heights h1 at its start and h2 at its end, no
-        ''' pipes yet, empty relief and marker lines (the first profile calculation fills HarPnts and
-        ''' HarPntsZem in place), scale 1:1 and no place in the list (ListIndex -1).
+        ''' A new route on the plan axis AXE_ with the heights h1 at its start and h2 at its end: one
+        ''' pipe per plan segment of the axis (chainage along the axis, heights from h1 to h2, the
+        ''' plan segment attached), empty relief and marker lines (the first profile calculation
+        ''' fills HarPnts and HarPntsZem in place), scale 1:1, no place in the list (ListIndex -1),
+        ''' the picket index taken from the solution name ("-1"), not locked, no group or order.
         ''' </summary>
         Public Sub New(ByVal h1 As Double, ByVal h2 As Double, ByVal AXE_ As piket)
             Me.New()
@@ -37,6 +39,24 @@ Namespace psm_Kernel
             _cols = New Communics
             _povs = New ObjPoverhs
             _LstInd = -1
+            _INDEX_PIK = "-1"
+            _perLock = "Нет"
+            _GRName = ""
+            _ZakName = ""
+            If AXE_ Is Nothing Then Return
+            Dim full As Double = Get_Len_Full()
+            Dim x As Double = 0
+            For Each seg As piket In GetSegments()
+                Dim l As Double = seg.Len(Nothing)
+                Dim ax As New piket(x, 0, New descrH(h1 + (h2 - h1) * If(full > 0, x / full, 0)), Nothing,
+                                    New piket(x + l, 0, New descrH(h1 + (h2 - h1) * If(full > 0, (x + l) / full, 1))))
+                ax.PlanSegment = psm_User.functions.MakeLine(New piket(seg.x, seg.y), New piket(seg.base.x, seg.base.y))
+                Dim trb As New Communic(ax, True, True)
+                trb.MyTrassa = Me
+                _trbs.Add(trb)
+                x += l
+            Next
+            UpdateDataComms()
         End Sub
 
 #Region "Kind of network"

@@ -289,7 +289,12 @@ Namespace psm_Cmd
         End Sub
 
         ''' <summary>
-        ''' Inserts Pplan as vertex index of the axis polyline of trs and reloads the axis from it.
+        ''' Inserts Pplan as vertex index of the axis polyline of trs, reloads the axis from it and
+        ''' splits the pipe index - 1 at the new vertex: the pipe keeps its part up to the vertex, a
+        ''' copy of it (as the drawing's records keep it) takes the rest, both at the height of the
+        ''' pipe line there; the vertex gets its wells on both sides (INSERT_PLAN_PNT hides them
+        ''' for an insert without a well). The pipes are saved to the drawing, from which the profile
+        ''' refresh reads them back.
         ''' </summary>
         Public Shared Function COMM_PLAN_AXE_INSERT_PNT(ByVal index As Integer, ByVal Pplan As piket, ByVal trs As Trassa) As Boolean
             Dim db As Database = acadnet_document_GetDatabase()
@@ -307,6 +312,22 @@ Namespace psm_Cmd
             If axe Is Nothing Then Return False
             trs.AXE = axe
             trs.AXE.ID = id
+            Dim trb As Communic = trs.Trubs(index - 1)
+            Dim a As piket = trs.AXE
+            For i As Integer = 2 To index
+                a = a.base
+            Next
+            Dim xs As Double = trb.AXE.x + a.Len(Nothing)
+            Dim hs As Double = trb.AXE.H1.H + (trb.AXE.base.H1.H - trb.AXE.H1.H) * (xs - trb.AXE.x) / (trb.AXE.base.x - trb.AXE.x)
+            Dim nw As Communic = psm_User.functions.PrComm_xmlFromString(trb.XmlToString)
+            trb.AXE.base.x = xs : trb.AXE.base.H1.H = hs
+            nw.AXE.x = xs : nw.AXE.H1.H = hs
+            trb.AXE.PlanSegment = psm_User.functions.MakeLine(New piket(a.x, a.y), New piket(a.base.x, a.base.y))
+            nw.AXE.PlanSegment = psm_User.functions.MakeLine(New piket(a.base.x, a.base.y), New piket(a.base.base.x, a.base.base.y))
+            trb.dtColRight = Nothing : trb.RV_Trb = Nothing : trb.RColVis = True
+            nw.dtColLeft = Nothing : nw.LV_Trb = Nothing : nw.LColVis = True
+            trs.Trubs.Insert(index, nw)
+            acadnet_Project_XRec_Save(trs, False, False)
             Return True
         End Function
 

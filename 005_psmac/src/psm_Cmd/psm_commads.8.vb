@@ -339,6 +339,7 @@ Namespace psm_Cmd
             ' Local data is saved for both new and redefined axes. The handle record and tree
             ' refresh apply only to new ones.
             newTrass.SaveLocal_MainData()
+            acadnet_Project_XRec_Save(newTrass, False, False)
             If Not flag_exists_saved Then
                 COMM_XREC_SAVE_ID_AXE(newTrass)
                 If Not psm_acad_Global.Fmain_ Is Nothing Then

@@ -55,6 +55,7 @@ Namespace psm_Cmd
                     trs.TypeComm = "Водопровод" & "_" & "AUTO"
                 End If
                 trs.SaveLocal_MainData()
+                acadnet_Project_XRec_Save(trs, False, False)
                 COMM_XREC_SAVE_ID_AXE(trs)
                 If Fmain_ IsNot Nothing Then
                     Fmain_.Lst_Comms_Add(Now.ToString & "  " & "________________________________")

@@ -1,0 +1,220 @@
+Imports System.Drawing
+Imports System.Reflection
+Imports psm_ac.PanelCommands
+Imports psm_ac.psm_Cmd
+Imports obmevel
+
+''' <summary>
+''' A route added in the main panel from a polyline of the drawing, as a new user adds one: the
+''' panel opened behind the licence checks (APP_INIT, FIRST_START, LOAD_DB, PSM_SHOW_MAIN) over a
+''' drawing with two polylines and existing ground of two triangles, "Добавить ось проектируемой
+''' сети" answered with the first polyline, the route chosen in the tree; then its profile jobs and
+''' the well inserts from the plan and from the profile.
+''' </summary>
+<Collection("psm_ac")>
+Public Class NewRouteTests
+
+    Private Shared Function Ctl(Of T)(ByVal frm As FrmMain, ByVal name As String) As T
+        Return CType(GetType(FrmMain).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(frm), T)
+    End Function
+
+    Private Shared Function Call_(ByVal frm As FrmMain, ByVal name As String, ParamArray args() As Object) As Object
+        Return GetType(FrmMain).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(frm, args)
+    End Function
+
+    Private Shared Sub Mouse(ByVal c As Control, ByVal what As String, ByVal b As MouseButtons, ByVal p As Point)
+        GetType(Control).GetMethod("On" & what, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New MouseEventArgs(b, 1, p.X, p.Y, 0)})
+    End Sub
+
+    Private Shared Function AddPolyline(ByVal h As CadHost.Host, ParamArray xy() As Double) As String
+        Dim pl As New Polyline
+        For i As Integer = 0 To xy.Length \ 2 - 1
+            pl.AddVertexAt(i, New Point2d(xy(2 * i), xy(2 * i + 1)), 0, 0, 0)
+        Next
+        Using tr As Transaction = h.Database.TransactionManager.StartTransaction()
+            CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(h.Database), OpenMode.ForWrite), BlockTableRecord).AppendEntity(pl)
+            tr.AddNewlyCreatedDBObject(pl, True)
+            tr.Commit()
+        End Using
+        Return pl.Handle.ToString()
+    End Function
+
+    Private Shared Function Polyline(ByVal h As CadHost.Host, ByVal handle As String) As Polyline
+        Using tr As Transaction = h.Database.TransactionManager.StartTransaction()
+            Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(h.Database), OpenMode.ForRead), BlockTableRecord)
+            Return ms.Cast(Of ObjectId)().Select(Function(id) tr.GetObject(id, OpenMode.ForRead)).OfType(Of Polyline)().Single(Function(pl) pl.Handle.ToString() = handle)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The panel with the route added from the polyline (0,0)-(30,40)-(30,70) (a second polyline
+    ''' lies beside it) and chosen in the tree; prompts are answered from answers.
+    ''' </summary>
+    Private Shared Function OpenPanelWithNewRoute(ByRef h As CadHost.Host, ByRef axis As String, ByVal answers As Queue(Of String)) As FrmMain
+        h = New CadHost.Host(Path.GetDirectoryName(GetType(NewRouteTests).Assembly.Location))
+        h.Load("psm_ac")
+        If psm_acad_Global.Fmain_ IsNot Nothing Then CType(psm_acad_Global.Fmain_, Form).Close()
+        Commander.APP_INIT()
+        psm_ac.acad_function_net.acadnet_Plan_SaveMainData(psm_constants.WORK_ONE)
+        psm_commads.FIRST_START(False, False)
+        Commander.LOAD_DB()
+        Commander.PSM_SHOW_MAIN(True, False, False)
+        Dim frm As FrmMain = CType(psm_acad_Global.Fmain_, FrmMain)
+
+        psm_Vars.Treangles.Clear()
+        psm_Vars.mggtPiketsAll.Clear()
+        psm_Vars.PrTrasses.Clear()
+        Dim c() As piket = {New piket(-10, -10, New descrH(100), Nothing, Nothing, Nothing, ""), New piket(60, -10, New descrH(100.5), Nothing, Nothing, Nothing, ""),
+                            New piket(60, 90, New descrH(101), Nothing, Nothing, Nothing, ""), New piket(-10, 90, New descrH(100.5), Nothing, Nothing, Nothing, "")}
+        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(1), c(2)))
+        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(2), c(3)))
+        For Each p As piket In c
+            psm_Vars.mggtPiketsAll.Add(p)
+        Next
+        psm_User.functions.INDEX_ADD_ALL_OBJECTS(False)
+        axis = AddPolyline(h, 0, 0, 30, 40, 30, 70)
+        AddPolyline(h, 0, 10, 50, 10)
+
+        answers.Enqueue(axis)
+        h.Input = Function() If(answers.Count > 0, answers.Dequeue(), Nothing)
+        Using d As New Dialogs(Function(f) Dialogs.Click(f, "OK"))
+            Ctl(Of ToolStripButton)(frm, "ToolStripButton24").PerformClick()
+            Assert.True(d.Seen.Count = 1 AndAlso d.Seen(0).StartsWith("Frm_Add_Trs"), String.Join(" // ", d.Seen))
+        End Using
+        frm.Cat_Solutions.PerformClick()
+        Using d As New Dialogs()
+            frm.dTree.SelectedNode = frm.dTree.Nodes.Find(axis, True)(0)
+            Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
+        End Using
+        Return frm
+    End Function
+
+    <Fact>
+    Public Sub NewRoute_HasProfile_PublishesStraightensDragsUndoes()
+        Dim h As CadHost.Host = Nothing, axis As String = Nothing
+        Dim frm As FrmMain = OpenPanelWithNewRoute(h, axis, New Queue(Of String))
+        Try
+            ' one pipe per plan segment, laid 1.2 m under the ground by the first calculation
+            Dim trs As Trassa = psm_Vars.ActiveTrassa
+            Assert.Equal(axis, trs.AXE.ID)
+            Assert.Equal(2, trs.Trubs.Count)
+            Assert.Equal({0.0, 50.0, 80.0}, {trs.Trubs(0).AXE.x, trs.Trubs(1).AXE.x, trs.Trubs(1).AXE.base.x})
+            Assert.Equal(100.121429 - 1.2, trs.Trubs(0).AXE.H1.H, 5)
+            Assert.Equal(trs.Trubs(0).AXE.base.H1.H, trs.Trubs(1).AXE.H1.H, 9)
+            Assert.Equal(40.0, trs.Trubs(0).AXE.PlanSegment.base.y, 9)
+
+            ' publishing without an order opens the publish form, which says the order is not chosen
+            Dim said As String = ""
+            Using d As New Dialogs(Function(f)
+                                       Dim t As TextBox = Dialogs.All(f).OfType(Of TextBox)().First(Function(x) x.Name = "txtResume")
+                                       Dim till As DateTime = Now.AddSeconds(5)
+                                       While t.Text = "" AndAlso Now < till
+                                           Application.DoEvents()
+                                       End While
+                                       said = t.Text
+                                       Return False
+                                   End Function)
+                Ctl(Of ToolStripButton)(frm, "pub3d").PerformClick()
+                Assert.True(d.Seen.Count = 1 AndAlso d.Seen(0).StartsWith("FrmPublicTrs"), String.Join(" // ", d.Seen))
+            End Using
+            Assert.Contains("Заказ: не выбран...", said)
+
+            ' straighten between the end levels
+            Using d As New Dialogs(Function(f) Dialogs.Click(f, "Yes"))
+                Ctl(Of ToolStripButton)(frm, "tb_UpDown_Trassa").PerformClick()
+            End Using
+            trs = psm_Vars.ActiveTrassa
+            Dim hs As Double = trs.Trubs(0).AXE.H1.H, he As Double = trs.Trubs(1).AXE.base.H1.H
+            Assert.Equal(hs + (he - hs) * 50 / 80, trs.Trubs(0).AXE.base.H1.H, 6)
+            Dim straight As Double = trs.Trubs(0).AXE.base.H1.H
+
+            ' a drag in the middle of the first pipe (its diameter as the property grid sets it)
+            ' lifts both of its ends by the same height
+            For Each trb As Communic In trs.Trubs
+                trb.Dia_project = 200
+            Next
+            Call_(frm, "Picture_Draw_Fit_All", False)
+            Call_(frm, "Picture_Sys_Draw_Any", False)
+            Dim p As Point = CType(Call_(frm, "Picture_Sys_PiketToPoint", New piket(25, (hs + straight) / 2, Nothing, Nothing, Nothing, Nothing, ""), False), Point)
+            Using d As New Dialogs()
+                Mouse(frm.pBox, "MouseDown", MouseButtons.Left, p)
+                Mouse(frm.pBox, "MouseMove", MouseButtons.Left, New Point(p.X, p.Y - 20))
+                Mouse(frm.pBox, "MouseUp", MouseButtons.Left, New Point(p.X, p.Y - 20))
+                Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
+            End Using
+            trs = psm_Vars.ActiveTrassa
+            Assert.True(trs.Trubs(0).AXE.H1.H > hs)
+            Assert.Equal(trs.Trubs(0).AXE.H1.H - hs, trs.Trubs(0).AXE.base.H1.H - straight, 6)
+
+            ' undo brings the straightened levels back
+            Ctl(Of ToolStripButton)(frm, "btn_Undo").PerformClick()
+            Assert.Equal(hs, psm_Vars.ActiveTrassa.Trubs(0).AXE.H1.H, 6)
+            Assert.Equal(straight, psm_Vars.ActiveTrassa.Trubs(0).AXE.base.H1.H, 6)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>A well inserted in the plan splits the pipe under the picked point, with wells at the new vertex.</summary>
+    <Fact>
+    Public Sub WellInsertedFromPlan_SplitsThePipe()
+        Dim h As CadHost.Host = Nothing, axis As String = Nothing
+        Dim answers As New Queue(Of String)
+        Dim frm As FrmMain = OpenPanelWithNewRoute(h, axis, answers)
+        Try
+            Dim h1 As Double = psm_Vars.ActiveTrassa.Trubs(1).AXE.H1.H, h2 As Double = psm_Vars.ActiveTrassa.Trubs(1).AXE.base.H1.H
+            answers.Enqueue("30,55")
+            Using d As New Dialogs()
+                Ctl(Of ToolStripButton)(frm, "InsPntPlan").PerformClick()
+                Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
+            End Using
+            Assert.Equal(4, Polyline(h, axis).NumberOfVertices)
+            Assert.Equal(New Point2d(30, 55), Polyline(h, axis).GetPoint2dAt(2))
+            ' read back from the drawing by the profile refresh
+            Dim trbs As Communics = psm_Vars.ActiveTrassa.Trubs
+            Assert.Equal(3, trbs.Count)
+            Assert.Equal({50.0, 65.0, 65.0, 80.0}, {trbs(1).AXE.x, trbs(1).AXE.base.x, trbs(2).AXE.x, trbs(2).AXE.base.x})
+            Assert.Equal((h1 + h2) / 2, trbs(1).AXE.base.H1.H, 6)
+            Assert.Equal(trbs(1).AXE.base.H1.H, trbs(2).AXE.H1.H, 9)
+            Assert.Equal(55.0, trbs(1).AXE.PlanSegment.base.y, 9)
+            Assert.Equal(55.0, trbs(2).AXE.PlanSegment.y, 9)
+            Assert.True(trbs(1).RColVis And trbs(2).LColVis)
+            Assert.False(trbs(2).RColVis)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A click in the profile with "insert a characteristic point" checked splits the pipe at the
+    ''' clicked chainage; without a well the new vertex gets none.
+    ''' </summary>
+    <Fact>
+    Public Sub PointInsertedFromProfile_SplitsThePipeAtTheClick()
+        Dim h As CadHost.Host = Nothing, axis As String = Nothing
+        Dim frm As FrmMain = OpenPanelWithNewRoute(h, axis, New Queue(Of String))
+        Try
+            Call_(frm, "Picture_Draw_Fit_All", False)
+            Ctl(Of ToolStripButton)(frm, "TbInPnt_withoutColod").PerformClick()
+            Dim q As Point = CType(Call_(frm, "Picture_Sys_PiketToPoint", New piket(20, 99, Nothing, Nothing, Nothing, Nothing, ""), True), Point)
+            Dim x As Double = CType(Call_(frm, "Picture_Sys_PointToPiket", q, True), piket).x
+            Using d As New Dialogs()
+                Mouse(frm.pBox, "MouseDown", MouseButtons.Left, q)
+                Mouse(frm.pBox, "MouseUp", MouseButtons.Left, q)
+                Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
+            End Using
+            Dim trbs As Communics = psm_Vars.ActiveTrassa.Trubs
+            Assert.Equal(3, trbs.Count)
+            Assert.Equal(x, trbs(0).AXE.base.x, 6)
+            Assert.Equal(x, trbs(1).AXE.x, 6)
+            Assert.Equal(50.0, trbs(1).AXE.base.x, 9)
+            Dim v As Point2d = Polyline(h, axis).GetPoint2dAt(1)
+            Assert.Equal(x * 0.6, v.X, 6)
+            Assert.Equal(x * 0.8, v.Y, 6)
+            Assert.False(trbs(0).RColVis Or trbs(1).LColVis)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+End Class
