@@ -132,9 +132,10 @@ Partial Public Class FrmMain
             For ni As Integer = 0 To .Count - 1
                 .Item(ni).selected = False
             Next
+            SelPik = Nothing
 
             ' Takes the first point within 0.6 in list order, not the nearest. If none is close
-            ' enough, SelPik keeps its previous value.
+            ' enough, no point is picked.
             For ni As Integer = 0 To .Count - 1
                 If .Item(ni).Len(p) < 0.6 Then
                     SelPik = .Item(ni)

@@ -217,4 +217,26 @@ Public Class NewRouteTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A click on the plan picks the level next to it; a click on empty plan then picks nothing
+    ''' and leaves the property grid on what it shows.
+    ''' </summary>
+    <Fact>
+    Public Sub PlanClick_OnEmptyPlan_PicksNothing()
+        Dim h As CadHost.Host = Nothing, axis As String = Nothing
+        Dim frm As FrmMain = OpenPanelWithNewRoute(h, axis, New Queue(Of String))
+        Try
+            Dim pk As piket = psm_Vars.mggtPiketsAll.Item(0)
+            Mouse(frm.bPlan, "MouseDown", MouseButtons.Left, CType(Call_(frm, "Picture_Sys_PiketToPointP", New piket(-9.8, -9.9, Nothing, Nothing, Nothing, Nothing, "")), Point))
+            Assert.True(pk.selected)
+            Assert.Same(pk, frm.PropObj.SelectedObject)
+            frm.PropObj.SelectedObject = psm_Vars.ActiveTrassa
+            Mouse(frm.bPlan, "MouseDown", MouseButtons.Left, CType(Call_(frm, "Picture_Sys_PiketToPointP", New piket(20, 0, Nothing, Nothing, Nothing, Nothing, "")), Point))
+            Assert.False(pk.selected)
+            Assert.Same(psm_Vars.ActiveTrassa, frm.PropObj.SelectedObject)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
 End Class
