@@ -58,6 +58,7 @@ Public Class CalculationTests
         End Using
         Dim trs As Trassa = psm_Vars.PrTrasses(0)
         trs.TypeComm = "Дождевая канализация"
+        trs.Trubs.Clear()
         Dim trb As New Communic(New piket(0, 0, New descrH(98), Nothing, New piket(50, 0, New descrH(97.5))), True, True)
         trb.MyTrassa = trs
         trb.Dia_project = 300

@@ -25,6 +25,7 @@ Public Class WellTableTests
         Dim trs As New Trassa(0, 0, axe)
         trs.TypeComm = "Водопровод"
         trs.INDEX_PIK = ""
+        trs.Trubs.Clear()
         Dim x As Double = 0
         Dim p As piket = axe
         For Each ld As Double() In pipes
