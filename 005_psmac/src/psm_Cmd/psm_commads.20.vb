@@ -208,7 +208,7 @@ Partial Public Class psm_commads
       ' Hatches are selected again after creation so the new ones are sent behind other objects
       ' too.
       Dim ssP As SelectionSet = acadnet_primitive_Select("_PSM_PLAN_SOLID", "HATCH", "", Nothing)
-      Call acadnet_primitive_SendToBack_Selection(ssP)
+      If ssP IsNot Nothing Then Call acadnet_primitive_SendToBack_Selection(ssP)
       Call SelSet_Dispose(ssP)
 
    End Sub

@@ -149,7 +149,7 @@ Namespace psm_Cmd
                         ' Both network reloads fail silently and independently, so the server
                         ' solution is still loaded after a failure in the first call.
                         Try
-                            COMM_RELOAD_PROJAXE(True, True, False)
+                            COMM_RELOAD_PROJAXE(True, True, True)
                         Catch ex As Exception
                         End Try
                         Try
