@@ -50,6 +50,7 @@ Public Class ReloadAndPlanTests
             End Using
             Dim trs As Trassa = CType(psm_Vars.PrTrasses, Trasses).Cast(Of Trassa)().Single(Function(t) t.AXE.ID = pl.Handle.ToString())
             trs.TypeComm = r.Type
+            trs.Trubs.Clear()
             Dim x As Double = 0
             For i As Integer = 0 To r.Lens.Length - 1
                 Dim len As Double = r.Lens(i)
