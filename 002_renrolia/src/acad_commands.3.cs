@@ -120,10 +120,11 @@ namespace renrolia
                     int hT = 0;
                     int hC = 0;
                     double zz = 9999;
-                    if(brr==null)
+                    if(brr==null && vds2)
                     {
-                        // Without a template, each well needs its own cover block from gj. A well
-                        // with none is skipped here and is not added to the missing list.
+                        // In the VDS mode without a template, each well needs its own cover block
+                        // from gj. A well with none is skipped here and is not added to the missing
+                        // list. The sewer mode collects no covers and takes the surface at the well.
                         br = FindMyCover(stru, gj);
                         if (br != null) zz = br.Rotation * 180 / Math.PI;
                         else
