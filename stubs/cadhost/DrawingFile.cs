@@ -224,7 +224,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         /// <summary>Copies the objects of this database into the owner (a block or a symbol table) of another; a
-        /// symbol table record of an existing name is kept (Ignore) or gets the source's content (Replace).</summary>
+        /// symbol table record of an existing name is kept (Ignore) or gets the source's content (Replace). The mapping
+        /// gets each source object with its copy, the records brought along with them included.</summary>
         public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
         {
             var target = id.Obj.db;
@@ -233,49 +234,64 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 if (id.Obj is SymbolTable table && src.Obj is SymbolTableRecord rec)
                 {
                     var copy = table.Find(rec.Name);
-                    if (copy.IsNull) copy = target.Record(table, rec);
+                    if (copy.IsNull) copy = target.Record(table, rec, mapping);
                     else if (cloning == DuplicateRecordCloning.Replace && rec is BlockTableRecord sb && copy.Obj is BlockTableRecord tb)
                     {
                         foreach (var e in tb.Entities.ToList()) e.MarkErased();
-                        foreach (var e in sb.Entities) tb.AppendEntity((Entity)target.CopyFrom(e));
+                        foreach (var e in sb.Entities) tb.AppendEntity((Entity)target.CopyFrom(e, mapping));
                     }
-                    mapping.pairs.Add(new IdPair(src, copy));
+                    Pair(mapping, src, copy);
                 }
-                else mapping.pairs.Add(new IdPair(src, ((BlockTableRecord)id.Obj).AppendEntity((Entity)target.CopyFrom((Entity)src.Obj))));
+                else mapping.pairs.Add(new IdPair(src, ((BlockTableRecord)id.Obj).AppendEntity((Entity)target.CopyFrom((Entity)src.Obj, mapping))));
             }
         }
 
-        /// <summary>A record like the source one added to the table of this database; a block brings its entities.</summary>
-        ObjectId Record(SymbolTable table, SymbolTableRecord rec)
+        static void Pair(IdMapping mapping, ObjectId key, ObjectId value)
         {
-            var copy = (SymbolTableRecord)CopyFrom(rec);
+            if (mapping != null && !mapping.pairs.Any(p => p.Key == key)) mapping.pairs.Add(new IdPair(key, value));
+        }
+
+        /// <summary>A record like the source one added to the table of this database; a block brings its entities.</summary>
+        ObjectId Record(SymbolTable table, SymbolTableRecord rec, IdMapping mapping = null)
+        {
+            var copy = (SymbolTableRecord)CopyFrom(rec, mapping);
             if (copy is BlockTableRecord b) b.entities = new List<ObjectId>();
             var id = table.AddRecord(copy);
-            if (rec is BlockTableRecord sb) foreach (var e in sb.Entities) ((BlockTableRecord)copy).AppendEntity((Entity)CopyFrom(e));
+            Pair(mapping, rec.ObjectId, id);
+            if (rec is BlockTableRecord sb) foreach (var e in sb.Entities) ((BlockTableRecord)copy).AppendEntity((Entity)CopyFrom(e, mapping));
             return id;
         }
 
-        /// <summary>A copy of an object of another database, its references to symbol table records pointed at the
-        /// records of the same name here (added when missing); other references are dropped.</summary>
-        internal DBObject CopyFrom(DBObject o)
+        /// <summary>A copy of an object of another database (a block reference with its attributes), translated.</summary>
+        internal DBObject CopyFrom(DBObject o, IdMapping mapping = null)
         {
             var c = (DBObject)o.Clone();
+            Translate(c, o.db, mapping);
+            if (c is BlockReference br) foreach (var a in br.attributes) Translate(a, o.db, mapping);
+            return c;
+        }
+
+        /// <summary>Points a copy's references to objects of another database at their copies in the mapping, or at the
+        /// records of the same name here (added when missing); other references are dropped. Its layer is added when
+        /// missing.</summary>
+        void Translate(DBObject c, Database source, IdMapping mapping)
+        {
             foreach (var f in Fields(c.GetType()).Where(f => f.FieldType == typeof(ObjectId)))
             {
                 var r = ((ObjectId)f.GetValue(c)).Obj;
                 if (r == null || r.db == this) continue;
-                ObjectId mapped = ObjectId.Null;
-                if (r is SymbolTableRecord rec && r.ownerId.Obj is SymbolTable st)
+                ObjectId mapped = mapping?.pairs.FirstOrDefault(p => p.Key.Obj == r).Value ?? ObjectId.Null;
+                if (mapped.IsNull && r is SymbolTableRecord rec && r.ownerId.Obj is SymbolTable st)
                 {
                     var table = (SymbolTable)objects.Values.First(x => x.GetType() == st.GetType());
                     mapped = table.Find(rec.Name);
-                    if (mapped.IsNull) mapped = Record(table, rec);
+                    if (mapped.IsNull) mapped = Record(table, rec, mapping);
+                    Pair(mapping, r.ObjectId, mapped);
                 }
                 f.SetValue(c, mapped);
             }
-            if (c is Entity e && !((LayerTable)LayerTableId.Obj).Has(e.Layer) && o.db != null && ((LayerTable)o.db.LayerTableId.Obj).Find(e.Layer).Obj is LayerTableRecord l)
-                Record((LayerTable)LayerTableId.Obj, l);
-            return c;
+            if (c is Entity e && !((LayerTable)LayerTableId.Obj).Has(e.Layer) && source != null && ((LayerTable)source.LayerTableId.Obj).Find(e.Layer).Obj is LayerTableRecord l)
+                Record((LayerTable)LayerTableId.Obj, l, mapping);
         }
     }
 }

@@ -11,7 +11,7 @@ using Xunit;
 
 namespace renrolia.Tests
 {
-    /// <summary>The sewer well schedule. The commands write into the folders that the
+    /// <summary>The sewer well schedule and the borehole sheet files. The commands write into the folders that the
     /// configuration file names (the runner's cadrun.exe.config): each test runs them in an application domain
     /// of its own whose configuration file points the folders at a new one.</summary>
     public class WellScheduleAndBoreholeFileTests
@@ -90,6 +90,53 @@ namespace renrolia.Tests
                 Assert.Equal(3, File.ReadAllLines(Path.Combine(dir, "positions_test_01.txt")).Length);
             }
             finally { AppDomain.Unload(domain); }
+        }
+
+        [Fact]
+        public void Borehole_file_holds_the_borehole_block_with_its_definition_attributes_and_layers()
+        {
+            var session = Start(
+                "object 21 TextStyleTableRecord\n ownerId #3\n name \"GOST\"\n" +
+                "object 22 LayerTableRecord\n ownerId #2\n name \"СКВ\"\n" +
+                "object 30 BlockTableRecord\n ownerId #1\n name \"_PSM_SKVA_7\"\n" +
+                "object 31 Circle\n ownerId #30\n center (0 0 0)\n radius 0.5\n" +
+                "object 32 AttributeDefinition\n ownerId #30\n position (1 0 0)\n tag \"NUM\"\n textStyleId #21\n" +
+                "object 40 Circle\n ownerId #8\n layer \"К1@К-1\"\n center (0 0 0)\n radius 1\n" +
+                "object 41 DBText\n ownerId #8\n position (2 2 0)\n textString \"7\"\n" +
+                "object 42 BlockReference\n ownerId #8\n layer \"СКВ\"\n position (0.2 0.1 0)\n blockTableRecord #30\n attributes [#43]\n" +
+                "object 43 AttributeReference\n ownerId #42\n position (1.2 0.1 0)\n tag \"NUM\"\n textString \"7\"\n textStyleId #21\n",
+                out string dir, out var domain);
+            try
+            {
+                Directory.CreateDirectory(Path.Combine(dir, "SKVA"));
+                File.WriteAllText(Path.Combine(dir, "SKVA", "шаблон.dwg"), "CADHOST DRAWING 1\nobject 20 Line\n ownerId #8\n start (-10 -10 0)\n end (10 -10 0)\n");
+                Assert.Null(session.Run("PSM_COL_SKVA_TO_FILE", "40", "41", "42"));
+            }
+            finally { AppDomain.Unload(domain); }
+
+            using (var db = new Database(false, true))
+            {
+                db.ReadDwgFile(Path.Combine(dir, "SKVA", "К1", "PSM_SKVA_К-001.DWG"), FileShare.Read, false, "");
+                using (var tr = db.TransactionManager.StartTransaction())
+                {
+                    var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead);
+                    var ents = ms.Cast<ObjectId>().Select(id => tr.GetObject(id, OpenMode.ForRead)).ToList();
+                    Assert.Single(ents.OfType<Line>());
+                    var br = Assert.Single(ents.OfType<BlockReference>());
+                    Assert.Equal("СКВ", br.Layer);
+                    Assert.True(((LayerTable)tr.GetObject(db.LayerTableId, OpenMode.ForRead)).Has("СКВ"));
+                    // the reference points at a definition of this file, which holds the circle and the attribute definition
+                    Assert.Equal(br.BlockTableRecord, ((BlockTable)tr.GetObject(db.BlockTableId, OpenMode.ForRead))["_PSM_SKVA_7"]);
+                    var parts = ((BlockTableRecord)tr.GetObject(br.BlockTableRecord, OpenMode.ForRead)).Cast<ObjectId>()
+                        .Select(id => tr.GetObject(id, OpenMode.ForRead)).ToList();
+                    Assert.Single(parts.OfType<Circle>());
+                    var gost = ((TextStyleTable)tr.GetObject(db.TextStyleTableId, OpenMode.ForRead))["GOST"];
+                    Assert.Equal(gost, Assert.Single(parts.OfType<AttributeDefinition>()).TextStyleId);
+                    var att = (AttributeReference)tr.GetObject(br.AttributeCollection[0], OpenMode.ForRead);
+                    Assert.Equal("7", att.TextString);
+                    Assert.Equal(gost, att.TextStyleId);
+                }
+            }
         }
     }
 }
