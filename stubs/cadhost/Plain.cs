@@ -162,17 +162,59 @@ namespace Autodesk.AutoCAD.DatabaseServices
             }
             return r;
         }
-        /// <summary>Unite adds the other's loops, subtract adds them as holes; intersect keeps the smaller region.</summary>
+        /// <summary>Unite adds the other's loops, subtract adds them as holes; intersect clips one straight-edged loop
+        /// by the other when either is convex, and else keeps the smaller region.</summary>
         public void BooleanOperation(BooleanOperationType operation, Region otherRegion)
         {
             W();
             var other = otherRegion.Loops().Select((l, i) => (l, otherRegion.holes[i])).ToList();
-            if (operation == BooleanOperationType.BoolIntersect)
+            var clipped = operation == BooleanOperationType.BoolIntersect ? ClipConvex(otherRegion) : null;
+            if (clipped != null) { segs.Clear(); loopStarts.Clear(); holes.Clear(); if (clipped.Count > 2) AddLoop(clipped.Select((p, i) => new Seg(p, clipped[(i + 1) % clipped.Count], 0)).ToList(), false); }
+            else if (operation == BooleanOperationType.BoolIntersect)
             {
                 if (otherRegion.Area < Area) { segs.Clear(); loopStarts.Clear(); holes.Clear(); foreach (var (l, h) in other) AddLoop(l, h); }
             }
             else foreach (var (l, h) in other) AddLoop(l, operation == BooleanOperationType.BoolSubtract ? !h : h);
             otherRegion.segs.Clear(); otherRegion.loopStarts.Clear(); otherRegion.holes.Clear();
+        }
+        /// <summary>The corners of the overlap of two one-loop regions of straight edges, one of them convex: the other
+        /// loop cut by each edge of the convex one in turn. Null for regions of another kind.</summary>
+        List<Point3d> ClipConvex(Region other)
+        {
+            if (loopStarts.Count != 1 || other.loopStarts.Count != 1 || holes[0] || other.holes[0] || segs.Concat(other.segs).Any(s => s.IsArc)) return null;
+            var poly = segs.Select(s => s.A).ToList();
+            var clip = other.segs.Select(s => s.A).ToList();
+            if (!Convex(clip)) { if (!Convex(poly)) return null; var t = poly; poly = clip; clip = t; }
+            double turn = Math.Sign(clip.Select((p, i) => p.X * clip[(i + 1) % clip.Count].Y - clip[(i + 1) % clip.Count].X * p.Y).Sum());
+            for (int e = 0; e < clip.Count && poly.Count > 0; e++)
+            {
+                Point3d c1 = clip[e], c2 = clip[(e + 1) % clip.Count];
+                Func<Point3d, double> side = p => turn * ((c2.X - c1.X) * (p.Y - c1.Y) - (c2.Y - c1.Y) * (p.X - c1.X));
+                var cut = new List<Point3d>();
+                for (int i = 0; i < poly.Count; i++)
+                {
+                    Point3d prev = poly[(i + poly.Count - 1) % poly.Count], cur = poly[i];
+                    double sp = side(prev), sc = side(cur);
+                    if (sp * sc < 0) { double k = sp / (sp - sc); cut.Add(new Point3d(prev.X + (cur.X - prev.X) * k, prev.Y + (cur.Y - prev.Y) * k, prev.Z)); }
+                    if (sc >= 0) cut.Add(cur);
+                }
+                poly = cut;
+            }
+            // regions that only touch share no area
+            return Math.Abs(poly.Select((p, i) => p.X * poly[(i + 1) % poly.Count].Y - poly[(i + 1) % poly.Count].X * p.Y).Sum()) < 1e-9 ? new List<Point3d>() : poly;
+        }
+        static bool Convex(List<Point3d> p)
+        {
+            int sign = 0;
+            for (int i = 0; i < p.Count; i++)
+            {
+                Point3d a = p[i], b = p[(i + 1) % p.Count], c = p[(i + 2) % p.Count];
+                double cross = (b.X - a.X) * (c.Y - b.Y) - (b.Y - a.Y) * (c.X - b.X);
+                int s = Math.Abs(cross) < 1e-9 ? 0 : Math.Sign(cross);
+                if (s != 0 && sign != 0 && s != sign) return false;
+                if (s != 0) sign = s;
+            }
+            return true;
         }
         internal override IEnumerable<Point3d> ExtentPoints() => CurveMath.Hull(segs);
         internal override IList<Seg> IntersectSegs() => segs;

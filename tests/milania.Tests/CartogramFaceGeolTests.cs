@@ -1,0 +1,105 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.Geometry;
+using CadHost;
+using obmevel.psm_knl.psm_Global;
+using obmevel.psm_knl.psm_Kernel;
+using Point3d = Autodesk.AutoCAD.Geometry.Point3d;
+using Xunit;
+
+namespace milania.Tests
+{
+    /// <summary>
+    /// The earthwork cartogram on the resource drawing's blocks, the face colouring pass and the
+    /// borehole head texts, run as the host runs them.
+    /// </summary>
+    [Collection("host")]
+    public class CartogramFaceGeolTests
+    {
+        static Host Start()
+        {
+            Host h = new Host();
+            h.Load("milania", "psm_ac");
+            return h;
+        }
+
+        static string Add(Host h, Entity e)
+        {
+            Database db = h.Database;
+            using (Transaction tr = db.TransactionManager.StartTransaction())
+            {
+                BlockTable bt = (BlockTable)tr.GetObject(db.BlockTableId, OpenMode.ForRead);
+                BlockTableRecord ms = (BlockTableRecord)tr.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForWrite);
+                ObjectId id = ms.AppendEntity(e);
+                tr.AddNewlyCreatedDBObject(e, true);
+                tr.Commit();
+                return id.Handle.ToString();
+            }
+        }
+
+        static List<Entity> Ents(Host h)
+        {
+            Database db = h.Database;
+            List<Entity> ents = new List<Entity>();
+            using (Transaction tr = db.TransactionManager.StartTransaction())
+            {
+                BlockTable bt = (BlockTable)tr.GetObject(db.BlockTableId, OpenMode.ForRead);
+                BlockTableRecord ms = (BlockTableRecord)tr.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForRead);
+                foreach (ObjectId id in ms) ents.Add((Entity)tr.GetObject(id, OpenMode.ForRead));
+                tr.Commit();
+            }
+            return ents;
+        }
+
+        /// <summary>A loaded surface, as the panel keeps it: one triangle of height h over the whole site.</summary>
+        static void Surface(arrPikets trgs, double h)
+        {
+            trgs.Clear();
+            piket trg = new piket(-100, -100, new descrH(h, ""));
+            trg.Add(new piket(200, -100, new descrH(h, "")));
+            trg.Add(new piket(-100, 200, new descrH(h, "")));
+            trgs.Add(trg);
+        }
+
+        [Fact]
+        public void Cart_DrawsCellsClippedToContourWithLevelBlocks()
+        {
+            Host h = Start();
+            Polyline contour = new Polyline();
+            double[] xy = { 0, 0, 30, 0, 30, 25, 10, 35, 0, 25 };
+            for (int i = 0; i < xy.Length; i += 2) contour.AddVertexAt(i / 2, new Point2d(xy[i], xy[i + 1]), 0, 0, 0);
+            contour.Closed = true;
+            string c = Add(h, contour);
+            Surface((arrPikets)psm_Vars.Treangles, 100);
+            Surface((arrPikets)psm_Vars.RedTreangles, 100.5);
+            try
+            {
+                Assert.True(h.Run("PSM_CART", c, "0,0", "0,10"));
+            }
+            finally
+            {
+                ((arrPikets)psm_Vars.Treangles).Clear();
+                ((arrPikets)psm_Vars.RedTreangles).Clear();
+            }
+            List<Entity> ents = Ents(h);
+            List<Polyline> cells = ents.OfType<Polyline>().Where(p => p.ColorIndex == 5).ToList();
+            Assert.Equal(4, cells.Count);
+            Assert.Equal(900, cells.Sum(p => p.Area), 6);
+            List<BlockReference> marks = ents.OfType<BlockReference>().ToList();
+            Assert.NotEmpty(marks);
+            Assert.All(marks, b => Assert.Equal(3, b.AttributeCollection.Count));
+            BlockReference corner = Assert.Single(marks, b => b.Position == new Point3d(30, 0, 0));
+            using (Transaction tr = h.Database.TransactionManager.StartTransaction())
+            {
+                List<string> texts = corner.AttributeCollection.Cast<ObjectId>()
+                    .Select(id => ((AttributeReference)tr.GetObject(id, OpenMode.ForRead)).TextString).ToList();
+                Assert.Equal(new[] { "100,50", "100,00", "+0,50" }, texts);
+                tr.Commit();
+            }
+            Assert.Contains(ents.OfType<DBText>(), t => t.TextString == "200");
+            Assert.Single(ents.OfType<Table>());
+        }
+    }
+}
