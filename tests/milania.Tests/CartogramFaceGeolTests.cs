@@ -101,5 +101,25 @@ namespace milania.Tests
             Assert.Contains(ents.OfType<DBText>(), t => t.TextString == "200");
             Assert.Single(ents.OfType<Table>());
         }
+
+        [Fact]
+        public void FSetColors_RecoloursPickedFacesAndClosesForm()
+        {
+            Host h = Start();
+            string low = Add(h, new Face(new Point3d(0, 0, 10), new Point3d(10, 0, 10), new Point3d(0, 10, 10), new Point3d(0, 10, 10), true, true, true, true));
+            string high = Add(h, new Face(new Point3d(10, 0, 20), new Point3d(10, 10, 20), new Point3d(0, 10, 20), new Point3d(0, 10, 20), true, true, true, true));
+            Assert.True(h.Run("psmFSetColors", low + " " + high));
+            // the pass runs on a worker thread that hands each face to the progress form
+            DateTime end = DateTime.Now.AddSeconds(20);
+            Func<bool> formOpen = () => System.Windows.Forms.Application.OpenForms.OfType<FrmProc>().Any(f => f.Visible);
+            while (DateTime.Now < end && formOpen())
+            {
+                System.Windows.Forms.Application.DoEvents();
+                System.Threading.Thread.Sleep(20);
+            }
+            Assert.False(formOpen());
+            List<Face> faces = Ents(h).OfType<Face>().ToList();
+            Assert.Equal(new[] { 11, 21 }, faces.Select(f => f.ColorIndex).ToArray());
+        }
     }
 }

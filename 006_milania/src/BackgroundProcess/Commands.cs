@@ -114,6 +114,13 @@ namespace BackgroundProcess
             bool flag = ActiveDB == null;
             if (!flag)
             {
+                // The faces are picked with the prompt of the other face commands; nothing picked
+                // starts no pass.
+                PromptSelectionOptions opt = new PromptSelectionOptions();
+                opt.MessageForAdding = "\nУкажите 3М-грань: ";
+                PromptSelectionResult sel = Adoc.Editor.GetSelection(opt, new SelectionFilter(new[] { new TypedValue((int)DxfCode.Start, "3DFACE") }));
+                if (sel.Status != PromptStatus.OK || sel.Value == null || sel.Value.Count == 0) return;
+                psm_Vars.SelectionFace = sel.Value;
                 // The thread is created before the form, but it is only started after MyFrm is
                 // replaced, so it sees the new form.
                 Thread thread = new Thread(process_SetColors);
@@ -168,7 +175,7 @@ namespace BackgroundProcess
 
         /// <summary>
         /// Recolours every entity in the stored face selection, one Invoke per entity; it does
-        /// nothing when no selection was stored.
+        /// nothing when no selection was stored. The form is hidden at the end.
         /// </summary>
         public void process_SetColors()
         {
@@ -212,6 +219,7 @@ namespace BackgroundProcess
                 }
                 psm_Vars.WiteProces = false;
             }
+            MyFrm.Invoke(new MethodInvoker(MyFrm.Hide));
         }
 
         private void Set_Color_obj()
