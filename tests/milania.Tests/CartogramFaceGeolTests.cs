@@ -121,5 +121,72 @@ namespace milania.Tests
             List<Face> faces = Ents(h).OfType<Face>().ToList();
             Assert.Equal(new[] { 11, 21 }, faces.Select(f => f.ColorIndex).ToArray());
         }
+
+        static DBText Txt(string s, double x, double y, string layer)
+        {
+            DBText t = new DBText();
+            t.TextString = s;
+            t.Height = 0.5;
+            t.Position = new Point3d(x, y, 0);
+            t.Layer = layer;
+            return t;
+        }
+
+        static MText MTxt(string s, double x, double y)
+        {
+            MText t = new MText();
+            t.Contents = s;
+            t.TextHeight = 0.5;
+            t.Location = new Point3d(x, y, 0);
+            return t;
+        }
+
+        [Fact]
+        public void GeolUst_JoinsHeadTextsThatGeolDrawsAsColumns()
+        {
+            Host h = Start();
+            using (Transaction tr = h.Database.TransactionManager.StartTransaction())
+            {
+                LayerTable lt = (LayerTable)tr.GetObject(h.Database.LayerTableId, OpenMode.ForWrite);
+                LayerTableRecord ltr = new LayerTableRecord();
+                ltr.Name = "_PSM_LINE";
+                lt.Add(ltr);
+                tr.AddNewlyCreatedDBObject(ltr, true);
+                tr.Commit();
+            }
+            List<string> picks = new List<string>();
+            string[] heads = { "100.5", "98.25" };
+            for (int i = 0; i < 2; i++)
+            {
+                double x = 20 * i;
+                Line axis = new Line(new Point3d(x, 0, 0), new Point3d(x, -10, 0));
+                axis.Layer = "_PSM_LINE";
+                Add(h, axis);
+                picks.Add(Add(h, Txt(heads[i], x, 0, "_PSM_LINE")));
+                picks.Add(Add(h, MTxt((i + 1).ToString(), x + 0.5, 2)));
+                Polyline outline = new Polyline();
+                double[] xy = { x - 2, -1, x + 2, -1, x + 2, -5, x - 2, -5 };
+                for (int k = 0; k < xy.Length; k += 2) outline.AddVertexAt(k / 2, new Point2d(xy[k], xy[k + 1]), 0, 0, 0);
+                outline.Closed = true;
+                Add(h, outline);
+                Hatch soil = new Hatch();
+                soil.SetHatchPattern(HatchPatternType.PreDefined, "ANSI31");
+                Add(h, soil);
+                using (Transaction tr = h.Database.TransactionManager.StartTransaction())
+                {
+                    Hatch w = (Hatch)tr.GetObject(soil.ObjectId, OpenMode.ForWrite);
+                    w.AppendLoop(HatchLoopTypes.External, new ObjectIdCollection(new[] { outline.ObjectId }));
+                    tr.Commit();
+                }
+                Add(h, MTxt("3", x + 0.5, -2));
+                Add(h, Txt("Песок", x - 1, -4, "0"));
+            }
+            Assert.True(h.Run("PSM_GEOL_UST", picks.ToArray()));
+            Assert.True(h.Run("PSM_GEOL"));
+            List<string> titles = Ents(h).OfType<DBText>().Where(t => t.Layer == "0").Select(t => t.TextString).ToList();
+            Assert.Contains("1:100.5", titles);
+            Assert.Contains("2:98.25", titles);
+            Assert.Equal(2, titles.Count(t => t == "3 Песок"));
+        }
     }
 }

@@ -361,8 +361,9 @@ namespace milevo
                 // ignored and the prompt repeats.
                 if ((p1 is DBText) && (p2 is MText))
                 {
-                    // The "wellhead:number" form is what PSM_GEOL later splits on ':'.
-                    string s = (p1 as DBText).TextString + ":" + (p2 as MText).Text;
+                    // The "number:wellhead" form is what PSM_GEOL later splits on ':'; the joined
+                    // text takes the wellhead text's place, which PSM_GEOL would otherwise read first.
+                    string s = (p2 as MText).Text + ":" + (p1 as DBText).TextString;
                     DBText dbt = new DBText();
                     dbt.TextString = s;
                     dbt.Position = (p1 as DBText).Position;
@@ -371,6 +372,7 @@ namespace milevo
                     dbt.Layer = (p1 as DBText).Layer;
 
                     acad_Func.add_Ents(new List<Autodesk.AutoCAD.DatabaseServices.Entity>() { dbt}, false);
+                    ent_delete(p1.ObjectId);
                 }
 
             }
