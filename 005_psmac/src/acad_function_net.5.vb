@@ -512,8 +512,8 @@ SETH1:
         ' A literal is passed for the ByRef handle, so the handle is discarded and only the
         ' ObjectId is used.
         Dim textId As ObjectId = acadnet_add_entity(ac_text, "")
-        ' The text always goes to layer "_PSM_TRG_GRANI_BLK".
-        acadnet_primitive_SetLayerByID(textId, "_PSM_TRG_GRANI_BLK", Nothing)
+        ' The text goes to layer sloy; an empty name leaves the layer it was made on.
+        acadnet_primitive_SetLayerByID(textId, sloy, Nothing)
         Return textId
     End Function
 

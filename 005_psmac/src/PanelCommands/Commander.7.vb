@@ -84,7 +84,7 @@ Partial Public Class Commander
 
         Dim datas As New List(Of List(Of String))
         If promptObjres.Status = PromptStatus.OK Then
-            For Each Id2 As ObjectId In promptObjres.Value
+            For Each Id2 As ObjectId In promptObjres.Value.GetObjectIds()
                 'создаём универсальную переменную для новых примитивов
                 Dim ent As Entity = acad_function_net.acadnet_Primitive_GetByID(Id2)
                 If TypeOf ent Is DBText Then
@@ -165,7 +165,7 @@ Partial Public Class Commander
         Dim promptObjres As PromptSelectionResult = ed.GetSelection
 
         If promptObjres.Status = PromptStatus.OK Then
-            For Each Id2 As ObjectId In promptObjres.Value
+            For Each Id2 As ObjectId In promptObjres.Value.GetObjectIds()
                 'создаём универсальную переменную для новых примитивов
                 Dim ent As Entity = acad_function_net.acadnet_Primitive_GetByID(Id2)
                 If TypeOf ent Is DBText Then
@@ -249,7 +249,7 @@ Partial Public Class Commander
         Dim nbs As New List(Of String)
         If promptObjres.Status = PromptStatus.OK Then
             Dim rds As Double = 0.5
-            For Each Id2 As ObjectId In promptObjres.Value
+            For Each Id2 As ObjectId In promptObjres.Value.GetObjectIds()
                 'создаём универсальную переменную для новых примитивов
                 Dim ent As Entity = acad_function_net.acadnet_Primitive_GetByID(Id2)
                 If TypeOf ent Is Polyline Then
@@ -271,7 +271,7 @@ Partial Public Class Commander
 
         Dim nbs As New List(Of String)
         If promptObjres.Status = PromptStatus.OK Then
-            For Each Id2 As ObjectId In promptObjres.Value
+            For Each Id2 As ObjectId In promptObjres.Value.GetObjectIds()
                 'создаём универсальную переменную для новых примитивов
                 Dim ent As Entity = acad_function_net.acadnet_Primitive_GetByID(Id2)
                 If TypeOf ent Is MLeader Then
@@ -342,7 +342,7 @@ Partial Public Class Commander
         If promptObjres.Status = PromptStatus.OK Then
             Try
                 Dim cnt As Integer = 0
-                For Each Id2 As ObjectId In promptObjres.Value
+                For Each Id2 As ObjectId In promptObjres.Value.GetObjectIds()
                     'создаём универсальную переменную для новых примитивов
                     Dim ent As Entity = acadnet_Primitive_GetByID(Id2)
                     If TypeOf ent Is DBText Then
@@ -379,7 +379,7 @@ Partial Public Class Commander
         Dim nbs As New List(Of String)
 
         If promptObjres.Status = PromptStatus.OK Then
-            For Each Id2 As ObjectId In promptObjres.Value
+            For Each Id2 As ObjectId In promptObjres.Value.GetObjectIds()
                 'создаём универсальную переменную для новых примитивов
                 Dim ent As Entity = acadnet_Primitive_GetByID(Id2)
                 If TypeOf ent Is Line Then
@@ -408,7 +408,7 @@ Partial Public Class Commander
         Dim nbs As New List(Of String)
         If promptObjres.Status = PromptStatus.OK Then
             Try
-                For Each Id2 As ObjectId In promptObjres.Value
+                For Each Id2 As ObjectId In promptObjres.Value.GetObjectIds()
                     'создаём универсальную переменную для новых примитивов
                     Dim ent As Entity
                     ent = acad_function_net.acadnet_Primitive_GetByID(Id2)

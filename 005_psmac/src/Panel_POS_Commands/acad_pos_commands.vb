@@ -1150,12 +1150,12 @@ nextelemLINE:
 
             If Not ent Is Nothing Then
 
-                acadnet_pos_add_trassa(plhandle, "")
+                acadnet_pos_add_trassa(plhandle, "", amode = modeAdd.point)
                 acadnet_Primitive_SetColor(plhandle, 192, Nothing, Nothing)
             End If
         End If
     End Sub
-    Public Sub acadnet_pos_add_trassa(H As String, ByVal DefGrName As String)
+    Public Sub acadnet_pos_add_trassa(H As String, ByVal DefGrName As String, Optional ByVal drawnAxis As Boolean = False)
         Call psm_ac.psm_Cmd.psm_commads.COMM_STATISTIC_ADD(2)
 
         Dim tr As New Trassa
@@ -1169,16 +1169,16 @@ nextelemLINE:
         If DefGrName = "" Then
             Dim F As New obmevel.Frm_pos_add_grupa(list1, LastSelectGrName)
             F.ShowDialog()
-            ' Cancelling or giving a blank group deletes the drawn axis, so no unregistered axis
-            ' is left.
+            ' Cancelling or giving a blank group deletes the axis the command drew (drawnAxis), so
+            ' no unregistered axis is left; a picked axis stays.
             If Not F.POST Then
-                acadnet_Primitive_Delete(H)
+                If drawnAxis Then acadnet_Primitive_Delete(H)
                 F.Dispose()
                 Exit Sub
             End If
             xxx = F.GrName
             If xxx.Trim = "" Then
-                acadnet_Primitive_Delete(H)
+                If drawnAxis Then acadnet_Primitive_Delete(H)
                 F.Dispose()
                 Exit Sub
             End If
