@@ -214,6 +214,7 @@ Namespace psm_Cmd
             axe.Add(New piket(p2.x, p2.y, New descrH(h2, "не определен"), Nothing))
             axe.ID = acadnet_add_polyLine2d(axe, False, False, "", psm_Vars.psmSettings.wsComm, 0, 1, 0, 0)
             Dim c As New Communic(axe, "")
+            c.Shit = New SemplGabarit()
             c.isKabel = (kkey = 1)
             c.isTruba = (kkey = 2 Or kkey = 5)
             c.isKanal = (kkey = 3)
@@ -252,6 +253,7 @@ Namespace psm_Cmd
             axe.Add(New piket(cols(1)._RightTrb.AXE.PlanSegment.x, cols(1)._RightTrb.AXE.PlanSegment.y, cols(1)._RightTrb.AXE.H1, Nothing))
             axe.ID = acadnet_add_polyLine2d(axe, False, False, "", psm_Vars.psmSettings.wsComm, 0, 1, 0, 0)
             Dim c As New Communic(axe, "")
+            c.Shit = New SemplGabarit()
             c.isTruba = True
             acadnet_ExComm_setXdata(c)
             Dim loaded As Communic = acadnet_primitive_load_comm_Data(acadnet_Primitive_GetByHandle(axe.ID, Nothing, False), axe.ID)
