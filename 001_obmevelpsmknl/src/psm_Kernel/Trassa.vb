@@ -191,7 +191,7 @@ Partial Public Class Trassa
     Public _GNB_DFut As Double
     Public _INDEX_PIK As String
     Public gnbSelectIndex As Integer
-    Public ControlSPnt As arrPikets
+    Public ControlSPnt As New arrPikets
 
 
     Private _Suff As String

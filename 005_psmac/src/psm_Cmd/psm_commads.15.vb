@@ -164,9 +164,9 @@ Partial Public Class psm_commads
                     Dim bul As Boolean = Str_FindSubStr(objpvrh.Name, "Здание", True, 0)
                     Dim b As Boolean = Str_FindSubStr(objpvrh.Name, "Опора", True, 0)
                     Dim bpit As Boolean = Str_FindSubStr(objpvrh.Name, "Котлован", True, 0)
-                    ' For buildings, each outline edge is tested. Every hit becomes an entry whose
-                    ' top and base are both at ground height.
-                    If bul Then
+                    ' For buildings and pits, each outline edge is tested. Every hit becomes an entry
+                    ' whose top and base are both at ground height.
+                    If bul Or bpit Then
                         Dim axe As piket = psm_Vars.Poverhs(j).AXE
                         axe.Reset()
                         Dim curP As piket = axe
@@ -214,7 +214,7 @@ Partial Public Class psm_commads
                             Dim d2 As piket = MakeLine(New piket(p4.X, p4.Y, Nothing, Nothing, Nothing, Nothing, "", False), New piket(P1.X, P1.Y, Nothing, Nothing, Nothing, Nothing, "", False))
                             drlw = MakeLine(psm_User.functions.psm_Get_Center_Line(d1), psm_User.functions.psm_Get_Center_Line(d2))
                         End If
-                        ' Pits are never added to the surface list.
+                        ' Pits were added above, at the crossings of their outline.
                         If Not bpit Then
                             Dim Crs(1) As piket
                             If Not (drlw Is Nothing) AndAlso drlw.CrossLine(ms, ms.base, Crs, 0, True) = 0 Then

@@ -163,17 +163,17 @@ Namespace psm_Cmd
         End Function
 
         ''' <summary>
-        ''' Each building the active route passes under is entered and left at two crossings of its
-        ''' outline (COMM_CALC_POVERHN puts one entry per crossing); every pair becomes one building
-        ''' entry spanning both, with the building's height, basement and floors, as the profile
-        ''' draws it. Remote solutions keep their entries.
+        ''' Each building or pit the active route passes under is entered and left at two crossings of
+        ''' its outline (COMM_CALC_POVERHN puts one entry per crossing); every pair becomes one entry
+        ''' spanning both, with the object's height, basement (a pit's depth) and floors, as the
+        ''' profile draws it. Remote solutions keep their entries.
         ''' </summary>
         Public Shared Sub COMM_CALC_HOME(ByVal isRemote As Boolean)
             If isRemote Then Exit Sub
             Dim trs As Trassa = psm_Vars.ActiveTrassa
             Dim homes As New List(Of ObjPoverh)
             For i = 0 To trs.Poverhes.Count - 1
-                If Str_FindSubStr(trs.Poverhes(i).Name, "Здание", True, 0) Then homes.Add(trs.Poverhes(i))
+                If Str_FindSubStr(trs.Poverhes(i).Name, "Здание", True, 0) Or Str_FindSubStr(trs.Poverhes(i).Name, "Котлован", True, 0) Then homes.Add(trs.Poverhes(i))
             Next
             homes.Sort(Function(a, b) a.ProfPos.x.CompareTo(b.ProfPos.x))
             For i = 0 To homes.Count - 2 Step 2
