@@ -96,6 +96,9 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         {
             if (!Variables.ContainsKey(name)) throw new Runtime.Exception(Runtime.ErrorStatus.InvalidInput, "unknown variable " + name);
             Variables[name] = value;
+            // naming an arrowhead loads its block into the working drawing
+            if (string.Equals(name, "DIMBLK", StringComparison.OrdinalIgnoreCase) && value is string arrow)
+                HostApplicationServices.WorkingDatabase?.LoadArrowBlock(arrow);
         }
         public static Version Version => new Version(24, 0);
     }

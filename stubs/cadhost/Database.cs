@@ -119,7 +119,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 {
                     if (tv.TypeCode == (short)DxfCode.ExtendedDataRegAppName) groups.Add(new List<TypedValue>());
                     else if (groups.Count == 0) throw new Exception(ErrorStatus.BadDxfSequence);
-                    groups[groups.Count - 1].Add(tv);
+                    groups[groups.Count - 1].Add(tv.Stored());
                 }
                 foreach (var g in groups)
                 {

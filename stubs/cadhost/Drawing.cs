@@ -96,6 +96,21 @@ namespace Autodesk.AutoCAD.DatabaseServices
             throw new Exception(ErrorStatus.KeyNotFound, "handle " + objHandle);
         }
 
+        /// <summary>Adds the block of a standard arrowhead the drawing lacks. The one known here is _DOT: a filled dot of
+        /// diameter 1 (a closed polyline of two half circles, width 0.5) at the origin.</summary>
+        internal void LoadArrowBlock(string name)
+        {
+            var bt = (BlockTable)BlockTableId.Obj;
+            if (!string.Equals(name, "_DOT", StringComparison.OrdinalIgnoreCase) || bt.Has(name)) return;
+            var btr = new BlockTableRecord { Name = "_DOT" };
+            bt.AddRecord(btr);
+            var dot = new Polyline();
+            dot.AddVertexAt(0, new Geometry.Point2d(-0.25, 0), 1, 0.5, 0.5);
+            dot.AddVertexAt(1, new Geometry.Point2d(0.25, 0), 1, 0.5, 0.5);
+            dot.Closed = true;
+            btr.AppendEntity(dot);
+        }
+
         /// <summary>Takes the external reference's block out of the block table.</summary>
         public void DetachXref(ObjectId xrefId)
         {

@@ -61,7 +61,7 @@ namespace Autodesk.AutoCAD.Runtime
         internal virtual void OnDispose() { }
     }
 
-    public abstract class RXObject : DisposableWrapper
+    public abstract class RXObject : DisposableWrapper, ICloneable
     {
         public RXClass GetRXClass() => new RXClass(ClassName, DxfName);
         public virtual object Clone() => MemberwiseClone();

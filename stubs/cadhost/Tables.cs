@@ -20,6 +20,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public short TypeCode { get; }
         public object Value { get; }
         public TypedValue(int typeCode, object value) { TypeCode = (short)typeCode; Value = value; }
+        /// <summary>The value as the host stores it: a text group code (0-9, 300-309, 1000-1003, 1005) keeps a string,
+        /// so a null text is stored as "".</summary>
+        internal TypedValue Stored()
+        {
+            int c = TypeCode;
+            bool text = c >= 0 && c <= 9 || c >= 300 && c <= 309 || c >= 1000 && c <= 1003 || c == 1005;
+            return Value == null && text ? new TypedValue(c, "") : this;
+        }
         public override string ToString() => "(" + TypeCode + "," + Value + ")";
     }
 
@@ -226,7 +234,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ResultBuffer Data
         {
             get => data.Count == 0 ? null : new ResultBuffer(data.ToArray());
-            set { W(); data = value == null ? new List<TypedValue>() : value.AsArray().ToList(); }
+            set { W(); data = value == null ? new List<TypedValue>() : value.AsArray().Select(v => v.Stored()).ToList(); }
         }
         internal override string DxfName => "XRECORD";
     }

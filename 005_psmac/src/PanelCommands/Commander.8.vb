@@ -262,6 +262,7 @@ lnStart:
         Dim ss As SelectionSet = acadnet_getSelectUserSet("Укажите 2d-полилинию", "LWPOLYLINE", "*")
         If ss Is Nothing Then Exit Sub
         For Each sobj As SelectedObject In ss
+            lstIntegers.Clear() ' the vertices of this polyline only
             Dim id As ObjectId = sobj.ObjectId
 
             Dim en As Teigha.DatabaseServices.Polyline
