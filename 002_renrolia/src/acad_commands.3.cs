@@ -148,7 +148,7 @@ namespace renrolia
                         vds2 = false;
                         double H = 0;
                         getH_formSurface(out H, SurF, stru.Position.X, stru.Position.Y);
-                        rPosition = new Point3d(H, stru.Position.X, stru.Position.Y);
+                        rPosition = new Point3d(stru.Position.X, stru.Position.Y, H);
                         hT = (int)(H*1000);
                     }
                     // Depths are in millimetres: surface minus tray. For example, hT 152300 and lh

@@ -85,9 +85,11 @@ namespace renrolia.Tests
                 // no cover blocks: the sewer mode takes the depth from the surface at each well
                 Assert.Null(session.Run("PSM_CIVIL_KAN_COL_TYPE", "40"));
                 string[] rows = session.Clipboard().Split('\n');
-                foreach (var well in new[] { "К-001", "К-002", "К-003" })
-                    Assert.Single(rows, r => r.StartsWith("К1\t" + well + "\t||\tВГ-15\t"));
-                Assert.Equal(3, File.ReadAllLines(Path.Combine(dir, "positions_test_01.txt")).Length);
+                // each row with its type and, under "отм зем.", the surface level at the well
+                foreach (var (well, ground) in new[] { ("К-001", 101.0), ("К-002", 100.8), ("К-003", 100.5) })
+                    Assert.Single(rows, r => r.StartsWith("К1\t" + well + "\t||\tВГ-15\t") && r.Split('\t')[40] == string.Format("{0:000.00}", ground));
+                string[] positions = File.ReadAllLines(Path.Combine(dir, "positions_test_01.txt"));
+                Assert.Equal(3, positions.Length);
             }
             finally { AppDomain.Unload(domain); }
         }
