@@ -497,6 +497,22 @@ Partial Public Class FrmMain
             PntCentr = New Point(PntOldCentr.X + e.X - PntGetMouse.X, PntOldCentr.Y + e.Y - PntGetMouse.Y)
         ElseIf flStartMove And CanMovePrObj Then
             Picture_Project_DynamicModify()
+            Picture_Project_SetColodecChange()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Колодцы у концов, которые сдвинуло перетаскивание (ModeMove 4 - колодец между Coltrb1 и
+    ''' Coltrb2, -1/1/0 - начало, конец или весь SelectPrObject), подбираются заново при сохранении.
+    ''' </summary>
+    Private Sub Picture_Project_SetColodecChange()
+        If DY_move = 0 Then Exit Sub
+        If ModeMove = 4 Then
+            Coltrb1.SetColodecChange(True)
+            Coltrb2.SetColodecChange(False)
+        ElseIf SelectPrObject IsNot Nothing Then
+            If ModeMove = -1 Or ModeMove = 0 Then SelectPrObject.SetColodecChange(False)
+            If ModeMove = 1 Or ModeMove = 0 Then SelectPrObject.SetColodecChange(True)
         End If
     End Sub
 #End Region

@@ -230,6 +230,12 @@ Partial Public Class acad_function_net
             Next
             INIT_LOAD = False
 
+            ' The control points of a GNB route are not kept in the drawing: they are the ends of its pipes.
+            If trs.IsGNB Then
+                trs.ControlSPnt = New arrPikets
+                trs.GNB_SET_CONTROLPNTS_FROM_TRUBS(False)
+            End If
+
             ' True only when at least one pipe was restored. History is added only in that case.
             Return trs.Trubs.Count > 0
         Catch ex As Exception

@@ -381,6 +381,18 @@ Namespace psm_Kernel
             If n IsNot Nothing Then Return n.dtColLeft
             Return dtColRight
         End Function
+
+        ''' <summary>
+        ''' The level of the left (right) end has changed: a well standing there is refitted to the
+        ''' pipes by Trassa.RECALC_COLODEC when the route's segments are next saved.
+        ''' </summary>
+        Public Sub SetColodecChange(ByVal right As Boolean)
+            If right Then
+                If GetRightCol() IsNot Nothing Then IsRight_Colodec_Change = True
+            Else
+                If dtColLeft IsNot Nothing Then IsLeft_Colodec_Change = True
+            End If
+        End Sub
 #End Region
 
 #Region "Attached objects"

@@ -620,6 +620,7 @@ Namespace psm_Kernel
             Dim l1 = SetVal_OtmetkaByType(value)
             ' The stored axis excludes SelectSW, which is converted from mm to m.
             EditObj.AXE.H1.H = l1 - (EditObj.SelectSW() / 1000)
+            EditObj.SetColodecChange(False)
             Dim prevTrb = EditObj.GetPrevTrb(1)
             ' For the first segment, its start elevation is also the trassa's start value in
             ' TrassaPiket.x, and the segment data is saved.
@@ -654,6 +655,7 @@ Namespace psm_Kernel
         Set(ByVal value As String)
             Dim l1 = SetVal_OtmetkaByType(value)
             EditObj.AXE.base.H1.H = l1 - (EditObj.SelectSW() / 1000)
+            EditObj.SetColodecChange(True)
             Dim nextTrb = EditObj.GetNextTrb(1)
             If nextTrb Is Nothing Then
                 ' For the last segment, its end elevation is also the trassa's end value in
@@ -690,6 +692,7 @@ Namespace psm_Kernel
                 ' H1 148.00, V -0.005, Dist 40 gives base 147.80, so a positive V means the right
                 ' end is higher.
                 EditObj.AXE.base.H1.H = EditObj.AXE.H1.H + (V * (EditObj.Dist()))
+                EditObj.SetColodecChange(True)
                 If EditObj.RV_Trb IsNot Nothing Then
                     EditObj.RV_Trb.AXE.H1.H = EditObj.AXE.base.H1.H
                 End If
@@ -714,6 +717,7 @@ Namespace psm_Kernel
                 ' The right end stays fixed and the left end is back-computed with the same sign.
                 ' Example: base 147.80, V -0.005, Dist 40 gives H1 148.00.
                 EditObj.AXE.H1.H = EditObj.AXE.base.H1.H - (V * (EditObj.Dist()))
+                EditObj.SetColodecChange(False)
                 If EditObj.LV_Trb IsNot Nothing Then
                     EditObj.LV_Trb.AXE.base.H1.H = EditObj.AXE.H1.H
                 End If

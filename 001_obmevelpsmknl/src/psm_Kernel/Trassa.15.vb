@@ -32,6 +32,7 @@ Namespace psm_Kernel
             RelefLines = New arrPikets
             HarPnts = New arrPikets
             HarPntsZem = New arrPikets
+            ControlSPnt = New arrPikets
             _trbs = New Communics
             _pereses = New Communics
             _cols = New Communics

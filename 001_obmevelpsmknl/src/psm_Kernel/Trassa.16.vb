@@ -180,14 +180,19 @@ Namespace psm_Kernel
             For i As Integer = 0 To Trubs.Count - 1
                 Dim trb As Communic = Trubs(i)
                 If trb.isLock Then Continue For
+                Dim old1 As Double = trb.AXE.H1.H, old2 As Double = trb.AXE.base.H1.H
                 If align AndAlso xN <> x0 Then
                     trb.AXE.H1.H = h0 + (hN - h0) * (trb.AXE.x - x0) / (xN - x0)
                     trb.AXE.base.H1.H = h0 + (hN - h0) * (trb.AXE.base.x - x0) / (xN - x0)
                 End If
                 If joinEnds Then
                     If i = 0 Then trb.AXE.H1.H = h0 Else trb.AXE.H1.H = Trubs(i - 1).AXE.base.H1.H
-                    If i = Trubs.Count - 1 Then trb.AXE.base.H1.H = hN
+                    ' A GNB route's HEnd is the level its drilling aims at, not the end of its last
+                    ' pipe (acadnet_Trassa_SetXdata does not take it from the pipe either).
+                    If i = Trubs.Count - 1 And Not Me.IsGNB Then trb.AXE.base.H1.H = hN
                 End If
+                If trb.AXE.H1.H <> old1 Then trb.SetColodecChange(False)
+                If trb.AXE.base.H1.H <> old2 Then trb.SetColodecChange(True)
                 If withRisers Then clac_vertLine(trb)
             Next
         End Sub
@@ -219,8 +224,11 @@ Namespace psm_Kernel
             For i As Integer = i1 To i2
                 Dim trb As Communic = Trubs(i)
                 Dim r As Double = If(shelyga, trb.GetProjectRadius(), 0)
+                Dim old1 As Double = trb.AXE.H1.H, old2 As Double = trb.AXE.base.H1.H
                 trb.AXE.H1.H = h0 + (hN - h0) * (trb.AXE.x - x0) / (xN - x0) - r
                 trb.AXE.base.H1.H = h0 + (hN - h0) * (trb.AXE.base.x - x0) / (xN - x0) - r
+                If trb.AXE.H1.H <> old1 Then trb.SetColodecChange(False)
+                If trb.AXE.base.H1.H <> old2 Then trb.SetColodecChange(True)
             Next
         End Sub
 
@@ -409,11 +417,14 @@ Namespace psm_Kernel
             Return res
         End Function
 
-        ''' <summary>The GNB route takes the control points pnts and lays its pipes along them.</summary>
+        ''' <summary>The GNB route takes the control points pnts, lays its pipes along them and saves them, as GNB_CALC does.</summary>
         Public Sub GET_POINTS_GNB(ByVal pnts As arrPikets)
             If pnts Is Nothing OrElse pnts.Count < 2 Then Return
             ControlSPnt = pnts
             GNB_SET_TRUBS_FROM_CONTROLPNTS()
+            GNB_CCount = ControlSPnt.Count
+            SaveLocal_MainData()
+            SaveLocal_Data_Segments(True, True)
         End Sub
 
         ''' <summary>

@@ -330,6 +330,8 @@ Namespace psm_Kernel
                         Dim prevH As Double = PREV_TRB.AXE.base.H1.H
                         If prevH < thisTrbH Then ColCant = prevH
                     End If
+                    ' The bottom of the well follows the lower pipe at it, unless it is fixed.
+                    If TRB.dtColLeft.FixedDno <> "Да" Then TRB.dtColLeft.cDno = ColCant
                     COLODEC_GORLOVINA_AUTO_PODBORKA(Me, TRB, False, ColCant, "")
                 End If
 
@@ -342,6 +344,7 @@ Namespace psm_Kernel
                         Dim nextH As Double = NEXT_TRB.AXE.H1.H
                         If nextH < thisTrbH Then ColCant = nextH
                     End If
+                    If TRB.GetRightCol().FixedDno <> "Да" Then TRB.GetRightCol().cDno = ColCant
                     COLODEC_GORLOVINA_AUTO_PODBORKA(Me, TRB, True, ColCant, "")
                 End If
             Next
