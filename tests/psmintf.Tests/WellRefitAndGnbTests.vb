@@ -251,8 +251,8 @@ Public Class WellRefitAndGnbTests
             frm.Cat_Solutions.PerformClick()
             Dim node As TreeNode = frm.dTree.Nodes.Find(axeId, True)(0)
             frm.dTree.SelectedNode = node
-            Assert.NotNull(psm_Vars.ActiveTrassa.ControlSPnt)
-            Assert.Equal(0, psm_Vars.ActiveTrassa.ControlSPnt.Count)
+            ' a new route's points are the ends of the pipes it was given
+            Assert.Equal(psm_Vars.ActiveTrassa.Trubs.Count + 1, psm_Vars.ActiveTrassa.ControlSPnt.Count)
 
             Dim drill As String = AddPolyline(host, 1000, 0, 1020, -5, 1060, -5, 1080, 0)
             Assert.True(host.Run("PSM_TRS_GET_PROFIL", drill, "1000,0", "100", "1"))

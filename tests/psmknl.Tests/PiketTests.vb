@@ -117,9 +117,8 @@ Public Class PiketTests
         ln.Add(New piket(20, 0, New descrH(100)))
         Assert.Equal(104.0, ln.pGetCurrentH(4, False).H1.H, 9)
         Assert.Equal(106.0, ln.pGetCurrentH(14, False).H1.H, 9)
-        ' The end of the line counts only for its last segment when asked.
-        Assert.Null(ln.pGetCurrentH(20, False))
-        Assert.Equal(100.0, ln.pGetCurrentH(20, True).H1.H, 9)
+        ' The end of the line counts.
+        Assert.Equal(100.0, ln.pGetCurrentH(20, False).H1.H, 9)
         Assert.Null(ln.pGetCurrentH(-1, True))
         Dim p As piket = LAxis().PiketByLen(65)
         Assert.Equal(30.0, p.x, 9)

@@ -34,7 +34,6 @@ Namespace psm_Kernel
             RelefLines = New arrPikets
             HarPnts = New arrPikets
             HarPntsZem = New arrPikets
-            ControlSPnt = New arrPikets
             _trbs = New Communics
             _pereses = New Communics
             _cols = New Communics

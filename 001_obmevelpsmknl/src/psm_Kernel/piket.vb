@@ -345,8 +345,8 @@ Namespace psm_Kernel
         ''' <summary>
         ''' Point of a profile line (x along, heights in H1/H2) at position x, with the heights
         ''' interpolated on the segment holding x. A segment holds x from its start up to, not
-        ''' including, its end; the end of the last segment counts only when isLast is set. Nothing when
-        ''' no segment holds x.
+        ''' including, its end (with isLast set, including it, so that at a vertex the segment ending
+        ''' there is taken); the end of the last segment counts. Nothing when no segment holds x.
         ''' </summary>
         Public Function pGetCurrentH(ByVal x As Double, Optional ByVal isLast As Boolean = False) As piket
             Dim p As piket = Me
@@ -358,7 +358,7 @@ Namespace psm_Kernel
                 Dim a As piket = p, b As piket = p._base
                 Dim x1 As Double = Math.Min(a.x, b.x), x2 As Double = Math.Max(a.x, b.x)
                 Dim last As Boolean = b._base Is Nothing
-                If x >= x1 And (x < x2 Or (x = x2 And last And isLast)) Then
+                If x >= x1 And (x < x2 Or (x = x2 And (last Or isLast))) Then
                     Dim t As Double = 0
                     If b.x <> a.x Then t = (x - a.x) / (b.x - a.x)
                     Return New piket(x, a.y + (b.y - a.y) * t, LerpH(a.H1, b.H1, t), LerpH(a.H2, b.H2, t))
