@@ -1,6 +1,4 @@
 Imports System.Reflection
-Imports psm_ac.PanelCommands
-Imports psm_ac.psm_Cmd
 Imports obmevel
 
 ''' <summary>
@@ -11,54 +9,14 @@ Imports obmevel
 <Collection("psm_ac")>
 Public Class CalculationTests
 
-    ''' <summary>A control of the panel that FrmMain keeps Friend, by name.</summary>
-    Private Shared Function Ctl(Of T)(ByVal frm As FrmMain, ByVal name As String) As T
-        Return CType(GetType(FrmMain).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm), T)
-    End Function
-
     ''' <summary>
     ''' The panel over existing ground of two triangles (100 to 101 m) with a project route added
     ''' the way the panel adds one: a rain sewer of one 300 mm pipe of 50 m from 98 m down to
     ''' 97.5 m, the "Грунт" section as the route's default, chosen in the panel's tree.
     ''' </summary>
     Private Shared Function OpenPanelWithSewer(ByRef h As CadHost.Host) As FrmMain
-        h = New CadHost.Host(Path.GetDirectoryName(GetType(CalculationTests).Assembly.Location))
-        h.Load("psm_ac")
-        If psm_acad_Global.Fmain_ IsNot Nothing Then CType(psm_acad_Global.Fmain_, Form).Close()
-        Commander.APP_INIT()
-        psm_ac.acad_function_net.acadnet_Plan_SaveMainData(psm_constants.WORK_ONE)
-        psm_commads.FIRST_START(False, False)
-        Commander.LOAD_DB()
-        Commander.PSM_SHOW_MAIN(True, False, False)
-        Dim frm As FrmMain = CType(psm_acad_Global.Fmain_, FrmMain)
-
-        psm_Vars.Treangles.Clear()
-        psm_Vars.mggtPiketsAll.Clear()
-        psm_Vars.PrTrasses.Clear()
-        Dim c() As piket = {New piket(-10, -10, New descrH(100), Nothing, Nothing, Nothing, ""), New piket(60, -10, New descrH(100.5), Nothing, Nothing, Nothing, ""),
-                            New piket(60, 90, New descrH(101), Nothing, Nothing, Nothing, ""), New piket(-10, 90, New descrH(100.5), Nothing, Nothing, Nothing, "")}
-        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(1), c(2)))
-        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(2), c(3)))
-        For Each p As piket In c
-            psm_Vars.mggtPiketsAll.Add(p)
-        Next
-        psm_User.functions.INDEX_ADD_ALL_OBJECTS(False)
-
-        Dim pl As New Polyline
-        pl.AddVertexAt(0, New Point2d(0, 0), 0, 0, 0)
-        pl.AddVertexAt(1, New Point2d(30, 40), 0, 0, 0)
-        Using tr As Transaction = h.Database.TransactionManager.StartTransaction()
-            CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(h.Database), OpenMode.ForWrite), BlockTableRecord).AppendEntity(pl)
-            tr.AddNewlyCreatedDBObject(pl, True)
-            tr.Commit()
-        End Using
-        Dim name As String = ""
-        Using d As New Dialogs(Function(f) Dialogs.Click(f, "OK"))
-            Assert.True(psm_acad_Global.ObjAcCmd.COMM_ADD_TRASSES_AXE(False, pl.Handle.ToString(), "К2", name, False))
-        End Using
-        Dim trs As Trassa = psm_Vars.PrTrasses(0)
-        trs.TypeComm = "Дождевая канализация"
-        trs.Trubs.Clear()
+        Dim frm As FrmMain = OpenPanelOnGround(h)
+        Dim trs As Trassa = NewRoute(h, "К2", "Дождевая канализация", 0, 0, 30, 40)
         Dim trb As New Communic(New piket(0, 0, New descrH(98), Nothing, New piket(50, 0, New descrH(97.5))), True, True)
         trb.MyTrassa = trs
         trb.Dia_project = 300
@@ -68,11 +26,7 @@ Public Class CalculationTests
         trs.SaveLocal_MainData()
         trs.SaveLocal_Data_Segments()
 
-        frm.Cat_Solutions.PerformClick()
-        Using d As New Dialogs()
-            frm.dTree.SelectedNode = frm.dTree.Nodes.Find(pl.Handle.ToString(), True)(0)
-            Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
-        End Using
+        ChooseInTree(frm, trs.AXE.ID)
         Return frm
     End Function
 
@@ -112,18 +66,11 @@ Public Class CalculationTests
         Dim frm As FrmMain = OpenPanelWithSewer(h)
         Try
             ' a POS axis of the route, as the panel's button asks for it in the drawing
-            Dim pl As New Polyline
-            pl.AddVertexAt(0, New Point2d(0, 1), 0, 0, 0)
-            pl.AddVertexAt(1, New Point2d(30, 41), 0, 0, 0)
-            Using tr As Transaction = h.Database.TransactionManager.StartTransaction()
-                CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(h.Database), OpenMode.ForWrite), BlockTableRecord).AppendEntity(pl)
-                tr.AddNewlyCreatedDBObject(pl, True)
-                tr.Commit()
-            End Using
-            Dim answers As New Queue(Of String)({pl.Handle.ToString()})
+            Dim pos As String = AddPolyline(h, 0, 1, 30, 41)
+            Dim answers As New Queue(Of String)({pos})
             h.Input = Function() If(answers.Count > 0, answers.Dequeue(), Nothing)
             frm.TbposTrassa_Add.PerformClick()
-            Assert.Equal(pl.Handle.ToString(), psm_Vars.ActiveTrassa.posID)
+            Assert.Equal(pos, psm_Vars.ActiveTrassa.posID)
 
             ' the "ПОС" item of the layer menu takes the check from the technological layer and
             ' recalculates the profile with the POS segments of that axis

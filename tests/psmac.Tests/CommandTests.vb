@@ -13,8 +13,7 @@ Public Class CommandTests
 
     ''' <summary>A host with a new drawing and psm_ac loaded; with init, the settings read as APP_START reads them.</summary>
     Private Shared Function Start(Optional ByVal init As Boolean = True) As CadHost.Host
-        Dim h As New CadHost.Host(Path.GetDirectoryName(GetType(CommandTests).Assembly.Location))
-        h.Load("psm_ac")
+        Dim h As CadHost.Host = NewHost()
         If psm_acad_Global.Fmain_ IsNot Nothing Then CType(psm_acad_Global.Fmain_, Form).Close()
         psm_acad_Global.Fmain_ = Nothing
         psm_Vars.mggtPiketsAll.Clear()
@@ -25,41 +24,6 @@ Public Class CommandTests
         psm_Vars.ActiveTrassaIndex = -1
         If init Then Commander.APP_INIT()
         Return h
-    End Function
-
-    Private Shared Function Add(ByVal h As CadHost.Host, ByVal e As Entity, Optional ByVal layer As String = "0") As String
-        Dim db As Database = h.Database
-        Using tr As Transaction = db.TransactionManager.StartTransaction()
-            Dim lt As LayerTable = CType(tr.GetObject(db.LayerTableId, OpenMode.ForWrite), LayerTable)
-            If Not lt.Has(layer) Then
-                Dim ltr As New LayerTableRecord With {.Name = layer}
-                lt.Add(ltr)
-                tr.AddNewlyCreatedDBObject(ltr, True)
-            End If
-            Dim bt As BlockTable = CType(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)
-            Dim ms As BlockTableRecord = CType(tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite), BlockTableRecord)
-            e.Layer = layer
-            Dim id As ObjectId = ms.AppendEntity(e)
-            tr.AddNewlyCreatedDBObject(e, True)
-            tr.Commit()
-            Return id.Handle.ToString()
-        End Using
-    End Function
-
-    ''' <summary>The model space entities, in drawing order.</summary>
-    Private Shared Function Ents(ByVal h As CadHost.Host) As List(Of Entity)
-        Dim l As New List(Of Entity)
-        Dim db As Database = h.Database
-        Using tr As Transaction = db.TransactionManager.StartTransaction()
-            Dim bt As BlockTable = CType(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)
-            Dim ms As BlockTableRecord = CType(tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForRead), BlockTableRecord)
-            For Each id As ObjectId In ms
-                Dim e As Entity = CType(tr.GetObject(id, OpenMode.ForRead), Entity)
-                If Not e.IsErased Then l.Add(e)
-            Next
-            tr.Commit()
-        End Using
-        Return l
     End Function
 
     ''' <summary>Tag=text of the attributes of a block reference.</summary>
@@ -73,14 +37,6 @@ Public Class CommandTests
             tr.Commit()
         End Using
         Return d
-    End Function
-
-    Private Shared Function Pl(ByVal ParamArray xy() As Double) As Polyline
-        Dim p As New Polyline
-        For i As Integer = 0 To xy.Length - 1 Step 2
-            p.AddVertexAt(i \ 2, New Point2d(xy(i), xy(i + 1)), 0, 0, 0)
-        Next
-        Return p
     End Function
 
     ''' <summary>A water main of two pipes (50 m and 30 m) on a plan axis of three points, active.</summary>
@@ -252,7 +208,7 @@ Public Class CommandTests
         Assert.Contains(marks, Function(m) m.Position.DistanceTo(New Point3d(9.3, 10, 0)) < 0.000001)
         Assert.Equal(1, psm_Vars.Treangles.Count)
 
-        Dim border As String = Add(h, Pl(0, 0, 100, 0, 100, 100, 0, 100))
+        Dim border As String = AddPolyline(h, 0, 0, 100, 0, 100, 100, 0, 100)
         Dim inside As New Face(New Point3d(20, 20, 1), New Point3d(30, 20, 2), New Point3d(25, 30, 3), New Point3d(25, 30, 3), True, True, True, True)
         Dim outside As New Face(New Point3d(200, 20, 1), New Point3d(230, 20, 2), New Point3d(225, 30, 3), New Point3d(225, 30, 3), True, True, True, True)
         Dim fi As String = Add(h, inside), fo As String = Add(h, outside)
@@ -266,9 +222,9 @@ Public Class CommandTests
     <Fact>
     Public Sub Vertical_LevelCopiedToPickedPolylines()
         Dim h As CadHost.Host = Start()
-        Dim src As Polyline = Pl(0, 0, 10, 0)
+        Dim src As Polyline = Pl(False, 0, 0, 10, 0)
         src.Elevation = 12.5
-        Dim dst As Polyline = Pl(0, 5, 10, 5)
+        Dim dst As Polyline = Pl(False, 0, 5, 10, 5)
         Dim hs As String = Add(h, src), hd As String = Add(h, dst)
         Assert.True(h.Run("PSM_VERT_LEVEL_COPY", hs, hd))
         Assert.Equal(12.5, dst.Elevation, 6)
@@ -297,7 +253,7 @@ Public Class CommandTests
     <Fact>
     Public Sub LateBound_PlanAxisBecomesAProjectRoute()
         Dim h As CadHost.Host = Start()
-        Dim axis As String = Add(h, Pl(0, 0, 30, 40, 30, 70))
+        Dim axis As String = AddPolyline(h, 0, 0, 30, 40, 30, 70)
         Dim name As String = ""
         Dim ok As Boolean
         ' as the panel adds a route: psm_commads through the kernel's late-bound ObjAcCmd

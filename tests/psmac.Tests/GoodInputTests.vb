@@ -1,7 +1,5 @@
-Imports System.Reflection
 Imports psm_ac
 Imports psm_ac.PanelCommands
-Imports psm_ac.psm_Cmd
 Imports obmevel
 
 ''' <summary>
@@ -14,8 +12,7 @@ Public Class GoodInputTests
 
     ''' <summary>A host with a new drawing, psm_ac loaded and the settings read as APP_START reads them.</summary>
     Private Shared Function Start() As CadHost.Host
-        Dim h As New CadHost.Host(Path.GetDirectoryName(GetType(GoodInputTests).Assembly.Location))
-        h.Load("psm_ac")
+        Dim h As CadHost.Host = NewHost()
         If psm_acad_Global.Fmain_ IsNot Nothing Then CType(psm_acad_Global.Fmain_, Form).Close()
         psm_acad_Global.Fmain_ = Nothing
         psm_Vars.PrTrasses = New Trasses
@@ -29,46 +26,7 @@ Public Class GoodInputTests
     ''' <summary>As Start, then the panel as APP_START opens it once a licence has passed.</summary>
     Private Shared Function StartPanel(ByRef h As CadHost.Host) As FrmMain
         h = Start()
-        acad_function_net.acadnet_Plan_SaveMainData(psm_constants.WORK_ONE)
-        psm_commads.FIRST_START(False, False)
-        Commander.LOAD_DB()
-        Commander.PSM_SHOW_MAIN(True, False, False)
-        Return CType(psm_acad_Global.Fmain_, FrmMain)
-    End Function
-
-    Private Shared Function Add(ByVal h As CadHost.Host, ByVal e As Entity, Optional ByVal layer As String = "0") As String
-        Dim db As Database = h.Database
-        Using tr As Transaction = db.TransactionManager.StartTransaction()
-            Dim lt As LayerTable = CType(tr.GetObject(db.LayerTableId, OpenMode.ForWrite), LayerTable)
-            If Not lt.Has(layer) Then
-                Dim ltr As New LayerTableRecord With {.Name = layer}
-                lt.Add(ltr)
-                tr.AddNewlyCreatedDBObject(ltr, True)
-            End If
-            Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
-            e.Layer = layer
-            Dim id As ObjectId = ms.AppendEntity(e)
-            tr.AddNewlyCreatedDBObject(e, True)
-            tr.Commit()
-            Return id.Handle.ToString()
-        End Using
-    End Function
-
-    ''' <summary>The entities of a block (model space when none is given) of the drawing.</summary>
-    Private Shared Function Ents(ByVal db As Database, Optional ByVal blk As ObjectId = Nothing) As List(Of Entity)
-        Using tr As Transaction = db.TransactionManager.StartTransaction()
-            If blk.IsNull Then blk = SymbolUtilityServices.GetBlockModelSpaceId(db)
-            Dim btr As BlockTableRecord = CType(tr.GetObject(blk, OpenMode.ForRead), BlockTableRecord)
-            Return btr.Cast(Of ObjectId)().Select(Function(id) CType(tr.GetObject(id, OpenMode.ForRead), Entity)).Where(Function(e) Not e.IsErased).ToList()
-        End Using
-    End Function
-
-    Private Shared Function Pl(ByVal closed As Boolean, ByVal ParamArray xy() As Double) As Polyline
-        Dim p As New Polyline With {.Closed = closed}
-        For i As Integer = 0 To xy.Length - 1 Step 2
-            p.AddVertexAt(i \ 2, New Point2d(xy(i), xy(i + 1)), 0, 0, 0)
-        Next
-        Return p
+        Return ShowPanel()
     End Function
 
     Private Shared Function Vertices(ByVal p As Polyline) As Point2d()
@@ -164,35 +122,18 @@ Public Class GoodInputTests
         Dim h As CadHost.Host = Nothing
         Dim frm As FrmMain = StartPanel(h)
         Try
-            psm_Vars.Treangles.Clear()
-            psm_Vars.mggtPiketsAll.Clear()
             psm_Vars.PrTrasses.Clear()
             psm_Vars.Poverhs.Clear()
-            Dim c() As piket = {New piket(-10, -10, New descrH(100), Nothing, Nothing, Nothing, ""), New piket(60, -10, New descrH(100.5), Nothing, Nothing, Nothing, ""),
-                                New piket(60, 90, New descrH(101), Nothing, Nothing, Nothing, ""), New piket(-10, 90, New descrH(100.5), Nothing, Nothing, Nothing, "")}
-            psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(1), c(2)))
-            psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(2), c(3)))
-            For Each p As piket In c
-                psm_Vars.mggtPiketsAll.Add(p)
-            Next
-            psm_User.functions.INDEX_ADD_ALL_OBJECTS(False)
+            Ground()
 
             ' the drilled route (80 m) added as the panel adds one, with two pipes at 97 m
-            Dim axis As String = Add(h, Pl(False, 0, 0, 30, 40, 30, 70))
-            Dim name As String = ""
-            Using d As New Dialogs(Function(f) Dialogs.Click(f, "OK"))
-                Assert.True(psm_acad_Global.ObjAcCmd.COMM_ADD_TRASSES_AXE(False, axis, "ГНБ1", name, False))
-            End Using
+            Dim axis As String = AddPolyline(h, 0, 0, 30, 40, 30, 70)
+            AddRoute(axis, "ГНБ1")
             Dim trs As Trassa = psm_Vars.PrTrasses(0)
             trs.TypeComm = "Проект ГНБ"
             trs.ShapkaName = "ВОДОПРОВОД"
             trs.INDEX_PIK = "-1"
-            For Each x As Double() In {New Double() {0, 50}, New Double() {50, 80}}
-                Dim trb As New Communic(New piket(x(0), 0, New descrH(97), Nothing, New piket(x(1), 0, New descrH(97))), True, True)
-                trb.MyTrassa = trs
-                trb.Dia_project = 200
-                trs.Trubs.Add(trb)
-            Next
+            AddPipes(trs, 97, 50, 30)
             trs.SaveLocal_MainData()
             trs.SaveLocal_Data_Segments()
 
@@ -203,7 +144,7 @@ Public Class GoodInputTests
             Dim answers As New Queue(Of String)({pit1, pit2})
             h.Input = Function() If(answers.Count > 0, answers.Dequeue(), Nothing)
             Using d As New Dialogs()
-                CType(GetType(FrmMain).GetProperty("BtnKotlovan", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm), ToolStripButton).PerformClick()
+                Ctl(Of ToolStripButton)(frm, "BtnKotlovan").PerformClick()
             End Using
             h.Input = Nothing
             Assert.Equal(2, psm_Vars.Poverhs.Count)

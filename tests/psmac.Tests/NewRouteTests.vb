@@ -1,7 +1,4 @@
 Imports System.Drawing
-Imports System.Reflection
-Imports psm_ac.PanelCommands
-Imports psm_ac.psm_Cmd
 Imports obmevel
 
 ''' <summary>
@@ -14,36 +11,8 @@ Imports obmevel
 <Collection("psm_ac")>
 Public Class NewRouteTests
 
-    Private Shared Function Ctl(Of T)(ByVal frm As FrmMain, ByVal name As String) As T
-        Return CType(GetType(FrmMain).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(frm), T)
-    End Function
-
-    Private Shared Function Call_(ByVal frm As FrmMain, ByVal name As String, ParamArray args() As Object) As Object
-        Return GetType(FrmMain).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(frm, args)
-    End Function
-
-    Private Shared Sub Mouse(ByVal c As Control, ByVal what As String, ByVal b As MouseButtons, ByVal p As Point)
-        GetType(Control).GetMethod("On" & what, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New MouseEventArgs(b, 1, p.X, p.Y, 0)})
-    End Sub
-
-    Private Shared Function AddPolyline(ByVal h As CadHost.Host, ParamArray xy() As Double) As String
-        Dim pl As New Polyline
-        For i As Integer = 0 To xy.Length \ 2 - 1
-            pl.AddVertexAt(i, New Point2d(xy(2 * i), xy(2 * i + 1)), 0, 0, 0)
-        Next
-        Using tr As Transaction = h.Database.TransactionManager.StartTransaction()
-            CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(h.Database), OpenMode.ForWrite), BlockTableRecord).AppendEntity(pl)
-            tr.AddNewlyCreatedDBObject(pl, True)
-            tr.Commit()
-        End Using
-        Return pl.Handle.ToString()
-    End Function
-
     Private Shared Function Polyline(ByVal h As CadHost.Host, ByVal handle As String) As Polyline
-        Using tr As Transaction = h.Database.TransactionManager.StartTransaction()
-            Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(h.Database), OpenMode.ForRead), BlockTableRecord)
-            Return ms.Cast(Of ObjectId)().Select(Function(id) tr.GetObject(id, OpenMode.ForRead)).OfType(Of Polyline)().Single(Function(pl) pl.Handle.ToString() = handle)
-        End Using
+        Return Ents(h).OfType(Of Polyline)().Single(Function(pl) pl.Handle.ToString() = handle)
     End Function
 
     ''' <summary>
@@ -51,27 +20,7 @@ Public Class NewRouteTests
     ''' lies beside it) and chosen in the tree; prompts are answered from answers.
     ''' </summary>
     Private Shared Function OpenPanelWithNewRoute(ByRef h As CadHost.Host, ByRef axis As String, ByVal answers As Queue(Of String)) As FrmMain
-        h = New CadHost.Host(Path.GetDirectoryName(GetType(NewRouteTests).Assembly.Location))
-        h.Load("psm_ac")
-        If psm_acad_Global.Fmain_ IsNot Nothing Then CType(psm_acad_Global.Fmain_, Form).Close()
-        Commander.APP_INIT()
-        psm_ac.acad_function_net.acadnet_Plan_SaveMainData(psm_constants.WORK_ONE)
-        psm_commads.FIRST_START(False, False)
-        Commander.LOAD_DB()
-        Commander.PSM_SHOW_MAIN(True, False, False)
-        Dim frm As FrmMain = CType(psm_acad_Global.Fmain_, FrmMain)
-
-        psm_Vars.Treangles.Clear()
-        psm_Vars.mggtPiketsAll.Clear()
-        psm_Vars.PrTrasses.Clear()
-        Dim c() As piket = {New piket(-10, -10, New descrH(100), Nothing, Nothing, Nothing, ""), New piket(60, -10, New descrH(100.5), Nothing, Nothing, Nothing, ""),
-                            New piket(60, 90, New descrH(101), Nothing, Nothing, Nothing, ""), New piket(-10, 90, New descrH(100.5), Nothing, Nothing, Nothing, "")}
-        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(1), c(2)))
-        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(2), c(3)))
-        For Each p As piket In c
-            psm_Vars.mggtPiketsAll.Add(p)
-        Next
-        psm_User.functions.INDEX_ADD_ALL_OBJECTS(False)
+        Dim frm As FrmMain = OpenPanelOnGround(h)
         axis = AddPolyline(h, 0, 0, 30, 40, 30, 70)
         AddPolyline(h, 0, 10, 50, 10)
 
@@ -81,11 +30,7 @@ Public Class NewRouteTests
             Ctl(Of ToolStripButton)(frm, "ToolStripButton24").PerformClick()
             Assert.True(d.Seen.Count = 1 AndAlso d.Seen(0).StartsWith("Frm_Add_Trs"), String.Join(" // ", d.Seen))
         End Using
-        frm.Cat_Solutions.PerformClick()
-        Using d As New Dialogs()
-            frm.dTree.SelectedNode = frm.dTree.Nodes.Find(axis, True)(0)
-            Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
-        End Using
+        ChooseInTree(frm, axis)
         Return frm
     End Function
 

@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports psm_ac.PanelCommands
-Imports psm_ac.psm_Cmd
 Imports obmevel
 
 ''' <summary>
@@ -11,20 +8,6 @@ Imports obmevel
 <Collection("psm_ac")>
 Public Class OutputTests
 
-    ''' <summary>A control of the panel that FrmMain keeps Friend, by name.</summary>
-    Private Shared Function Ctl(Of T)(ByVal frm As FrmMain, ByVal name As String) As T
-        Return CType(GetType(FrmMain).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm), T)
-    End Function
-
-    ''' <summary>The entities of a block (model space when none is given) of the drawing.</summary>
-    Private Shared Function Ents(ByVal db As Database, Optional ByVal blk As ObjectId = Nothing) As List(Of Entity)
-        Using tr As Transaction = db.TransactionManager.StartTransaction()
-            If blk.IsNull Then blk = SymbolUtilityServices.GetBlockModelSpaceId(db)
-            Dim btr As BlockTableRecord = CType(tr.GetObject(blk, OpenMode.ForRead), BlockTableRecord)
-            Return btr.Cast(Of ObjectId)().Select(Function(id) CType(tr.GetObject(id, OpenMode.ForRead), Entity)).Where(Function(e) Not e.IsErased).ToList()
-        End Using
-    End Function
-
     ''' <summary>
     ''' The panel as APP_START opens it once a licence has passed, over existing ground of two
     ''' triangles (100 to 101 m). A plan axis of three points is added as a project route the way
@@ -32,61 +15,13 @@ Public Class OutputTests
     ''' drawing, and chosen in the panel's tree, which calculates its profile.
     ''' </summary>
     Private Shared Function OpenPanelWithRoute(ByRef h As CadHost.Host) As FrmMain
-        h = New CadHost.Host(Path.GetDirectoryName(GetType(OutputTests).Assembly.Location))
-        h.Load("psm_ac")
-        If psm_acad_Global.Fmain_ IsNot Nothing Then CType(psm_acad_Global.Fmain_, Form).Close()
-        Commander.APP_INIT()
-        psm_ac.acad_function_net.acadnet_Plan_SaveMainData(psm_constants.WORK_ONE)
-        psm_commads.FIRST_START(False, False)
-        Commander.LOAD_DB()
-        Commander.PSM_SHOW_MAIN(True, False, False)
-        Dim frm As FrmMain = CType(psm_acad_Global.Fmain_, FrmMain)
-
-        psm_Vars.Treangles.Clear()
-        psm_Vars.mggtPiketsAll.Clear()
-        psm_Vars.PrTrasses.Clear()
-        Dim c() As piket = {New piket(-10, -10, New descrH(100), Nothing, Nothing, Nothing, ""), New piket(60, -10, New descrH(100.5), Nothing, Nothing, Nothing, ""),
-                            New piket(60, 90, New descrH(101), Nothing, Nothing, Nothing, ""), New piket(-10, 90, New descrH(100.5), Nothing, Nothing, Nothing, "")}
-        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(1), c(2)))
-        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(2), c(3)))
-        For Each p As piket In c
-            psm_Vars.mggtPiketsAll.Add(p)
-        Next
-        psm_User.functions.INDEX_ADD_ALL_OBJECTS(False)
-
-        Dim pl As New Polyline
-        For Each xy As Double() In {New Double() {0, 0}, New Double() {30, 40}, New Double() {30, 70}}
-            pl.AddVertexAt(pl.NumberOfVertices, New Point2d(xy(0), xy(1)), 0, 0, 0)
-        Next
-        Using tr As Transaction = h.Database.TransactionManager.StartTransaction()
-            CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(h.Database), OpenMode.ForWrite), BlockTableRecord).AppendEntity(pl)
-            tr.AddNewlyCreatedDBObject(pl, True)
-            tr.Commit()
-        End Using
-        Dim name As String = ""
-        Using d As New Dialogs(Function(f) Dialogs.Click(f, "OK"))
-            Assert.True(psm_acad_Global.ObjAcCmd.COMM_ADD_TRASSES_AXE(False, pl.Handle.ToString(), "В1", name, False))
-        End Using
-        ' the type as chosen in the property grid, the pipes as the profile editor leaves them
-        Dim trs As Trassa = psm_Vars.PrTrasses(0)
-        trs.TypeComm = "Водопровод"
-        trs.Trubs.Clear() ' the route's own pipes give way to the test's
-        Dim x As Double = 0
-        For Each len As Double In {50, 30}
-            Dim trb As New Communic(New piket(x, 0, New descrH(98), Nothing, New piket(x + len, 0, New descrH(98))), True, True)
-            trb.MyTrassa = trs
-            trb.Dia_project = 200
-            trs.Trubs.Add(trb)
-            x += len
-        Next
+        Dim frm As FrmMain = OpenPanelOnGround(h)
+        Dim trs As Trassa = NewRoute(h, "В1", "Водопровод", 0, 0, 30, 40, 30, 70)
+        AddPipes(trs, 98, 50, 30) ' the pipes as the profile editor leaves them
         trs.SaveLocal_MainData()
         trs.SaveLocal_Data_Segments()
 
-        frm.Cat_Solutions.PerformClick()
-        Using d As New Dialogs()
-            frm.dTree.SelectedNode = frm.dTree.Nodes.Find(pl.Handle.ToString(), True)(0)
-            Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
-        End Using
+        ChooseInTree(frm, trs.AXE.ID)
         Return frm
     End Function
 
@@ -136,16 +71,7 @@ Public Class OutputTests
         Try
             ' a new section of the project as the panel adds one, made two 219 mm pipes in 300 mm
             ' insulation, 600 mm apart, in a filled channel
-            Using d As New Dialogs(Function(f) Dialogs.Type(f, "ТС 2x219"))
-                frm.ToolAddSec.PerformClick()
-            End Using
-            Dim sec As psm_uni_Sec.psm_Universal_Sec = psm_Vars.psm_lib.Secs.FindByName("ТС 2x219")
-            sec.SecType = psm_constants.TP_KAN_ZP
-            sec.uTCount = "2"
-            For Each t As psm_uni_Sec.SecTruba In {sec.Truba1, sec.Truba2}
-                t.EDIT_DIAMETR = "219:300"
-                t.DIST_AXE.SetSize(400, 0, 600, 150)
-            Next
+            Dim sec As psm_uni_Sec.psm_Universal_Sec = AddHeatSection(frm)
             frm.Cat_Secs.PerformClick()
             frm.dTree.SelectedNode = frm.dTree.Nodes.Find("0", True)(0)
             Assert.Same(sec, psm_Vars.uActiveSec)

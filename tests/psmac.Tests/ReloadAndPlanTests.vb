@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports psm_ac.PanelCommands
-Imports psm_ac.psm_Cmd
 Imports obmevel
 
 ''' <summary>
@@ -11,17 +8,6 @@ Imports obmevel
 <Collection("psm_ac")>
 Public Class ReloadAndPlanTests
 
-    ''' <summary>The panel as APP_START opens it once a licence has passed, over the active drawing.</summary>
-    Private Shared Function StartPanel() As FrmMain
-        If psm_acad_Global.Fmain_ IsNot Nothing Then CType(psm_acad_Global.Fmain_, Form).Close()
-        Commander.APP_INIT()
-        psm_ac.acad_function_net.acadnet_Plan_SaveMainData(psm_constants.WORK_ONE)
-        psm_commads.FIRST_START(False, False)
-        Commander.LOAD_DB()
-        Commander.PSM_SHOW_MAIN(True, False, False)
-        Return CType(psm_acad_Global.Fmain_, FrmMain)
-    End Function
-
     ''' <summary>
     ''' A drawing file holding two project routes added the way the panel adds them: a water main
     ''' В1 on an axis of three points with two pipes (50 m and 30 m, axis at 98 m) and a sewer К1
@@ -29,52 +15,21 @@ Public Class ReloadAndPlanTests
     ''' section is a channel 2 m wide in plan.
     ''' </summary>
     Private Shared Function SavedDrawingWithRoutes(Optional ByVal heat As Boolean = False) As String
-        Dim h As New CadHost.Host(Path.GetDirectoryName(GetType(ReloadAndPlanTests).Assembly.Location))
-        h.Load("psm_ac")
-        Dim frm As FrmMain = StartPanel()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanel(h)
         psm_Vars.PrTrasses.Clear()
         For Each r In {New With {.Name = "В1", .Type = If(heat, "Теплосеть", "Водопровод"), .XY = {0.0, 0, 30, 40, 30, 70}, .Lens = {50.0, 30}},
                        New With {.Name = "К1", .Type = "Бытовая канализация", .XY = {40.0, 0, 40, 60}, .Lens = {60.0}}}
-            Dim pl As New Polyline
-            For i As Integer = 0 To r.XY.Length - 1 Step 2
-                pl.AddVertexAt(pl.NumberOfVertices, New Point2d(r.XY(i), r.XY(i + 1)), 0, 0, 0)
-            Next
-            Using tr As Transaction = h.Database.TransactionManager.StartTransaction()
-                CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(h.Database), OpenMode.ForWrite), BlockTableRecord).AppendEntity(pl)
-                tr.AddNewlyCreatedDBObject(pl, True)
-                tr.Commit()
-            End Using
-            Dim name As String = ""
-            Using d As New Dialogs(Function(f) Dialogs.Click(f, "OK"))
-                Assert.True(psm_acad_Global.ObjAcCmd.COMM_ADD_TRASSES_AXE(False, pl.Handle.ToString(), r.Name, name, False))
-            End Using
-            Dim trs As Trassa = CType(psm_Vars.PrTrasses, Trasses).Cast(Of Trassa)().Single(Function(t) t.AXE.ID = pl.Handle.ToString())
-            trs.TypeComm = r.Type
-            trs.Trubs.Clear()
-            Dim x As Double = 0
+            Dim trs As Trassa = NewRoute(h, r.Name, r.Type, r.XY)
+            AddPipes(trs, 98, r.Lens)
             For i As Integer = 0 To r.Lens.Length - 1
-                Dim len As Double = r.Lens(i)
-                Dim trb As New Communic(New piket(x, 0, New descrH(98), Nothing, New piket(x + len, 0, New descrH(98))), True, True)
-                trb.AXE.PlanSegment = psm_User.functions.MakeLine(New piket(r.XY(2 * i), r.XY(2 * i + 1)), New piket(r.XY(2 * i + 2), r.XY(2 * i + 3)))
-                trb.MyTrassa = trs
-                trb.Dia_project = 200
-                trs.Trubs.Add(trb)
-                x += len
+                trs.Trubs(i).AXE.PlanSegment = psm_User.functions.MakeLine(New piket(r.XY(2 * i), r.XY(2 * i + 1)), New piket(r.XY(2 * i + 2), r.XY(2 * i + 3)))
             Next
             trs.SaveLocal_MainData()
             trs.SaveLocal_Data_Segments()
             If heat AndAlso r.Name = "В1" Then
                 ' the section as the panel adds one, made the route's default as its section OK does
-                Using d As New Dialogs(Function(f) Dialogs.Type(f, "ТС 2x219"))
-                    frm.ToolAddSec.PerformClick()
-                End Using
-                Dim sec As psm_uni_Sec.psm_Universal_Sec = psm_Vars.psm_lib.Secs.FindByName("ТС 2x219")
-                sec.SecType = psm_constants.TP_KAN_ZP
-                sec.uTCount = "2"
-                For Each t As psm_uni_Sec.SecTruba In {sec.Truba1, sec.Truba2}
-                    t.EDIT_DIAMETR = "219:300"
-                    t.DIST_AXE.SetSize(400, 0, 600, 150)
-                Next
+                Dim sec As psm_uni_Sec.psm_Universal_Sec = AddHeatSection(frm)
                 trs.prdefSec = psm_User.functions.Usec_Copy(sec)
                 psm_acad_Global.ObjAcfNet.acadnet_Project_Xrec_DefaultSec_Rewrite(trs)
             End If
@@ -92,10 +47,7 @@ Public Class ReloadAndPlanTests
     ''' </summary>
     Private Shared Function Reopen(ByVal file As String, ByRef h As CadHost.Host, ByVal seen As List(Of String)) As FrmMain
         psm_Vars.PrTrasses.Clear()
-        h = New CadHost.Host(Path.GetDirectoryName(GetType(ReloadAndPlanTests).Assembly.Location))
-        h.Load("psm_ac")
-        h.Open(file)
-        Dim frm As FrmMain = StartPanel()
+        Dim frm As FrmMain = OpenPanel(h, file)
         Using d As New Dialogs()
             Dim till As DateTime = Now.AddSeconds(20)
             Do While frm.TmrAutoLoad.Enabled And Now < till
@@ -105,36 +57,16 @@ Public Class ReloadAndPlanTests
         End Using
         Assert.False(frm.TmrAutoLoad.Enabled)
 
-        psm_Vars.Treangles.Clear()
-        psm_Vars.mggtPiketsAll.Clear()
-        Dim c() As piket = {New piket(-10, -10, New descrH(100), Nothing, Nothing, Nothing, ""), New piket(60, -10, New descrH(100.5), Nothing, Nothing, Nothing, ""),
-                            New piket(60, 90, New descrH(101), Nothing, Nothing, Nothing, ""), New piket(-10, 90, New descrH(100.5), Nothing, Nothing, Nothing, "")}
-        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(1), c(2)))
-        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(2), c(3)))
-        For Each p As piket In c
-            psm_Vars.mggtPiketsAll.Add(p)
-        Next
-        psm_User.functions.INDEX_ADD_ALL_OBJECTS(False)
+        Ground()
         Return frm
     End Function
 
     ''' <summary>Chooses the route of this name in the panel's tree, which calculates its profile.</summary>
     Private Shared Function Choose(ByVal frm As FrmMain, ByVal name As String) As Trassa
         Dim trs As Trassa = CType(psm_Vars.PrTrasses, Trasses).Cast(Of Trassa)().Single(Function(t) t.SolutionName = name)
-        frm.Cat_Solutions.PerformClick()
-        Using d As New Dialogs()
-            frm.dTree.SelectedNode = frm.dTree.Nodes.Find(trs.AXE.ID, True)(0)
-            Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
-        End Using
+        ChooseInTree(frm, trs.AXE.ID)
         Assert.Equal(name, psm_Vars.ActiveTrassa.SolutionName)
         Return psm_Vars.ActiveTrassa
-    End Function
-
-    Private Shared Function Ents(ByVal db As Database, ByVal layer As String) As List(Of Entity)
-        Using tr As Transaction = db.TransactionManager.StartTransaction()
-            Dim btr As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead), BlockTableRecord)
-            Return btr.Cast(Of ObjectId)().Select(Function(id) CType(tr.GetObject(id, OpenMode.ForRead), Entity)).Where(Function(e) Not e.IsErased AndAlso e.Layer = layer).ToList()
-        End Using
     End Function
 
     <Fact>
@@ -211,9 +143,9 @@ Public Class ReloadAndPlanTests
             trs.SetVisColodec(True)
             trs.COLODS_DEFAULT_CALC(Nothing, Nothing)
             frm.Colodec_Constructor.PerformClick()
-            Dim p As System.Drawing.Point = CType(GetType(FrmMain).GetMethod("Picture_Sys_PiketToPoint", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(frm, {New piket(50 * trs.ms.x, 98, Nothing, Nothing, Nothing, Nothing, ""), False}), System.Drawing.Point)
+            Dim p As System.Drawing.Point = CType(Call_(frm, "Picture_Sys_PiketToPoint", New piket(50 * trs.ms.x, 98, Nothing, Nothing, Nothing, Nothing, ""), False), System.Drawing.Point)
             Using d As New Dialogs()
-                GetType(Control).GetMethod("OnMouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(frm.pBox, {New MouseEventArgs(MouseButtons.Right, 1, p.X, p.Y, 0)})
+                Mouse(frm.pBox, "MouseDown", MouseButtons.Right, p)
                 Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
             End Using
             Assert.Contains("Типовые решения", frm.pBox.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Select(Function(i) i.Text))

@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports psm_ac.PanelCommands
-Imports psm_ac.psm_Cmd
 Imports obmevel
 
 ''' <summary>
@@ -9,11 +6,6 @@ Imports obmevel
 ''' </summary>
 <Collection("psm_ac")>
 Public Class WellTableTests
-
-    ''' <summary>A control of the panel, by name.</summary>
-    Private Shared Function Ctl(Of T)(ByVal frm As FrmMain, ByVal name As String) As T
-        Return CType(GetType(FrmMain).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(frm), T)
-    End Function
 
     ''' <summary>A water route of pipes (length, diameter) from the plan point start along the plan points given.</summary>
     Private Shared Function Route(ByVal id As String, ByVal plan() As Double, ByVal pipes()() As Double) As Trassa
@@ -51,28 +43,9 @@ Public Class WellTableTests
     ''' </summary>
     <Fact>
     Public Sub WellTable_GridAndDrawingTable()
-        Dim h As New CadHost.Host(Path.GetDirectoryName(GetType(WellTableTests).Assembly.Location))
-        h.Load("psm_ac")
-        If psm_acad_Global.Fmain_ IsNot Nothing Then CType(psm_acad_Global.Fmain_, Form).Close()
-        Commander.APP_INIT()
-        psm_ac.acad_function_net.acadnet_Plan_SaveMainData(psm_constants.WORK_ONE)
-        psm_commads.FIRST_START(False, False)
-        Commander.LOAD_DB()
-        Commander.PSM_SHOW_MAIN(True, False, False)
-        Dim frm As FrmMain = CType(psm_acad_Global.Fmain_, FrmMain)
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelOnGround(h)
         Try
-            psm_Vars.Treangles.Clear()
-            psm_Vars.mggtPiketsAll.Clear()
-            psm_Vars.PrTrasses.Clear()
-            Dim c() As piket = {New piket(-10, -10, New descrH(100), Nothing, Nothing, Nothing, ""), New piket(60, -10, New descrH(100.5), Nothing, Nothing, Nothing, ""),
-                                New piket(60, 90, New descrH(101), Nothing, Nothing, Nothing, ""), New piket(-10, 90, New descrH(100.5), Nothing, Nothing, Nothing, "")}
-            psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(1), c(2)))
-            psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(2), c(3)))
-            For Each p As piket In c
-                psm_Vars.mggtPiketsAll.Add(p)
-            Next
-            psm_User.functions.INDEX_ADD_ALL_OBJECTS(False)
-
             Dim trs As Trassa = Route("1A", {0, 0, 30, 40, 30, 70}, {New Double() {50, 200}, New Double() {30, 160}})
             For Each trb As Communic In trs.Trubs
                 trb.LColVis = True
@@ -126,11 +99,7 @@ Public Class WellTableTests
                 Ctl(Of Button)(frm, "TabColActiveDWG").PerformClick()
                 Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
             End Using
-            Dim t As Table
-            Using tr As Transaction = h.Database.TransactionManager.StartTransaction()
-                Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(h.Database), OpenMode.ForRead), BlockTableRecord)
-                t = ms.Cast(Of ObjectId)().Select(Function(id) tr.GetObject(id, OpenMode.ForRead)).OfType(Of Table)().First()
-            End Using
+            Dim t As Table = Ents(h).OfType(Of Table)().First()
             Assert.Equal(New Point3d(1000, 2000, 0), t.Position)
             ' 14 fixed columns, the 5 grades, the 4 material columns; 5 header rows, 3 wells, totals
             Assert.Equal(23, t.Columns.Count)

@@ -6,82 +6,22 @@
 <Collection("panel")>
 Public Class PanelTests
 
-    Private Shared Function Call_(ByVal o As Object, ByVal name As String, ParamArray args() As Object) As Object
-        Return o.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(o, args)
-    End Function
-
-    Private Shared Sub Mouse(ByVal c As Control, ByVal what As String, ByVal b As MouseButtons, ByVal p As Point)
-        GetType(Control).GetMethod("On" & what, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New MouseEventArgs(b, 1, p.X, p.Y, 0)})
-    End Sub
-
-    ''' <summary>The handle of a new polyline of the drawing through the points (x0, y0, x1, y1 ...).</summary>
-    Private Shared Function AddPolyline(ByVal host As CadHost.Host, ParamArray xy() As Double) As String
-        Dim db = host.Database
-        Using tr = db.TransactionManager.StartTransaction()
-            Dim msp = CType(tr.GetObject(Autodesk.AutoCAD.DatabaseServices.SymbolUtilityServices.GetBlockModelSpaceId(db), Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite), Autodesk.AutoCAD.DatabaseServices.BlockTableRecord)
-            Dim pl As New Autodesk.AutoCAD.DatabaseServices.Polyline()
-            For i As Integer = 0 To xy.Length \ 2 - 1
-                pl.AddVertexAt(i, New Autodesk.AutoCAD.Geometry.Point2d(xy(2 * i), xy(2 * i + 1)), 0, 0, 0)
-            Next
-            msp.AppendEntity(pl)
-            tr.AddNewlyCreatedDBObject(pl, True)
-            tr.Commit()
-            Return pl.Handle.ToString()
-        End Using
-    End Function
-
     ''' <summary>
     ''' A water main of two pipes on a plan axis of three points (a polyline of the drawing) over
     ''' existing ground of two triangles, active in the panel with its profile calculated.
     ''' </summary>
     Private Shared Function OpenPanelWithRoute() As FrmMain
-        Dim host As New CadHost.Host(Path.GetDirectoryName(GetType(PanelTests).Assembly.Location))
-        host.Load("psm_ac")
-        ' APP_START's steps once a licence has passed; the drawing is marked as a stand-alone plan
-        ' as FrmFirstStart would mark it.
-        psm_ac.PanelCommands.Commander.APP_INIT()
-        psm_ac.acad_function_net.acadnet_Plan_SaveMainData(psm_constants.WORK_ONE)
-        Dim retZak As Boolean = False
-        psm_ac.psm_Cmd.psm_commads.FIRST_START(False, retZak)
-        psm_ac.PanelCommands.Commander.LOAD_DB()
-        psm_ac.PanelCommands.Commander.PSM_SHOW_MAIN(True, False, False)
-        Dim frm As FrmMain = CType(psm_acad_Global.Fmain_, FrmMain)
+        Dim host As CadHost.Host = NewHost("psm_ac")
+        Dim frm As FrmMain = StartPanel()
         Assert.NotNull(frm)
 
-        psm_Vars.Treangles.Clear()
-        psm_Vars.mggtPiketsAll.Clear()
         psm_Vars.PrTrasses.Clear()
-        Dim c() As piket = {New piket(-10, -10, New descrH(100), Nothing, Nothing, Nothing, ""), New piket(60, -10, New descrH(100.5), Nothing, Nothing, Nothing, ""),
-                            New piket(60, 90, New descrH(101), Nothing, Nothing, Nothing, ""), New piket(-10, 90, New descrH(100.5), Nothing, Nothing, Nothing, "")}
-        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(1), c(2)))
-        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(2), c(3)))
-        For Each p As piket In c
-            psm_Vars.mggtPiketsAll.Add(p)
-        Next
-        psm_Vars.mggtPiketsAll.Add(New piket(30, 40, New descrH(100.7), Nothing, Nothing, Nothing, ""))
-        psm_User.functions.INDEX_ADD_ALL_OBJECTS(False)
+        Ground(New piket(30, 40, New descrH(100.7), Nothing, Nothing, Nothing, ""))
 
-        Dim axe As New piket(0, 0, Nothing, Nothing, Nothing, Nothing, "", False)
-        axe.ID = AddPolyline(host, 0, 0, 30, 40, 30, 70)
-        axe.Add(New piket(30, 40))
-        axe.Add(New piket(30, 70))
-        Dim trs As New Trassa(0, 0, axe)
-        trs.TypeComm = "Водопровод"
-        trs.SolutionName = "В1"
-        trs.INDEX_PIK = ""
+        Dim trs As Trassa = WaterMain(AddPolyline(host, 0, 0, 30, 40, 30, 70))
         trs.Trubs.Clear() ' the route's own pipes give way to the test's
-        Dim x As Double = 0
-        For Each len As Double In {50, 30}
-            Dim trb As New Communic(New piket(x, 0, New descrH(98), Nothing, New piket(x + len, 0, New descrH(98))), True, True)
-            trb.MyTrassa = trs
-            trb.Dia_project = 200
-            trs.Trubs.Add(trb)
-            x += len
-        Next
-        psm_Vars.PrTrasses.Add(trs)
-        psm_Vars.ActiveTrassa = trs
-        psm_Vars.ActiveTrassaIndex = 0
-        frm.INTF_COMM_CALC_PROFIL(False, True)
+        AddPipes(trs, 98, 50, 30)
+        Activate(frm, trs)
         frm.planShow.Checked = True
         Call_(frm, "PlanVisible", True)
         Call_(frm, "Picture_Draw_Fit_All", False)

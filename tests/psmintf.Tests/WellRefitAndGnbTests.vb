@@ -6,14 +6,6 @@
 <Collection("panel")>
 Public Class WellRefitAndGnbTests
 
-    Private Shared Function Call_(ByVal o As Object, ByVal name As String, ParamArray args() As Object) As Object
-        Return o.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(o, args)
-    End Function
-
-    Private Shared Sub Mouse(ByVal c As Control, ByVal what As String, ByVal b As MouseButtons, ByVal p As Point)
-        GetType(Control).GetMethod("On" & what, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New MouseEventArgs(b, 1, p.X, p.Y, 0)})
-    End Sub
-
     Private Shared Sub Key(ByVal c As Control, ByVal what As String, ByVal k As Keys)
         GetType(Control).GetMethod("On" & what, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New KeyEventArgs(k)})
     End Sub
@@ -49,46 +41,14 @@ Public Class WellRefitAndGnbTests
         Assert.True(CBool(item.GetType().GetMethod("SetValue", {GetType(Object), GetType(String).MakeByRefType()}).Invoke(item, args)), CStr(args(1)))
     End Sub
 
-    ''' <summary>The handle of a new polyline of the drawing through the points (x0, y0, x1, y1 ...).</summary>
-    Private Shared Function AddPolyline(ByVal host As CadHost.Host, ParamArray xy() As Double) As String
-        Dim db = host.Database
-        Using tr = db.TransactionManager.StartTransaction()
-            Dim msp = CType(tr.GetObject(Autodesk.AutoCAD.DatabaseServices.SymbolUtilityServices.GetBlockModelSpaceId(db), Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite), Autodesk.AutoCAD.DatabaseServices.BlockTableRecord)
-            Dim pl As New Autodesk.AutoCAD.DatabaseServices.Polyline()
-            For i As Integer = 0 To xy.Length \ 2 - 1
-                pl.AddVertexAt(i, New Autodesk.AutoCAD.Geometry.Point2d(xy(2 * i), xy(2 * i + 1)), 0, 0, 0)
-            Next
-            msp.AppendEntity(pl)
-            tr.AddNewlyCreatedDBObject(pl, True)
-            tr.Commit()
-            Return pl.Handle.ToString()
-        End Using
-    End Function
-
     ''' <summary>
     ''' The panel opened behind the licence checks over existing ground of two triangles (100 to
     ''' 101 m); the plan axis of three points is added to the drawing and returned in axeId.
     ''' </summary>
     Private Shared Function OpenPanel(ByVal host As CadHost.Host, ByRef axeId As String) As FrmMain
-        psm_ac.PanelCommands.Commander.APP_INIT()
-        psm_ac.acad_function_net.acadnet_Plan_SaveMainData(psm_constants.WORK_ONE)
-        Dim retZak As Boolean = False
-        psm_ac.psm_Cmd.psm_commads.FIRST_START(False, retZak)
-        psm_ac.PanelCommands.Commander.LOAD_DB()
-        psm_ac.PanelCommands.Commander.PSM_SHOW_MAIN(True, False, False)
-        Dim frm As FrmMain = CType(psm_acad_Global.Fmain_, FrmMain)
-
-        psm_Vars.Treangles.Clear()
-        psm_Vars.mggtPiketsAll.Clear()
+        Dim frm As FrmMain = StartPanel()
         psm_Vars.PrTrasses.Clear()
-        Dim c() As piket = {New piket(-10, -10, New descrH(100), Nothing, Nothing, Nothing, ""), New piket(60, -10, New descrH(100.5), Nothing, Nothing, Nothing, ""),
-                            New piket(60, 90, New descrH(101), Nothing, Nothing, Nothing, ""), New piket(-10, 90, New descrH(100.5), Nothing, Nothing, Nothing, "")}
-        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(1), c(2)))
-        psm_Vars.Treangles.Add(New piket().CreateTreang(c(0), c(2), c(3)))
-        For Each p As piket In c
-            psm_Vars.mggtPiketsAll.Add(p)
-        Next
-        psm_User.functions.INDEX_ADD_ALL_OBJECTS(False)
+        Ground()
         axeId = AddPolyline(host, 0, 0, 30, 40, 30, 70)
         Return frm
     End Function
@@ -98,31 +58,13 @@ Public Class WellRefitAndGnbTests
     ''' calculation, active in the panel with its profile calculated.
     ''' </summary>
     Private Shared Function OpenPanelWithWells() As FrmMain
-        Dim host As New CadHost.Host(Path.GetDirectoryName(GetType(WellRefitAndGnbTests).Assembly.Location))
-        host.Load("psm_ac")
+        Dim host As CadHost.Host = NewHost("psm_ac")
         Dim axeId As String = Nothing
         Dim frm As FrmMain = OpenPanel(host, axeId)
-        Dim axe As New piket(0, 0, Nothing, Nothing, Nothing, Nothing, "", False)
-        axe.ID = axeId
-        axe.Add(New piket(30, 40))
-        axe.Add(New piket(30, 70))
-        Dim trs As New Trassa(0, 0, axe)
-        trs.TypeComm = "Водопровод"
-        trs.SolutionName = "В1"
-        trs.INDEX_PIK = ""
-        Dim x As Double = 0
-        For Each len As Double In {50, 30}
-            Dim trb As New Communic(New piket(x, 0, New descrH(98), Nothing, New piket(x + len, 0, New descrH(98))), True, True)
-            trb.MyTrassa = trs
-            trb.Dia_project = 200
-            trs.Trubs.Add(trb)
-            x += len
-        Next
+        Dim trs As Trassa = WaterMain(axeId)
+        AddPipes(trs, 98, 50, 30)
         trs.SetVisColodec(True)
-        psm_Vars.PrTrasses.Add(trs)
-        psm_Vars.ActiveTrassa = trs
-        psm_Vars.ActiveTrassaIndex = 0
-        frm.INTF_COMM_CALC_PROFIL(False, True)
+        Activate(frm, trs)
         trs.COLODS_DEFAULT_CALC(Nothing, Nothing)
         Return frm
     End Function
@@ -231,8 +173,7 @@ Public Class WellRefitAndGnbTests
     ''' </summary>
     <Fact>
     Public Sub GnbRoute_KeepsControlPointsAcrossSelections_ArrowKeyMovesPoint()
-        Dim host As New CadHost.Host(Path.GetDirectoryName(GetType(WellRefitAndGnbTests).Assembly.Location))
-        host.Load("psm_ac", "milania")
+        Dim host As CadHost.Host = NewHost("psm_ac", "milania")
         Dim axeId As String = Nothing
         Dim frm As FrmMain = OpenPanel(host, axeId)
         Dim seen As New List(Of String)
