@@ -8,6 +8,7 @@ using obmevel.psm_knl.psm_Global;
 using obmevel.psm_knl.psm_Kernel;
 using Point3d = Autodesk.AutoCAD.Geometry.Point3d;
 using Xunit;
+using static milania.Tests.HostSetup;
 
 namespace milania.Tests
 {
@@ -18,41 +19,6 @@ namespace milania.Tests
     [Collection("host")]
     public class CartogramFaceGeolTests
     {
-        static Host Start()
-        {
-            Host h = new Host();
-            h.Load("milania", "psm_ac");
-            return h;
-        }
-
-        static string Add(Host h, Entity e)
-        {
-            Database db = h.Database;
-            using (Transaction tr = db.TransactionManager.StartTransaction())
-            {
-                BlockTable bt = (BlockTable)tr.GetObject(db.BlockTableId, OpenMode.ForRead);
-                BlockTableRecord ms = (BlockTableRecord)tr.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForWrite);
-                ObjectId id = ms.AppendEntity(e);
-                tr.AddNewlyCreatedDBObject(e, true);
-                tr.Commit();
-                return id.Handle.ToString();
-            }
-        }
-
-        static List<Entity> Ents(Host h)
-        {
-            Database db = h.Database;
-            List<Entity> ents = new List<Entity>();
-            using (Transaction tr = db.TransactionManager.StartTransaction())
-            {
-                BlockTable bt = (BlockTable)tr.GetObject(db.BlockTableId, OpenMode.ForRead);
-                BlockTableRecord ms = (BlockTableRecord)tr.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForRead);
-                foreach (ObjectId id in ms) ents.Add((Entity)tr.GetObject(id, OpenMode.ForRead));
-                tr.Commit();
-            }
-            return ents;
-        }
-
         /// <summary>A loaded surface, as the panel keeps it: one triangle of height h over the whole site.</summary>
         static void Surface(arrPikets trgs, double h)
         {
@@ -67,9 +33,7 @@ namespace milania.Tests
         public void Cart_DrawsCellsClippedToContourWithLevelBlocks()
         {
             Host h = Start();
-            Polyline contour = new Polyline();
-            double[] xy = { 0, 0, 30, 0, 30, 25, 10, 35, 0, 25 };
-            for (int i = 0; i < xy.Length; i += 2) contour.AddVertexAt(i / 2, new Point2d(xy[i], xy[i + 1]), 0, 0, 0);
+            Polyline contour = Pl(0, 0, 30, 0, 30, 25, 10, 35, 0, 25);
             contour.Closed = true;
             string c = Add(h, contour);
             Surface((arrPikets)psm_Vars.Treangles, 100);
@@ -122,16 +86,6 @@ namespace milania.Tests
             Assert.Equal(new[] { 11, 21 }, faces.Select(f => f.ColorIndex).ToArray());
         }
 
-        static DBText Txt(string s, double x, double y, string layer)
-        {
-            DBText t = new DBText();
-            t.TextString = s;
-            t.Height = 0.5;
-            t.Position = new Point3d(x, y, 0);
-            t.Layer = layer;
-            return t;
-        }
-
         static MText MTxt(string s, double x, double y)
         {
             MText t = new MText();
@@ -164,9 +118,7 @@ namespace milania.Tests
                 Add(h, axis);
                 picks.Add(Add(h, Txt(heads[i], x, 0, "_PSM_LINE")));
                 picks.Add(Add(h, MTxt((i + 1).ToString(), x + 0.5, 2)));
-                Polyline outline = new Polyline();
-                double[] xy = { x - 2, -1, x + 2, -1, x + 2, -5, x - 2, -5 };
-                for (int k = 0; k < xy.Length; k += 2) outline.AddVertexAt(k / 2, new Point2d(xy[k], xy[k + 1]), 0, 0, 0);
+                Polyline outline = Pl(x - 2, -1, x + 2, -1, x + 2, -5, x - 2, -5);
                 outline.Closed = true;
                 Add(h, outline);
                 Hatch soil = new Hatch();

@@ -8,6 +8,7 @@ using obmevel.psm_knl.psm_Global;
 using obmevel.psm_knl.psm_Kernel;
 using Point3d = Autodesk.AutoCAD.Geometry.Point3d;
 using Xunit;
+using static milania.Tests.HostSetup;
 
 namespace milania.Tests
 {
@@ -24,66 +25,6 @@ namespace milania.Tests
     [Collection("host")]
     public class CommandTests
     {
-        static Host Start()
-        {
-            Host h = new Host();
-            h.Load("milania", "psm_ac");
-            return h;
-        }
-
-        static string Add(Host h, Entity e, string layer = "0")
-        {
-            Database db = h.Database;
-            using (Transaction tr = db.TransactionManager.StartTransaction())
-            {
-                LayerTable lt = (LayerTable)tr.GetObject(db.LayerTableId, OpenMode.ForWrite);
-                if (!lt.Has(layer))
-                {
-                    LayerTableRecord ltr = new LayerTableRecord();
-                    ltr.Name = layer;
-                    lt.Add(ltr);
-                    tr.AddNewlyCreatedDBObject(ltr, true);
-                }
-                BlockTable bt = (BlockTable)tr.GetObject(db.BlockTableId, OpenMode.ForRead);
-                BlockTableRecord ms = (BlockTableRecord)tr.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForWrite);
-                e.Layer = layer;
-                ObjectId id = ms.AppendEntity(e);
-                tr.AddNewlyCreatedDBObject(e, true);
-                tr.Commit();
-                return id.Handle.ToString();
-            }
-        }
-
-        static List<Entity> Ents(Host h)
-        {
-            Database db = h.Database;
-            List<Entity> ents = new List<Entity>();
-            using (Transaction tr = db.TransactionManager.StartTransaction())
-            {
-                BlockTable bt = (BlockTable)tr.GetObject(db.BlockTableId, OpenMode.ForRead);
-                BlockTableRecord ms = (BlockTableRecord)tr.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForRead);
-                foreach (ObjectId id in ms) ents.Add((Entity)tr.GetObject(id, OpenMode.ForRead));
-                tr.Commit();
-            }
-            return ents;
-        }
-
-        static Polyline Pl(params double[] xy)
-        {
-            Polyline pl = new Polyline();
-            for (int i = 0; i < xy.Length; i += 2) pl.AddVertexAt(i / 2, new Point2d(xy[i], xy[i + 1]), 0, 0, 0);
-            return pl;
-        }
-
-        static DBText Txt(string s, double x, double y)
-        {
-            DBText t = new DBText();
-            t.TextString = s;
-            t.Height = 0.5;
-            t.Position = new Point3d(x, y, 0);
-            return t;
-        }
-
         [Fact]
         public void TxtDif_RewritesWrongDepthLabel()
         {
