@@ -62,6 +62,7 @@ Public Class WellRefitAndGnbTests
         Dim axeId As String = Nothing
         Dim frm As FrmMain = OpenPanel(host, axeId)
         Dim trs As Trassa = WaterMain(axeId)
+        trs.Trubs.Clear()
         AddPipes(trs, 98, 50, 30)
         trs.SetVisColodec(True)
         Activate(frm, trs)
