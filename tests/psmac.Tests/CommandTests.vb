@@ -248,6 +248,19 @@ Public Class CommandTests
         Assert.Single(Ents(h).OfType(Of Line)()) ' the source line stays
     End Sub
 
+    ''' <summary>PSM_IB: the blocks of the resource drawing that the cartogram and the panel's leaders insert.</summary>
+    <Fact>
+    Public Sub Drawing_ImportBlocks_BringsTheResourceBlocks()
+        Dim h As CadHost.Host = Start()
+        Assert.True(h.Run("PSM_IB"))
+        Using tr As Transaction = h.Database.TransactionManager.StartTransaction()
+            Dim bt As BlockTable = CType(tr.GetObject(h.Database.BlockTableId, OpenMode.ForRead), BlockTable)
+            For Each name As String In {"psm_kartogramma_piket", "выноска", "выноска вода"}
+                Assert.True(bt.Has(name), name)
+            Next
+        End Using
+    End Sub
+
     ' ---- the late-bound API the panel calls -----------------------------------------------------
 
     <Fact>
