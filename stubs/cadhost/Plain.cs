@@ -169,7 +169,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             W();
             var other = otherRegion.Loops().Select((l, i) => (l, otherRegion.holes[i])).ToList();
             var clipped = operation == BooleanOperationType.BoolIntersect ? ClipConvex(otherRegion) : null;
-            if (clipped != null) { segs.Clear(); loopStarts.Clear(); holes.Clear(); if (clipped.Count > 2) AddLoop(clipped.Select((p, i) => new Seg(p, clipped[(i + 1) % clipped.Count], 0)).ToList(), false); }
+            if (clipped != null) { segs.Clear(); loopStarts.Clear(); holes.Clear(); if (clipped.Count > 2) AddLoop(clipped, false); }
             else if (operation == BooleanOperationType.BoolIntersect)
             {
                 if (otherRegion.Area < Area) { segs.Clear(); loopStarts.Clear(); holes.Clear(); foreach (var (l, h) in other) AddLoop(l, h); }
@@ -177,15 +177,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
             else foreach (var (l, h) in other) AddLoop(l, operation == BooleanOperationType.BoolSubtract ? !h : h);
             otherRegion.segs.Clear(); otherRegion.loopStarts.Clear(); otherRegion.holes.Clear();
         }
-        /// <summary>The corners of the overlap of two one-loop regions of straight edges, one of them convex: the other
+        /// <summary>The edges of the overlap of two one-loop regions of straight edges, one of them convex: the other
         /// loop cut by each edge of the convex one in turn. Null for regions of another kind.</summary>
-        List<Point3d> ClipConvex(Region other)
+        List<Seg> ClipConvex(Region other)
         {
             if (loopStarts.Count != 1 || other.loopStarts.Count != 1 || holes[0] || other.holes[0] || segs.Concat(other.segs).Any(s => s.IsArc)) return null;
-            var poly = segs.Select(s => s.A).ToList();
-            var clip = other.segs.Select(s => s.A).ToList();
-            if (!Convex(clip)) { if (!Convex(poly)) return null; var t = poly; poly = clip; clip = t; }
-            double turn = Math.Sign(clip.Select((p, i) => p.X * clip[(i + 1) % clip.Count].Y - clip[(i + 1) % clip.Count].X * p.Y).Sum());
+            var polySegs = segs;
+            var clipSegs = other.segs;
+            if (!Convex(clipSegs.Select(s => s.A).ToList())) { if (!Convex(polySegs.Select(s => s.A).ToList())) return null; (polySegs, clipSegs) = (clipSegs, polySegs); }
+            var poly = polySegs.Select(s => s.A).ToList();
+            var clip = clipSegs.Select(s => s.A).ToList();
+            double turn = Math.Sign(CurveMath.SignedArea(clipSegs));
             for (int e = 0; e < clip.Count && poly.Count > 0; e++)
             {
                 Point3d c1 = clip[e], c2 = clip[(e + 1) % clip.Count];
@@ -200,8 +202,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 }
                 poly = cut;
             }
+            var result = poly.Select((p, i) => new Seg(p, poly[(i + 1) % poly.Count], 0)).ToList();
             // regions that only touch share no area
-            return Math.Abs(poly.Select((p, i) => p.X * poly[(i + 1) % poly.Count].Y - poly[(i + 1) % poly.Count].X * p.Y).Sum()) < 1e-9 ? new List<Point3d>() : poly;
+            return Math.Abs(CurveMath.SignedArea(result)) * 2 < 1e-9 ? new List<Seg>() : result;
         }
         static bool Convex(List<Point3d> p)
         {
