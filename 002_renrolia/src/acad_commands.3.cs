@@ -18,6 +18,7 @@ namespace renrolia
     {
         public void COMM_CALC_TYPE(bool WithLabel, bool typeK1,bool isLook,bool vds2)
         {
+            us.Clear();
             List<Entity> gj = new List<Entity>();
             BlockReference brr = null;
             if (vds2)

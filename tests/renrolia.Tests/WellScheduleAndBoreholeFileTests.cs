@@ -72,14 +72,17 @@ namespace renrolia.Tests
         static string Pipe(int h, string a, string b) =>
             $"object {h} Autodesk.Civil.DatabaseServices.Pipe\n ownerId #8\n networkName \"К1\"\n startPoint ({a})\n endPoint ({b})\n innerDiameterOrWidth 0.3\n";
 
+        /// <summary>Three sewer wells of the network К1 on two pipes, the surface 40 over them and a text by the first.</summary>
+        static readonly string Sewer =
+            Well(20, "К-1", 0, 0, "#30") + Well(21, "К-2", 30, 0, "#30 #31") + Well(22, "К-3", 30, 40, "#31") +
+            Pipe(30, "0 0 98.5", "30 0 98.2") + Pipe(31, "30 0 98.2", "30 40 97.9") +
+            "object 40 Autodesk.Civil.DatabaseServices.TinSurface\n ownerId #8\n points [(0 0 101) (30 0 100.8) (30 40 100.5)]\n" +
+            "object 50 DBText\n ownerId #8\n position (1 1 0)\n textString \"К-1\"\n";
+
         [Fact]
         public void Sewer_schedule_lists_every_well_with_its_type_from_the_surface_at_the_well()
         {
-            var session = Start(
-                Well(20, "К-1", 0, 0, "#30") + Well(21, "К-2", 30, 0, "#30 #31") + Well(22, "К-3", 30, 40, "#31") +
-                Pipe(30, "0 0 98.5", "30 0 98.2") + Pipe(31, "30 0 98.2", "30 40 97.9") +
-                "object 40 Autodesk.Civil.DatabaseServices.TinSurface\n ownerId #8\n points [(0 0 101) (30 0 100.8) (30 40 100.5)]\n" +
-                "object 50 DBText\n ownerId #8\n position (1 1 0)\n textString \"К-1\"\n", out string dir, out var domain);
+            var session = Start(Sewer, out string dir, out var domain);
             try
             {
                 // no cover blocks: the sewer mode takes the depth from the surface at each well
@@ -90,6 +93,21 @@ namespace renrolia.Tests
                     Assert.Single(rows, r => r.StartsWith("К1\t" + well + "\t||\tВГ-15\t") && r.Split('\t')[40] == string.Format("{0:000.00}", ground));
                 string[] positions = File.ReadAllLines(Path.Combine(dir, "positions_test_01.txt"));
                 Assert.Equal(3, positions.Length);
+            }
+            finally { AppDomain.Unload(domain); }
+        }
+
+        [Fact]
+        public void Sewer_schedule_run_twice_in_one_drawing_gives_the_same_network_totals()
+        {
+            var session = Start(Sewer, out _, out var domain);
+            try
+            {
+                Assert.Null(session.Run("PSM_CIVIL_KAN_COL_TYPE", "40"));
+                string first = session.Clipboard();
+                Assert.Contains("К1\t\nиндивид.\t0\nКЛ-20\t0\nВГ-20\t3\nВД-8\t0\n", first);
+                Assert.Null(session.Run("PSM_CIVIL_KAN_COL_TYPE", "40"));
+                Assert.Equal(first, session.Clipboard());
             }
             finally { AppDomain.Unload(domain); }
         }
