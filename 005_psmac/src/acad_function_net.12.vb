@@ -53,7 +53,7 @@ Partial Public Class acad_function_net
                     ' application name.
                     Dim appName As String = IIf(c = 0, "ПР.СЕТЬ", "ПР.СЕТЬ2")
                     c += 1
-                    If Not acadnet_primitive_read_Xdata(H, rb, appName, Nothing) Then Return False
+                    If Not acadnet_primitive_read_Xdata(H, rb, appName, db) Then Return False
 
                     ' Items 1 to 10 are read without guards. A record shorter than 11 items
                     ' throws, and the whole load returns False.

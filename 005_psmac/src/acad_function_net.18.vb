@@ -287,7 +287,7 @@ Partial Public Class acad_function_net
 
         Dim colT As New Trasses(False)
 
-        Dim oFns = COMM_XREC_LOAD_ID_AXE(Nothing)
+        Dim oFns = COMM_XREC_LOAD_ID_AXE(Nothing, db)
         psm_Vars.CurrTypeObjLoad = "пр. сеть"
 
         If oFns Is Nothing Then Return colT
@@ -302,13 +302,13 @@ Partial Public Class acad_function_net
                 psm_Vars.prog_load.OutCurrent_(i, oFns.Count)
             End If
             Dim oH As String = oFns.Item(i)
-            Dim oEnt = acadnet_Primitive_GetByHandle(oH, Nothing, False)
+            Dim oEnt = If(db Is Nothing, acadnet_Primitive_GetByHandle(oH, Nothing, False), acadnet_Primitive_GetByHandle(oH, db))
 
             If oEnt IsNot Nothing Then
 
                 acadnet_Layers_setLock_ByName(oEnt.Layer, False)
                 Dim countColors = 0
-                Dim trass = acadnet_Primitive_Load_CoordPolyLine2D_FOR_TRASSA(oH, 0.01, countColors, False, False, msgErr, Nothing)
+                Dim trass = acadnet_Primitive_Load_CoordPolyLine2D_FOR_TRASSA(oH, 0.01, countColors, False, False, msgErr, db)
                 If trass Is Nothing Then
                     msgErr += vbCrLf
                     HasErr = True
@@ -316,7 +316,9 @@ Partial Public Class acad_function_net
 
                 Dim trsNET = New Trassa(0, 0, trass)
                 If trsNET IsNot Nothing AndAlso trsNET.AXE IsNot Nothing Then
-                    If acadnet_Trassa_GetXdata(trsNET, "", Nothing) Then
+                    ' SolutionName reads the axis layer from acad_Db (the active drawing when Nothing).
+                    trsNET.acad_Db = db
+                    If acadnet_Trassa_GetXdata(trsNET, "", db) Then
                         ' A network without a stored list index takes its position in colT.
                         If trsNET.ListIndex = -1 Then
                             trsNET.ListIndex = colT.Count
@@ -339,6 +341,8 @@ Partial Public Class acad_function_net
 
 
                         colT.Add(trsNET)
+                        ' A route of another drawing brings its pipes from that drawing.
+                        If db IsNot Nothing Then milania.dwg_loader.acadnet_Project_XRec_Load(trsNET, db)
 
                         If WithAddHistory Then
                             If acadnet_Project_XRec_Load(trsNET) Then

@@ -98,7 +98,7 @@ Public Class GoodInputTests
         ' the save dialog: the file name typed into its name box, then Save
         Dim save As Func(Of Form, Boolean) =
             Function(f)
-                Dim cb As ComboBox = f.Controls.OfType(Of ComboBox)().FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.Items.Count = 0)
+                Dim cb As ComboBox = f.Controls.OfType(Of ComboBox)().FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
                 If cb Is Nothing Then Return False
                 cb.Text = file
                 Return Dialogs.Click(f, "Save")

@@ -155,4 +155,31 @@ Public Class ReloadAndPlanTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AddSolutionsFromDwgFile_BringsInTheFilesRoutes_NotCopiesOfTheActiveDrawings()
+        Dim file As String = SavedDrawingWithRoutes()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelOnGround(h)
+        Try
+            NewRoute(h, "Т1", "Теплосеть", 0, 100, 50, 100) ' the active drawing's own route
+            ' "Добавить решения из DWG-файла": the file dialog opens on the saved drawing's name, Open pressed
+            Using d As New Dialogs(Function(f) Dialogs.Click(f, "Open"))
+                frm.DiaOpen.FileName = file
+                frm.mnuAdd_trassa_fromFileDWG.PerformClick()
+                Assert.True(d.Seen.Count = 1, String.Join(" // ", d.Seen))
+            End Using
+            Assert.Equal({"В1_из файла", "К1_из файла", "Т1"}, CType(psm_Vars.PrTrasses, Trasses).Cast(Of Trassa)().Select(Function(t) t.SolutionName).OrderBy(Function(n) n))
+            Assert.Equal("Профили проектируемых сетей[3]", frm.dTree.Nodes.Find("PR_TRS", True)(0).Text)
+            Dim trs As Trassa = Choose(frm, "В1_из файла")
+            Assert.Equal("Водопровод", trs.TypeComm)
+            Assert.Equal({0.0, 50.0}, trs.Trubs.Cast(Of Communic)().Select(Function(t) t.AXE.x))
+            Assert.All(trs.Trubs.Cast(Of Communic)(), Sub(t) Assert.Equal(200, t.Dia_project))
+            Assert.All(trs.Trubs.Cast(Of Communic)(), Sub(t) Assert.Equal(98, t.AXE.H1.H, 6))
+            Assert.Equal("Бытовая канализация", Choose(frm, "К1_из файла").TypeComm)
+        Finally
+            frm.Close()
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
 End Class

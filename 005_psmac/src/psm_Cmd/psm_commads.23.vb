@@ -76,10 +76,11 @@ Namespace psm_Cmd
 
         ''' <summary>
         ''' Handles of the project route axes, keys "0", "1", ... of the dictionary PSM_DIC_ID_AXE.
-        ''' Returns Nothing, also through retColl, when the drawing holds none.
+        ''' Returns Nothing, also through retColl, when the drawing (db, or the active one when db is
+        ''' Nothing) holds none.
         ''' </summary>
-        Public Shared Function COMM_XREC_LOAD_ID_AXE(ByRef retColl As Collection) As Collection
-            retColl = acad_Xrecord_LoadToCollection("PSM_DIC_ID_AXE")
+        Public Shared Function COMM_XREC_LOAD_ID_AXE(ByRef retColl As Collection, Optional ByVal db As Database = Nothing) As Collection
+            retColl = If(db Is Nothing, acad_Xrecord_LoadToCollection("PSM_DIC_ID_AXE"), acad_Xrecord_LoadToCollection("PSM_DIC_ID_AXE", db))
             If retColl.Count = 0 Then retColl = Nothing
             Return retColl
         End Function

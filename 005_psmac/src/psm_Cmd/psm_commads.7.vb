@@ -189,7 +189,7 @@ Namespace psm_Cmd
 
             Dim rTrss As Trasses = Nothing
             Try
-                rTrss = acad_Load_Trasses_FromPrimitive(False, False, Nothing)
+                rTrss = acad_Load_Trasses_FromPrimitive(False, False, acDd)
             Catch ex As Exception
                 Return Nothing
             End Try
