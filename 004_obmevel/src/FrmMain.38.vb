@@ -338,8 +338,8 @@ Partial Public Class FrmMain
 #Region "Выбор узла дерева"
     ''' <summary>
     ''' Узел дерева становится активным объектом панели: сеть (своя или чужая), сечение проекта
-    ''' или шаблон, шапка таблицы, элемент поверхности, участок имеющейся сети; для корневых узлов
-    ''' в свойствах показывается описание группы.
+    ''' или шаблон, шапка таблицы, элемент поверхности, участок имеющейся сети; узлы настроек
+    ''' показывают в свойствах свои настройки, остальные корневые узлы - описание группы.
     ''' </summary>
     Private Sub SelectNode(ByVal node As TreeNode, ByVal sender As Object)
         If node Is Nothing Then Exit Sub
@@ -350,6 +350,16 @@ Partial Public Class FrmMain
         If node.Name = "Данные основного штампа" Then
             ActiveSHT = psm_Vars.oSHT.Item(node.Index)
             PropObj.SelectedObject = ActiveSHT
+            Exit Sub
+        End If
+        ' The settings nodes (FrmMain.20.vb): "Общие" shows the program settings, a local node the
+        ' local settings set of its name.
+        If node.Name = psm_constants.TREE_KEY_SETTING Then
+            PropObj.SelectedObject = psm_Vars.psmSettings
+            Exit Sub
+        End If
+        If CStr(node.Tag) = psm_constants.NAME_GROUPE_SETT_LOCAL Then
+            PropObj.SelectedObject = psm_Vars.psmSettingsLocal.Find(Function(s) psm_constants.TREE_KEY_SETTING & s.NameSett = node.Name)
             Exit Sub
         End If
         If node.Parent Is Nothing Then

@@ -35,6 +35,28 @@ Module PanelSetup
         Return StartPanel()
     End Function
 
+    ''' <summary>
+    ''' The drawing file (a new drawing when none is given) opened in a new session and the panel
+    ''' started over it; its auto-load timer runs the load from the drawing, as it does once the
+    ''' panel is shown. Then existing ground of two triangles (100 to 101 m), as the other panel
+    ''' tests give it. The dialogs of the load go to seen.
+    ''' </summary>
+    Function OpenPanelLoaded(ByVal file As String, ByRef h As CadHost.Host, ByVal seen As List(Of String)) As obmevel.FrmMain
+        psm_Vars.PrTrasses.Clear()
+        Dim frm As obmevel.FrmMain = OpenPanel(h, file)
+        Using d As New Dialogs()
+            Dim till As DateTime = Now.AddSeconds(20)
+            Do While frm.TmrAutoLoad.Enabled And Now < till
+                Application.DoEvents()
+            Loop
+            seen.AddRange(d.Seen)
+        End Using
+        Assert.False(frm.TmrAutoLoad.Enabled)
+
+        Ground()
+        Return frm
+    End Function
+
     ''' <summary>The panel started in a new host over existing ground of two triangles, with no project routes.</summary>
     Function OpenPanelOnGround(ByRef h As CadHost.Host) As obmevel.FrmMain
         Dim frm As obmevel.FrmMain = OpenPanel(h)

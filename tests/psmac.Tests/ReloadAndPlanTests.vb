@@ -40,27 +40,6 @@ Public Class ReloadAndPlanTests
         Return file
     End Function
 
-    ''' <summary>
-    ''' The drawing opened in a new session and the panel started over it; its auto-load timer runs
-    ''' the load from the drawing. Then existing ground of two triangles (100 to 101 m), as the
-    ''' other panel tests give it.
-    ''' </summary>
-    Private Shared Function Reopen(ByVal file As String, ByRef h As CadHost.Host, ByVal seen As List(Of String)) As FrmMain
-        psm_Vars.PrTrasses.Clear()
-        Dim frm As FrmMain = OpenPanel(h, file)
-        Using d As New Dialogs()
-            Dim till As DateTime = Now.AddSeconds(20)
-            Do While frm.TmrAutoLoad.Enabled And Now < till
-                Application.DoEvents()
-            Loop
-            seen.AddRange(d.Seen)
-        End Using
-        Assert.False(frm.TmrAutoLoad.Enabled)
-
-        Ground()
-        Return frm
-    End Function
-
     ''' <summary>Chooses the route of this name in the panel's tree, which calculates its profile.</summary>
     Private Shared Function Choose(ByVal frm As FrmMain, ByVal name As String) As Trassa
         Dim trs As Trassa = CType(psm_Vars.PrTrasses, Trasses).Cast(Of Trassa)().Single(Function(t) t.SolutionName = name)
@@ -74,7 +53,7 @@ Public Class ReloadAndPlanTests
         Dim file As String = SavedDrawingWithRoutes()
         Dim h As CadHost.Host = Nothing
         Dim seen As New List(Of String)
-        Dim frm As FrmMain = Reopen(file, h, seen)
+        Dim frm As FrmMain = OpenPanelLoaded(file, h, seen)
         Try
             Assert.True(seen.Count = 0, String.Join(" // ", seen))
             Assert.Equal("Профили проектируемых сетей[2]", frm.dTree.Nodes.Find("PR_TRS", True)(0).Text)
@@ -100,7 +79,7 @@ Public Class ReloadAndPlanTests
         ' no heat network: nothing to outline, and no fill to send back
         Dim file As String = SavedDrawingWithRoutes()
         Dim h As CadHost.Host = Nothing
-        Dim frm As FrmMain = Reopen(file, h, New List(Of String))
+        Dim frm As FrmMain = OpenPanelLoaded(file, h, New List(Of String))
         Try
             frm.ToolOutPlan.PerformClick()
             Assert.Empty(Ents(h.Database, "_PSM_PLAN_KONTUR"))
@@ -111,7 +90,7 @@ Public Class ReloadAndPlanTests
         End Try
 
         file = SavedDrawingWithRoutes(True)
-        frm = Reopen(file, h, New List(Of String))
+        frm = OpenPanelLoaded(file, h, New List(Of String))
         Try
             For run As Integer = 1 To 2 ' a second output replaces the first
                 frm.ToolOutPlan.PerformClick()
@@ -135,7 +114,7 @@ Public Class ReloadAndPlanTests
     Public Sub WellConstructor_ShowsTypicalSolutions()
         Dim file As String = SavedDrawingWithRoutes()
         Dim h As CadHost.Host = Nothing
-        Dim frm As FrmMain = Reopen(file, h, New List(Of String))
+        Dim frm As FrmMain = OpenPanelLoaded(file, h, New List(Of String))
         Try
             ' the water main's wells shown and calculated, the constructor switched on, then a
             ' right click on the well between the two pipes

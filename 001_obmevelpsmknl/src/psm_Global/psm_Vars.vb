@@ -26,7 +26,7 @@ Namespace psm_Global
         Public PrevPiketTrassa As Trassa
         Public CurrPrTrsColor As Integer
         Public Fl_Remote_Trassa As Boolean
-        Public OLD_VAL_PUB_UPD As Boolean
+        Public OLD_VAL_PUB_UPD As String
         Public TRS_INFO As New List(Of Trsinfo)
         Public Buf_data_trasses As New List(Of BufferTrassa)
         Public izSpec_TroynikOtvPPU As New List(Of Troinik_otvetvlenie)
