@@ -67,12 +67,17 @@ Partial Public Class acad_function_net
             Return False
         End If
 
+        ' The project's list gets the reloaded route in place of the one it replaces, so the jobs
+        ' that walk the list (the well table) see the active route.
+        Dim inList As Integer = psm_Vars.PrTrasses.ToList.IndexOf(psm_Vars.ActiveTrassa)
+
         ' функция проверки и встаки новой полилинии в текущую станицу трассы - читаем координаты
         psm_Vars.ActiveTrassa = New Trassa(0, 0, acadnet_Primitive_Load_CoordPolyLine2D_FOR_TRASSA(id_pline, 0.01, t_min, False, psm_Vars.ActiveTrassa.VirtualAXE, "", Nothing))
 
         If psm_Vars.ActiveTrassa.AXE Is Nothing Then
             Return False
         End If
+        If inList <> -1 Then psm_Vars.PrTrasses(inList) = psm_Vars.ActiveTrassa
 
         ' читаем точку вставки профиля
         acadnet_primitive_Select("_PSM_VINOSKA", "INSERT", "", Nothing)

@@ -35,6 +35,19 @@ Public Class WellTableTests
     End Function
 
     ''' <summary>
+    ''' The tab's calculation, as ticking "ВД" runs it, giving no message; the rows of its grid
+    ''' (cell texts), the new-row placeholder left out.
+    ''' </summary>
+    Private Shared Function TickVD(ByVal frm As FrmMain) As List(Of String())
+        Using d As New Dialogs()
+            Ctl(Of CheckBox)(frm, "VD").Checked = True
+            Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
+        End Using
+        Return Ctl(Of DataGridView)(frm, "Tabl_Colodec").Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).
+            Select(Function(r) r.Cells.Cast(Of DataGridViewCell)().Select(Function(x) CStr(x.Value).Trim).ToArray).ToList
+    End Function
+
+    ''' <summary>
     ''' A water main of a 200 mm and a 160 mm pipe with wells at all three ends, each well built of
     ''' a bottom, a ring, a cover slab, a tray and a hatch, and a 110 mm branch from the middle
     ''' well. The tab's calculation fills the grid with the wells' values under its headers; the
@@ -67,14 +80,8 @@ Public Class WellTableTests
             Next
             psm_Vars.PrTrasses.Add(Route("2B", {30, 40, 60, 40}, {New Double() {30, 110}}))
 
-            ' the tab's calculation, as ticking "ВД" runs it
-            Using d As New Dialogs()
-                Ctl(Of CheckBox)(frm, "VD").Checked = True
-                Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
-            End Using
+            Dim grid As List(Of String()) = TickVD(frm)
             Dim g As DataGridView = Ctl(Of DataGridView)(frm, "Tabl_Colodec")
-            Dim grid As List(Of String()) = g.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).
-                Select(Function(r) r.Cells.Cast(Of DataGridViewCell)().Select(Function(x) CStr(x.Value).Trim).ToArray).ToList
             ' 7 columns of the designer, then one per grade: ПН-15, Лоток, КЦ-15-9, ПП15-1, Люк Т
             Assert.Equal(12, g.Columns.Count)
             Assert.Equal(4, grid.Count)
@@ -89,9 +96,7 @@ Public Class WellTableTests
             Assert.Equal({"3", "3", "3", "3", "3"}, grid(3).Skip(7))
             Assert.True(Ctl(Of Button)(frm, "TabColActiveDWG").Enabled)
 
-            ' "Таблицу в AutoCAD" on the tab, the table placed at the picked point. The tab is shown
-            ' only now: Mono's grid, once shown, gives its new-row placeholder no cells for columns
-            ' added later, and the calculation's summary loop reads that row.
+            ' "Таблицу в AutoCAD" on the tab, the table placed at the picked point
             Ctl(Of TabControl)(frm, "tabs").SelectedTab = Ctl(Of TabPage)(frm, "TabColodec")
             Dim answers As New Queue(Of String)({"1000,2000"})
             h.Input = Function() If(answers.Count > 0, answers.Dequeue(), Nothing)
@@ -121,6 +126,80 @@ Public Class WellTableTests
                               {"0", "200", "0"}(i), "-", "1", "1", "1", "1", "1", "-", "-", "-", "-"}, row)
             Next
             Assert.Equal({"3", "3", "3", "3", "3"}, Enumerable.Range(14, 5).Select(Function(j) t.Cells(8, j).TextString))
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The tab on a route the panel builds: В1 added from a polyline, typed "Водопровод" in the
+    ''' property grid, its pipes 300 mm; two wells inserted in plan and each given a bottom through
+    ''' the well constructor. With the tab shown, ticking "ВД" lists both wells with the group
+    ''' columns of their elements and the totals, and "Таблицу в AutoCAD" places those rows and
+    ''' totals in the drawing.
+    ''' </summary>
+    <Fact>
+    Public Sub WellTable_OfWellsInsertedAndBuiltInThePanel()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelLoaded(Nothing, h, New List(Of String))
+        Try
+            Dim axis As String = AddPolyline(h, 0, 0, 30, 40, 30, 70)
+            Dim answers As New Queue(Of String)({axis})
+            h.Input = Function() If(answers.Count > 0, answers.Dequeue(), Nothing)
+            Using d As New Dialogs(Function(f) Dialogs.Type(f, "В1"))
+                Ctl(Of ToolStripButton)(frm, "ToolStripButton24").PerformClick()
+            End Using
+            ChooseInTree(frm, axis)
+            Dim trs As Trassa = psm_Vars.ActiveTrassa
+            Assert.Equal("В1", trs.SolutionName)
+            ' the type as the property grid posts it, the diameter as the grid sets it
+            trs.TypeComm = "Водопровод"
+            frm.POST_DATA_TRASSA(trs, "TypeComm", False)
+            For Each trb As Communic In trs.Trubs
+                trb.Dia_project = 300
+            Next
+
+            ' "Вставить колодец (в плане)" at chainages 65 and 25; the message a plan insert may
+            ' show is answered
+            For Each p As String In {"30,55", "15,20"}
+                answers.Enqueue(p)
+                Using d As New Dialogs()
+                    Ctl(Of ToolStripButton)(frm, "InsPntPlan").PerformClick()
+                End Using
+            Next
+            ' a bottom ПД-15 given to each new well from the constructor's menu
+            frm.Colodec_Constructor.PerformClick()
+            For Each x As Double In {25.0, 65.0}
+                Dim pt As Drawing.Point = CType(Call_(frm, "Picture_Sys_PiketToPoint", New piket(x * psm_Vars.ActiveTrassa.ms.x, 99, Nothing, Nothing, Nothing, Nothing, ""), False), Drawing.Point)
+                Using d As New Dialogs()
+                    Mouse(frm.pBox, "MouseDown", MouseButtons.Right, pt)
+                    Dim dno As ToolStripMenuItem = frm.pBox.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Text = "Днище")
+                    dno.DropDownItems.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Text = "ПД-15").PerformClick()
+                    Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
+                End Using
+            Next
+
+            Ctl(Of TabControl)(frm, "tabs").SelectedTab = Ctl(Of TabPage)(frm, "TabColodec")
+            Dim grid As List(Of String()) = TickVD(frm)
+            Dim g As DataGridView = Ctl(Of DataGridView)(frm, "Tabl_Colodec")
+            ' the two wells, between pipes of 300 mm, then the totals of the group columns
+            Assert.Equal(3, grid.Count)
+            Assert.Equal("ПД-15", g.Columns(7).HeaderText)
+            Assert.All(grid.Take(2), Sub(r) Assert.Equal({"300/300", "1"}, {r(1), r(7)}))
+            Assert.All(grid(2).Take(7), Sub(x) Assert.Equal("", x))
+            Dim totals() As String = Enumerable.Range(7, g.Columns.Count - 7).Select(Function(j) (Val(grid(0)(j)) + Val(grid(1)(j))).ToString).ToArray
+            Assert.Equal(totals, grid(2).Skip(7))
+
+            answers.Enqueue("1000,2000")
+            Using d As New Dialogs()
+                Ctl(Of Button)(frm, "TabColActiveDWG").PerformClick()
+                Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
+            End Using
+            Dim t As Table = Ents(h).OfType(Of Table)().Single(Function(x) x.Position = New Point3d(1000, 2000, 0))
+            ' 5 header rows, the two wells, the totals under the grades (from the 15th column)
+            Assert.Equal(8, t.Rows.Count)
+            Assert.Equal({grid(0)(0), grid(1)(0)}, {t.Cells(5, 0).TextString, t.Cells(6, 0).TextString})
+            Assert.Equal(totals, Enumerable.Range(14, totals.Length).Select(Function(j) t.Cells(7, j).TextString))
         Finally
             frm.Close()
         End Try
