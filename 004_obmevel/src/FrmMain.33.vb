@@ -159,10 +159,9 @@ ResetMoveFlags:
             If psm_acad_Global.ObjAcCmd.COMM_PLAN_AXE_INSERT_PNT(index + 1, Pplan, trs) Then
                 '
                 trs.UpdateDataComms()
-                If withRefreshProfil Then Call COMM_REFRESH_PROFIL(False)
                 ' The new vertex between index and index + 1 gets no manholes unless the "with
                 ' manhole" button was used. The outer ends get their original left and right flags
-                ' back.
+                ' back. They are saved before the refresh, which reads the pipes back.
                 If insertWithCol = False Then
                     psm_Vars.ActiveTrassa.Trubs(index).RColVis = False
                     psm_Vars.ActiveTrassa.Trubs(index + 1).LColVis = False
@@ -170,6 +169,7 @@ ResetMoveFlags:
                 psm_Vars.ActiveTrassa.Trubs(index).LColVis = LColViss
                 psm_Vars.ActiveTrassa.Trubs(index + 1).RColVis = RColViss
                 trs.SaveLocal_Data_Segments(False, False)
+                If withRefreshProfil Then Call COMM_REFRESH_PROFIL(False)
             End If
         Else
             Call psm_Msg_Box("Вставка точки отменена, т.к. участок профиля не соответствует участку сети в плане." & vbNewLine & _

@@ -17,9 +17,10 @@ Public Class NewRouteTests
 
     ''' <summary>
     ''' The panel with the route added from the polyline (0,0)-(30,40)-(30,70) (a second polyline
-    ''' lies beside it) and chosen in the tree; prompts are answered from answers.
+    ''' lies beside it) and chosen in the tree, then of the type when one is given, as the property
+    ''' grid sets it; prompts are answered from answers.
     ''' </summary>
-    Private Shared Function OpenPanelWithNewRoute(ByRef h As CadHost.Host, ByRef axis As String, ByVal answers As Queue(Of String)) As FrmMain
+    Private Shared Function OpenPanelWithNewRoute(ByRef h As CadHost.Host, ByRef axis As String, ByVal answers As Queue(Of String), Optional ByVal type As String = Nothing) As FrmMain
         Dim frm As FrmMain = OpenPanelOnGround(h)
         axis = AddPolyline(h, 0, 0, 30, 40, 30, 70)
         AddPolyline(h, 0, 10, 50, 10)
@@ -31,6 +32,10 @@ Public Class NewRouteTests
             Assert.True(d.Seen.Count = 1 AndAlso d.Seen(0).StartsWith("Frm_Add_Trs"), String.Join(" // ", d.Seen))
         End Using
         ChooseInTree(frm, axis)
+        If type IsNot Nothing Then
+            psm_Vars.ActiveTrassa.TypeComm = type
+            frm.POST_DATA_TRASSA(psm_Vars.ActiveTrassa, "TypeComm", False)
+        End If
         Return frm
     End Function
 
@@ -157,6 +162,60 @@ Public Class NewRouteTests
             Assert.Equal(x * 0.6, v.X, 6)
             Assert.Equal(x * 0.8, v.Y, 6)
             Assert.False(trbs(0).RColVis Or trbs(1).LColVis)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' On a typed water main and gravity sewer: a well inserted in the plan and a point without a
+    ''' well inserted from the profile give no message and keep the pipe levels, the new well gets
+    ''' its data and can be dragged at once, moving both pipe ends at it.
+    ''' </summary>
+    <Theory>
+    <InlineData("Водопровод")>
+    <InlineData("Бытовая канализация")>
+    Public Sub WellInserts_OnATypedRoute_KeepLevels_NewWellDrags(ByVal type As String)
+        Dim h As CadHost.Host = Nothing, axis As String = Nothing
+        Dim answers As New Queue(Of String)
+        Dim frm As FrmMain = OpenPanelWithNewRoute(h, axis, answers, type)
+        Try
+            Dim trs As Trassa = psm_Vars.ActiveTrassa
+            For Each trb As Communic In trs.Trubs
+                trb.Dia_project = 200
+            Next
+            trs.SaveLocal_Data_Segments()
+            Dim h0 As Double = trs.Trubs(0).AXE.H1.H, h50 As Double = trs.Trubs(0).AXE.base.H1.H, h80 As Double = trs.Trubs(1).AXE.base.H1.H
+
+            answers.Enqueue("30,55")
+            Using d As New Dialogs()
+                Ctl(Of ToolStripButton)(frm, "InsPntPlan").PerformClick()
+                Call_(frm, "Picture_Draw_Fit_All", False)
+                Ctl(Of ToolStripButton)(frm, "TbInPnt_withoutColod").PerformClick()
+                Dim q As Point = CType(Call_(frm, "Picture_Sys_PiketToPoint", New piket(20, 99, Nothing, Nothing, Nothing, Nothing, ""), True), Point)
+                Mouse(frm.pBox, "MouseDown", MouseButtons.Left, q)
+                Mouse(frm.pBox, "MouseUp", MouseButtons.Left, q)
+                Ctl(Of ToolStripButton)(frm, "TbInPnt_withoutColod").PerformClick()
+                Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
+            End Using
+            Dim trbs As Communics = psm_Vars.ActiveTrassa.Trubs
+            Assert.Equal({50.0, 65.0, 80.0}, {trbs(2).AXE.x, trbs(3).AXE.x, trbs(3).AXE.base.x})
+            Assert.Equal({h0, h50, (h50 + h80) / 2, h80}, {trbs(0).AXE.H1.H, trbs(2).AXE.H1.H, trbs(3).AXE.H1.H, trbs(3).AXE.base.H1.H})
+            Assert.Equal(trbs(0).AXE.base.H1.H, trbs(1).AXE.H1.H, 9)
+            Assert.False(trbs(0).RColVis Or trbs(1).LColVis)
+            Assert.True(trbs(2).RColVis And trbs(3).LColVis)
+            Assert.NotNull(trbs(3).dtColLeft)
+
+            ' the well at 65 dragged down at once, zoomed as a window zoom does
+            Call_(frm, "Picture_Sys_FitAll", psm_User.functions.MakeLine(New piket(59, 96), New piket(71, 101)))
+            Dim p As Point = CType(Call_(frm, "Picture_Sys_PiketToPoint", New piket(64.8, trbs(2).AXE.base.H1.H + 0.05, Nothing, Nothing, Nothing, Nothing, ""), False), Point)
+            Mouse(frm.pBox, "MouseDown", MouseButtons.Left, p)
+            Mouse(frm.pBox, "MouseMove", MouseButtons.Left, New Point(p.X, p.Y + 40))
+            Mouse(frm.pBox, "MouseUp", MouseButtons.Left, New Point(p.X, p.Y + 40))
+            trbs = psm_Vars.ActiveTrassa.Trubs
+            Assert.True(trbs(2).AXE.base.H1.H < (h50 + h80) / 2 - 1)
+            Assert.Equal(trbs(2).AXE.base.H1.H, trbs(3).AXE.H1.H, 9)
+            Assert.Equal(h80, trbs(3).AXE.base.H1.H, 9)
         Finally
             frm.Close()
         End Try

@@ -295,8 +295,9 @@ Namespace psm_Cmd
         ''' splits the pipe index - 1 at the new vertex: the pipe keeps its part up to the vertex, a
         ''' copy of it (as the drawing's records keep it) takes the rest, both at the height of the
         ''' pipe line there; the vertex gets its wells on both sides (INSERT_PLAN_PNT hides them
-        ''' for an insert without a well). The pipes are saved to the drawing, from which the profile
-        ''' refresh reads them back.
+        ''' for an insert without a well). The pipes, tied to the route, are saved to the drawing:
+        ''' the save's well calculation gives the wells their data, and the profile refresh reads
+        ''' the pipes back.
         ''' </summary>
         Public Shared Function COMM_PLAN_AXE_INSERT_PNT(ByVal index As Integer, ByVal Pplan As piket, ByVal trs As Trassa) As Boolean
             Dim db As Database = acadnet_document_GetDatabase()
@@ -329,6 +330,7 @@ Namespace psm_Cmd
             trb.dtColRight = Nothing : trb.RV_Trb = Nothing : trb.RColVis = True
             nw.dtColLeft = Nothing : nw.LV_Trb = Nothing : nw.LColVis = True
             trs.Trubs.Insert(index, nw)
+            trs.UpdateDataComms()
             acadnet_Project_XRec_Save(trs, False, False)
             Return True
         End Function
