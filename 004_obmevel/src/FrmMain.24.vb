@@ -244,7 +244,8 @@ Partial Public Class FrmMain
 
                 SecNames.Items.Add(U.Name)
                 Try
-                    Tnode = Tnod.Nodes.Add(U.Name, U.Name, "sec.bmp", "sec.bmp")
+                    ' Keyed by the position in lib.Secs, as COMM_RELOAD_SEC_TREE keys the tree.
+                    Tnode = Tnod.Nodes.Add(CType([lib].Secs, IList).IndexOf(U).ToString, U.Name, "sec.bmp", "sec.bmp")
                     psm_User.functions.SetNodeImage(Tnode, "sec.bmp")
                 Catch ex As Exception
                 End Try

@@ -374,6 +374,8 @@ Partial Public Class FrmMain
                 psm_Vars.ActiveSecIndex = CInt(node.Name)
                 psm_Vars.uActiveSec = [lib].Secs(psm_Vars.ActiveSecIndex)
                 PropObj.SelectedObject = psm_Vars.uActiveSec
+                ' While a section is being chosen for the pipes or the route, OK takes this one.
+                SecOK.Enabled = psm_Vars.callSelectSecForTruba
                 tabImage.Text = "Сечение: " & psm_Vars.uActiveSec.Name & "  "
                 Picture_Draw_Fit_All(isRemote)
             Case "SHAPKY_KEY"
@@ -405,7 +407,8 @@ Partial Public Class FrmMain
     ''' <summary>
     ''' Левая кнопка: полоса оси слева - перенос условного горизонта, выноска перехода, выбор
     ''' участков (FL_USER_SELECT) или захват трубы/колодца для изменения отметок. Правая кнопка:
-    ''' контекстное меню диаметров, плит сечения или элементов колодца. Средняя - сдвиг чертежа.
+    ''' контекстное меню диаметров, плит сечения, элементов колодца или участка (psm_sel_sec, для
+    ''' участка под курсором или выбранных в FL_USER_SELECT). Средняя - сдвиг чертежа.
     ''' </summary>
     Private Sub pBox_MouseDown(sender As Object, e As MouseEventArgs) Handles pBox.MouseDown
         PntMouse = e.Location
@@ -430,6 +433,7 @@ Partial Public Class FrmMain
             ElseIf psm_Vars.ActiveTrassaIndex > -1 Then
                 Flag_find_colodec = Find_Colodec(realPnt)
                 If Flag_find_colodec <> 0 Then InitMenuElementsColodec(psm_Vars.ActiveTrassa.TypeComm)
+                If Flag_find_colodec = 0 AndAlso (FL_USER_SELECT OrElse Project_Analize_IntervalTrubs(e.X)) Then pBox.ContextMenuStrip = psm_sel_sec
             End If
             Exit Sub
         End If

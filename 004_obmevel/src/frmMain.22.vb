@@ -386,7 +386,7 @@ Partial Public Class FrmMain
         If prms Is Nothing Then Exit Sub
 
         Dim d As Integer = prms(0).Trim()
-        Dim sw As Integer = 0 : If prms.Length > 1 Then sw = prms(1)
+        Dim sw As String = "0" : If prms.Length > 1 Then sw = prms(1)
         If Not IsNumeric(d) Then Exit Sub
         If (Not psm_Vars.trbEdit.prFut Is Nothing And FL_FUT) Then
             psm_Vars.trbEdit.prFut.DF = str_diametr

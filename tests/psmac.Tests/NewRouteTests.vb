@@ -5,8 +5,8 @@ Imports obmevel
 ''' A route added in the main panel from a polyline of the drawing, as a new user adds one: the
 ''' panel opened behind the licence checks (APP_INIT, FIRST_START, LOAD_DB, PSM_SHOW_MAIN) over a
 ''' drawing with two polylines and existing ground of two triangles, "Добавить ось проектируемой
-''' сети" answered with the first polyline, the route chosen in the tree; then its profile jobs and
-''' the well inserts from the plan and from the profile.
+''' сети" answered with the first polyline, the route chosen in the tree; then its profile jobs,
+''' the well inserts from the plan and from the profile and the pipe menu.
 ''' </summary>
 <Collection("psm_ac")>
 Public Class NewRouteTests
@@ -37,6 +37,16 @@ Public Class NewRouteTests
             frm.POST_DATA_TRASSA(psm_Vars.ActiveTrassa, "TypeComm", False)
         End If
         Return frm
+    End Function
+
+    ''' <summary>The pipe menu opened by a right click on the whole profile at chainage x, on the level y.</summary>
+    Private Shared Function PipeMenu(ByVal frm As FrmMain, ByVal x As Double, ByVal y As Double) As ToolStripDropDown
+        Call_(frm, "Picture_Draw_Fit_All", False)
+        Dim p As Point = CType(Call_(frm, "Picture_Sys_PiketToPoint", New piket(x, y, Nothing, Nothing, Nothing, Nothing, ""), True), Point)
+        Mouse(frm.pBox, "MouseDown", MouseButtons.Right, p)
+        Assert.Same(frm.psm_sel_sec, frm.pBox.ContextMenuStrip)
+        frm.psm_sel_sec.Show(frm.pBox, p)
+        Return frm.psm_sel_sec
     End Function
 
     <Fact>
@@ -216,6 +226,58 @@ Public Class NewRouteTests
             Assert.True(trbs(2).AXE.base.H1.H < (h50 + h80) / 2 - 1)
             Assert.Equal(trbs(2).AXE.base.H1.H, trbs(3).AXE.H1.H, 9)
             Assert.Equal(h80, trbs(3).AXE.base.H1.H, 9)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A right click on a pipe of a typed heat network opens the pipe menu: "Диаметр трубы" sets
+    ''' the pipe's diameter from the catalogue the network type uses, and "Указать общее сечение
+    ''' всей сети", the channel section chosen and confirmed, gives the route its section, so that
+    ''' its POS shows the section and total volumes and the plan output outlines it.
+    ''' </summary>
+    <Fact>
+    Public Sub PipeMenu_OnARightClick_SetsDiameterAndNetworkSection()
+        Dim h As CadHost.Host = Nothing, axis As String = Nothing
+        Dim frm As FrmMain = OpenPanelWithNewRoute(h, axis, New Queue(Of String), "Теплосеть")
+        Try
+            ' the pipe catalogues as the database editor saves them, one of them used by heat networks
+            psm_Vars.GlobalDB_.UsedMaterials = New List(Of UsedMaterials) From {New UsedMaterials(New List(Of String) From {"Ст.тр.(ГОСТ 10704-91)"}, "Теплосеть")}
+            psm_Vars.GlobalDB_.TrbCatalogs = New Sec_Clsses.TrubCtalogs(psm_Vars.GlobalDB_)
+            Dim menu As ToolStripDropDown = PipeMenu(frm, 60, 99)
+            Dim cat As ToolStripMenuItem = CType(CType(menu.Items("MENU_SET_DIA"), ToolStripMenuItem).DropDownItems(0), ToolStripMenuItem)
+            Assert.Equal("Ст.тр.(ГОСТ 10704-91)", cat.Text)
+            cat.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "219х?").PerformClick()
+            menu.Close()
+            Assert.Equal({0, 219}, psm_Vars.ActiveTrassa.Trubs.Cast(Of Communic)().Select(Function(t) t.Dia_project))
+            Assert.Equal("Ст.тр.(ГОСТ 10704-91)", psm_Vars.ActiveTrassa.Trubs(1).Mater)
+
+            Dim sec As psm_uni_Sec.psm_Universal_Sec = AddHeatSection(frm)
+            menu = PipeMenu(frm, 20, 99)
+            menu.Items("SEL_SEC_DEFAULT").PerformClick()
+            menu.Close()
+            ' the channel sections listed, the first one chosen
+            Ctl(Of ToolStripButton)(frm, "sec_kan").PerformClick()
+            Assert.Same(sec, psm_Vars.uActiveSec)
+            Assert.True(frm.SecOK.Enabled)
+            frm.SecOK.PerformClick()
+            Dim trs As Trassa = psm_Vars.ActiveTrassa
+            Assert.Equal("ТС 2x219", trs.prdefSec.Name)
+
+            Using d As New Dialogs(Function(f) Dialogs.Click(f, "OK"))
+                frm.pos_show_butt.PerformClick()
+            End Using
+            Dim zones As ListBox = Ctl(Of ListBox)(frm, "POS_Zones")
+            zones.SelectedIndex = 0
+            Dim shown As VMS = CType(frm.POS_Props.SelectedObject, VMS)
+            Assert.True(shown.V_LOC.V_VG > 0)
+            Assert.Equal(trs.pos_uch.Sum(Function(u) u._pos_v._V_VG), shown.V_ALL._V_VG, 6)
+
+            frm.ToolOutPlan.PerformClick()
+            Dim kontur As Polyline = Assert.IsType(Of Polyline)(Assert.Single(Ents(h.Database, "_PSM_PLAN_KONTUR")))
+            Assert.Equal(New Point2d(-0.8, 0.6), kontur.GetPoint2dAt(0))
+            Assert.Equal(New Point2d(31, 70), kontur.GetPoint2dAt(3))
         Finally
             frm.Close()
         End Try
