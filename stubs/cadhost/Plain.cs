@@ -178,7 +178,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             otherRegion.segs.Clear(); otherRegion.loopStarts.Clear(); otherRegion.holes.Clear();
         }
         /// <summary>The edges of the overlap of two one-loop regions of straight edges, one of them convex: the other
-        /// loop cut by each edge of the convex one in turn. Null for regions of another kind.</summary>
+        /// loop cut by each edge of the convex one in turn, each corner kept once. Null for regions of another kind.</summary>
         List<Seg> ClipConvex(Region other)
         {
             if (loopStarts.Count != 1 || other.loopStarts.Count != 1 || holes[0] || other.holes[0] || segs.Concat(other.segs).Any(s => s.IsArc)) return null;
@@ -202,6 +202,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 }
                 poly = cut;
             }
+            poly = poly.Where((p, i) => p.DistanceTo(poly[(i + 1) % poly.Count]) > 1e-6).ToList();
             var result = poly.Select((p, i) => new Seg(p, poly[(i + 1) % poly.Count], 0)).ToList();
             // regions that only touch share no area
             return Math.Abs(CurveMath.SignedArea(result)) * 2 < 1e-9 ? new List<Seg>() : result;

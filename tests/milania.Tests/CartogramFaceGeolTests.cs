@@ -19,13 +19,14 @@ namespace milania.Tests
     [Collection("host")]
     public class CartogramFaceGeolTests
     {
-        /// <summary>A loaded surface, as the panel keeps it: one triangle of height h over the whole site.</summary>
-        static void Surface(arrPikets trgs, double h)
+        /// <summary>A loaded surface, as the panel keeps it: one triangle over the whole site, of height h at x = 0
+        /// changing by dh a metre eastward.</summary>
+        static void Surface(arrPikets trgs, double h, double dh = 0)
         {
             trgs.Clear();
-            piket trg = new piket(-100, -100, new descrH(h, ""));
-            trg.Add(new piket(200, -100, new descrH(h, "")));
-            trg.Add(new piket(-100, 200, new descrH(h, "")));
+            piket trg = new piket(-100, -100, new descrH(h - 100 * dh, ""));
+            trg.Add(new piket(200, -100, new descrH(h + 200 * dh, "")));
+            trg.Add(new piket(-100, 200, new descrH(h - 100 * dh, "")));
             trgs.Add(trg);
         }
 
@@ -64,6 +65,33 @@ namespace milania.Tests
             }
             Assert.Contains(ents.OfType<DBText>(), t => t.TextString == "200");
             Assert.Single(ents.OfType<Table>());
+        }
+
+        /// <summary>
+        /// An L of three 20 m cells on ground at 100 m, planned at 99 m at x = 0 falling 1 m per 20 m eastward, so
+        /// cut is 1, 2 and 3 m at x = 0, 20 and 40. A cell's volume is the mean cut of its corners times its area:
+        /// (1+1+2+2)/4*400 = 600 for the two western cells, (2+2+3+3)/4*400 = 1000 for the cell at the inner corner.
+        /// </summary>
+        [Fact]
+        public void Pzm_LShapedContour_EachCellAveragesItsCornersOnce()
+        {
+            Host h = Start();
+            Polyline contour = Pl(0, 0, 40, 0, 40, 20, 20, 20, 20, 40, 0, 40);
+            contour.Closed = true;
+            string c = Add(h, contour);
+            Surface((arrPikets)psm_Vars.Treangles, 100);
+            Surface((arrPikets)psm_Vars.RedTreangles, 99, -0.05);
+            try
+            {
+                Assert.True(h.Run("PSM_PZM", c, "0,0", "0,10"));
+            }
+            finally
+            {
+                ((arrPikets)psm_Vars.Treangles).Clear();
+                ((arrPikets)psm_Vars.RedTreangles).Clear();
+            }
+            List<string> volumes = Ents(h).OfType<DBText>().Select(t => t.TextString).Where(t => t.StartsWith("-")).ToList();
+            Assert.Equal(new[] { "-600", "-600", "-1000" }, volumes);
         }
 
         [Fact]
