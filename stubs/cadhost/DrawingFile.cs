@@ -10,9 +10,9 @@
 // Reading starts from a new drawing's standard objects (block table 1, layer table 2, ..., model space 8);
 // objects of the file replace those of the same handle, and an entity or record whose ownerId names a block
 // or table that does not list it is appended there, so a hand-written file may hold just its entities.
-// Values: ~ (null), "text" (with \\ \" \n \r \t escapes), numbers, true/false, enum names, #<hex> (an object,
-// #0 none), (x y z) points and vectors, [a b ...] lists, {name=value ...} other structures, and
-// <type>:<value> where the field's type is object.
+// Values: ~ (null), "text" (with \\ \" \n \r \t escapes), numbers, true/false, enum names, #<hex> (an object of
+// the drawing, #0 none), (x y z) points and vectors, [a b ...] lists, {name=value ...} other structures and objects
+// of no drawing (a leader's text), and <type>:<value> where the field's type is object.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -115,7 +115,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 case double d: return Num(d);
                 case Enum e: return e.ToString().Replace(", ", "|");
                 case ObjectId id: return "#" + (id.Obj == null ? "0" : id.Obj.Handle.ToString());
-                case DBObject o: return "#" + o.Handle;
+                case DBObject o when o.db != null: return "#" + o.Handle;
                 case Point3d p: return "(" + Num(p.X) + " " + Num(p.Y) + " " + Num(p.Z) + ")";
                 case Vector3d p: return "(" + Num(p.X) + " " + Num(p.Y) + " " + Num(p.Z) + ")";
                 case Point2d p: return "(" + Num(p.X) + " " + Num(p.Y) + ")";

@@ -155,4 +155,28 @@ Public Class ReloadAndPlanTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' PSM_MLEADER_XY_REPLACE on the two coordinate leaders that PSM_TRS_COORD_XY puts at the ends of a route the
+    ''' panel adds, in a drawing saved and opened again: each is replaced by a leader whose lines and axis names are
+    ''' swapped (the code splits the text at the CR, so the new text starts with the LF; Trim leaves it out).
+    ''' </summary>
+    <Fact>
+    Public Sub ReopenedDrawing_MLeaderXyReplace_SwapsTheLeadersTexts()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelOnGround(h)
+        NewRoute(h, "В1", "Водопровод", 10, 0, 30, 40)
+        Assert.True(h.Run("PSM_TRS_COORD_XY"))
+        Dim file As String = Path.Combine(Path.GetTempPath(), "psm_mleader_" & Guid.NewGuid().ToString("N") & ".dwg")
+        h.Save(file)
+        frm.Close()
+        h = NewHost()
+        h.Open(file)
+        IO.File.Delete(file)
+        Dim leaders As String() = Ents(h).OfType(Of MLeader)().Select(Function(m) m.Handle.ToString()).ToArray()
+        Assert.Equal(2, leaders.Length)
+        Assert.True(h.Run("PSM_MLEADER_XY_REPLACE", String.Join(" ", leaders)))
+        Dim texts As List(Of String) = Ents(h).OfType(Of MLeader)().Select(Function(m) m.MText.Text.Trim()).ToList()
+        Assert.Equal({"X=10.00" & vbCrLf & "Y=0.00", "X=30.00" & vbCrLf & "Y=40.00"}, texts)
+    End Sub
+
 End Class
