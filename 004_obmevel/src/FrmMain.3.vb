@@ -318,6 +318,7 @@ Partial Public Class FrmMain
         Me.TabColodec.TabIndex = 6
         Me.TabColodec.Text = "Таблица колодцев"
         Me.TabColodec.UseVisualStyleBackColor = True
+        Me.Tabl_Colodec.AllowUserToAddRows = False
         Me.Tabl_Colodec.CellBorderStyle = System.Windows.Forms.DataGridViewCellBorderStyle.Sunken
         Me.Tabl_Colodec.ColumnHeadersBorderStyle = System.Windows.Forms.DataGridViewHeaderBorderStyle.Single
         DataGridViewCellStyle27.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleCenter

@@ -473,7 +473,6 @@ Partial Public Class FrmMain
             For jj As Integer = i1 To Tabl_Colodec.Columns.Count - 1
                 Dim sum As Integer = 0
                 For d1 As Integer = 0 To Tabl_Colodec.Rows.Count - 1
-                    If Tabl_Colodec.Rows(d1).IsNewRow Then Continue For
                     Dim c1 As DataGridViewCell = Tabl_Colodec.Item(jj, d1)
                     If c1.Value IsNot Nothing Then
                         Dim sx As String = c1.Value.ToString.Trim

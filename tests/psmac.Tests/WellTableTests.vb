@@ -135,8 +135,8 @@ Public Class WellTableTests
     ''' The tab on a route the panel builds: В1 added from a polyline, typed "Водопровод" in the
     ''' property grid, its pipes 300 mm; two wells inserted in plan and each given a bottom through
     ''' the well constructor. With the tab shown, ticking "ВД" lists both wells with the group
-    ''' columns of their elements and the totals, and "Таблицу в AutoCAD" places those rows and
-    ''' totals in the drawing.
+    ''' columns of their elements and the totals, the grid paints with the panel left open, and
+    ''' "Таблицу в AutoCAD" places those rows and totals in the drawing.
     ''' </summary>
     <Fact>
     Public Sub WellTable_OfWellsInsertedAndBuiltInThePanel()
@@ -179,9 +179,15 @@ Public Class WellTableTests
                 End Using
             Next
 
+            ' the tab shown on a panel wide enough for the group columns; the filled grid painted
+            ' with messages pumped leaves the panel open
+            frm.Size = New Drawing.Size(1400, 800)
             Ctl(Of TabControl)(frm, "tabs").SelectedTab = Ctl(Of TabPage)(frm, "TabColodec")
             Dim grid As List(Of String()) = TickVD(frm)
             Dim g As DataGridView = Ctl(Of DataGridView)(frm, "Tabl_Colodec")
+            g.Refresh()
+            Application.DoEvents()
+            Assert.False(frm.IsDisposed)
             ' the two wells, between pipes of 300 mm, then the totals of the group columns
             Assert.Equal(3, grid.Count)
             Assert.Equal("ПД-15", g.Columns(7).HeaderText)
