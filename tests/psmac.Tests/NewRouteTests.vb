@@ -284,6 +284,40 @@ Public Class NewRouteTests
     End Sub
 
     ''' <summary>
+    ''' A heat network given its section by "Указать общее сечение всей сети", then its second pipe
+    ''' its own by "Указать сечение участку": the POS panel lists a zone up to the change of section
+    ''' and one after it to the route's end, and the total volume holds both.
+    ''' </summary>
+    <Fact>
+    Public Sub PosZones_WithTheLastPipesOwnSection_CoverTheWholeRoute()
+        Dim h As CadHost.Host = Nothing, axis As String = Nothing
+        Dim frm As FrmMain = OpenPanelWithNewRoute(h, axis, New Queue(Of String), "Теплосеть")
+        Try
+            AddHeatSection(frm)
+            For Each m In {New With {.X = 20, .Item = "SEL_SEC_DEFAULT"}, New With {.X = 60, .Item = "SEL_SEC_EXIST"}}
+                Dim menu As ToolStripDropDown = PipeMenu(frm, m.X, 99)
+                menu.Items(m.Item).PerformClick()
+                menu.Close()
+                Ctl(Of ToolStripButton)(frm, "sec_kan").PerformClick()
+                frm.SecOK.PerformClick()
+            Next
+
+            Using d As New Dialogs(Function(f) Dialogs.Click(f, "OK"))
+                frm.pos_show_butt.PerformClick()
+            End Using
+            Dim zones As ListBox = Ctl(Of ListBox)(frm, "POS_Zones")
+            Dim u As List(Of psm_pos_classes.POS_UCHASTOK) = psm_Vars.ActiveTrassa.pos_uch
+            Assert.Equal(2, zones.Items.Count)
+            Assert.Equal({0, 49.25, 49.25, 80}, {u(0).KREPL.X1, u(0).KREPL.X2, u(1).KREPL.X1, u(1).KREPL.X2})
+            zones.SelectedIndex = 0
+            ' the section's outline of 2000 x 850 mm over the whole 80 m
+            Assert.Equal(1.7 * 80, CType(frm.POS_Props.SelectedObject, VMS).V_ALL._V_VG, 6)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A click on the plan picks the level next to it; a click on empty plan then picks nothing
     ''' and leaves the property grid on what it shows.
     ''' </summary>

@@ -18,19 +18,21 @@ Public Class psm_pos_function
             Else
                 If i = posList.Count - 1 Then
                     ' A final stretch shorter than 2 units that is not deeper than the open
-                    ' section is absorbed into it.
+                    ' section is absorbed into it; otherwise it is a section of its own.
                     If ch.x2 - ch.x1 < 2 Then
                         If ch.Hsr <= ck.Hsr Then
                             ck = ck.Union(ch)
                         End If
                     End If
                     us.Add(ck)
+                    If ck.x2 < ch.x2 Then us.Add(ch)
                 Else
                     us.Add(ck)
                     ck = ch
                 End If
             End If
         Next
+        If posList.Count = 1 Then us.Add(ck)
         Return True
     End Function
     Public Shared Function CreateLocalUsh(ByVal trs As Trassa, ByVal LocaLen As Double, ByRef res As List(Of LocalPOS)) As Boolean
