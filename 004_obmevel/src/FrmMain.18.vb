@@ -133,6 +133,8 @@ Partial Public Class FrmMain
             End If
 
             Call Picture_Project_AnimateReset()
+            ' A POS zone chosen belongs to the route it was chosen on; another route lets it go.
+            If CollTrs.Item(ColTrsIndex) IsNot psm_Global.psm_Vars.ActiveTrassa Then psm_Global.psm_Vars.CurrPOS_uch = Nothing
             If Not (flRemoveTrs) Then
                 Call _SetActiveTrassa(CollTrs.Item(ColTrsIndex).AXE.ID, CollTrs, flRemoveTrs)
 

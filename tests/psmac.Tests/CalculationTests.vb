@@ -131,4 +131,39 @@ Public Class CalculationTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A zone of a heat network В1 chosen in the POS panel, then the sewer К1 chosen in the tree:
+    ''' the zone stays with В1 and the panel shows К1.
+    ''' </summary>
+    <Fact>
+    Public Sub PosZone_OfARoute_IsLetGoWhenAnotherRouteIsChosen()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelOnGround(h)
+        Try
+            Dim v1 As Trassa = NewRoute(h, "В1", "Теплосеть", 0, 0, 30, 40, 30, 70)
+            AddPipes(v1, 98, 50, 30)
+            v1.prdefSec = psm_User.functions.Usec_Copy(AddHeatSection(frm))
+            psm_acad_Global.ObjAcfNet.acadnet_Project_Xrec_DefaultSec_Rewrite(v1)
+            v1.SaveLocal_Data_Segments()
+            Dim k1 As Trassa = NewRoute(h, "К1", "Бытовая канализация", 40, 0, 40, 60)
+            AddPipes(k1, 98, 60)
+            k1.SaveLocal_Data_Segments()
+
+            ChooseInTree(frm, v1.AXE.ID)
+            Using d As New Dialogs(Function(f) Dialogs.Click(f, "OK"))
+                frm.pos_show_butt.PerformClick()
+            End Using
+            Ctl(Of ListBox)(frm, "POS_Zones").SelectedIndex = 0
+            Application.DoEvents()
+            Assert.NotNull(frm.POS_Props.SelectedObject)
+
+            ChooseInTree(frm, k1.AXE.ID)
+            Application.DoEvents()
+            Assert.Equal("К1", psm_Vars.ActiveTrassa.SolutionName)
+            Assert.Equal("Профиль: К1  ", frm.tabImage.Text)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
 End Class
