@@ -64,6 +64,12 @@ Namespace psm_Global
         End Function
         Public Property PROJ_USER As String = ""
         Public Property STAT_USER As String = ""
+        <XmlIgnore(), Editor(GetType(myClassEditor), GetType(Drawing.Design.UITypeEditor))>
+        Public ReadOnly Property SettingsNet As String
+            Get
+                Return ROOT_PROFIL_SERVER
+            End Get
+        End Property
         ''' <summary>Folder of the local licence server.</summary>
         Public Property LSP As String = ""
         <XmlIgnore(), Browsable(False)>
@@ -122,6 +128,48 @@ Namespace psm_Global
         Public Property wsAddPiket As String = "_PSM_PIKET"
         Public Property wsPoverh As String = "_PSM_POVERH"
         Public Property wsComm As String = ""
+        <XmlIgnore(), Editor(GetType(myClassEditor), GetType(Drawing.Design.UITypeEditor))>
+        Public ReadOnly Property wsDiaPikets As String
+            Get
+                Return wsPikets
+            End Get
+        End Property
+        <XmlIgnore(), Editor(GetType(myClassEditor), GetType(Drawing.Design.UITypeEditor))>
+        Public ReadOnly Property wsDiaPikets_RED As String
+            Get
+                Return wsPikets_RED
+            End Get
+        End Property
+        <XmlIgnore(), Editor(GetType(myClassEditor), GetType(Drawing.Design.UITypeEditor))>
+        Public ReadOnly Property wsDialogBloks As String
+            Get
+                Return wsBlkNames
+            End Get
+        End Property
+        <XmlIgnore(), Editor(GetType(myClassEditor), GetType(Drawing.Design.UITypeEditor))>
+        Public ReadOnly Property wsDialogBloks_RED As String
+            Get
+                Return wsBlkNames_RED
+            End Get
+        End Property
+        <XmlIgnore(), Editor(GetType(myClassEditor), GetType(Drawing.Design.UITypeEditor))>
+        Public ReadOnly Property wsDialogATT As String
+            Get
+                Return wsBlkATT
+            End Get
+        End Property
+        <XmlIgnore(), Editor(GetType(myClassEditor), GetType(Drawing.Design.UITypeEditor))>
+        Public ReadOnly Property wsDiaDorogs As String
+            Get
+                Return wsDorogs
+            End Get
+        End Property
+        <XmlIgnore(), Editor(GetType(myClassEditor), GetType(Drawing.Design.UITypeEditor))>
+        Public ReadOnly Property wsDictDiaLayers As String
+            Get
+                Return wsComm
+            End Get
+        End Property
         <Browsable(False)>
         Public Property wsacadTypes As String = ""
         <XmlIgnore(), Editor(GetType(myClassEditor), GetType(Drawing.Design.UITypeEditor))>
@@ -135,6 +183,13 @@ Namespace psm_Global
         Public Property SL_Ellipce As String = ""
         Public Property SL_Arc As String = ""
         Public Property SL_Poly As String = ""
+        ''' <summary>The layers of each entity type, in the order of FrmPiksTS: point, circle, ellipse, arc, polyline.</summary>
+        <XmlIgnore(), Editor(GetType(myClassEditor), GetType(Drawing.Design.UITypeEditor))>
+        Public ReadOnly Property wsDiaPikSL As String
+            Get
+                Return String.Join(" | ", {SL_Point, SL_Circle, SL_Ellipce, SL_Arc, SL_Poly})
+            End Get
+        End Property
         <TypeConverter(GetType(DynamicPropertyList))>
         Public Property FILTER_NAME_PIKET As String = "содержит <Ключевое имя блока>"
         ''' <summary>How block names are matched, as Str_FindSubStr's mode: 0 contains, 1 starts, 2 ends, 3 equals.</summary>
