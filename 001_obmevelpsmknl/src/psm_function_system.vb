@@ -532,7 +532,7 @@ Public Class psm_function_system
         Dim stmpl As New SettingsLocal
         ' psmSettings must already be loaded because it is read outside the Try. A bad file is
         ' skipped without losing the others.
-        Dim FolderStat As String = psmSettings.GET_PATH_CURRENT_USER_FOR_STAT
+        Dim FolderStat As String = psmSettings.GET_PATH_CURRENT_USER_FOR_DATA
 
         Try
             Dim sfiles As System.Collections.ObjectModel.ReadOnlyCollection(Of String) = FileIO.FileSystem.GetFiles(FolderStat)

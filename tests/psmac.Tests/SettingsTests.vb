@@ -64,4 +64,38 @@ Public Class SettingsTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' With the program's folders on a server, a local settings set made from the menu of "Общие"
+    ''' is listed again under its own node once the panel is started anew.
+    ''' </summary>
+    <Fact>
+    Public Sub LocalSet_MadeFromTheMenu_IsListedAtTheNextStart()
+        Dim file As String = psm_function_system.sys_GetAppPathWork(True) & "\SETTINGS\psm_stt.xml"
+        Dim old As String = IO.File.ReadAllText(file, Text.Encoding.GetEncoding(1251))
+        Dim stt As Settings = psm_function_system.sys_Load_Settings()
+        stt.ROOT_PROFIL_SERVER = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
+        stt.Save()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelLoaded(Nothing, h, New List(Of String))
+        Try
+            IO.Directory.CreateDirectory(psm_Vars.psmSettings.GET_PATH_CURRENT_USER_FOR_DATA())
+            frm.Cat_Settings.PerformClick()
+            Using d As New Dialogs()
+                frm.mnuSettLoc.PerformClick()
+                Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
+            End Using
+            Dim name As String = psm_Vars.psmSettingsLocal.Last().NameSett
+
+            frm.Close()
+            frm = OpenPanelLoaded(Nothing, h, New List(Of String))
+            frm.Cat_Settings.PerformClick()
+            Assert.Single(frm.dTree.Nodes.Find("SYS_SETTINGS" & name, False))
+        Finally
+            frm.Close()
+            IO.Directory.Delete(stt.ROOT_PROFIL_SERVER, True)
+            IO.File.WriteAllText(file, old, Text.Encoding.GetEncoding(1251))
+            psm_Vars.psmSettings = psm_function_system.sys_Load_Settings()
+        End Try
+    End Sub
+
 End Class
