@@ -29,25 +29,14 @@ Public Class SettingsTests
             Assert.Equal("Общие", frm.dTree.SelectedNode.Text)
             Assert.Same(psm_Vars.psmSettings, frm.PropObj.SelectedObject)
 
-            ' the row of the loaded object types chosen in the grid, and its editor opened as the
-            ' grid's "..." opens it
-            Dim root As GridItem = frm.PropObj.SelectedGridItem
-            While root.Parent IsNot Nothing
-                root = root.Parent
-            End While
-            Dim item As GridItem = root.GridItems.Cast(Of GridItem)().SelectMany(Function(c) c.GridItems.Cast(Of GridItem)()).
-                First(Function(g) g.PropertyDescriptor IsNot Nothing AndAlso g.PropertyDescriptor.Name = "wsDiaacadTypes")
-            frm.PropObj.SelectedGridItem = item
-            Dim editor As Drawing.Design.UITypeEditor = CType(item.PropertyDescriptor.GetEditor(GetType(Drawing.Design.UITypeEditor)), Drawing.Design.UITypeEditor)
-            Using d As New Dialogs(Function(f)
-                                       For Each c As CheckBox In Dialogs.All(f).OfType(Of CheckBox)().OrderBy(Function(x) x.Name <> "optAll")
-                                           c.Checked = (c.Name = "optPnt")
-                                       Next
-                                       Return Dialogs.Click(f, "Принять")
-                                   End Function)
-                editor.EditValue(CType(item, ComponentModel.ITypeDescriptorContext), CType(item, IServiceProvider), item.Value)
-                Assert.Equal({"FrmFilterClass"}, d.Seen.Select(Function(s) s.Split(":"c)(0)))
-            End Using
+            ' the loaded object types chosen in the grid, its editor opened as the grid's "..." opens it
+            Dim seen As List(Of String) = EditItem(frm, "wsDiaacadTypes", Function(f)
+                                                                             For Each c As CheckBox In Dialogs.All(f).OfType(Of CheckBox)().OrderBy(Function(x) x.Name <> "optAll")
+                                                                                 c.Checked = (c.Name = "optPnt")
+                                                                             Next
+                                                                             Return Dialogs.Click(f, "Принять")
+                                                                         End Function)
+            Assert.Equal({"FrmFilterClass"}, seen.Select(Function(s) s.Split(":"c)(0)))
             Assert.Equal("Точка", psm_Vars.psmSettings.wsacadTypes)
             Assert.Equal("Точка", psm_function_system.sys_Load_Settings().wsacadTypes)
 
@@ -121,6 +110,40 @@ Public Class SettingsTests
             Assert.Equal("Рельеф2;", psm_function_system.sys_Load_Settings().SL_Point)
         Finally
             frm.Close()
+            IO.File.WriteAllText(file, old, Text.Encoding.GetEncoding(1251))
+            psm_Vars.psmSettings = psm_function_system.sys_Load_Settings()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' With the program's folders on a server, a local settings set made from the menu of "Общие"
+    ''' is listed again under its own node once the panel is started anew.
+    ''' </summary>
+    <Fact>
+    Public Sub LocalSet_MadeFromTheMenu_IsListedAtTheNextStart()
+        Dim file As String = psm_function_system.sys_GetAppPathWork(True) & "\SETTINGS\psm_stt.xml"
+        Dim old As String = IO.File.ReadAllText(file, Text.Encoding.GetEncoding(1251))
+        Dim stt As Settings = psm_function_system.sys_Load_Settings()
+        stt.ROOT_PROFIL_SERVER = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
+        stt.Save()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelLoaded(Nothing, h, New List(Of String))
+        Try
+            IO.Directory.CreateDirectory(psm_Vars.psmSettings.GET_PATH_CURRENT_USER_FOR_DATA())
+            frm.Cat_Settings.PerformClick()
+            Using d As New Dialogs()
+                frm.mnuSettLoc.PerformClick()
+                Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
+            End Using
+            Dim name As String = psm_Vars.psmSettingsLocal.Last().NameSett
+
+            frm.Close()
+            frm = OpenPanelLoaded(Nothing, h, New List(Of String))
+            frm.Cat_Settings.PerformClick()
+            Assert.Single(frm.dTree.Nodes.Find("SYS_SETTINGS" & name, False))
+        Finally
+            frm.Close()
+            IO.Directory.Delete(stt.ROOT_PROFIL_SERVER, True)
             IO.File.WriteAllText(file, old, Text.Encoding.GetEncoding(1251))
             psm_Vars.psmSettings = psm_function_system.sys_Load_Settings()
         End Try
