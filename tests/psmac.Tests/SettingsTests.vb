@@ -57,7 +57,8 @@ Public Class SettingsTests
     ''' Under "Общие" the grid's editor of each list of layers, block names and attributes opens FrmList:
     ''' the two names ticked there (layers of the drawing, block and attribute names typed in) are saved
     ''' and read back from the settings file. The level layers so chosen are offered in FrmPiksTS, opened
-    ''' from its item, and the layer given there to "Точка" is saved.
+    ''' from its item, and the layer given there to "Точка" is saved. The server folder set in
+    ''' FrmServFolders, opened from the network settings item, is saved.
     ''' </summary>
     <Fact>
     Public Sub SettingsLists_OpenTheirDialogs_TheChoiceIsSaved()
@@ -108,6 +109,20 @@ Public Class SettingsTests
             Assert.Equal({"FrmPiksTS"}, seenTS.Select(Function(s) s.Split(":"c)(0)))
             Assert.Equal("Рельеф2;", psm_Vars.psmSettings.SL_Point)
             Assert.Equal("Рельеф2;", psm_function_system.sys_Load_Settings().SL_Point)
+
+            ' the network settings item opens FrmServFolders, locked until its password is typed
+            Dim locked As Boolean = False
+            Dim seenNet As List(Of String) = EditItem(frm, "SettingsNet", Function(f)
+                                                                          locked = Not Dialogs.All(f).OfType(Of Button)().Single(Function(b) b.Name = "OK_Button").Enabled
+                                                                          ' the password as the form's code holds it
+                                                                          Dialogs.All(f).OfType(Of TextBox)().Single(Function(t) t.Name = "TextBox1").Text = "Sett"
+                                                                          Dialogs.All(f).OfType(Of ComboBox)().Single().Text = "C:\psm_srv"
+                                                                          Return Dialogs.Click(f, "Принять")
+                                                                      End Function)
+            Assert.Equal({"FrmServFolders"}, seenNet.Select(Function(s) s.Split(":"c)(0)))
+            Assert.True(locked)
+            Assert.Equal("C:\psm_srv", psm_Vars.psmSettings.ROOT_PROFIL_SERVER)
+            Assert.Equal("C:\psm_srv", psm_function_system.sys_Load_Settings().ROOT_PROFIL_SERVER)
         Finally
             frm.Close()
             IO.File.WriteAllText(file, old, Text.Encoding.GetEncoding(1251))
@@ -144,37 +159,6 @@ Public Class SettingsTests
         Finally
             frm.Close()
             IO.Directory.Delete(stt.ROOT_PROFIL_SERVER, True)
-            IO.File.WriteAllText(file, old, Text.Encoding.GetEncoding(1251))
-            psm_Vars.psmSettings = psm_function_system.sys_Load_Settings()
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Under "Общие" the network settings item opens FrmServFolders, locked until its password is typed;
-    ''' the server folder set there is saved and read back from the settings file.
-    ''' </summary>
-    <Fact>
-    Public Sub NetworkSettings_OpenFrmServFolders_TheFolderIsSaved()
-        Dim h As CadHost.Host = Nothing
-        Dim frm As FrmMain = OpenPanelLoaded(Nothing, h, New List(Of String))
-        Dim file As String = psm_Vars.psmSettings.FileSttName
-        Dim old As String = IO.File.ReadAllText(file, Text.Encoding.GetEncoding(1251))
-        Try
-            frm.Cat_Settings.PerformClick()
-            Dim locked As Boolean = False
-            Dim seen As List(Of String) = EditItem(frm, "SettingsNet", Function(f)
-                                                                          locked = Not Dialogs.All(f).OfType(Of Button)().Single(Function(b) b.Name = "OK_Button").Enabled
-                                                                          ' the password as the form's code holds it
-                                                                          Dialogs.All(f).OfType(Of TextBox)().Single(Function(t) t.Name = "TextBox1").Text = "Sett"
-                                                                          Dialogs.All(f).OfType(Of ComboBox)().Single().Text = "C:\psm_srv"
-                                                                          Return Dialogs.Click(f, "Принять")
-                                                                      End Function)
-            Assert.Equal({"FrmServFolders"}, seen.Select(Function(s) s.Split(":"c)(0)))
-            Assert.True(locked)
-            Assert.Equal("C:\psm_srv", psm_Vars.psmSettings.ROOT_PROFIL_SERVER)
-            Assert.Equal("C:\psm_srv", psm_function_system.sys_Load_Settings().ROOT_PROFIL_SERVER)
-        Finally
-            frm.Close()
             IO.File.WriteAllText(file, old, Text.Encoding.GetEncoding(1251))
             psm_Vars.psmSettings = psm_function_system.sys_Load_Settings()
         End Try
