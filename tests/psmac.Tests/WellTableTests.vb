@@ -36,14 +36,14 @@ Public Class WellTableTests
 
     ''' <summary>
     ''' The tab's calculation, as ticking "ВД" runs it, giving no message; the rows of its grid
-    ''' (cell texts), the new-row placeholder left out.
+    ''' (cell texts).
     ''' </summary>
     Private Shared Function TickVD(ByVal frm As FrmMain) As List(Of String())
         Using d As New Dialogs()
             Ctl(Of CheckBox)(frm, "VD").Checked = True
             Assert.True(d.Seen.Count = 0, String.Join(" // ", d.Seen))
         End Using
-        Return Ctl(Of DataGridView)(frm, "Tabl_Colodec").Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).
+        Return Ctl(Of DataGridView)(frm, "Tabl_Colodec").Rows.Cast(Of DataGridViewRow)().
             Select(Function(r) r.Cells.Cast(Of DataGridViewCell)().Select(Function(x) CStr(x.Value).Trim).ToArray).ToList
     End Function
 
