@@ -51,6 +51,9 @@ Partial Public Class FrmMain
         TabManager(tabs, tabImage, permission, 0)
 
         Me.tabs.SelectedIndex = 0
+        For Each tp As TabPage In tabs.TabPages
+            If tp IsNot tabs.SelectedTab Then tp.Hide()
+        Next
 
         Cat_Solutions.Visible = permission
         Cat_Secs.Visible = permission

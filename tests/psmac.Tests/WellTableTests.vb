@@ -134,8 +134,9 @@ Public Class WellTableTests
     ''' <summary>
     ''' The tab on a route the panel builds: В1 added from a polyline, typed "Водопровод" in the
     ''' property grid, its pipes 300 mm; two wells inserted in plan and each given a bottom through
-    ''' the well constructor. With the tab shown, ticking "ВД" lists both wells with the group
-    ''' columns of their elements and the totals, the grid paints with the panel left open, and
+    ''' the well constructor. With the tab chosen, its page alone is shown; ticking "ВД" lists both
+    ''' wells with the group columns of their elements and the totals, the grid paints with the
+    ''' panel left open, and
     ''' "Таблицу в AutoCAD" places those rows and totals in the drawing.
     ''' </summary>
     <Fact>
@@ -188,6 +189,8 @@ Public Class WellTableTests
             g.Refresh()
             Application.DoEvents()
             Assert.False(frm.IsDisposed)
+            ' the chosen tab's page is the only one shown, none left over it
+            Assert.Equal({"TabColodec"}, Ctl(Of TabControl)(frm, "tabs").TabPages.Cast(Of TabPage)().Where(Function(p) p.Visible).Select(Function(p) p.Name))
             ' the two wells, between pipes of 300 mm, then the totals of the group columns
             Assert.Equal(3, grid.Count)
             Assert.Equal("ПД-15", g.Columns(7).HeaderText)
