@@ -175,6 +175,7 @@ namespace renrolia
             {
                 acad_Func.get_ent("Укажите элемент", out ret, out ent);
                 if (!ret) return;
+                if (!(ent is BlockReference)) continue;
                 BlockReference bl = (BlockReference)ent.Clone();
                 // The circle of radius 3 marks the insertion point that the block is turned about.
                 Circle c = new Circle(bl.Position, Vector3d.ZAxis, 3);
