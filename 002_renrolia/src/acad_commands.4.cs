@@ -177,7 +177,7 @@ namespace renrolia
 
 
                 double minA = double.MaxValue;
-                for (int i = 0; i < item1.ConnectedPipesCount - 1; i++)
+                for (int i = 0; i < item1.ConnectedPipesCount; i++)
                 {
                     Entity abj = acad_Func.get_entByID(item1.get_ConnectedPipe(i));
                     if (abj != null)
@@ -309,7 +309,7 @@ namespace renrolia
                             Point3d p4 = new Point3d(p1b2b.EndPoint.X, p1b2b.EndPoint.Y, p1b2b.EndPoint.Z);
                             p1b2b.StartPoint = p4;
                             p1b2b.EndPoint = p3;
-                            if (COMM_CIVIL_VDS_COL(p1b2b, p2))
+                            if (COMM_CIVIL_VDS_COL(p2, p1b2b))
                             {
                                 a++;
                             }
