@@ -52,14 +52,14 @@ namespace renrolia
                         Point3d p3 = new Point3d(0d, 0d, 0d);
                         if (IsConnect(p1, p2, ref p3))
                         {
-                            bool t = true;
-                            // The joint is kept only if every collected outline contains it. With
+                            // The joint is kept if any collected outline contains it. With
                             // no outlines collected, every joint is kept. Each entity on the layer
                             // must be a Polyline, or the cast throws outside any catch and the
                             // command stops.
+                            bool t = wellsid.Count == 0;
                             foreach(Entity ent in wellsid)
                             {
-                                if (0 == point_InPolygone(p3, (Polyline)ent)) { t = false; break; }
+                                if (0 != point_InPolygone(p3, (Polyline)ent)) { t = true; break; }
                             }
                             if (t)// только в колодце
                             {
@@ -183,8 +183,8 @@ namespace renrolia
                                                         bool cr1 = acad_Func.cross_ent(t13, t23);
                                                         double xdist = 0.0;
                                                         double ydist = 0.0;
-                                                        Point3d po0 = new Point3d(0.0, 0.0, 0.0);
-                                                        Point3d po2 = new Point3d(0.0, 0.0, 0.0);
+                                                        Point3d po0 = new Point3d(p3.X, p3.Y, 0.0);
+                                                        Point3d po2 = new Point3d(p3.X, p3.Y, 0.0);
                                                         int ddd = 0;
                                                         if (cr1)
                                                         {
@@ -192,7 +192,7 @@ namespace renrolia
                                                             // Yes1 and Yes2 pick the pipe end at the joint: 1
                                                             // means EndPoint, 0 means StartPoint. If the offset
                                                             // is not shorter than the pipe, the pipe is left
-                                                            // alone and po0 or po2 stays at the origin, which
+                                                            // alone and po0 or po2 stays at the joint, which
                                                             // the steps below then use.
                                                             if (clac_pnt_kromka_point(p1, Yes1, lp2, ref po0))
                                                                 acadnet_pipe_edit_point(p1, Yes1, new Point2d(po0.X, po0.Y), false);
@@ -432,9 +432,10 @@ namespace renrolia
 
         public void add_std_otvod(string str, ref int[] k)
         {
-            // Each angle counts once if it appears in the name, so "10+30" raises k[0] and k[2].
+            // Each angle counts once per appearance in the name, so "10+30" raises k[0] and k[2].
             // The indices must stay in line with pos in the report.
             if(str.IndexOf("10") != -1) k[0]++;
+            if (str.IndexOf("10+10") != -1) k[0]++;
             if (str.IndexOf("15") != -1) k[1]++;
             if (str.IndexOf("30") != -1) k[2]++;
             if (str.IndexOf("45") != -1) k[3]++;
