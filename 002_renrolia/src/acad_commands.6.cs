@@ -97,8 +97,9 @@ namespace renrolia
                             // is harmless because the DWG test has already run.
                             string[] file_s = file_back.Split('-');
                             file_s[1] = file_s[1].Replace("ВК", "");
-                            if (file_s.Length == 1) file_s[1] = "00" + file_s[1];
-                            if (file_s.Length == 2) file_s[1] = "0" + file_s[1];
+                            int digits = file_s[1].TakeWhile(char.IsDigit).Count();
+                            if (digits == 1) file_s[1] = "00" + file_s[1];
+                            if (digits == 2) file_s[1] = "0" + file_s[1];
                             file_back = file_s[0] + "-" + file_s[1];
                         }
                         // Every criterion must occur somewhere in the name as a substring.
@@ -255,9 +256,9 @@ namespace renrolia
             foreach (Autodesk.Civil.DatabaseServices.Structure col in cols)
             {
                 // Будем брать номер и тип колодца из имени А-ХХ, А-ХХХ
+                if (col.Name.IndexOf('-') == -1) continue;
                 c1 = col.Name.Split('-')[0].ToUpper().Replace(" ", "");
-                // A name without a dash throws here and stops the whole command, because this loop
-                // has no try.
+                // A name without a dash is skipped above.
                 c2 = col.Name.Split('-')[1].ToUpper().Replace(" ", "");
                 // The number is zero-padded to three characters, so "5" becomes "005" and "12"
                 // becomes "012". Numbers of three or more characters stay unchanged.
@@ -310,15 +311,17 @@ namespace renrolia
                             if (TypeObj.ToUpper() == PSM_BRF)
                                 if (ent is Autodesk.AutoCAD.DatabaseServices.BlockReference)
                                     if (NameBlk != "")
+                                    {
                                         if (NameBlk == (ent as Autodesk.AutoCAD.DatabaseServices.BlockReference).Name)
                                             ents.Add(ent);
-                                        else
-                                            ents.Add(ent);
+                                    }
+                                    else
+                                        ents.Add(ent);
 
                             if (TypeObj.ToUpper() == PSM_LIN)
                                 if (ent is Autodesk.AutoCAD.DatabaseServices.Line)
                                     ents.Add((Entity)ent.Clone());
-                            if (ent is Autodesk.AutoCAD.DatabaseServices.Polyline)
+                            if (TypeObj.ToUpper() == PSM_LIN && ent is Autodesk.AutoCAD.DatabaseServices.Polyline)
                                 ents.Add((Entity)ent.Clone());
                             // Если окружность то филтруем по имени слоя
                             if (TypeObj.ToUpper() == PSM_CIR)
@@ -662,6 +665,7 @@ namespace renrolia
                                     // для создания блока колодца необходимо выполнение этого условия
                                     if (callbl)
                                     {
+                                        bool blk_exists = acadnet_Blocks_AddByName_(blockname, ref objId, true);
                                         // Создадим блок типового колодца
                                         if (acadnet_Blocks_AddByName_(blockname, ref objId, false))
                                         {
@@ -683,7 +687,7 @@ namespace renrolia
                                             // Добавим графику блока
                                             Document doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
                                             Database db = doc.Database;
-                                            acadnet_add_entity_to_DataBase(doc, db, blockname, tocadobl1);
+                                            if (!blk_exists) acadnet_add_entity_to_DataBase(doc, db, blockname, tocadobl1);
 
                                             // Образим блок колодца в B-ref  "ИКП"_ХХ_ХХХ
                                             Autodesk.AutoCAD.DatabaseServices.BlockReference bref = acadnet_Create_BlockReference(objId, col.Position, 0.001);

@@ -68,7 +68,7 @@ namespace renrolia
         public void read_db(string dwgFile, string SpecSloy, string TypeObj, ref List<Entity> ents)
         {
             Database db = OpenDB(dwgFile);
-            if (db != null) acadnet_select(db, SpecSloy, TypeObj, "*", ref ents);
+            if (db != null) acadnet_select(db, SpecSloy, TypeObj, "", ref ents);
         }
 
         /// <summary>
