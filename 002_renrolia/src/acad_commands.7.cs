@@ -517,7 +517,7 @@ namespace renrolia
                         // Обычное преобразование имени слоя в объект LayerTableRecord
                         // чья аббревиатура (в доке)"ltrec"
                         LayerTableRecord pLayerTableRecord = (LayerTableRecord)pTrans.GetObject(
-                            pDBObject.Id, OpenMode.ForWrite);
+                            pDBObject.Id, OpenMode.ForRead);
                         pLayerTableRecord.UpgradeOpen();
                         // The layer is turned off rather than frozen.
                         pLayerTableRecord.IsOff = !vis;
@@ -622,7 +622,7 @@ namespace renrolia
                         }
                     
                     // сохранить
-                   string finishFile = foldDwgFile + '\\' + "ЛИСТ_" + string.Format("{0:000}", (num)) + ".dwg";
+                   string finishFile = foldDwgFile + '\\' + "ЛИСТ_" + string.Format("{0:000}", (num != "" ? num : "_" + string.Format("{0:000}", count_good))) + ".dwg";
                     acCurDb.SaveAs(finishFile, DwgVersion.AC1027);
                         //счетчик
                         
