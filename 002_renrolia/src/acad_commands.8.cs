@@ -141,8 +141,8 @@ acadnet_primitive_GetMtextLines(Autodesk.AutoCAD.DatabaseServices.MTextFragment 
 
         /// <summary>
         /// Returns the first text whose normalized content contains the normalized structure name,
-        /// comparing in upper case; an empty string means no match. The cast to MText gives null
-        /// for other entity types, and the caller's catch absorbs the resulting failure.
+        /// comparing in upper case; an empty string means no match. Entities other than MText
+        /// are skipped.
         /// </summary>
         public string find_col_metka(civ3D.Structure col, List<acaddbDbServ.Entity> txts)
         {
@@ -154,6 +154,7 @@ acadnet_primitive_GetMtextLines(Autodesk.AutoCAD.DatabaseServices.MTextFragment 
                 // Both sides go through NormTxt with '-' so formatting differences around the dash
                 // don't block a match.
                 string colName = NormTxt(col.Name,'-').ToUpper();
+                if (!(ent is acaddbDbServ.MText)) continue;
                 string txtMtext = this.get_Mtext(ent as acaddbDbServ.MText, -1, ref upStr, ref normStr);
                 string normcolname = NormTxt(txtMtext,'-').ToUpper();
 
