@@ -508,7 +508,7 @@ namespace renrolia
                     DBText txt =
                         new DBText()
                         {
-                            Position = (e as MText).Location,
+                            Position = e is DBText ? (e as DBText).Position : (e as MText).Location,
                             TextString = ss,
                             Height = 1
                         };
