@@ -15,7 +15,7 @@ public class Autogrph
         if (files == null) return;
         foreach (string f in files)
         {
-            Database db = dwgloader.OpenDwgDatabase(f);
+            using (Database db = dwgloader.OpenDwgDatabase(f))
             if (db != null)
             {
                 Extents2d ext = new Extents2d();
