@@ -91,10 +91,10 @@ namespace cartogramma_Earth_AutoCAD
                             {
                                 AttributeReference attRef = new AttributeReference();
                                 attRef.Visible = true;
-                                attRef.SetAttributeFromBlock(attDef, blkRef.BlockTransform);
+                                attRef.SetAttributeFromBlock(attDef, br.BlockTransform);
                                 attRef.TextString = txt;
                                 attRef.Position = attDef.Position;
-                                blkRef.AttributeCollection.AppendAttribute(attRef);
+                                br.AttributeCollection.AppendAttribute(attRef);
                                 tr.AddNewlyCreatedDBObject(attRef, true);
                             }
                         }
