@@ -716,7 +716,7 @@ namespace colodec_table
                 cell.Contents.Add();
                 
                 cell.Contents[0].TextString = this.Data();
-                cell.Contents[0].ContentColor = Color.FromColorIndex(ColorMethod.ByColor,this.frm.color);
+                cell.Contents[0].ContentColor = Color.FromColorIndex(ColorMethod.ByAci,this.frm.color);
                 // Vertical text is rotated by π/2 radians, which is 90 degrees.
                 cell.Contents[0].Rotation =  this.frm.isVertical ? Math.PI / 2.0 : 0;
                 double txtSize = 2.5;
