@@ -258,8 +258,8 @@ namespace colodec_table
         {
             if (value is int)
             {
-                // An int is shown through a UInt32 conversion, so a negative value throws here.
-                return Convert.ToUInt32(value).ToString();
+                // An int is shown through an Int32 conversion, so negative values are kept.
+                return Convert.ToInt32(value).ToString();
             }
             if (value is double)
             {
