@@ -149,7 +149,7 @@ namespace milania
 				{
 					// The comma is replaced so that a culture with a decimal comma does not break
 					// the x,y,bulge list.
-					curr_poly_coord = $"{curr_poly_coord}{pl.GetPoint2dAt(i).X.ToString().Replace(",", ".")},{pl.GetPoint2dAt(i).Y.ToString().Replace(",", ".")},{pl.GetBulgeAt(i)},\r\n";
+					curr_poly_coord = $"{curr_poly_coord}{pl.GetPoint2dAt(i).X.ToString().Replace(",", ".")},{pl.GetPoint2dAt(i).Y.ToString().Replace(",", ".")},{pl.GetBulgeAt(i).ToString().Replace(",", ".")},\r\n";
 				}
 				output = $"{output}double[] arr{n} = {{{curr_poly_coord}}};\r\n";
 
