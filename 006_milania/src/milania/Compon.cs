@@ -144,11 +144,12 @@ namespace milania
             for (int i = Start; i < gr.profiles.Length; i++)
             {
                 SumW += gr.profiles[i].Width;
-                // A single profile wider than the sheet makes the loop end with i == Start, so an
-                // empty sheet is added and Start does not move.
+                // A single profile wider than the sheet is put on a sheet of its own, so Start
+                // always moves.
                 if (SumW > stdL.Width - 40)
                 {
                     Companovka comp = new Companovka(stdL);
+                    if (i == Start) i++;
                   
                     for (int j = Start; j < i; j++)
                         comp.addPr(gr.profiles[j]);
