@@ -130,6 +130,7 @@ namespace milania
             }
 
             TrassaTree.ExpandAll();
+            SELECT_TRASSES(null);
             #endregion
         }
 
