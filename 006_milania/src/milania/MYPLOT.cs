@@ -202,7 +202,7 @@ namespace milania
             ps.CopyFrom(layout);
             psv.SetPlotConfigurationName(ps, plotter_name, null);
             psv.RefreshLists(ps);
-            string closest = SetClosestMediaName(ps, new Point2d(210, 297), true);
+            string closest = SetClosestMediaName(ps, new Point2d((rect.MaxPoint.X - rect.MinPoint.X) / scale, (rect.MaxPoint.Y - rect.MinPoint.Y) / scale), true);
             if (String.IsNullOrEmpty(closest))
                 throw new Exception("Paper format not found");
             psv.SetPlotPaperUnits(ps, PlotPaperUnit.Millimeters);
@@ -214,8 +214,8 @@ namespace milania
             // The rotation chosen by the media search is turned a further 180 degrees: 0 becomes
             // 180 and 90 becomes 270.
             psv.SetPlotRotation(ps, ps.PlotRotation == PlotRotation.Degrees000 ? PlotRotation.Degrees180 : PlotRotation.Degrees270);
-            Point3d p1=new Point3d(0.126985232607694, -0.501646732562222, 0);
-            Point3d p2 =new Point3d(10500.1269852326, 14849.4983532674, 0);
+            Point3d p1=new Point3d(rect.MinPoint.X, rect.MinPoint.Y, 0);
+            Point3d p2 =new Point3d(rect.MaxPoint.X, rect.MaxPoint.Y, 0);
             // Result-buffer code 5003 carries the coordinate system number; the corners are
             // converted from system 0 to system 2 before they become the print window.
             ResultBuffer source = new ResultBuffer(new TypedValue(5003, 0));
