@@ -359,8 +359,9 @@ namespace milania
             // slope applied.
             int oldD = (int)pot.Mytrb.GetProjectDia(false);
             del = pot.Mytrb.Select_And_SetNextDia();
-            plusD = (int)oldD < (int)pot.Mytrb.GetProjectDia(false);
-            if (plusD)
+            bool grew = (int)oldD < (int)pot.Mytrb.GetProjectDia(false);
+            plusD = plusD || grew;
+            if (grew)
             {
                 double newU = SelectUklon((int)pot.Mytrb.GetProjectDia(false));
                 pot.Mytrb.SET_UKLON(newU, resetReport: false);
