@@ -48,9 +48,6 @@ namespace milania
 			Btn.AddHandler(Button.ClickEvent, new RoutedEventHandler(CmdClick), true);
 			Btn.Content = data.content;
 			Btn.ToolTip = data.ToolTip;
-			// This overwrites the content assigned two lines earlier, so data.content is not what
-			// the button shows.
-			Btn.Content = RS.FindName("Upload");
 			Btn.Tag = data;
 			
 			return Btn;
