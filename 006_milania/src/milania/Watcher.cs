@@ -108,7 +108,11 @@ namespace milania
         {
             try
             {
-                return data.TryGetValue(dia, out uklon);
+                double v;
+                if (!data.TryGetValue(dia, out v))
+                    return false;
+                uklon = v;
+                return true;
             }catch
             {
                 return false;
