@@ -67,15 +67,22 @@ namespace milania
             {
                 return false;
             }
-            while (reader.Read())
+            try
             {
-                // Matches the element name case-insensitively and stops at the first LANDXML
-                // element. The reader is not disposed, so the file stays open until it is
-                // finalized.
-                if (reader.NodeType == XmlNodeType.Element && reader.Name.ToUpper() == "LANDXML")
+                while (reader.Read())
                 {
-                    return true;
+                    // Matches the element name case-insensitively and stops at the first LANDXML
+                    // element. The reader is not disposed, so the file stays open until it is
+                    // finalized.
+                    if (reader.NodeType == XmlNodeType.Element && reader.Name.ToUpper() == "LANDXML")
+                    {
+                        return true;
+                    }
                 }
+            }
+            catch (XmlException)
+            {
+                return false;
             }
             return false;
         }
