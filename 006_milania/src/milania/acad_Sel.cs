@@ -66,6 +66,7 @@ namespace milania
             // Uses every object in the drawing; an empty drawing or a failed selection leaves
             // Value null.
             PromptSelectionResult pr = doc.Editor.SelectAll();
+            if (pr.Status != PromptStatus.OK || pr.Value == null) return;
 
             Extents2d r = psm_ovs.getRange(pr.Value.GetObjectIds(), doc);
 
