@@ -313,6 +313,7 @@ namespace milania
                 retVal.AddVertexAt(0, pnt, 0, 0, 0);
             }
             retVal.Closed = closed;
+            retVal.Elevation = lev;
             return retVal;
         }
 
