@@ -36,8 +36,9 @@ namespace milania
             int Old = anc_analizer.Lns.Count;
             // Resetting the flags lets every crossing be tested again; Make marks each one as
             // handled so it splits the line at most once.
-            foreach (Communic c in trs.Pereses)
-                c.IsGreenOK = false;
+            if (trs.Pereses != null)
+                foreach (Communic c in trs.Pereses)
+                    c.IsGreenOK = false;
             Make(trs, dh, ref Old);
             if (trs.GreenLines == null)
                 trs.GreenLines = new List<piket>();
