@@ -482,7 +482,7 @@ public class c_psm_functions
           // XTrbsPos still advances.
           double ClRad = truba.diam / 2000;
 
-          if (ClRad > 0)
+          if (ClRad > 0 && (existmodel._Zal == 0 || (pntmin != null && pntend != null)))
           {
             // Z отметки трубы
             double Z1 = 0;
@@ -497,8 +497,8 @@ public class c_psm_functions
             {
               if (pntmin.H1 != null) Z1 = pntmin.H1.H - _ZD - well_h + CurOffset_Z + ClRad;
               // Reached only when _Zal is non-zero, where pntmin and pntend came from
-              // Get_Zem_From_Pnt; if that call threw, the catch left them null and this line
-              // throws.
+              // Get_Zem_From_Pnt; if that call threw, the catch left them null and the pipe is
+              // skipped.
               if (pntend.H1 != null) Z2 = pntend.H1.H - _ZD - well_h + CurOffset_Z + ClRad;
               // For sEXIST_D the second ground height H2 is used where present and overrides the
               // value taken from H1.
