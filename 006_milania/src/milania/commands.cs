@@ -222,9 +222,9 @@ namespace milania
                         // A triangle is held as its first vertex with the other two attached by
                         // Add. Its indices may point at appended copies as well as at the original
                         // points.
-                        psm_Kernel.piket t = pks[p1];
-                        t.Add(pks[p2]);
-                        t.Add(pks[p3]);
+                        psm_Kernel.piket t = pks[p1].Copy(true);
+                        t.Add(pks[p2].Copy(true));
+                        t.Add(pks[p3].Copy(true));
                         pov.Add(t);
                         
 
@@ -283,7 +283,7 @@ namespace milania
                     refH2 rf = null;
                     if (piks[i].H2 != null)
                     {
-                        rf = new refH2(i, (float)piks[i].H2.H, refh.Count+cntAddPic++);
+                        rf = new refH2(i, (float)piks[i].H2.H, piks.Count + cntAddPic++);
                         refh.Add(rf);
                        
 
