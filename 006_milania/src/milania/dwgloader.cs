@@ -52,7 +52,7 @@ namespace milania
                     blkEnum.Reset();
                     while (blkEnum.MoveNext())
                     {
-                        DBObject dbo = acTrans.GetObject(blkEnum.Current, OpenMode.ForWrite);
+                        DBObject dbo = acTrans.GetObject(blkEnum.Current, OpenMode.ForRead);
                         if (dbo is Entity)
                         {
                             Entity ee = dbo as Entity;
@@ -139,7 +139,12 @@ namespace milania
                 }
                 else
                 {
-                    createdBlock = acadnet_Blocks_AddByName(bName);
+                    BlockTableRecord acBlkTblRec = new BlockTableRecord();
+                    acBlkTblRec.Name = bName;
+                    acBlkTbl.UpgradeOpen();
+                    acBlkTbl.Add(acBlkTblRec);
+                    acTrans.AddNewlyCreatedDBObject(acBlkTblRec, true);
+                    createdBlock = true;
                     retCode = -1;
                 }
 
