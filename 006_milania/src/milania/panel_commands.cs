@@ -149,6 +149,8 @@ namespace milania
             catch (System.Exception e)
             {
                 MessageBox.Show(e.Message);
+                if (ProjModel.Trasses == null)
+                    ProjModel.Trasses = new List<Trassa>();
             }
         }
 
