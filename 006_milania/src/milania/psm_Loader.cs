@@ -774,7 +774,7 @@ namespace milania
                             {
                                 ObjectId acLyrTblRec; acLyrTblRec = acTr.GetObject(acLyrTbl[s], OpenMode.ForRead).Id;
 
-                                LayerTableRecord acLyrTblRec2; acLyrTblRec2 = acTr.GetObject(acLyrTblRec, OpenMode.ForWrite) as LayerTableRecord;
+                                LayerTableRecord acLyrTblRec2; acLyrTblRec2 = acTr.GetObject(acLyrTblRec, OpenMode.ForRead) as LayerTableRecord;
                                 acLyrTblRec2.UpgradeOpen();
                                 acLyrTblRec2.IsLocked = Lock;
                                 // Lock both locks and freezes; false unlocks and thaws. Layers
