@@ -10,7 +10,7 @@ namespace milania
         public void Execute()
         {
             BlockTableRecord btr = null;
-            string comment = btr.Comments;
+            string comment = btr?.Comments;
         }
     }
 }
