@@ -170,7 +170,7 @@ using milania;
                     {
                         // The leader's text is set by assigning a changed clone back to MText;
                         // editing the returned MText in place is not assumed to write through.
-                        MLeader line = (MLeader)tr.GetObject(id, OpenMode.ForWrite, false, true);
+                        MLeader line = (MLeader)tr.GetObject(id, OpenMode.ForRead, false, true);
                         MText new_t = (MText)line.MText.Clone();
                         new_t.Contents = s;
                         line.UpgradeOpen();
@@ -384,9 +384,9 @@ using milania;
                         Point3d pnt = pol.GetPointAtDist(Pos);
                         Pos = Pos + ln;
 
-                        // X is the offset from the base point and Y is the drawing height plus the
-                        // ground level at the start, both scaled by the scale factor.
-                        piket pPiket = new piket(((pnt.X-bpnt.X))* mac, (pnt.Y - bpnt.Y + h0) * mac, null, null,  null, null, "");
+                        // X is the offset from the base point and Y is the drawing height, both scaled
+                        // by the scale factor, with the ground level at the start added to Y.
+                        piket pPiket = new piket(((pnt.X-bpnt.X))* mac, (pnt.Y - bpnt.Y) * mac + h0, null, null,  null, null, "");
                         TRgetP.ControlSPnt.Add(pPiket);
                     }
 
@@ -694,7 +694,7 @@ using milania;
             // Text without "D=" gives the default of 200.
             if (txt.IndexOf(primsb) == -1) { return 200;  }
 
-            string[] rl = txt.Split('=');
+            string[] rl = txt.Substring(txt.IndexOf(primsb)).Split('=');
             string dia = "";
             
 
@@ -834,11 +834,11 @@ using milania;
               acad_Func.get_ent("окружность 1", out cancel, out CIR1);
               Entity CIR2 = null;
               acad_Func.get_ent("окружность 2", out cancel, out CIR2);
-              // Only the second pick's result is tested.
-              if (cancel == false) { return; }
+              // Both picks must be circles.
+              if (cancel == false || CIR1 is Circle == false || CIR2 is Circle == false) { return; }
               double Ang = MyAng(acad_Func.Pnt3dToPnt2d((CIR1 as Circle).Center), acad_Func.Pnt3dToPnt2d((CIR2 as Circle).Center));
-              // The angle is printed as 180·a/π/2, so 90 degrees between centres prints as 45.
-              MessageBox.Show((180*Ang/Math.PI/2).ToString());
+              // The angle is printed in degrees as 180·a/π.
+              MessageBox.Show((180*Ang/Math.PI).ToString());
           
 
           }
