@@ -155,7 +155,7 @@ namespace milania
                 k++;
                 foreach(Entity ent2 in ents_lines)
                 {
-                    if (((ent1 as Line).StartPoint.DistanceTo((ent2 as Line).StartPoint) < 10) && ent1.ObjectId != ent2.ObjectId)
+                    if (ent1 is Line && ent2 is Line && ((ent1 as Line).StartPoint.DistanceTo((ent2 as Line).StartPoint) < 10) && ent1.ObjectId != ent2.ObjectId)
                     {
                         foreach (Entity ent_cr in ents_krug)
                         {
@@ -641,6 +641,7 @@ namespace milania
             {
                 foreach (Entity ent in ents)
                 {
+                    if (!(ent is Line)) { continue; }
                     double lenn0 = ((ent as Line).Length);
                     // New scale = (length + addition) / length, e.g. 100 and 20 give 1.2. A
                     // negative addition shortens the line. A zero-length line divides by zero.
