@@ -364,13 +364,14 @@ namespace milania
                     string a = Path.GetDirectoryName(d1);
 
                     string n = Path.GetFileName(d1);
+                    if (string.Equals(a + "\\", tpath, StringComparison.OrdinalIgnoreCase)) continue;
 
                     // The relative folder becomes part of the copy's name: root\A\B\x_f.dwg is
                     // copied as "_A_B___x_f.dwg". Same-named files from different folders
                     // therefore do not collide.
                     string l = a.Replace(mpath, "").Replace("\\", "_");
                     string ttt = tpath + l +"___"+ n;
-                    File.Copy(d1, ttt);
+                    if (!File.Exists(ttt)) File.Copy(d1, ttt);
                 }
             }
         }
@@ -506,6 +507,7 @@ namespace milania
                                 {
                                     BlockTable bt = (BlockTable)trans1.GetObject(db.BlockTableId, OpenMode.ForWrite);
                                     BlockTableRecord btr = (BlockTableRecord)trans1.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForWrite);
+                                    HashSet<ObjectId> done = new HashSet<ObjectId>();
                                     foreach (ObjectId oid in btr)
                                     {
                                         
@@ -517,6 +519,7 @@ namespace milania
                                             BlockReference bR = ent as BlockReference;
                                             k++;
                                             var id = bR.BlockTableRecord;
+                                            if (!done.Add(id)) continue;
                                             // Edits go to the block definition rather than the
                                             // reference, so every insertion of that block shows
                                             // them.
