@@ -371,9 +371,9 @@ namespace milania
                 {
                     TextStyleTableRecord tsr = tr.GetObject(id, OpenMode.ForRead) as TextStyleTableRecord;
                     {
-                        // A style read from this same table always satisfies Has, so this branch
-                        // cannot add anything. The list comes back as it was passed in.
-                        if (!tt.Has(tsr.Name))
+                        // A style read from this same table always satisfies Has, so every
+                        // style is cloned into the list.
+                        if (tt.Has(tsr.Name))
                         {
                             MessageBox.Show("tsr.Name = " + tsr.Name);
                             tss.Add((TextStyleTableRecord)tsr.Clone());
@@ -598,10 +598,10 @@ namespace milania
         public int GetNumRight(string txt)
         {
             string res ="";
-            // The loop stops at i > 0, so the first character is never examined. An all-digit
+            // The loop examines every character down to index 0. An all-digit
             // string returns -1, and a string whose last character is not a digit makes
             // Convert.ToInt32("") throw.
-            for (int i = txt.Length-1; i > 0; i--)
+            for (int i = txt.Length-1; i >= 0; i--)
             {
                 int cur=0;
                 if ( int.TryParse(txt[i].ToString(),out cur))
@@ -616,9 +616,9 @@ namespace milania
         public string GetSubStrBeforeNumRight(string txt)
         {
               int cur = 0;
-            // Index 0 is never tested, so a string with no non-digit after the first character
-            // comes back whole.
-            for (int i = txt.Length - 1; i > 0; i--)
+            // Index 0 is tested too; a string made entirely of digits comes back
+            // whole.
+            for (int i = txt.Length - 1; i >= 0; i--)
             {
                 if (!int.TryParse(txt[i].ToString(), out cur))
                 {
