@@ -76,11 +76,12 @@ using milania;
         {
             Entity e1 = null; bool ok;
             acad_Func.get_ent("окружность 1", out ok, out e1);
+            if (!ok || !(e1 is Circle)) { return; }
             Entity e2 = null;
             acad_Func.get_ent("окружность 2", out ok, out e2);
-            if (!ok) { return; }
+            if (!ok || !(e2 is Circle)) { return; }
             double angle = MyAng(acad_Func.Pnt3dToPnt2d((e1 as Circle).Center), acad_Func.Pnt3dToPnt2d((e2 as Circle).Center));
-            MessageBox.Show((180 * angle / Math.PI / 2).ToString());
+            MessageBox.Show((180 * angle / Math.PI).ToString());
         }
 #endif
 
