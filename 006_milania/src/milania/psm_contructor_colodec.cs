@@ -71,7 +71,7 @@ namespace milania
             {
                 if (Diams[1] >= 600 && Diams[1] <= 700) DK = 1500;
                 else if (Diams[1] == 500 && Diams[1] > 400) DK = 1500;
-                if (Diams[1] > 600) DK = 2000;
+                if (Diams[1] > 700) DK = 2000;
             }
 
             List<string> Elems = new List<string>();
