@@ -27,9 +27,8 @@ namespace milania
         {
             try
             {
-                // The surface goes into a new in-memory database with no document, not into the
-                // open drawing.
-                Database db = new Database(false, true);
+                // The surface goes into the working database of the open drawing.
+                Database db = HostApplicationServices.WorkingDatabase;
                 TinSurface.Create(db, "test");
             }
             catch (System.Exception ex)
