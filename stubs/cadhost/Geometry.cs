@@ -140,6 +140,22 @@ namespace Autodesk.AutoCAD.Geometry
             this[0, 0] * p.X + this[0, 1] * p.Y + this[0, 2] * p.Z,
             this[1, 0] * p.X + this[1, 1] * p.Y + this[1, 2] * p.Z,
             this[2, 0] * p.X + this[2, 1] * p.Y + this[2, 2] * p.Z);
+        /// <summary>The inverse affine transform: the 3x3 part inverted by cofactors, then the moved origin taken back.</summary>
+        public Matrix3d Inverse()
+        {
+            var m = new double[16];
+            double d = this[0, 0] * (this[1, 1] * this[2, 2] - this[1, 2] * this[2, 1])
+                     - this[0, 1] * (this[1, 0] * this[2, 2] - this[1, 2] * this[2, 0])
+                     + this[0, 2] * (this[1, 0] * this[2, 1] - this[1, 1] * this[2, 0]);
+            for (int r = 0; r < 3; r++)
+                for (int c = 0; c < 3; c++)
+                    m[r * 4 + c] = (this[(c + 1) % 3, (r + 1) % 3] * this[(c + 2) % 3, (r + 2) % 3]
+                                  - this[(c + 1) % 3, (r + 2) % 3] * this[(c + 2) % 3, (r + 1) % 3]) / d;
+            for (int r = 0; r < 3; r++)
+                m[r * 4 + 3] = -(m[r * 4] * this[0, 3] + m[r * 4 + 1] * this[1, 3] + m[r * 4 + 2] * this[2, 3]);
+            m[15] = 1;
+            return new Matrix3d { M = m };
+        }
         /// <summary>Length scale of the transform (cube root of the determinant's magnitude).</summary>
         internal double ScaleFactor
         {

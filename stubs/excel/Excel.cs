@@ -9,11 +9,24 @@ namespace Microsoft.Office.Interop.Excel
     public class Application
     {
         public bool Visible { get; set; }
+        public Workbooks Workbooks { get; } = new Workbooks();
+    }
+
+    public class Workbooks
+    {
+        public Workbook Open(string Filename) => new Workbook();
     }
 
     public class Workbook
     {
-        public List<Worksheet> Worksheets { get; } = new List<Worksheet> { new Worksheet() };
+        public Sheets Worksheets { get; } = new Sheets();
+    }
+
+    /// <summary>The sheets of a workbook, numbered from 1 as in the host.</summary>
+    public class Sheets
+    {
+        readonly List<Worksheet> sheets = new List<Worksheet> { new Worksheet() };
+        public object this[object Index] => sheets[(int)Index - 1];
     }
 
     public class Worksheet

@@ -89,13 +89,15 @@ namespace milevo
             var top = double.MinValue;
             double right = double.MinValue;
             var objeie = new DBObjectCollection();
-            // Explode returns copies in block-insertion coordinates. Only polylines count toward
-            // the bounds, and texts are read only for the wellhead value.
+            // Explode returns copies in world coordinates, and polylines are mapped back into
+            // block-definition coordinates. Only polylines count toward the bounds, and texts are
+            // read only for the wellhead value.
             blk.Explode(objeie);
             foreach (DBObject obj in objeie)
             {
                 if (obj is Autodesk.AutoCAD.DatabaseServices.Polyline)
                 {
+                    (obj as Autodesk.AutoCAD.DatabaseServices.Polyline).TransformBy(blk.BlockTransform.Inverse());
                     double y = (obj as Autodesk.AutoCAD.DatabaseServices.Polyline).GeometricExtents.MaxPoint.Y;
                     double x = (obj as Autodesk.AutoCAD.DatabaseServices.Polyline).GeometricExtents.MaxPoint.X;
                     top = Math.Max(y, top);
@@ -307,7 +309,6 @@ namespace milevo
                 var point2 = new Autodesk.AutoCAD.Geometry.Point2d(txtC.Position.X, txtC.Position.Y);
                 if (point.GetDistanceTo(point2) < maxDist)
                 {
-                    cntTextMax++;
                     try
                     {
                         string instr = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator;
@@ -318,8 +319,9 @@ namespace milevo
                         {
                             vds2 = Convert.ToDouble(txtC.TextString.Replace(",", instr).Replace(".", instr));
                         }
-                        // Only the first two nearby texts are used. The count also grows for texts
-                        // that fail to parse, so such a text uses up a slot.
+                        // Only the first two nearby texts that parse are used. A text that fails to
+                        // parse does not use up a slot.
+                        cntTextMax++;
                         if (cntTextMax == 2) { break; }
                     }
                     catch
@@ -685,9 +687,9 @@ namespace milevo
                     Entity entt = (Entity)obj;
                     Autodesk.AutoCAD.Geometry.Vector3d from = new Vector3d(distxy.X, distxy.Y, 0);
                     Matrix3d matrix = Matrix3d.Displacement(from);
-                    // The object is already open for write, so this upgrade call is redundant
-                    // there.
-                    entt.UpgradeOpen();
+                    // The object is already open for write, so the upgrade runs only when it is
+                    // not write-enabled.
+                    if (!entt.IsWriteEnabled) { entt.UpgradeOpen(); }
                     entt.TransformBy(matrix);
                 }
                 trans.Commit();
