@@ -11,6 +11,7 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
+using System.Linq;
 using System.Windows.Forms;
 using Color = Autodesk.AutoCAD.Colors.Color;
 
@@ -360,18 +361,25 @@ using Color = Autodesk.AutoCAD.Colors.Color;
             HashSet<Color> cls = new HashSet<Color>();
             List<Entity> ents1 = GET_LIST_ENTS(ref cls);
             double[] areas = new double[cls.Count];
+            Document areaDoc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
 
             foreach (Entity ent in ents1)
             {
 
                 int count = -1;
                 int i = 0;
+                Color entColor = ent.Color;
+                if (ent.ColorIndex == 192)
+                {
+                    LayerTableRecord cL = GetLayerByName(ent.Layer, areaDoc.Database, areaDoc);
+                    if (cL != null) entColor = cL.Color;
+                }
 
                 // Areas are indexed by each colour's place in the set. The same unchanged set is
                 // enumerated again below, so index DX matches the colour it labels.
                 foreach (Color cl in cls)
                 {
-                    if (cl == ent.Color)
+                    if (cl == entColor)
                     {
                         count = i;
                         break;
@@ -380,7 +388,8 @@ using Color = Autodesk.AutoCAD.Colors.Color;
                     i++;
                 }
 
-                // An area is added only when the entity's own colour equals a colour in the set.
+                // An area is added only when the entity's colour, or its layer's colour for index
+                // 192, equals a colour in the set.
                 if (count != -1) areas[count] += ((ent as Polyline) as Curve).Area;
             }
 
@@ -516,8 +525,9 @@ using Color = Autodesk.AutoCAD.Colors.Color;
 
             double StaPos_Blocs = acad_Func.get_num("Стартовая длина");
             double Int_Blocs = acad_Func.get_num("Интервал");
+            if (Int_Blocs == 0) return;
 
-            foreach (Polyline pl in polylines)
+            foreach (Polyline pl in polylines.OfType<Polyline>())
             {
                 double x = StaPos_Blocs;
                 // Copies go at start, start plus interval, and so on. GetPointAtDist throws past
@@ -567,6 +577,7 @@ using Color = Autodesk.AutoCAD.Colors.Color;
                 List<Point2d> new_pnts = new List<Point2d>();
 
                 Polyline pl = ent as Polyline;
+                if (pl == null) continue;
                 ObjOld_Delete.Add(pl.ObjectId);
                 
                 new_pnts.Add(pl.GetPoint2dAt(0));
@@ -589,11 +600,12 @@ using Color = Autodesk.AutoCAD.Colors.Color;
                             break;
                         }
                         p2 = pl.GetPoint3dAt(i);
-                        leng = leng + pl.GetDistAtPoint(p2) - pl.GetDistAtPoint(p1);
+                        leng = pl.GetDistAtPoint(p2) - pl.GetDistAtPoint(p1);
                     }
                     while (leng < dist);
 
-                    if (reached) new_pnts.Add(new Point2d(p2.X, p2.Y));
+                    if (reached && i < pl.NumberOfVertices - 1) new_pnts.Add(new Point2d(p2.X, p2.Y));
+                    i--;
                 }
                 // The last vertex is always kept, so the thinned line ends where the original did.
                 new_pnts.Add(pl.GetPoint2dAt(pl.NumberOfVertices - 1));
