@@ -55,9 +55,9 @@ public static class psm_commands_inner
         {
             Excel.Application excelApp = new Excel.Application();
             excelApp.Visible = true;
-            Excel.Workbook excelAppWorkbooks = new Excel.Workbook();
+            Excel.Workbook excelAppWorkbooks = excelApp.Workbooks.Open(name);
             if (excelAppWorkbooks == null) return;
-            Excel.Worksheet sheetProject = (Excel.Worksheet)excelAppWorkbooks.Worksheets[0];
+            Excel.Worksheet sheetProject = (Excel.Worksheet)excelAppWorkbooks.Worksheets[1];
             Excel.Range temp_range = (Excel.Range)sheetProject.Cells["D", Type.Missing];
             temp_range.Insert(Excel.XlInsertShiftDirection.xlShiftToRight, null);
         }
