@@ -70,8 +70,12 @@ public class psm_connamds
         MessageBox.Show(ent.Count.ToString());
 
         // Every entity returned for "BLOCK" is a BlockReference, so this cast always succeeds.
-        foreach (BlockReference block in ent)
+        Database db = HostApplicationServices.WorkingDatabase;
+        using (Transaction tr = db.TransactionManager.StartTransaction())
         {
+        foreach (Entity blockEnt in ent)
+        {
+            BlockReference block = (BlockReference)tr.GetObject(blockEnt.ObjectId, OpenMode.ForRead);
             DBObjectCollection entColl = new DBObjectCollection();
             Extents3d geExtents = block.GeometricExtents;
             // The midpoint of the block's X extents is used to decide which side each hatch lies
@@ -184,6 +188,8 @@ public class psm_connamds
             }
 
 
+        }
+        tr.Commit();
         }
     }
 
