@@ -458,6 +458,7 @@ public partial class psm_connamds_F
         if (d > 0) DDD = d;
         Autodesk.AutoCAD.ApplicationServices.Document doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
         if (doc == null) return;
+        if (psm_Vars.PrTrasses == null) return;
         foreach (Trassa t in (Trasses)(psm_Vars.PrTrasses))
         {
             // Only trasses made of exactly one pipe are rescaled. The scale factor is the target
