@@ -384,11 +384,18 @@ public partial class psm_connamds_F
         {
             int ind_finded = -1;
             int i = 0;
+            Color en_color = en.Color;
+            if (en.ColorIndex == 192)
+            {
+                var en_doc = Application.DocumentManager.MdiActiveDocument;
+                LayerTableRecord en_ltr = GetLayerByName(en.Layer, en_doc.Database, en_doc);
+                if (en_ltr != null) en_color = en_ltr.Color;
+            }
             // The position of the color in the set is its slot in the totals array; the output
             // loop walks the set in the same order, so text and totals line up.
             foreach (Color k in colors)
             {
-                if (k == en.Color)
+                if (k == en_color)
                 {
                     ind_finded = i;
                     break;
@@ -398,7 +405,7 @@ public partial class psm_connamds_F
             if (ind_finded != -1)
             {
                 // Entities whose color is not in the set add nothing. Color 192 polylines are
-                // registered under their layer color but compared by their own color here.
+                // compared by their layer color, as they are registered.
                 sq[ind_finded] += (en as Autodesk.AutoCAD.DatabaseServices.Polyline).Area;
             }
         }
@@ -601,7 +608,7 @@ public partial class psm_connamds_F
             pnt.Add(polyline.GetPoint2dAt(0));
             // The inner loop advances i on its own, so each outer pass starts from the last vertex
             // it kept.
-            for (int i=0; i<polyline.NumberOfVertices-1;i++ )
+            for (int i=0; i<polyline.NumberOfVertices-1; )
             {
                 Point3d cur_pnt = polyline.GetPoint3dAt(i);
                 double length = 0;
@@ -614,12 +621,12 @@ public partial class psm_connamds_F
                         break;
                     }
                     dst_pnt = polyline.GetPoint3dAt(i);
-                    // Adds the distance along the path from the kept vertex to the next candidate;
+                    // Measures the distance along the path from the kept vertex to the next candidate;
                     // vertices are kept once this reaches the thinning distance.
-                    length = length + polyline.GetDistAtPoint(dst_pnt) - polyline.GetDistAtPoint(cur_pnt);
+                    length = polyline.GetDistAtPoint(dst_pnt) - polyline.GetDistAtPoint(cur_pnt);
                 }
                 while (length < dist_wd);
-                if (i <= polyline.NumberOfVertices - 1)
+                if (i < polyline.NumberOfVertices - 1)
                 {
                     pnt.Add(new Point2d(dst_pnt.X,dst_pnt.Y));
                 }
