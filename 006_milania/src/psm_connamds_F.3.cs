@@ -385,7 +385,7 @@ public partial class psm_connamds_F
                 // unchanged.
                 try
                     {
-                    MLeader ml = (MLeader)tr.GetObject(id, OpenMode.ForWrite, false, true);
+                    MLeader ml = (MLeader)tr.GetObject(id, OpenMode.ForRead, false, true);
 
                     // Contents are changed on a copy and assigned back through the MText property.
                     MText txt = (MText)ml.MText.Clone();
@@ -552,10 +552,10 @@ public partial class psm_connamds_F
                     {
                     Point3d pnt = pol.GetPointAtDist(dist);
                     dist += trb_len;
-                    // Positions are taken relative to the base point, with ground level added to
-                    // Y, then scaled. For example, pnt (120,45), base (100,40), level 150 and
+                    // Positions are taken relative to the base point and scaled, then ground level
+                    // is added to Y. For example, pnt (120,45), base (100,40), level 150 and
                     // scale 1 give (20,155).
-                    psm_Kernel.piket pik = new piket((pnt.X - PVT.X) * msh, (pnt.Y - PVT.Y + mrk_povr) * msh);
+                    psm_Kernel.piket pik = new piket((pnt.X - PVT.X) * msh, (pnt.Y - PVT.Y) * msh + mrk_povr);
                     tr.ControlSPnt.Add(pik);
                     }
                 }
@@ -722,7 +722,7 @@ public partial class psm_connamds_F
                                                                         sl[0],
                                                                         new point2d(reservDia, 0),
                                                                         NameExistnetWater,
-                                                                        new descrH(Convert.ToDouble(sl[4]), sl[5]),
+                                                                        new descrH(Convert.ToDouble(sl[4].Trim().Replace(',', '.'), CultureInfo.InvariantCulture), sl[5]),
                                                                         null //условный знак
 
                                                                         );
