@@ -8,6 +8,7 @@ using Autodesk.AutoCAD.Internal;
 using Autodesk.AutoCAD.Runtime;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 
 using obmevel.psm_knl;
@@ -557,7 +558,7 @@ public partial class psm_connamds_F
             return;
         }
 
-        foreach (Trassa item in (Trasses)psm_Vars.PrTrasses)
+        foreach (Trassa item in (Trasses)psm_Vars.PrTrasses ?? new Trasses())
         {
             // Only routes made of exactly one pipe are scaled.
             if (item.Trubs.Count != 1)
@@ -660,7 +661,7 @@ public partial class psm_connamds_F
         double minzem = obmevel.psm_knl.psm_function_system.HErrVAl();
         // A row is produced only when invert and existing ground both parse. Otherwise the empty
         // string is returned.
-        if (double.TryParse(z1, out zpostsamo) && double.TryParse(z2, out zzamlika))
+        if (double.TryParse(z1, NumberStyles.Float, CultureInfo.InvariantCulture, out zpostsamo) && double.TryParse(z2, out zzamlika))
         {
             string gpl = "нет данных";
 
@@ -779,10 +780,11 @@ public partial class psm_connamds_F
                 {
                     var ext2 = ent.GeometricExtents;
                     // Every clone gets the same offset: the insertion point minus the lower-left
-                    // corner of the original selection's extents. With pt (100, 50) and extents
-                    // starting at (20, 10), each clone shifts by (80, 40), so their layout
+                    // corner of the original selection's extents, its X multiplied by the factor
+                    // as the clones were. With pt (100, 50), extents starting at (20, 10) and
+                    // factor 2, each clone shifts by (60, 40), so their layout
                     // relative to one another is kept.
-                    Point3d ptrans=new Point3d(pt.X - ext.MinPoint.X, pt.Y - ext.MinPoint.Y,0);
+                    Point3d ptrans=new Point3d(pt.X - ext.MinPoint.X * scalex, pt.Y - ext.MinPoint.Y,0);
                     milevo.acad_Func.Move(item, ptrans);
                 }
             }
