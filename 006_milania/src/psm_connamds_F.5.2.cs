@@ -29,6 +29,7 @@ public partial class psm_connamds_F
 
        foreach (Entity pl in list_polylines)
        {
+           if (!(pl is Polyline)) continue;
            List<psm_Kernel.piket> p_km = new List<psm_Kernel.piket>();
 
            foreach (Entity ent in list_KM)
@@ -278,6 +279,7 @@ public partial class psm_connamds_F
             string sKnNum = KAD_NUN(ent.Layer);
 
             DBText txt = new DBText();
+            txt.SetDatabaseDefaults();
             txt.Position = acad_Func.get_ent_center(ent);
 
             string st = sKnNum;
@@ -290,7 +292,6 @@ public partial class psm_connamds_F
 
             txt.Layer = ent.Layer;
             txt.TextString = st;
-            txt.SetDatabaseDefaults();
             
 
             acad_Func.add_Ent(txt);
@@ -958,7 +959,7 @@ public partial class psm_connamds_F
             {
                 txt = txt + System.IO.Path.GetFileName(s) + "\r\n";
             }
-            System.Windows.Forms.Clipboard.SetText(txt);
+            if (txt != "") System.Windows.Forms.Clipboard.SetText(txt);
         }
 
 
