@@ -343,8 +343,8 @@ public partial class psm_connamds_F
             List<Communic> cmms = this.getAllCommnucs(trams);
 
             foreach (Trassa trss in trams) {
-                // A single-pipe run gets its end well marked through asRight. Longer runs only get
-                // left wells of pipes with a predecessor, so their last well is not marked here.
+                // A single-pipe run gets its end well marked through asRight. Longer runs get left
+                // wells of pipes with a predecessor, and the last pipe's end well through asRight.
                 if(trss.Trubs.Count == 1) {
                     if(trss.Trubs[0].IsColVis(true)) {
                         Communic tr = trss.Trubs[0];
@@ -353,7 +353,7 @@ public partial class psm_connamds_F
                 } else {
                     for(int i = 0; i < trss.Trubs.Count; i++) {
                         Communic tr = trss.Trubs[i];
-                        SelectTypeCol(ref tr, false, false, ref cmms);
+                        SelectTypeCol(ref tr, false, i == trss.Trubs.Count - 1, ref cmms);
 
                     }
 				}
