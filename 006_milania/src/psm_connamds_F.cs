@@ -222,6 +222,7 @@ public partial class psm_connamds_F
 		MessageBox.Show("Найдено текстов: " + ents.Count + " шт.");
 
 		dels.Clear();
+		if (ents.Count == 0) return;
 		Point3d pt = (ents[0] as DBText).Position;
 		Point2d pt2;
 
@@ -579,13 +580,13 @@ public partial class psm_connamds_F
 	}
 
 	/// <summary>
-	/// Returns the trailing digits as a number, so "A12" gives 12. The first character is never
-	/// read, so a string of digits only gives -1.
+	/// Returns the trailing digits as a number, so "A12" gives 12. A string of digits only, or
+	/// one without trailing digits, gives -1.
 	/// </summary>
 	public int GetNumRight(string txt)
     {
 		string tr = "";
-		for (int i = txt.Length - 1; i > 0; i--)
+		for (int i = txt.Length - 1; i >= 0; i--)
         {
 			int ind=0;
             if (int.TryParse(txt[i].ToString(),out ind))
@@ -594,7 +595,7 @@ public partial class psm_connamds_F
             }
             else
             {
-				return Convert.ToInt32(tr);
+				return tr == "" ? -1 : Convert.ToInt32(tr);
             }
         }
 		return -1;
@@ -607,7 +608,7 @@ public partial class psm_connamds_F
 	public string GetSubStrBeforeNumRight(string txt)
 	{
 		int ind = 0;
-		for (int i = txt.Length - 1; i > 0; i--)
+		for (int i = txt.Length - 1; i >= 0; i--)
 		{
 			if (!int.TryParse(txt[i].ToString(), out ind))
 			{
