@@ -26,11 +26,11 @@ namespace psm_data_panshet
                 // would end up with two separators and fail.
                 if (double.TryParse(col[10].Trim().Replace(",", decSeparator).Replace(".", decSeparator),out Dia))
                 {
-                    int Length = 0;
+                    double Length = 0;
                     int dLength = 0;
-                    // The length is parsed as an int, so a fractional value such as "12,5" fails
-                    // and leaves Length at 0 without rejecting the record.
-                    int.TryParse(col[9].Trim().Replace(",", decSeparator).Replace(".", decSeparator),out Length);
+                    // The length is parsed as a double, so a fractional value such as "12,5" is kept;
+                    // an unparseable value leaves Length at 0 without rejecting the record.
+                    double.TryParse(col[9].Trim().Replace(",", decSeparator).Replace(".", decSeparator),out Length);
                     Net_Line L = new Net_Line(ID, new point2d(Length, dLength), col[8].Trim(), new descrH(Dia, "не задан"),
                         new descrH(0, "не задан"));
 
