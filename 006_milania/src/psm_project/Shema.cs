@@ -86,6 +86,9 @@ namespace psm_project
             if (pnts[0].PntEqual2D(pnts[2])) { sv1 = pnts[1]; sv2 = pnts[0]; }
             if (pnts[1].PntEqual2D(pnts[3])) { sv2 = pnts[1]; sv3 = pnts[2]; }
             if (pnts[0].PntEqual2D(pnts[3])) { sv1 = pnts[1]; sv2 = pnts[0]; sv3 = pnts[2]; }
+            sv1 = new piket(sv1.x, sv1.y);
+            sv2 = new piket(sv2.x, sv2.y);
+            sv3 = new piket(sv3.x, sv3.y);
             sv2.Add(sv3);
 
             Vector = sv1; Vector.Add(sv2); Vector.Add(sv3);
