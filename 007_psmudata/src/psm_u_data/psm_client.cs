@@ -19,9 +19,8 @@ namespace psm_u_data
             {      
                 IPHostEntry hostEntry = Dns.GetHostEntry(server);                
 
-                int idAddr = 1;
-                // Takes the second resolved address, so a host that resolves to a single address
-                // throws and falls into the error text.
+                int idAddr = hostEntry.AddressList.Length > 1 ? 1 : 0;
+                // Takes the second resolved address when there is one, otherwise the first.
                 IPAddress ipAddress = hostEntry.AddressList[idAddr];
 
                 // создаём endpoint используя IP-адрес и номер порта
@@ -59,10 +58,8 @@ namespace psm_u_data
                     for (int ind=0;ind<LenAll;ind++)
                     {
                         bytesRec = socket.Receive(bytes2, bytes2.Length, SocketFlags.None);
-                        // The buffer only ever shrinks. After one short read, every later part is
-                        // limited to that smaller size.
-                        if (bytesRec < LastBufferLen) Array.Resize(ref bytes2, bytesRec);
-                        all.AddRange(bytes2);                                                
+                        // Only the bytes actually received are kept; the buffer keeps its full size.
+                        all.AddRange(bytes2.Take(bytesRec));                                                
                     }
                 
                 if (all.Count > 0)
