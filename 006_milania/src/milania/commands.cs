@@ -57,6 +57,7 @@ namespace milania
             Document doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
             Database db = doc.Database;
             Autodesk.AutoCAD.EditorInput.PromptSelectionResult psr = doc.Editor.SelectAll();
+            if (psr.Status != Autodesk.AutoCAD.EditorInput.PromptStatus.OK || psr.Value == null) return;
             Extents2d ext = psm_ovs.getRange(psr.Value.GetObjectIds(), doc);
             List<Entity> elems = new List<Entity>();
             double step = 1.00;
