@@ -674,7 +674,7 @@ namespace colodec_table
         public string Data()
         {
             if (value is int == true)
-                return Convert.ToUInt32(value).ToString();
+                return Convert.ToInt32(value).ToString();
             else if (value is double == true)
                 return Math.Round(Convert.ToDouble(value), this.Field.Rnd).ToString();
             else if (value is string == true)
