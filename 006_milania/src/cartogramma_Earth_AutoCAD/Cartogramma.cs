@@ -220,7 +220,7 @@ namespace cartogramma_Earth_AutoCAD
             CellContentsCollection n = t.Cells[r, c].Contents;
             n.Add();
             n[0].TextString = txt;
-            n[0].ContentColor = Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByColor, color);
+            n[0].ContentColor = Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByAci, color);
             n[0].Rotation = a;
             n[0].TextHeight = htxt;
             t.Cells[r, c].Alignment = CellAlignment.MiddleCenter;
