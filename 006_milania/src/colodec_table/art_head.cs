@@ -292,7 +292,7 @@ namespace colodec_table
                 // Устанавливаем количество содержимого в одну ячейку
                 cell.Contents.Add();
                 cell.Contents[0].TextString = Data();
-                cell.Contents[0].ContentColor = Color.FromColorIndex(ColorMethod.ByColor, frm.color);
+                cell.Contents[0].ContentColor = Color.FromColorIndex(ColorMethod.ByAci, frm.color);
                 cell.Contents[0].Rotation = frm.isVertical ? Math.PI / 2 : 0;
                 double fh = 2.5;
                 try
