@@ -63,15 +63,15 @@ namespace colodec_table
             t.Add(new FieldData("4. Изделие, тонна", EdIzm.tn, t31, 0, "-"));
 
             List<FieldData> t4 = new List<FieldData>();
-            t4.Add(new FieldData("5.1. Диаметр колодца, мм", EdIzm.tn, null, 0, "-"));
-            t4.Add(new FieldData("5.2. Диаметр отводящей трубы, мм", EdIzm.tn, null, 0, "-"));
-            t4.Add(new FieldData("5.3. Диаметр подлкл., мм", EdIzm.tn, null, 0, "-"));
-            t4.Add(new FieldData("5.4. Высота колодца (его полная глубина), мм", EdIzm.m, null, 0, "-"));
-            t4.Add(new FieldData("5.5. Высота колодца (до лотка отводящей трубы), мм", EdIzm.m, null, 0, "-"));
-            t4.Add(new FieldData("5.6. Высота перепада (между лотками подключаемой и отводящей трубой), мм", EdIzm.m, null, 0, "-"));
-            t4.Add(new FieldData("5.7. Высота рабочей камеры колодца, мм", EdIzm.m, null, 0, "-"));
-            t4.Add(new FieldData("5.8. Высота горловины с плитой перекрытия, мм", EdIzm.m, null, 0, "-"));
-            t4.Add(new FieldData("5.9. Высота колец горловины, мм", EdIzm.m, null, 0, "-"));
+            t4.Add(new FieldData("5.1. Диаметр колодца, мм", EdIzm.mm, null, 0, "-"));
+            t4.Add(new FieldData("5.2. Диаметр отводящей трубы, мм", EdIzm.mm, null, 0, "-"));
+            t4.Add(new FieldData("5.3. Диаметр подлкл., мм", EdIzm.mm, null, 0, "-"));
+            t4.Add(new FieldData("5.4. Высота колодца (его полная глубина), мм", EdIzm.mm, null, 0, "-"));
+            t4.Add(new FieldData("5.5. Высота колодца (до лотка отводящей трубы), мм", EdIzm.mm, null, 0, "-"));
+            t4.Add(new FieldData("5.6. Высота перепада (между лотками подключаемой и отводящей трубой), мм", EdIzm.mm, null, 0, "-"));
+            t4.Add(new FieldData("5.7. Высота рабочей камеры колодца, мм", EdIzm.mm, null, 0, "-"));
+            t4.Add(new FieldData("5.8. Высота горловины с плитой перекрытия, мм", EdIzm.mm, null, 0, "-"));
+            t4.Add(new FieldData("5.9. Высота колец горловины, мм", EdIzm.mm, null, 0, "-"));
 
             t.Add(new FieldData("5. Линейное измерение, мм", EdIzm.mm, t4, 0, "-"));
 
@@ -102,9 +102,9 @@ namespace colodec_table
             t.Add(new FieldData("7. Объем, м3", EdIzm.m3, t6, 0, "-"));
 
             List<FieldData> t7 = new List<FieldData>();
-            t7.Add(new FieldData("8.1. Площадь гидроизоляции (полная), м2", EdIzm.tn, null, 0, "-"));
-            t7.Add(new FieldData("8.2. Площадь гидроизоляции (днища), м2", EdIzm.tn, null, 0, "-"));
-            t7.Add(new FieldData("8.3. Площадь гидроизоляции (стен, горловин и покрывных элементов), м2", EdIzm.tn, null, 0, "-"));
+            t7.Add(new FieldData("8.1. Площадь гидроизоляции (полная), м2", EdIzm.m2, null, 0, "-"));
+            t7.Add(new FieldData("8.2. Площадь гидроизоляции (днища), м2", EdIzm.m2, null, 0, "-"));
+            t7.Add(new FieldData("8.3. Площадь гидроизоляции (стен, горловин и покрывных элементов), м2", EdIzm.m2, null, 0, "-"));
 
             t.Add(new FieldData("8. Площадь, м2", EdIzm.m2, t7, 0, "-"));
 
