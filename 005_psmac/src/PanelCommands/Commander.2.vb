@@ -41,7 +41,7 @@ Namespace PanelCommands
             tab.IsTitleSuppressed = True
             tab.ColorIndex = 7
 
-            Dim cb As Teigha.Colors.Color = Teigha.Colors.Color.FromColorIndex(Teigha.Colors.ColorMethod.ByColor, 7)
+            Dim cb As Teigha.Colors.Color = Teigha.Colors.Color.FromColorIndex(Teigha.Colors.ColorMethod.ByAci, 7)
 
             ' Rows 0 and 1 are headers, rows 2 to Count + 1 hold one record each, and the last row
             ' is the total. With an empty list the table has only the headers and "Итого:", and no

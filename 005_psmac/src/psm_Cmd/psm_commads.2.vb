@@ -66,7 +66,7 @@ Namespace psm_Cmd
                         Tabl.IsTitleSuppressed = True
                         Tabl.ColorIndex = 7
 
-                        Dim TxtColor As Teigha.Colors.Color = Teigha.Colors.Color.FromColorIndex(ColorMethod.ByColor, 7)
+                        Dim TxtColor As Teigha.Colors.Color = Teigha.Colors.Color.FromColorIndex(ColorMethod.ByAci, 7)
 
                         ' Rows are the wells plus a title row, a header row and one spare row; for
                         ' example, 10 wells give 13 rows. Wells dropped by the check below leave

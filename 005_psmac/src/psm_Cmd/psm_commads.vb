@@ -216,7 +216,7 @@ Partial Public Class psm_commads
             End While
 
             Dim RgrTabl() As Integer = {0, 1, 2, 3, 4}
-            Dim color As Teigha.Colors.Color = Teigha.Colors.Color.FromColorIndex(Teigha.Colors.ColorMethod.ByColor, 7)
+            Dim color As Teigha.Colors.Color = Teigha.Colors.Color.FromColorIndex(Teigha.Colors.ColorMethod.ByAci, 7)
 
             Dim SW As Integer = stIndexRecs 'Начальное смещение
             Dim NmrDk As Integer 'Номер строки такблицы
@@ -476,7 +476,7 @@ Partial Public Class psm_commads
         t.IsHeaderSuppressed = True
         t.IsTitleSuppressed = True
         t.ColorIndex = 7
-        Dim color As Teigha.Colors.Color = Teigha.Colors.Color.FromColorIndex(Teigha.Colors.ColorMethod.ByColor, 7)
+        Dim color As Teigha.Colors.Color = Teigha.Colors.Color.FromColorIndex(Teigha.Colors.ColorMethod.ByAci, 7)
 
 
         ' The first record sets the column count. An empty list throws here.
