@@ -129,7 +129,7 @@ Partial Public Class psm_out
             Else
                 ' имя блока не найдено в таблице
                 Dim isNew As Boolean
-                result = acad_function_net.acadnet_Blocks_AddByName(bName, isNew, Nothing)
+                result = acad_function_net.acadnet_Blocks_AddByName(bName, isNew, db)
                 retCode = -1
             End If
             trans.Commit()
