@@ -278,7 +278,7 @@ acadnet_primitive_GetMtextLines(Autodesk.AutoCAD.DatabaseServices.MTextFragment 
         }
 
         /// <summary>
-        /// Reads the digits after the first "=" that is followed by a number in a "D=" note,
+        /// Reads, from "D=" on, the digits after the first "=" that is followed by a number,
         /// ignoring spaces and case; "Ø D = 160 мм" gives 160. When there is no "D=" or no digits,
         /// it returns 200.
         /// </summary>
@@ -290,7 +290,7 @@ acadnet_primitive_GetMtextLines(Autodesk.AutoCAD.DatabaseServices.MTextFragment 
 
             if (txt.IndexOf(strT1) == -1) return 200;
 
-            string[] parts = txt.Split('=');
+            string[] parts = txt.Substring(txt.IndexOf(strT1)).Split('=');
 
             string resTemp = "";
             for (int i = 1; i < parts.Length; i++)
