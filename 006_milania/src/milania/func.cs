@@ -64,12 +64,12 @@ namespace milania
             }
             if (type == 3)
             {
-                // For type 3, Diams[1] of 500 or 600 gives 1500. Anything above 600 ends at 2000
-                // via the next rule, so 650 gives 2000.
+                // For type 3, Diams[1] of 500 or 600 to 700 gives 1500. Anything above 700 ends
+                // at 2000 via the next rule, so 650 gives 1500.
                 if ((Diams[1] >= 600) && (Diams[1] <= 700)) dk = 1500;
                 else
                     if ((Diams[1] == 500) && (Diams[1] > 400)) dk = 1500;
-                if (Diams[1] > 600) dk = 2000;
+                if (Diams[1] > 700) dk = 2000;
             }
 
             List<string> a = new List<string>();
