@@ -110,5 +110,17 @@ namespace renrolia.Tests
             var label = Assert.Single(ents.OfType<MLeader>());
             Assert.Contains("В1", label.MText.Contents);
         }
+
+        [Fact]
+        public void Typical_blocks_are_made_for_the_wells_after_one_whose_name_has_no_dash()
+        {
+            var host = NewHost();
+            Add(host, Well("К1", new Point3d(0, 0, 100)), Well("К-7", new Point3d(30, 0, 100)));
+
+            Run(host, "PSM_CIVIL_COL_TYPE");
+
+            using (var tr = host.Database.TransactionManager.StartTransaction())
+                Assert.True(((BlockTable)tr.GetObject(host.Database.BlockTableId, OpenMode.ForRead)).Has("_ИКП_К_007"));
+        }
     }
 }

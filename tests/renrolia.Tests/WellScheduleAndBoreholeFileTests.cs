@@ -47,16 +47,19 @@ namespace renrolia.Tests
             }
 
             public string Clipboard() => System.Windows.Forms.Clipboard.GetText();
+
+            public void Save(string path) => host.Save(path);
         }
 
-        /// <summary>A session in a new domain whose REVIT and WORK folders are the new folder dir, with the drawing opened.</summary>
+        /// <summary>A session in a new domain whose REVIT, BODY_3D and WORK folders are the new folder dir, with the drawing opened.</summary>
         static Session Start(string drawing, out string dir, out AppDomain domain)
         {
             dir = Path.Combine(Path.GetTempPath(), "renrolia.Tests", Path.GetRandomFileName());
             Directory.CreateDirectory(dir);
             string config = Path.Combine(dir, "test.config");
             File.WriteAllText(config, "<configuration><appSettings>" +
-                $"<add key=\"renrolia.REVIT\" value=\"{dir}\"/><add key=\"renrolia.WORK\" value=\"{dir}\"/></appSettings></configuration>");
+                $"<add key=\"renrolia.REVIT\" value=\"{dir}\"/><add key=\"renrolia.BODY_3D\" value=\"{dir}\"/>" +
+                $"<add key=\"renrolia.WORK\" value=\"{dir}\"/></appSettings></configuration>");
             File.WriteAllText(Path.Combine(dir, "drawing.dwg"), "CADHOST DRAWING 1\n" + drawing);
             var setup = new AppDomainSetup { ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, ConfigurationFile = config };
             domain = AppDomain.CreateDomain(dir, null, setup);
@@ -110,6 +113,58 @@ namespace renrolia.Tests
                 Assert.Equal(first, session.Clipboard());
             }
             finally { AppDomain.Unload(domain); }
+        }
+
+        [Fact]
+        public void Typical_well_blocks_placed_twice_keep_one_copy_of_the_template_turned_as_the_2D_block()
+        {
+            var session = Start(Well(20, "К-5", 10, 20, ""), out string dir, out var domain);
+            try
+            {
+                File.WriteAllText(Path.Combine(dir, "ROTATE_2D.DWG"), "CADHOST DRAWING 1\n" +
+                    "object 30 BlockTableRecord\n ownerId #1\n name \"_ИКП_К_005\"\n" +
+                    "object 40 BlockReference\n ownerId #8\n rotation 0.5\n blockTableRecord #30\n");
+                Directory.CreateDirectory(Path.Combine(dir, "КАМЕРЫ", "CENTER_2D"));
+                // the template's number has one digit: the well К-5 finds it as К-005
+                Directory.CreateDirectory(Path.Combine(dir, "ТИПОВЫЕ"));
+                File.WriteAllText(Path.Combine(dir, "ТИПОВЫЕ", "К-5.dwg"), "CADHOST DRAWING 1\nobject 20 Line\n ownerId #8\n start (-1 0 0)\n end (1 0 0)\n");
+                Assert.Null(session.Run("PSM_CIVIL_COL_3D", "Да"));
+                Assert.Null(session.Run("PSM_CIVIL_COL_3D", "Да"));
+                session.Save(Path.Combine(dir, "out.dwg"));
+            }
+            finally { AppDomain.Unload(domain); }
+
+            using (var db = new Database(false, true))
+            {
+                db.ReadDwgFile(Path.Combine(dir, "out.dwg"), FileShare.Read, false, "");
+                using (var tr = db.TransactionManager.StartTransaction())
+                {
+                    var block = (BlockTableRecord)tr.GetObject(((BlockTable)tr.GetObject(db.BlockTableId, OpenMode.ForRead))["_ИКП_К_005_3D"], OpenMode.ForRead);
+                    Assert.Single(block.Cast<ObjectId>());
+                    var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead);
+                    var refs = ms.Cast<ObjectId>().Select(id => tr.GetObject(id, OpenMode.ForRead)).OfType<BlockReference>().ToList();
+                    Assert.Equal(2, refs.Count);
+                    Assert.All(refs, r => Assert.Equal(0.5, r.Rotation));
+                }
+            }
+        }
+
+        [Fact]
+        public void Sheets_without_a_number_text_are_each_saved_to_a_file_of_their_own()
+        {
+            var session = Start(
+                "object 40 Line\n ownerId #8\n layer \"РАМКА\"\n start (0 0 0)\n end (10 10 0)\n" +
+                "object 41 Line\n ownerId #8\n layer \"РАМКА\"\n start (20 0 0)\n end (30 10 0)\n" +
+                "object 42 DBText\n ownerId #8\n layer \"НОМЕР\"\n position (50 50 0)\n textString \"7\"\n",
+                out string dir, out var domain);
+            try
+            {
+                Directory.CreateDirectory(Path.Combine(dir, "_участки"));
+                File.WriteAllText(Path.Combine(dir, "_участки", "LIST_BUFFER.dwg"), "CADHOST DRAWING 1\nobject 20 Line\n ownerId #8\n start (0 0 0)\n end (5 5 0)\n");
+                Assert.Null(session.Run("PSM_OBJECTS_TO_FILE", "40", "42", "0,0"));
+            }
+            finally { AppDomain.Unload(domain); }
+            Assert.Equal(2, Directory.GetFiles(Path.Combine(dir, "РАМКА")).Length);
         }
 
         [Fact]
