@@ -166,6 +166,46 @@ namespace milania.Tests
         }
 
         [Fact]
+        public void TrgSaveLoad_KeepsTrianglesAndContactPoint()
+        {
+            Host h = Start();
+            arrPikets piks = (arrPikets)psm_Vars.mggtPiketsAll;
+            piks.Clear();
+            foreach (double[] p in new[] { new double[] { 0, 0, 10 }, new double[] { 10, 0, 11 }, new double[] { 10, 10, 12 }, new double[] { 5, 5, 13 } })
+            {
+                piket pk = new piket(p[0], p[1], new descrH(p[2], ""));
+                pk.ID = "P" + piks.Count;
+                piks.Add(pk);
+            }
+            piks[3].H2 = new descrH(14, "");
+            piket contact = piks[3].Copy(true);
+            contact.MasterH = 1; // the vertex takes the planned height H2
+            arrPikets trgs = (arrPikets)psm_Vars.Treangles;
+            trgs.Clear();
+            trgs.Add(new piket().CreateTreang(piks[0], piks[1], contact));
+            trgs.Add(new piket().CreateTreang(piks[2], contact, piks[1]));
+            // the commands' fixed file C:\WORK\file.tpsm goes under the current folder here
+            System.IO.Directory.CreateDirectory("C:/WORK");
+            try
+            {
+                h.RunScript(new System.IO.StringReader("PSM_TRG_SAVE\nPSM_TRG_LOAD\n"));
+                Assert.Equal(2, trgs.Count);
+                Assert.Equal(new[] { "0,0,10", "10,0,11", "5,5,14" }, Corners(trgs[0]));
+                Assert.Equal(new[] { "10,10,12", "5,5,14", "10,0,11" }, Corners(trgs[1]));
+            }
+            finally { System.IO.File.Delete("C:\\WORK\\file.tpsm"); System.IO.Directory.Delete("C:", true); }
+        }
+
+        /// <summary>Each vertex of the chain as "x,y,h1".</summary>
+        static string[] Corners(piket p)
+        {
+            List<string> l = new List<string>();
+            for (int i = 0; p != null && i < 5; i++, p = p.GetBase())
+                l.Add(p.x + "," + p.y + "," + p.H1.H.ToString(System.Globalization.CultureInfo.InvariantCulture));
+            return l.ToArray();
+        }
+
+        [Fact]
         public void Sweep_AddsSolidAlongAxis()
         {
             Host h = Start();
@@ -242,6 +282,14 @@ namespace milania.Tests
             Assert.True(pls.Count >= 1000);
             Assert.Single(pls.Where(p => p.ColorIndex == 3));
             Assert.All(pls, p => Assert.True(p.Closed));
+        }
+
+        [Fact]
+        public void Ovs_EmptyDrawingEndsWithoutMarks()
+        {
+            Host h = Start();
+            Assert.True(h.Run("PSM_OVS"));
+            Assert.Empty(Ents(h));
         }
 
         [Fact]
