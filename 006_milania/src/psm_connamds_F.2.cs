@@ -723,9 +723,9 @@ public partial class psm_connamds_F
                 {
                     Communic cm = t.Trubs[i];
 
-                    // With both flags false, only the start wells of pipes that have a previous
-                    // pipe are set.
-                    SelectTypeCol(ref cm, false, false,  ref cmms);
+                    // The start wells of pipes that have a previous pipe are set, and the last
+                    // pipe's end well through asRight.
+                    SelectTypeCol(ref cm, false, i == t.Trubs.Count - 1,  ref cmms);
                 }
             t.SaveLocal_Data_Segments();
         }
