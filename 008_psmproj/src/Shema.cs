@@ -97,8 +97,11 @@ namespace psm_proj
         
 
 
-            // Add alters fp1, which may be the same object as a segment point, so the caller's
-            // segments can change.
+            // The points are copied, so Add links only the copies and the caller's segments stay
+            // as they are.
+            bp = new piket(bp.x, bp.y);
+            fp1 = new piket(fp1.x, fp1.y);
+            fp2 = new piket(fp2.x, fp2.y);
             fp1.Add(fp2);
 
 
