@@ -536,7 +536,7 @@ public partial class psm_connamds_F
         // Depth equals ground level minus bottom level. For ground 152.40 and bottom 150.10 the
         // depth is 2.30.
         double t_d_naz = 0, t_d_min = 0, t2n = psm_function_system.HErrVAl(), t2 = t2n;
-        if (double.TryParse(t_im, out t_d_naz))
+        if (double.TryParse(t_im, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, out t_d_naz))
             if (double.TryParse(t1_naz, out t_d_min))
             {
                 string r2 = "нет данных";
@@ -643,9 +643,9 @@ public partial class psm_connamds_F
                 acad_Func.get_obj_ByID(item, doc, ref x_Ent);
                 if (x_Ent == null) continue;
                 var ext2 = x_Ent.GeometricExtents;
-                // The offset uses the extents of the originals, not the stretched copies, so every
-                // copy moves by the same vector.
-                var mv = new Point3d(toPnt.X - ext.MinPoint.X, toPnt.Y - ext.MinPoint.Y,0);
+                // The offset uses the extents of the originals, their X multiplied by the factor as
+                // the copies were, so every copy moves by the same vector.
+                var mv = new Point3d(toPnt.X - ext.MinPoint.X * kof, toPnt.Y - ext.MinPoint.Y,0);
                 acad_Func.Move(item, mv);
             }
         }
