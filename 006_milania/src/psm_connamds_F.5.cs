@@ -31,10 +31,11 @@ public partial class psm_connamds_F
 
 
 
-        // Each entity in lst_ents is treated as a Polyline. Hit points are ordered by their
+        // Entities of lst_ents other than polylines are skipped. Hit points are ordered by their
         // distance from the polyline start.
         foreach (Entity entityPL in lst_ents)
         {
+            if (!(entityPL is Polyline)) continue;
             List<piket> lst_mk=new List<piket>();
             foreach (Entity entityMarker in lst_ents_marks)
             {
