@@ -398,7 +398,7 @@ public partial class psm_connamds_F
 			foreach (ObjectId textStyleId in sourceStyleTable)
 			{
 				TextStyleTableRecord textStyleRecord = (TextStyleTableRecord)myTransaction.GetObject(textStyleId, OpenMode.ForRead, false);
-				if (!sourceStyleTable.Has(textStyleRecord.Name))
+				if (sourceStyleTable.Has(textStyleRecord.Name))
 				{
 					MessageBox.Show("tsr.Name = " + textStyleRecord.Name);
 					tss.Add((TextStyleTableRecord)textStyleRecord.Clone());
