@@ -580,7 +580,7 @@ using milania;
                                   // A line record gives the name in field 0, an integer in field 1
                                   // used as X, and a level and its label in fields 4 and 5; a bad
                                   // record is skipped.
-                                  Net_Line legl = new Net_Line(Elements[0], new psm_data_panshet.point2d(ds, 0), tec, new psm_data_panshet.descrH(Convert.ToDouble(Elements[4]), Elements[5]), null);
+                                  Net_Line legl = new Net_Line(Elements[0], new psm_data_panshet.point2d(ds, 0), tec, new psm_data_panshet.descrH(Convert.ToDouble(Elements[4].Trim().Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture), Elements[5]), null);
                                   rez.cAdd(legl);
                               }
                           }
