@@ -222,8 +222,12 @@ namespace milania
 
             MessageBox.Show(l.Count.ToString());
 
-            foreach (BlockReference e in l)
+            Database db = HostApplicationServices.WorkingDatabase;
+            using (Transaction tr = db.TransactionManager.StartTransaction())
             {
+            foreach (Entity blockEnt in l)
+            {
+                BlockReference e = (BlockReference)tr.GetObject(blockEnt.ObjectId, OpenMode.ForRead);
                 DBObjectCollection dbc = new DBObjectCollection();
                 Extents3d monk = e.GeometricExtents;
                 // xcent is the horizontal centre of the whole block. It decides which side each
@@ -327,6 +331,8 @@ namespace milania
                     }
 
                 }
+            }
+            tr.Commit();
             }
 
         
