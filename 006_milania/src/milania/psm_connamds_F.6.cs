@@ -161,7 +161,7 @@ namespace milania
              Point2d pn;
 
 
-             // An empty selection throws here, since element 0 is read before the loop.
+             if (ts.Count == 0) return;
              Point2d pbase = new Point2d((ts[0] as DBText).Position.X,
                 (ts[0] as DBText).Position.Y);
 
@@ -599,8 +599,7 @@ namespace milania
         {
             string res ="";
             // The loop examines every character down to index 0. An all-digit
-            // string returns -1, and a string whose last character is not a digit makes
-            // Convert.ToInt32("") throw.
+            // string, or one whose last character is not a digit, returns -1.
             for (int i = txt.Length-1; i >= 0; i--)
             {
                 int cur=0;
@@ -608,7 +607,7 @@ namespace milania
                 {
                     res = cur.ToString() + res;
                 }else
-                    return Convert.ToInt32(res);
+                    return res == "" ? -1 : Convert.ToInt32(res);
             }
         return -1;
         }
