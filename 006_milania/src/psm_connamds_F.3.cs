@@ -843,7 +843,7 @@ public partial class psm_connamds_F
         if (txt.IndexOf(nmd) == -1)
             return 200;
 
-        string[] s = txt.Split('=');
+        string[] s = txt.Substring(txt.IndexOf(nmd)).Split('=');
 
         string nmd2 = "";
 
