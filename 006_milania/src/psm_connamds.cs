@@ -270,6 +270,7 @@ public class psm_connamds
                                 {
                                     BlockTable blTabl = (BlockTable)transact.GetObject(db1.BlockTableId, OpenMode.ForWrite);
                                     BlockTableRecord blTablR = (BlockTableRecord)transact.GetObject(blTabl[BlockTableRecord.ModelSpace], OpenMode.ForWrite);
+                                    HashSet<ObjectId> done = new HashSet<ObjectId>();
                                     foreach (ObjectId objId2 in blTablR)
                                     {
                                         DBObject entity2 = transact.GetObject(objId2, OpenMode.ForWrite);
@@ -284,9 +285,10 @@ public class psm_connamds
                                                 // model space, not once per file.
                                                 k = k + 1;
                                                 ObjectId objId3 = br.BlockTableRecord;
+                                                if (!done.Add(objId3)) continue;
                                                 // Changes are made to the block definition, so every
                                                 // insert of the same block shows them, and a block
-                                                // inserted several times is edited repeatedly.
+                                                // inserted several times is edited once.
                                                 BlockTableRecord btr = (BlockTableRecord)transact.GetObject(objId3, OpenMode.ForWrite);
                                                 foreach (ObjectId objId in btr)
                                                 {
@@ -305,8 +307,7 @@ public class psm_connamds
                                                               
                                                             mt.TextHeight = 144;
                                                             // The width is doubled each time the definition is
-                                                            // visited, so repeated inserts or repeated runs keep
-                                                            // widening the text.
+                                                            // visited, so repeated runs keep widening the text.
                                                             mt.Width = 2 * mt.Width;
                                                             mt.ColorIndex = 7;
                                                         }
