@@ -116,6 +116,21 @@ namespace milania.Tests
         }
 
         [Fact]
+        public void SetLen_WithoutRoutesLeavesDrawing()
+        {
+            Host h = Start();
+            Add(h, Pl(1, 1, 3, 1));
+            Trasses loaded = psm_Vars.PrTrasses;
+            psm_Vars.PrTrasses = null;
+            try
+            {
+                Assert.True(h.Run("PSM_SET_LEN", "3.65", "0"));
+            }
+            finally { psm_Vars.PrTrasses = loaded; }
+            Assert.Equal(2, Assert.Single(Ents(h).OfType<Polyline>()).Length, 6);
+        }
+
+        [Fact]
         public void VdsSetDiaCol_MarksLargeEndWell()
         {
             Host h = Start();
@@ -126,6 +141,32 @@ namespace milania.Tests
             Assert.Equal(1, c.ColorIndex);
             Assert.Equal(new Point3d(10, 0, 0), c.Center);
             Assert.Equal("ДКСУ-6", tr.Trubs[0].dtColRight.typeCol_);
+        }
+
+        [Fact]
+        public void VdsSetDiaCol_MarksEndWellOfTwoPipeRun()
+        {
+            Host h = Start();
+            Trassa tr = Route(Add(h, Pl(0, 0, 10, 0, 20, 0)), "Дождевая канализация", 10, 1000);
+            piket plan = new piket(10, 0);
+            plan.Add(new piket(20, 0));
+            piket prof = new piket(10, 0);
+            prof.Add(new piket(20, 0));
+            prof.PlanSegment = plan;
+            Communic last = new Communic(prof, tr.TypeComm);
+            last.Dia_project = 1000;
+            last.RColVis = true;
+            last.dtColRight = new DataColdec();
+            last.MyTrassa = tr;
+            tr.Trubs.Add(last);
+            bool msgStart = psm_Vars.MsgStart; // saving the route raises it
+            try
+            {
+                Assert.True(h.Run("PSM_TRS_VDS_SET_DIA_COL"));
+            }
+            finally { psm_Vars.MsgStart = msgStart; }
+            Assert.Contains(Ents(h).OfType<Circle>(), c => c.Center == new Point3d(20, 0, 0));
+            Assert.Equal("ДКСУ-6", last.dtColRight.typeCol_);
         }
 
         [Fact]
