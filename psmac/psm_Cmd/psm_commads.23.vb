@@ -7,7 +7,7 @@ Imports obmevel.psm_knl.Sec_Clsses
 Namespace psm_Cmd
 
     ''' <summary>
-    ''' Statistics codes that 005 passes to COMM_STATISTIC_ADD by name.
+    ''' Statistics codes that psm_ac passes to COMM_STATISTIC_ADD by name.
     ''' </summary>
     Public Enum PSM_STAT As Integer
         PublicTrassa = PSTAT_PROFIL_SENDTOSERVER
