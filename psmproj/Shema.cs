@@ -142,7 +142,7 @@ namespace psm_proj
 
             axis = new List<Communic>();
 
-            List<Trassa> trassas = (psm_Vars.PrTrasses as Trasses).FindByType("Водопровод");
+            List<Trassa> trassas = psm_Vars.PrTrasses.FindByType("Водопровод");
 
             foreach (var trass in trassas)
             {

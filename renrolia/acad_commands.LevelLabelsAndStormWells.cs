@@ -34,7 +34,7 @@ namespace renrolia
             List<string> layerZV = new List<string>();
             foreach (var item in qq)
             {
-                Pipe v = (Pipe)item;
+                Pipe v = item;
                 if (layers.IndexOf(v.NetworkName) == -1) continue;
 
                 double dx = v.EndPoint.X - v.StartPoint.X;
@@ -43,9 +43,9 @@ namespace renrolia
 
                 // Invert level is the centre Z minus half the inner diameter, e.g. Z 100.50 and
                 // diameter 0.30 give 100.35.
-                double rd = (double)v.InnerDiameterOrWidth / 2;
-                double lH = (double)v.StartPoint.Z - rd;
-                double rH = (double)v.EndPoint.Z - rd;
+                double rd = v.InnerDiameterOrWidth / 2;
+                double lH = v.StartPoint.Z - rd;
+                double rH = v.EndPoint.Z - rd;
 
                 // %%C draws the diameter symbol. Metres become whole millimetres, truncated, e.g.
                 // 0.315 gives 315.
@@ -209,7 +209,7 @@ namespace renrolia
                 if (item1.ConnectedPipesCount > 0)
                 {
                     // Radians to degrees, e.g. 0.5236 gives "30.00".
-                    string text = String.Format("{0:00.00}", Convert.ToDouble(180 * minA / Math.PI));
+                    string text = String.Format("{0:00.00}", 180 * minA / Math.PI);
                     // Tab-separated record of network, name and angle. The sort below orders the
                     // clipboard by network name, then manhole name, as plain strings.
                     layerZV.Add(item1.NetworkName + "\t" + NormTxt(item1.Name, '-') + '\t' + text);

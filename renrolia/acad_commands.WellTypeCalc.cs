@@ -238,7 +238,7 @@ namespace renrolia
                             br = (BlockReference)brr.Clone();
                             br.Position = stru.Position;
                             zz = tr_Diam + 180; 
-                            double rad = (double)(zz*Math.PI / 180); 
+                            double rad = zz*Math.PI / 180; 
                             acadnet_Primitive_Rotate_blk(ref br, rad, stru.Position);
                             acad_Func.add_Ent(br);
                         }
@@ -374,7 +374,7 @@ namespace renrolia
                    // H1 is the depth less 350 mm, shown in metres. For example, Hd 2500 gives
                    // 2.15, with the decimal separator of the current culture.
                    double H1 = Hd - 350;
-                    string h1 = string.Format("{0:#0.00}",(double)(H1/1000));
+                    string h1 = string.Format("{0:#0.00}",H1/1000);
                     string f1 = "-";
                     string f2 = "-";
                     if (EtTYPE_COD == TYPE_KL_20) f1 = "1";

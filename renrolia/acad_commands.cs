@@ -547,16 +547,16 @@ namespace renrolia
         public double Get_Min_lotok(Structure col, ref List<string> dimasOtm, ref int rmm, bool IsAxe)
         {
             double rez = 10000;
-            for (int i = 0; i < (col as Structure).ConnectedPipesCount; i++)
+            for (int i = 0; i < col.ConnectedPipesCount; i++)
             {
-                Entity e = acad_Func.get_entByID((col as Structure).get_ConnectedPipe(i));
+                Entity e = acad_Func.get_entByID(col.get_ConnectedPipe(i));
                 if (e != null)
                 {
                     Autodesk.Civil.DatabaseServices.Pipe p = e as Autodesk.Civil.DatabaseServices.Pipe;
                     double iint = p.InnerDiameterOrWidth/2;
                     // With IsAxe, pipe axis elevations are used instead of the bottom of the bore.
                     if (IsAxe) iint = 0;
-                    double dist = Pnt3dToPnt2d(p.StartPoint).GetDistanceTo(Pnt3dToPnt2d((col as Structure).Position));
+                    double dist = Pnt3dToPnt2d(p.StartPoint).GetDistanceTo(Pnt3dToPnt2d(col.Position));
                     double otmH;
                     otmH = p.EndPoint.Z - iint;
                     // The start elevation is used only when the start lies within a third of the
@@ -726,7 +726,7 @@ namespace renrolia
                 }
             }
 
-            Hgorl = (int)(h_lotok + 400 - (KL_20 + H_Rech_perekr));
+            Hgorl = h_lotok + 400 - (KL_20 + H_Rech_perekr);
 
             int levGanic = h_lotok + 400;
             int zn_levGanic = KL_20 + 100 + 145;
