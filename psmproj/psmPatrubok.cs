@@ -36,9 +36,7 @@ namespace psm_proj
                     double rad = Math.PI * ang / 180;
 
                     piket pNew = Shema.RotatePnt(rad, owner.pos, pBaseNoRot);
-                    psmFlanec fl = new psmFlanec(pNew, e.l, e.d, df, ang);
-
-                    return fl;
+                    return new psmFlanec(pNew, e.l, e.d, df, ang);
                 }
                 else
                 return null;

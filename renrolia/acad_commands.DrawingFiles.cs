@@ -446,9 +446,7 @@ namespace renrolia
                 psm_Kernel.piket pikCentreCircle = new psm_Kernel.piket(max.MinPoint.X, max.MinPoint.Y, null, null, null, null, "");
                     if (pItreig.InRect(pikCentreCircle))
                     {
-                        string num = (ent as DBText).TextString;
-                        
-                        return num;
+                        return (ent as DBText).TextString;
                     }
             }
             return "";

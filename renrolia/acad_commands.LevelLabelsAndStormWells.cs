@@ -197,8 +197,7 @@ namespace renrolia
                                 var colpt = Get3HarPnt(item1, prom, prom);
                                 var wa = MakeLine(new psm_Kernel.piket(colpt[0].X, colpt[0].Y, null, null, null, null, ""), new psm_Kernel.piket(colpt[1].X, colpt[1].Y, null, null, null, null, ""));
                                 var wa2 = MakeLine(new psm_Kernel.piket(colpt[1].X, colpt[1].Y, null, null, null, null, ""), new psm_Kernel.piket(colpt[1].X + 10, colpt[1].Y, null, null, null, null, ""));
-                                var wa3 = PSM_COMM_GET_ANGEL(wa, wa2);
-                                angel = wa3;
+                                angel = PSM_COMM_GET_ANGEL(wa, wa2);
                             }
                             catch { }
                         }
@@ -261,8 +260,7 @@ namespace renrolia
                 string buf = "";
                 foreach (var item in layerZV)
                 {
-                    string s = item;
-                    buf += s + '\n';
+                    buf += item + '\n';
                 }
                 // Clipboard.SetText throws on an empty string. The count check above keeps buf
                 // non-empty.

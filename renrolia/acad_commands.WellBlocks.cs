@@ -530,8 +530,7 @@ namespace renrolia
             Autodesk.AutoCAD.EditorInput.PromptResult pr = ed.GetKeywords(pko);
             try
             {
-                var kol = pr.StringResult;
-                return kol;
+                return pr.StringResult;
             }
             catch { return "0"; }
         }

@@ -113,10 +113,8 @@ namespace milania
                 string[] dataPos = Parts[0].Split(new Char[] { ',' });
                 string[] dataPosProts = ProtectData.Split(new Char[] { ','});
  
-                List<int> StringsPipe = new List<int>();
-                List<int> Offset = new List<int>();
-                StringsPipe = Get_Str(dataPos);
-                Offset = Get_Str(dataPosProts);
+                List<int> StringsPipe = Get_Str(dataPos);
+                List<int> Offset = Get_Str(dataPosProts);
                 List<PipePos> ltrubs = new List<PipePos>();
                 
                 // Offsets are used only when there is exactly one fewer than pipes, one gap
