@@ -729,7 +729,7 @@ namespace renrolia
             Hgorl = h_lotok + 400 - (KL_20 + H_Rech_perekr);
 
             int levGanic = h_lotok + 400;
-            int zn_levGanic = KL_20 + 100 + 145;
+            int zn_levGanic = KL_20 + 100 + H_kolco;
             HObrezka = 0;
             if (levGanic < zn_levGanic) HObrezka = zn_levGanic - levGanic;
 

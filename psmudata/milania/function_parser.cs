@@ -527,7 +527,7 @@ namespace milania
             if (c == 1063) e.KeyChar = LAT_X;
             if (c == '{') e.KeyChar = LAT_X;
             if (c == '[') e.KeyChar = LAT_X;
-            if (c == 1061) e.KeyChar = LAT_X;
+            if (c == RUS_X) e.KeyChar = LAT_X;
         }
     }
 }
