@@ -704,8 +704,8 @@ namespace renrolia
             else
                 H_Rech_perekr = H_kolco;
 
-            int Amudnow_ot_4green = h_lotok - Radius_master; // Верх лотка трубы от 0 обреза сооружения
-            int Verh_hor = Amudnow_ot_4green + 540;
+            int Verh_lotka = h_lotok - Radius_master; // Верх лотка трубы от 0 обреза сооружения
+            int Verh_hor = Verh_lotka + 540;
             Hgorl = Verh_hor - (VG_20 + H_Rech_perekr);
 
             if (Verh_hor >= H_Rech_perekr + VG_20)
