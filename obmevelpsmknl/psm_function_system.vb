@@ -736,7 +736,7 @@ Public Class psm_function_system
     ''' <param name="AB">Длина Хорды</param>
     Public Function GetDxDyByLenHorda(ByVal R As Double, ByVal AB As Double) As piket
 
-        Return New piket((AB / 2), Math.Sqrt((R * R) - (AB / 2) * (CDbl(AB) / 2)))
+        Return New piket((AB / 2), Math.Sqrt((R * R) - (AB / 2) * (AB / 2)))
 
     End Function
     ''' <summary>
@@ -1434,9 +1434,9 @@ Lblre:
         ' This is the cross-product sign: 1 means P lies left of LP1→LP2 with y up, -1 means
         ' right. The ±0.05 band for 0 is measured on D, which grows with segment length.
         Dim D As Double = (LP2.x - LP1.x) * (P.y - LP1.y) - (LP2.y - LP1.y) * (P.x - LP1.x)
-        If Math.Round(D, 1) > CDbl(0) Then Return 1
-        If Math.Round(D, 1) < CDbl(0) Then Return -1
-        Return CDbl(0)
+        If Math.Round(D, 1) > 0 Then Return 1
+        If Math.Round(D, 1) < 0 Then Return -1
+        Return 0
     End Function
     Public Shared Function acad_convert_color(acadColor As Integer) As Color
         If acadColor = -1 Then Return Color.Black

@@ -88,7 +88,7 @@ Partial Public Class Trassa
             If trbCurr Is Nothing Then Exit Sub
 
             ' Atan turns the pipe's slope into the angle used to rotate the step outline.
-            uklon = CDbl(Math.Atan(trbCurr.func_Uklon()))
+            uklon = Math.Atan(trbCurr.func_Uklon())
 
             If hzoneMain IsNot Nothing Then
 

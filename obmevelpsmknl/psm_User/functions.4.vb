@@ -163,14 +163,14 @@ Namespace psm_User
 
             CurrTypeObjLoad = "отметки"
             ' Progress is reported every 1000 items for large sets and every 100 otherwise.
-            Dim cntPrg = CType(IIf(pks.Count > 1000, 1000, 100), Object)
+            Dim cntPrg = IIf(pks.Count > 1000, 1000, 100)
 
             '--------------------------------------------------------------------------------------------------------
             For i As Integer = 0 To pks.Count - 1
 
                 ' Index 0 always reports; progress errors are swallowed so a failing progress
                 ' display never stops indexing.
-                If CType(i, Object) Mod cntPrg = 0 Then
+                If i Mod cntPrg = 0 Then
                     Try
                         prog_load.OutCurrent_(i, pks.Count)
                     Catch ex As Exception
@@ -237,7 +237,7 @@ Namespace psm_User
 
             '--------------------------------------------------------------------------------------------------------
             'основной цикл обновления по контейнеру trgs
-            Dim cntPrg = CType(IIf(trgs.Count > 1000, 1000, 100), Object)
+            Dim cntPrg = IIf(trgs.Count > 1000, 1000, 100)
             For i As Integer = 0 To trgs.Count - 1
 
                 'прямоугольник вокруг объекта
