@@ -87,7 +87,7 @@ Namespace psm_Kernel
             Get
                 Try
                     Dim Sum As Double
-                    With (CType((Psm_Global.psm_Vars.PrTrasses), Trasses))
+                    With Psm_Global.psm_Vars.PrTrasses
                         For i As Integer = 0 To .Count - 1
                             Sum += .Item(i).Get_Len_Full
                         Next
@@ -107,56 +107,56 @@ Namespace psm_Kernel
         <Category("Суммы длин по типам сетей"), DisplayName("Сеть электроснабжения от 110 кВ, м.")>
         Public ReadOnly Property LENS_TC_ELE() As String
             Get
-                Return Format(CType(Psm_Global.psm_Vars.PrTrasses, Trasses).Get_LenAll("Сеть электроснабжения от 110 кВ"), "##0.00")
+                Return Format(Psm_Global.psm_Vars.PrTrasses.Get_LenAll("Сеть электроснабжения от 110 кВ"), "##0.00")
             End Get
         End Property
 
         <Category("Суммы длин по типам сетей"), DisplayName("Газопровод, м.")>
         Public ReadOnly Property LENS_TC_GAZ() As String
             Get
-                Return Format(CType(Psm_Global.psm_Vars.PrTrasses, Trasses).Get_LenAll("Газопровод"), "##0.00")
+                Return Format(Psm_Global.psm_Vars.PrTrasses.Get_LenAll("Газопровод"), "##0.00")
             End Get
         End Property
 
         <Category("Суммы длин по типам сетей"), DisplayName("Бытовая канализация, м.")>
         Public ReadOnly Property LENS_TC_KSM() As String
             Get
-                Return Format(CType(Psm_Global.psm_Vars.PrTrasses, Trasses).Get_LenAll("Бытовая канализация"), "##0.00")
+                Return Format(Psm_Global.psm_Vars.PrTrasses.Get_LenAll("Бытовая канализация"), "##0.00")
             End Get
         End Property
 
         <Category("Суммы длин по типам сетей"), DisplayName("Телефонная канализация, м.")>
         Public ReadOnly Property LENS_TC_TEL() As String
             Get
-                Return Format(CType(Psm_Global.psm_Vars.PrTrasses, Trasses).Get_LenAll("Телефонная канализация"), "##0.00")
+                Return Format(Psm_Global.psm_Vars.PrTrasses.Get_LenAll("Телефонная канализация"), "##0.00")
             End Get
         End Property
 
         <Category("Суммы длин по типам сетей"), DisplayName("Теплосеть, м.")>
         Public ReadOnly Property LENS_TC_TPS() As Double
             Get
-                Return Format(CType(Psm_Global.psm_Vars.PrTrasses, Trasses).Get_LenAll("Теплосеть"), "##0.00")
+                Return Format(Psm_Global.psm_Vars.PrTrasses.Get_LenAll("Теплосеть"), "##0.00")
             End Get
         End Property
 
         <Category("Суммы длин по типам сетей"), DisplayName("Водопровод, м.")>
         Public ReadOnly Property LENS_TC_VDP() As String
             Get
-                Return Format(CType(Psm_Global.psm_Vars.PrTrasses, Trasses).Get_LenAll("Водопровод"), "##0.00")
+                Return Format(Psm_Global.psm_Vars.PrTrasses.Get_LenAll("Водопровод"), "##0.00")
             End Get
         End Property
 
         <Category("Суммы длин по типам сетей"), DisplayName("Дождевая канализация, м.")>
         Public ReadOnly Property LENS_TC_VDS() As String
             Get
-                Return Format(CType(Psm_Global.psm_Vars.PrTrasses, Trasses).Get_LenAll("Дождевая канализация"), "##0.00")
+                Return Format(Psm_Global.psm_Vars.PrTrasses.Get_LenAll("Дождевая канализация"), "##0.00")
             End Get
         End Property
 
         <Category("Суммы длин по типам сетей"), DisplayName("Дренаж, м.")>
         Public ReadOnly Property LENS_TC_VDS_D() As String
             Get
-                Return Format(CType(Psm_Global.psm_Vars.PrTrasses, Trasses).Get_LenAll("Дренаж"), "##0.00")
+                Return Format(Psm_Global.psm_Vars.PrTrasses.Get_LenAll("Дренаж"), "##0.00")
             End Get
         End Property
 #End Region

@@ -31,7 +31,7 @@ Partial Public Class Trassa
                 Dim T As Trassa = Prj.MyTrassa
                 If T.TypeComm <> "Теплосеть" OrElse Prj.AXE.PlanSegment Is Nothing Then Continue For
 
-                With CType(izSpec_TroynikOtvPPU, List(Of Troinik_otvetvlenie))
+                With izSpec_TroynikOtvPPU
                     For z = 0 To .Count - 1
                         Dim zap As Troinik_otvetvlenie = .Item(z)
                         If zap.AXE.ID_vector1 = Me.AXE.ID And zap.AXE.ID_vector2 = Prj.MyTrassa.AXE.ID Then

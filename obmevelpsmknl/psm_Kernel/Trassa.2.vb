@@ -715,7 +715,7 @@ repeatstep:
             Get
 
                 If _startID <> "" Then
-                    Dim ppp As psm_Kernel.Trassa = CType(psm_Vars.PrTrasses, Trasses).FindById(_startID)
+                    Dim ppp As psm_Kernel.Trassa = psm_Vars.PrTrasses.FindById(_startID)
                     If ppp Is Nothing = False Then
                         ' The getter refreshes the display text as "[length] name", with the
                         ' length formatted by pattern 0. The Edit_DobavkaLEN setter parses this
@@ -763,7 +763,7 @@ repeatstep:
 
                     Dim v_name As String = value.Split("]")(1).Trim
 
-                    psm_Vars.PrevPiketTrassa = CType(psm_Vars.PrTrasses, Trasses).FindByName(v_name)
+                    psm_Vars.PrevPiketTrassa = psm_Vars.PrTrasses.FindByName(v_name)
                     If psm_Vars.PrevPiketTrassa Is Nothing Then
                         MsgBox("Трасса " & v_name & "не найдена")
                         ' The length was already stored above, so a failed lookup must reset it.

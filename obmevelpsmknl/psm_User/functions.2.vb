@@ -259,7 +259,7 @@ Xer:        Return Nothing
             Dim V_poss_ng As New pos_VData(New Data_Kreplenie(sy, Nothing, Nothing, 0, 0))
             ' The index range is built from the PrTrasses count, not from Trss, so Trss must hold
             ' at least that many items.
-            Dim str As String = "1," + CType(psm_Global.psm_Vars.PrTrasses, Trasses).Count.ToString
+            Dim str As String = "1," + psm_Global.psm_Vars.PrTrasses.Count.ToString
             Dim vals() As String = str.Split(CType(",", Char))
             Dim ist As Integer = 0
             Dim ien As Integer = Trss.Count - 1
