@@ -213,7 +213,7 @@ Partial Public Class Trassa
                             For i As Integer = CountTelefon To AllCount - 1
                                 Dim drawHead() As PointF = {New PointF(Xtel1, basePnt.Y - (Y1 - (i) * (H_Phone_Trb_All + Zazor)) * m), New PointF(Xtel1, basePnt.Y - (Y1 - (i) * (H_Phone_Trb_All + Zazor)) * m + (H_Phone_Trb_All) * m), New PointF(Xtel2, basePnt.Y - (Y2 - (i) * (H_Phone_Trb_All + Zazor)) * m + (H_Phone_Trb_All) * m), New PointF(Xtel2, basePnt.Y - (Y2 - (i) * (H_Phone_Trb_All + Zazor)) * m)}
                                 Try
-                                    Dim brushes As New SolidBrush(Drawing.Color.FromArgb(180, PR_EXIST_COLOR))
+                                    Dim brushes As New SolidBrush(Drawing.Color.FromArgb(PR_EXIST_ALPHA, PR_EXIST_COLOR))
                                     gr.FillPolygon(brushes, drawHead)
                                     brushes.Dispose()
                                 Catch ex As Exception
@@ -226,7 +226,7 @@ Partial Public Class Trassa
                             For i As Integer = 1 To AllCount - 1
                                 Dim drawHead() As PointF = {New PointF(Xtel1, basePnt.Y - (Y1 - (i) * (H_Phone_Trb_All + Zazor)) * m), New PointF(Xtel1, basePnt.Y - (Y1 - (i) * (H_Phone_Trb_All + Zazor)) * m - Zazor * m), New PointF(Xtel2, basePnt.Y - (Y2 - (i) * (H_Phone_Trb_All + Zazor)) * m - Zazor * m), New PointF(Xtel2, basePnt.Y - (Y2 - (i) * (H_Phone_Trb_All + Zazor)) * m)}
                                 Try
-                                    Dim brushes As New SolidBrush(Drawing.Color.FromArgb(180, PR_EXIST_COLOR_LIGHT_PESOK))
+                                    Dim brushes As New SolidBrush(Drawing.Color.FromArgb(PR_EXIST_ALPHA, PR_EXIST_COLOR_LIGHT_PESOK))
                                     gr.FillPolygon(brushes, drawHead)
                                     brushes.Dispose()
                                 Catch ex As Exception

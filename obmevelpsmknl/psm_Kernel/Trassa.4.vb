@@ -421,7 +421,7 @@ Namespace psm_Kernel
                     planPnt = Get_PlanPnt_by_Len(pLast.x)
                     ' -9999 marks a missing ground reading. Other values are divided by 100 and
                     ' added to the last point's height, so 150 adds 1.5.
-                    If planPnt IsNot Nothing AndAlso gData.DataZem(i) <> -9999 Then
+                    If planPnt IsNot Nothing AndAlso gData.DataZem(i) <> ZErrVAl Then
                         hZem = pLast.y + gData.DataZem(i) / 100
                         psm_acad_Global.ObjAcCmdPanel.COMM_ADD_SPECIAL_ONE_TRG_BY_PNT(planPnt, hZem)
                     End If

@@ -373,7 +373,7 @@ Partial Public Class Trassa
                     If Not noDraw Then
                         ' Only existing manholes get a fill.
                         If dtCol.Status = "Существующий" Then '18.04.2018
-                            If Fmain_ IsNot Nothing Then Fmain_._Draw_fill_region(dtCol.pContur, gr, False, PR_EXIST_COLOR, 180)
+                            If Fmain_ IsNot Nothing Then Fmain_._Draw_fill_region(dtCol.pContur, gr, False, PR_EXIST_COLOR, PR_EXIST_ALPHA)
                         End If
                     End If
 

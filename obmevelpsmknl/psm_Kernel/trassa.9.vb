@@ -262,7 +262,7 @@ Partial Public Class Trassa
                     psm_acad_Global.Fmain_._DrawLine((X1 + zapZemRed / 2) * k, Hzem0.H1.H, (X1 + zapZemRed / 2) * k, Hzem0.H1.H - dlvspmag_vtrub, colorCol, gr, pn)
                     psm_acad_Global.Fmain_._DrawLine((X1 + zapZemRed / 2) * k, Hzem0.H1.H - dlvspmag_vtrub, PEnd * k, Hzem0.H1.H - dlvspmag_vtrub, colorCol, gr, pn)
 
-                    If zd.Status = "Существующий" Then psm_acad_Global.Fmain_._Draw_fill_region(zd.pContur, gr, False, PR_EXIST_COLOR, 180)
+                    If zd.Status = "Существующий" Then psm_acad_Global.Fmain_._Draw_fill_region(zd.pContur, gr, False, PR_EXIST_COLOR, PR_EXIST_ALPHA)
 
 
                 End If
