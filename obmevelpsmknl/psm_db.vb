@@ -124,7 +124,6 @@ End Class
     Public Shared Function FromXmlString(xmlStr As String) As psm_db
         Try
             Dim serial = New XmlSerializer(GetType(psm_db))
-            Dim sb = New Text.StringBuilder()
             Dim sr = New IO.StringReader(xmlStr)
 
             Try

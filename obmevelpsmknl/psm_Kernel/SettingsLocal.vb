@@ -202,7 +202,6 @@ Namespace psm_Kernel
     Public Shared Function FromXmlString(ByVal xmlStr As String) As SettingsLocal
       Try
         Dim xs As New XmlSerializer(GetType(SettingsLocal))
-        Dim sb As New StringBuilder
         Dim xstr As New StringReader(xmlStr)
         Try
           Return CType(xs.Deserialize(xstr), SettingsLocal)

@@ -139,7 +139,6 @@ Namespace psm_Kernel
             Try
                 ' Deserialize   Text File
                 Dim xmlSerializer As New XmlSerializer(GetType(Shaps))
-                Dim sb = New System.Text.StringBuilder()
                 Dim stringwriter As New System.IO.StringReader(xmlStr)
                 Try
                     Dim settings As New XmlReaderSettings()

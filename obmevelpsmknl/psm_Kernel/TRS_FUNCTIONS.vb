@@ -155,7 +155,6 @@ Public Module TRS_FUNC
 
         Try
             Dim ser As New Xml.Serialization.XmlSerializer(GetType(Trasses))
-            Dim sb As New System.Text.StringBuilder
             Dim tr As New System.IO.StringReader(xmlstr)
             t = ser.Deserialize(tr)
 

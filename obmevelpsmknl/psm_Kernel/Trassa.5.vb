@@ -296,7 +296,6 @@ Namespace psm_Kernel
         Function FromXmlString(ByVal xmlStr As String) As Trassa
             Try
                 Dim xmlTRS As New System.Xml.Serialization.XmlSerializer(GetType(Trassa))
-                Dim sb_trs As New Text.StringBuilder
                 Dim sr_trs As New IO.StringReader(xmlStr)
                 Try
                     Dim rtTrs As Trassa = xmlTRS.Deserialize(sr_trs)

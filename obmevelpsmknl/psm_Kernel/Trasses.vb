@@ -369,7 +369,6 @@ Namespace psm_Kernel
         Public Shared Function FromXmlString(xmlStr As String) As Communics
             Try
                 Dim XML_SERIALISER As New XmlSerializer(GetType(Communics))
-                Dim FrBuilder As New StringBuilder
                 Dim reader As New StringReader(xmlStr)
                 Try
                     Dim coms = CType(XML_SERIALISER.Deserialize(reader), Communics)

@@ -645,7 +645,6 @@ Namespace psm_Kernel
         Public Shared Function FromXmlString(ByVal xmlStr As String) As osnStamps
             Try
                 Dim xs As New XmlSerializer(GetType(osnStamps))
-                Dim sb As New System.Text.StringBuilder()
                 Dim reader As New System.IO.StringReader(xmlStr)
                 Try
                     Dim po As osnStamps = DirectCast(xs.Deserialize(reader), osnStamps)

@@ -207,7 +207,6 @@ Namespace psm_User
             Dim res As psm_uni_Sec.psm_Universal_Sec
             Try
                 Dim serializer As New System.Xml.Serialization.XmlSerializer(GetType(psm_uni_Sec.psm_Universal_Sec))
-                Dim stringWriter As New System.Text.StringBuilder()
                 Dim xmlTextReader As New System.IO.StringReader(xmlStr)
                 res = CType(serializer.Deserialize(xmlTextReader), psm_uni_Sec.psm_Universal_Sec)
             Catch ex As Exception
