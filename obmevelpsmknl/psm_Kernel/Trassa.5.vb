@@ -239,8 +239,7 @@ Namespace psm_Kernel
         Public Function trsCopy() As Trassa
             Try
                 Dim TRSstr = psm_History.TrsToString(Me)
-                Dim trs = psm_History.StringToTrs(TRSstr)
-                Return trs
+                Return psm_History.StringToTrs(TRSstr)
             Catch ex As Exception
                 psm_Msg_Box("Ошибка 191: Копирование сети" & vbNewLine & "Описание ошибки: " & ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
                 Return Nothing
@@ -298,8 +297,7 @@ Namespace psm_Kernel
                 Dim xmlTRS As New System.Xml.Serialization.XmlSerializer(GetType(Trassa))
                 Dim sr_trs As New IO.StringReader(xmlStr)
                 Try
-                    Dim rtTrs As Trassa = xmlTRS.Deserialize(sr_trs)
-                    Return rtTrs
+                    Return xmlTRS.Deserialize(sr_trs)
                 Catch ex As Exception
                     MsgBox("Ошибка 999 " & vbCr & ex.Message & vbNewLine & "Документ:" & vbNewLine & PublicFile & vbNewLine & SolutionName)
                 End Try

@@ -30,8 +30,7 @@ Namespace psm_Kernel
                 Dim FrBuilder As New StringBuilder
                 Dim writer As New StringWriter(FrBuilder, System.Globalization.CultureInfo.InvariantCulture)
                 XML_SERIALISER.Serialize(writer, Me)
-                Dim myString As String = FrBuilder.ToString
-                Return myString
+                Return FrBuilder.ToString
             Catch ex As Exception
                 Return Nothing
             End Try
@@ -350,8 +349,7 @@ Namespace psm_Kernel
             Dim FrBuilder As New StringBuilder
             Dim writer As New StringWriter(FrBuilder, System.Globalization.CultureInfo.InvariantCulture)
             XML_SERIALISER.Serialize(writer, Me)
-            Dim myString As String = FrBuilder.ToString
-            Return myString
+            Return FrBuilder.ToString
         End Function
         Public Function Save(FileName As String) As Boolean
             Try
@@ -371,8 +369,7 @@ Namespace psm_Kernel
                 Dim XML_SERIALISER As New XmlSerializer(GetType(Communics))
                 Dim reader As New StringReader(xmlStr)
                 Try
-                    Dim coms = CType(XML_SERIALISER.Deserialize(reader), Communics)
-                    Return coms
+                    Return CType(XML_SERIALISER.Deserialize(reader), Communics)
                 Catch ex2 As Exception
                 End Try
             Catch ex As Exception

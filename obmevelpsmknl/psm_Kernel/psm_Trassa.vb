@@ -647,8 +647,7 @@ Namespace psm_Kernel
                 Dim xs As New XmlSerializer(GetType(osnStamps))
                 Dim reader As New System.IO.StringReader(xmlStr)
                 Try
-                    Dim po As osnStamps = DirectCast(xs.Deserialize(reader), osnStamps)
-                    Return po
+                    Return DirectCast(xs.Deserialize(reader), osnStamps)
                 Catch ex As Exception
                 End Try
 

@@ -123,8 +123,7 @@ Namespace psm_User
                 Hby = psm_GetNizTranshei(trb, right, False, False)
                 HPod = Hby + trb.Podsypka / 1000
             End If
-            Dim R As piket = New piket(0, 0, New descrH(Hby, "не определен"), New descrH(HPod, "не определен"), Nothing, Nothing, "")
-            Return R
+            Return New piket(0, 0, New descrH(Hby, "не определен"), New descrH(HPod, "не определен"), Nothing, Nothing, "")
         End Function
 
 
