@@ -100,9 +100,9 @@ Namespace psm_Kernel
         Public Function FindByName(ByVal Name As String) As Shap
             ' With duplicate names the first match wins. ElementAt(0) throws when nothing matches,
             ' and that becomes Nothing.
-            Dim xxx = From Shapka In Me Where Shapka.Name = Name
+            Dim found = From Shapka In Me Where Shapka.Name = Name
             Try
-                FindByName = CType(xxx.ElementAt(0), Shap)
+                FindByName = CType(found.ElementAt(0), Shap)
             Catch ex As Exception
                 FindByName = Nothing
             End Try

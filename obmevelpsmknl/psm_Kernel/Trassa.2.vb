@@ -715,12 +715,12 @@ repeatstep:
             Get
 
                 If _startID <> "" Then
-                    Dim ppp As psm_Kernel.Trassa = psm_Vars.PrTrasses.FindById(_startID)
-                    If ppp Is Nothing = False Then
+                    Dim startTrs As psm_Kernel.Trassa = psm_Vars.PrTrasses.FindById(_startID)
+                    If startTrs Is Nothing = False Then
                         ' The getter refreshes the display text as "[length] name", with the
                         ' length formatted by pattern 0. The Edit_DobavkaLEN setter parses this
                         ' form back.
-                        _Edit_dobavkaLEN = "[" & Format(ppp.Get_Len_Full(), 0) & "] " & ppp.SolutionName
+                        _Edit_dobavkaLEN = "[" & Format(startTrs.Get_Len_Full(), 0) & "] " & startTrs.SolutionName
                     End If
                 End If
 
