@@ -139,12 +139,12 @@ Namespace psm_Kernel
             Try
                 ' Deserialize   Text File
                 Dim xmlSerializer As New XmlSerializer(GetType(Shaps))
-                Dim stringwriter As New System.IO.StringReader(xmlStr)
+                Dim stringReader As New System.IO.StringReader(xmlStr)
                 Try
                     Dim settings As New XmlReaderSettings()
                     settings.DtdProcessing = DtdProcessing.Prohibit
                     settings.XmlResolver = Nothing
-                    Using xmlReader As XmlReader = XmlReader.Create(stringwriter, settings)
+                    Using xmlReader As XmlReader = XmlReader.Create(stringReader, settings)
                         Return CType(xmlSerializer.Deserialize(xmlReader), Shaps)
                     End Using
                 Catch ex As Exception
