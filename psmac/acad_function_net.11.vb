@@ -402,7 +402,7 @@ Partial Public Class acad_function_net
                     ' 9 is kept when MaxZemVal cannot be converted.
                     Dim MaxZemVal As Double = 9
                     Try
-                        MaxZemVal = CDbl(current.MaxZemVal)
+                        MaxZemVal = current.MaxZemVal
                     Catch ex As Exception
 
                     End Try
@@ -428,8 +428,8 @@ Partial Public Class acad_function_net
                     Dim massT1() As Object = {
                                           strPosName,
                                           current.InvertMake,
-                                          CDbl(current.TrassaPiket.x),
-                                          CDbl(current.TrassaPiket.y),
+                                          current.TrassaPiket.x,
+                                          current.TrassaPiket.y,
                                           CShort(current.GlobalDia),
                                           current.TypeComm,
                                           current._UGor,

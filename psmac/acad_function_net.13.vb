@@ -46,7 +46,7 @@ Partial Public Class acad_function_net
             bt2 = DirectCast(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)
             Dim enumerator As SymbolTableEnumerator = bt2.GetEnumerator
             Do While enumerator.MoveNext
-                Dim BlkId As ObjectId = CType(enumerator.Current, ObjectId)
+                Dim BlkId As ObjectId = enumerator.Current
                 Dim rec As BlockTableRecord = CType(tr.GetObject(BlkId, OpenMode.ForWrite, False, False), BlockTableRecord)
                 Dim Bname = Mid(rec.Name, 1, 1)
                 If Not Bname = "*" Then
@@ -83,7 +83,7 @@ Partial Public Class acad_function_net
                 bt2 = DirectCast(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)
                 Dim enumerator As SymbolTableEnumerator = bt2.GetEnumerator
                 Do While enumerator.MoveNext
-                    Dim BlkId As ObjectId = CType(enumerator.Current, ObjectId)
+                    Dim BlkId As ObjectId = enumerator.Current
                     Dim rec As BlockTableRecord = CType(tr.GetObject(BlkId, OpenMode.ForWrite, False, False), BlockTableRecord)
 
                     Dim nm As String = rec.Name
@@ -143,7 +143,7 @@ Partial Public Class acad_function_net
                 bt2 = DirectCast(tr.GetObject(db.BlockTableId, OpenMode.ForWrite), BlockTable)
                 Dim enumerator As SymbolTableEnumerator = bt2.GetEnumerator
                 Do While enumerator.MoveNext
-                    Dim BlkId As ObjectId = CType(enumerator.Current, ObjectId)
+                    Dim BlkId As ObjectId = enumerator.Current
                     Dim rec As BlockTableRecord = CType(tr.GetObject(BlkId, OpenMode.ForWrite, False, False), BlockTableRecord)
                     Dim Bname = rec.Name
                     ' A non-empty NameBlock always produces an empty list. Here the settings

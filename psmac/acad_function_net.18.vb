@@ -389,7 +389,7 @@ Partial Public Class acad_function_net
 
             End Try
         Else
-            Dim trs As Trasses = CType(PrTrasses, Trasses)
+            Dim trs As Trasses = PrTrasses
             acadnet_Treang_LoabByTrasses(psmSettings.wsTreangles, "lwpolyline", "", trs)
         End If
         psm_Vars.CurrTypeObjLoad = ""

@@ -206,15 +206,15 @@ Partial Public Class acad_function_net
         PL(1) = ""
 
         If IsNothing(pov.PovRight) = False Then
-            PL(0) = CType(pov.PovRight, String)
+            PL(0) = pov.PovRight
         End If
         If IsNothing(pov.PovLeft) = False Then
-            PL(1) = CType(pov.PovLeft, String)
+            PL(1) = pov.PovLeft
         End If
 
         ' Zd_EtazhCount goes under code 1070, so it is cast to Int16.
         xdt = {1001, 1000, 1000, 1000, 1000, 1040, 1070, 1000, 1000, 1000}
-        val = {"ПОВ. ОБ.", pov.Name, CType(pov.opNum, String), PL(0), PL(1), pov.Hpodval, CType(pov.Zd_EtazhCount, Int16), CType(pov.Zd_Type, String), CType(pov.Zd_Mater, String), CType(pov.SubTypeObj, String)}
+        val = {"ПОВ. ОБ.", pov.Name, pov.opNum, PL(0), PL(1), pov.Hpodval, CType(pov.Zd_EtazhCount, Int16), pov.Zd_Type, pov.Zd_Mater, pov.SubTypeObj}
         acadnet_primitive_write_Xdata(pov.AXE.ID, xdt, val, True)
     End Sub
 
@@ -234,10 +234,10 @@ Partial Public Class acad_function_net
         PL(1) = ""
 
         If IsNothing(fut.PovRight) = False Then
-            PL(0) = CType(fut.PovRight, String)
+            PL(0) = fut.PovRight
         End If
         If IsNothing(fut.PovLeft) = False Then
-            PL(1) = CType(fut.PovLeft, String)
+            PL(1) = fut.PovLeft
         End If
 
         xdt = {1001, 1000, 1000, 1000, 1000, 1000}
@@ -260,8 +260,8 @@ Partial Public Class acad_function_net
         End If
         ' RX goes in slot 3 and LX in slot 4, the same slots as PovRight and PovLeft in
         ' acadnet_Futlar_SetXData.
-        PL(0) = CType(prFut.RX.ToString, String)
-        PL(1) = CType(prFut.LX.ToString, String)
+        PL(0) = prFut.RX.ToString
+        PL(1) = prFut.LX.ToString
 
         xdt = {1001, 1000, 1000, 1000, 1000, 1000}
         '                                    1          2                     3                   4          5           6                     
@@ -287,7 +287,7 @@ Partial Public Class acad_function_net
         Try
             HObjProfil_trs = CStr(val_Futl(2))
             DF = CStr(val_Futl(5))
-            tr = CType(psm_Global.psm_Vars.PrTrasses, psm_Kernel.Trasses).FindById(HObjProfil_trs)
+            tr = psm_Global.psm_Vars.PrTrasses.FindById(HObjProfil_trs)
             If IsNothing(tr) Then Exit Sub
             pls = Nothing
             pl = acadnet_Primitive_GetByHandle(HObjProfil_trs)

@@ -489,7 +489,7 @@ Partial Public Class acad_function_net
                     dd = Nothing
                     Dim j = 0
                     For Each point1 In Pkts
-                        Dim watch As Point3d = CType(point1, Point3d)
+                        Dim watch As Point3d = point1
                         Try
                             If dd Is Nothing Then
                                 dd = New psm_Kernel.piket(watch.X, watch.Y, New descrH(watch.Z, "не определен"), Nothing, Nothing, Nothing, "", False)

@@ -183,7 +183,7 @@ Partial Public Class acad_function_net
                             Dim Handle As Int64 = Convert.ToInt64(H, 16)
                             Dim myHandle As New Handle(Handle)
                             Dim ObjId As ObjectId = db.GetObjectId(isErased, myHandle, 0)
-                            Dim dbobj As DBObject = CType(Trans1.GetObject(ObjId, OpenMode.ForRead, isErased, True), DBObject)
+                            Dim dbobj As DBObject = Trans1.GetObject(ObjId, OpenMode.ForRead, isErased, True)
                             If Not (dbobj Is Nothing) Then
                                 res = dbobj
                                 ' When AsCloneAcadEntity is set, a copy is returned instead of the

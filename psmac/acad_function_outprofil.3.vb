@@ -534,7 +534,7 @@ Partial Public Class acad_function_outprofil
                                                     x1_axes += arr_trb(ii - 1).DIST_AXE.Right / 1000 * kofX
                                                     x2_axes += arr_trb(ii - 1).DIST_AXE.Right / 1000 * kofX
                                                 Else
-                                                    Dim cur_diams As Double = CDbl(dia_axes_left(ii - 1) / 1000) * kofX
+                                                    Dim cur_diams As Double = (dia_axes_left(ii - 1) / 1000) * kofX
                                                     If .IsProject Then
                                                         x1_axes += cur_diams
                                                         x2_axes += cur_diams
@@ -862,7 +862,7 @@ Partial Public Class acad_function_outprofil
                                 End If
                             End If
                             'крестик
-                            Dim crossDist = CDbl(psm_Global.psm_Vars.psmSettings.SizeCross) / 2
+                            Dim crossDist = psm_Global.psm_Vars.psmSettings.SizeCross / 2
                             ' The red cross spans ±SizeCross/2 around xpos and yline_pn. For
                             ' example, SizeCross 1 gives ±0.5.
                             If .isStatusCorss Then

@@ -306,7 +306,7 @@ Partial Public Class psm_out
                 Dim Uchastok_ As String = str_(0) & "-" & str_Next(0)
                 ' Plan distance divided by the x scale factor: a difference of 5000 at ms.x 100
                 ' gives 50. The decimal point is forced to a comma.
-                Dim Texter__ As String = Format(Math.Abs(CDbl(HarPnts(i).x - HarPnts(i + 1).x)) / CDbl((trs.ms).x), F_LEN_PR).Replace(".", ",")
+                Dim Texter__ As String = Format(Math.Abs(HarPnts(i).x - HarPnts(i + 1).x) / (trs.ms).x, F_LEN_PR).Replace(".", ",")
                 Dim diam As String = str_(1)
 
 

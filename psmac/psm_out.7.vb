@@ -257,11 +257,11 @@ Partial Public Class psm_out
                 Dim mlt As Integer = IIf(Shtrih = 0, -1, 1)
                 ' The lower band reaches Niz below the outer bottom, and the upper band reaches
                 ' Verh above the outer top. Example: r=0.25, Niz=100 gives d_k=-0.35.
-                Dim d_k As Double = CDbl(IIf(Shtrih = 0, CInt(mlt) * (r + tbtSec.Niz / 1000.0), CInt(mlt) * (r + tbtSec.Verh / 1000.0)))
+                Dim d_k As Double = CDbl(IIf(Shtrih = 0, mlt * (r + tbtSec.Niz / 1000.0), mlt * (r + tbtSec.Verh / 1000.0)))
                 Dim scl As Double = IIf(Shtrih = 0, shtrih_pesok, shtrih_pesok_v_grunte)
 
-                Dim listP1 As psm_Kernel.piket = New psm_Kernel.piket(x1, trb.AXE.H1.H + CInt(mlt) * r + offset(Shtrih))
-                listP1.Add(New psm_Kernel.piket(x2, trb.AXE.base.H1.H + CInt(mlt) * r + offset(Shtrih)))
+                Dim listP1 As psm_Kernel.piket = New psm_Kernel.piket(x1, trb.AXE.H1.H + mlt * r + offset(Shtrih))
+                listP1.Add(New psm_Kernel.piket(x2, trb.AXE.base.H1.H + mlt * r + offset(Shtrih)))
                 listP1.Add(New psm_Kernel.piket(x2, trb.AXE.base.H1.H + d_k + offset(Shtrih)))
                 listP1.Add(New psm_Kernel.piket(x1, trb.AXE.H1.H + d_k + offset(Shtrih)))
                 Dim img0_1 As acad_function_net.acad_ImageDataPrimitive = acad_function_net.acadnet_createImage_polyLine2d(listP1, True, False, _

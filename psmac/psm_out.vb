@@ -130,7 +130,7 @@ Partial Public Class psm_out
                 Dim blockId As ObjectId
                 ' Model space order decides which text is found; only the first handle is kept.
                 For Each blockId In myBtr
-                    Dim blockObj As DBObject = CType(myTrans.GetObject(blockId, OpenMode.ForRead), DBObject)
+                    Dim blockObj As DBObject = myTrans.GetObject(blockId, OpenMode.ForRead)
                     If TypeOf (blockObj) Is DBText Then
                         Dim dbText As DBText = CType(blockObj, DBText)
                         strTable = dbText.Handle.ToString

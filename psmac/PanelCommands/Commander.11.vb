@@ -243,7 +243,7 @@ Partial Public Class Commander
 
         ' If no routes are loaded the command does nothing. An empty collection shows a message.
         If psm_Vars.PrTrasses IsNot Nothing Then
-            If CType(psm_Vars.PrTrasses, Trasses).Count = 0 Then
+            If psm_Vars.PrTrasses.Count = 0 Then
                 MsgBox("Нет проектируемых трасс или трассы не загружены в программу")
                 Exit Sub
             End If
@@ -252,7 +252,7 @@ Partial Public Class Commander
             Dim db As Teigha.DatabaseServices.Database
             db = acad_function_net.acadnet_document_GetDatabase()
             Dim trb As Trassa
-            For Each trb In CType(psm_Vars.PrTrasses, Trasses)
+            For Each trb In psm_Vars.PrTrasses
                 For Each trub As Communic In trb.Trubs
                     Dim IdColLeft As String = ""
                     Dim IdColRight As String = ""

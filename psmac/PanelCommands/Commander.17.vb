@@ -89,7 +89,7 @@ Partial Public Class Commander
             MsgBox("Ошибка 8: Проектируемые трассы не загружены в ПС Профиль")
             Return False
         End If
-        If CType(psm_Vars.PrTrasses, Trasses).Count = 0 Then
+        If psm_Vars.PrTrasses.Count = 0 Then
             MsgBox("Ошибка 8: Проектируемые трассы не загружены в ПС Профиль")
             Return False
         End If

@@ -112,7 +112,7 @@ Namespace PanelCommands
         <CommandMethod("PSM_TRS_LENS_REPORT")>
         Public Sub REPORT_LENS()
             If psm_Global.psm_Vars.PrTrasses IsNot Nothing Then
-                Dim lstTrs As List(Of psm_Kernel.Trassa) = CType(psm_Global.psm_Vars.PrTrasses, Trasses).ToList
+                Dim lstTrs As List(Of psm_Kernel.Trassa) = psm_Global.psm_Vars.PrTrasses.ToList
                 If lstTrs.Count = 0 Then Exit Sub
                 ' The empty check runs before this filter, so a project with no storm-sewer routes
                 ' still builds a BIM_Model from an empty list.
@@ -204,8 +204,8 @@ Namespace PanelCommands
         <CommandMethod("PSM_TRS_LENS_TEXT_TO_PLAN")>
         Public Sub COMM_TRS_MATERS()
             If psm_Global.psm_Vars.PrTrasses IsNot Nothing Then
-                If CType(psm_Global.psm_Vars.PrTrasses, Trasses).Count = 0 Then Exit Sub
-                For Each trs As psm_Kernel.Trassa In CType(psm_Global.psm_Vars.PrTrasses, Trasses)
+                If psm_Global.psm_Vars.PrTrasses.Count = 0 Then Exit Sub
+                For Each trs As psm_Kernel.Trassa In psm_Global.psm_Vars.PrTrasses
                     For Each trb As psm_Kernel.Communic In trs.Trubs
                         ' Passing the same pipe as both ends gives the figure for that one pipe.
                         Dim lenS As String = trs.LEN_T1_T2(trb, trb).ToString
@@ -228,8 +228,8 @@ Namespace PanelCommands
         <CommandMethod("PSM_TRS_MATERIAL_TEXT_TO_PLAN")>
         Public Sub COMM_TRS_LENS()
             If psm_Global.psm_Vars.PrTrasses IsNot Nothing Then
-                If CType(psm_Global.psm_Vars.PrTrasses, Trasses).Count = 0 Then Exit Sub
-                For Each trs As psm_Kernel.Trassa In CType(psm_Global.psm_Vars.PrTrasses, Trasses)
+                If psm_Global.psm_Vars.PrTrasses.Count = 0 Then Exit Sub
+                For Each trs As psm_Kernel.Trassa In psm_Global.psm_Vars.PrTrasses
                     For Each trb As psm_Kernel.Communic In trs.Trubs
                         Dim lenS As String = trs.LEN_T1_T2(trb, trb).ToString
                         Dim pimid As psm_Kernel.piket = trb.AXE.PlanSegment
@@ -251,7 +251,7 @@ Namespace PanelCommands
             Dim pt As psm_Kernel.piket = acad_function_net.acadnet_GetPoint("Укажите точку вставки:", "", False)
             ' Rows are split on CR alone, so with CRLF text every row after the first starts with
             ' LF. A trailing CRLF yields a final element holding only LF.
-            Dim subsF As String() = myCopy.Split(CChar(Chr(13)))
+            Dim subsF As String() = myCopy.Split(Chr(13))
             Try
                 psm_ac.psm_Cmd.psm_commads.CreateSmlpTable(subsF.ToList, pt)
             Catch ex As Exception
@@ -264,7 +264,7 @@ Namespace PanelCommands
                 Dim STRS As String = psm_ac.psm_Cmd.psm_commads.getdataTrassa(psm_Global.psm_Vars.ActiveTrassa)
                 If STRS = "" Then Exit Sub
                 Dim pt As psm_Kernel.piket = acad_function_net.acadnet_GetPoint("Укажите точку вставки:", "", False)
-                Dim subsF As String() = STRS.Split(CChar(Chr(13)))
+                Dim subsF As String() = STRS.Split(Chr(13))
                 Try
                     psm_ac.psm_Cmd.psm_commads.CreateSmlpTable(subsF.ToList, pt)
                 Catch ex As Exception
@@ -275,11 +275,11 @@ Namespace PanelCommands
         <CommandMethod("PSM_TRS_TAB_V")>
         Public Sub COMM_POS_TRS_V()
             If psm_Global.psm_Vars.PrTrasses IsNot Nothing Then
-                If CType(psm_Global.psm_Vars.PrTrasses, Trasses).Count = 0 Then Exit Sub
+                If psm_Global.psm_Vars.PrTrasses.Count = 0 Then Exit Sub
                 Dim rigrows As New List(Of String)
                 Dim pous As New List(Of String)
-                Dim lstcol As List(Of psm_Kernel.DataColdec) = CType(psm_Global.psm_Vars.PrTrasses, Trasses).getBaseColodec("Дождевая канализация", 2, "ПУ")
-                For Each trs As psm_Kernel.Trassa In CType(psm_Global.psm_Vars.PrTrasses, Trasses)
+                Dim lstcol As List(Of psm_Kernel.DataColdec) = psm_Global.psm_Vars.PrTrasses.getBaseColodec("Дождевая канализация", 2, "ПУ")
+                For Each trs As psm_Kernel.Trassa In psm_Global.psm_Vars.PrTrasses
                     If trs.Is_DP_Resh = True Then
                         ' In this branch only the first pipe is used, and it needs a left well. A
                         ' row is added only if the well number has no "ПУ" and a base well with
@@ -318,7 +318,7 @@ Namespace PanelCommands
                         End If
                         ' kounIt is 1 only when the first pipe's well row was already written, so
                         ' the loop then starts at the second pipe.
-                        For i As Integer = kounIt To CType(trs, psm_Kernel.Trassa).Trubs.Count - 1
+                        For i As Integer = kounIt To trs.Trubs.Count - 1
                             Dim trb As psm_Kernel.Communic = trs.Trubs(i)
                             ' если решение или труба
                             If trb.IS_PU("ПУ") = False Then
@@ -371,7 +371,7 @@ Namespace PanelCommands
         <CommandMethod("PSM_TRS_DELETE_ALL")>
         Sub TRS_DELETE_ALL()
             If psm_Global.psm_Vars.PrTrasses Is Nothing Then Exit Sub
-            Dim trss As Trasses = CType(psm_Global.psm_Vars.PrTrasses, Trasses)
+            Dim trss As Trasses = psm_Global.psm_Vars.PrTrasses
             If trss.Count = 0 Then Exit Sub
             Dim frmdlgDel As New frmDeletetype
             ' Del_List_type is filled before ShowDialog and read again after the dialog closes.

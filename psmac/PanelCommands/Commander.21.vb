@@ -107,8 +107,8 @@ Partial Public Class Commander
         End If
 
         'Мы пройдем по лестнице как по массиву, поэтому сгенерим объект
-        Dim step_obj As Object = CType(sol1.Clone, Object)
-        Dim frame_obj As Object = CType(sol.Clone, Object)
+        Dim step_obj As Object = sol1.Clone
+        Dim frame_obj As Object = sol.Clone
         Dim l2 As String = ""
         Dim frame As ObjectId = acadnet_add_entity(sol, l2)
 

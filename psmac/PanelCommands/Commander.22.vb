@@ -372,7 +372,7 @@ Namespace PanelCommands
         Public Shared Sub PSM_3D_TRG()
             Try
                 acad_primitive_Add_3dTreangs(psm_Global.psm_Vars.Treangles, False)
-                acad_primitive_Add_3dTreangs(CType(psm_Global.psm_Vars.RedTreangles, arrPikets), True)
+                acad_primitive_Add_3dTreangs(psm_Global.psm_Vars.RedTreangles, True)
             Catch ex As System.Exception
             End Try
         End Sub
@@ -496,7 +496,7 @@ Namespace PanelCommands
         <CommandMethod("PSM_TRS_COLLIS")>
         Public Shared Sub COMM_TRS_COLLIS()
             ' All routes are recalculated in a full pass before any collision rows are collected.
-            Dim mTrasses As Trasses = CType(psm_Global.psm_Vars.PrTrasses, Trasses)
+            Dim mTrasses As Trasses = psm_Global.psm_Vars.PrTrasses
             Dim res As List(Of String)
             For Each objTrassa As Trassa In mTrasses
                 objTrassa.CALC_BLACK_ZEM()

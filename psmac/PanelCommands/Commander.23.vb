@@ -47,9 +47,9 @@ Partial Public Class Commander
             Exit Sub
         End If
 
-        If CType(psm_Vars.PrTrasses, Trasses).Count > 0 Then
+        If psm_Vars.PrTrasses.Count > 0 Then
             If MsgBox("Удалить решения dwg-ячейки проектирования с локального сервера Профиль?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                CType(psm_Vars.PrTrasses, Trasses).RESET_TRASSES(True)
+                psm_Vars.PrTrasses.RESET_TRASSES(True)
             End If
         Else
             psm_Msg_Box("Трассы не загружены в памать пограммы Профиль", MsgBoxStyle.OkOnly, "ПС Профиль")
@@ -62,7 +62,7 @@ Partial Public Class Commander
             Exit Sub
         End If
 
-        If CType(psm_Vars.PrTrasses, Trasses).Count <= 0 Then
+        If psm_Vars.PrTrasses.Count <= 0 Then
             psm_Msg_Box("Ошибка 8. Трассы не загружены в памать пограммы Профиль", MsgBoxStyle.OkOnly, "ПС Профиль")
             Exit Sub
         End If
@@ -134,14 +134,14 @@ Partial Public Class Commander
             Exit Sub
         End If
 
-        If CType(psm_Vars.PrTrasses, Trasses).Count <= 0 Then
+        If psm_Vars.PrTrasses.Count <= 0 Then
             psm_Msg_Box("Трассы не загружены в памать программы Профиль", MsgBoxStyle.OkOnly, "ПС Профиль")
             Exit Sub
         End If
 
         Dim AllTrs As New List(Of Trassa)
         If ActiveTrs = False Then
-            AllTrs = CType(psm_Vars.PrTrasses, Trasses).ToList
+            AllTrs = psm_Vars.PrTrasses.ToList
         Else
             ' Both sides of Or are evaluated. The command ends silently unless an active trace is
             ' set and ActiveTrassaIndex equals -1.
@@ -286,7 +286,7 @@ Partial Public Class Commander
         End If
         Dim SecLib As New Sec_Clsses.Libs
 
-        For Each Trss As Trassa In CType(psm_Vars.PrTrasses, Trasses)
+        For Each Trss As Trassa In psm_Vars.PrTrasses
             For Each com As Communic In Trss.Trubs
                 Dim addSec As Boolean = True
                 Dim Sec As psm_uni_Sec.psm_Universal_Sec = com.GetSecObj
@@ -369,7 +369,7 @@ Partial Public Class Commander
             Exit Sub
         End If
 
-        acadnet_Piket_LoabByTrasses(CType(psm_Vars.PrTrasses, Trasses))
+        acadnet_Piket_LoabByTrasses(psm_Vars.PrTrasses)
     End Sub
 
     <CommandMethod("PSM_OTR")>

@@ -354,7 +354,7 @@ Namespace PanelCommands
                     If PP = 1 And PP2 = 1 Or PP = 1 And PP2 = 2 Then
 
                     Else
-                        For PP_1 = 0 To CType(list_obj_otvod_ae(PP), List(Of String)).Count - 1
+                        For PP_1 = 0 To list_obj_otvod_ae(PP).Count - 1
                             Dim Ent_ID_by As String = list_obj_otvod_by(PP).Item(PP_1)
                             Dim ent_By As Entity = acadnet_Primitive_GetByHandle(Ent_ID_by, Nothing, False)
 

@@ -66,7 +66,7 @@ Public Class acad_EVE_API
 
     Public Shared Sub Set_Bufer_trassa_all_data(HObj As String)
         Dim trs As obmevel.psm_knl.psm_Kernel.Trassa
-        trs = CType(psm_Global.psm_Vars.PrTrasses, obmevel.psm_knl.psm_Kernel.Trasses).FindById(HObj)
+        trs = psm_Global.psm_Vars.PrTrasses.FindById(HObj)
         ' An unknown route id leaves the buffer unchanged.
         If trs Is Nothing Then Exit Sub
 

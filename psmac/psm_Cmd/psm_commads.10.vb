@@ -309,8 +309,8 @@ Namespace psm_Cmd
         ''' </summary>
         Public Shared Sub COMM_CALC_ZEM_PROFIL_PIKET(ByRef trb As Communic)
 
-            Dim d As Double = CDbl(trb.AXE.x * psm_Vars.ActiveTrassa.ms.x)
-            Dim dd As Double = CDbl(trb.AXE.base.x * psm_Vars.ActiveTrassa.ms.x)
+            Dim d As Double = trb.AXE.x * psm_Vars.ActiveTrassa.ms.x
+            Dim dd As Double = trb.AXE.base.x * psm_Vars.ActiveTrassa.ms.x
 
             Dim v_pknt_b As piket = Nothing
             Dim v_pknt_e As piket = Nothing

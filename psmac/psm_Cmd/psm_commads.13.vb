@@ -141,7 +141,7 @@ Partial Public Class psm_commads
             vId = acadnet_add_Treangle(tt, True, False)
             Dim WC = 0
             acad_Treang_Load_to_collecton(RedTreangles, vId, True, WC)
-            Dim zt = CType(RedTreangles, arrPikets)
+            Dim zt = RedTreangles
             ' Red triangles always get colour 1. The last element of the collection is taken as
             ' the one just loaded.
             acadnet_Primitive_SetColor(zt(zt.Count - 1).ID_trg, 1, Nothing, Nothing)

@@ -19,10 +19,10 @@ Partial Public Class psm_commads
             Dim scly As Double = .ms.y
             Dim scx As Double = .ms.x
             For i As Integer = 0 To .Trubs.Count - 1
-                Dim tr As Communic = CType(.Trubs(i), Communic)
+                Dim tr As Communic = .Trubs(i)
                 If Not (trs.Pereses Is Nothing) Then
                     For j As Integer = 0 To .Pereses.Count - 1
-                        Dim ps As Communic = CType(.Pereses(j), Communic)
+                        Dim ps As Communic = .Pereses(j)
                         Dim x As Double = ps.ProfPos.x
                         ' Only crossings whose profile position, divided by the horizontal scale,
                         ' lies within this pipe's axis span are checked. Automatically created

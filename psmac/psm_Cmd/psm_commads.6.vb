@@ -75,7 +75,7 @@ Partial Public Class psm_commads
         Dim sset = acadnet_primitive_Select("_PSM_PPU_TROINIK_OTVETVLENIE", "LWPOLYLINE", "", Nothing)
         ' The shared global list is cleared in place, so every holder of it sees the reloaded
         ' items.
-        Dim TrojOtv As List(Of Troinik_otvetvlenie) = CType(psm_Global.psm_Vars.izSpec_TroynikOtvPPU, List(Of Troinik_otvetvlenie))
+        Dim TrojOtv As List(Of Troinik_otvetvlenie) = psm_Global.psm_Vars.izSpec_TroynikOtvPPU
         TrojOtv.Clear()
         If sset Is Nothing Then
             TrojOtv.Clear()
@@ -219,7 +219,7 @@ Partial Public Class psm_commads
         If Fmain_ Is Nothing Then Exit Sub
 
         ' The count is taken before the tree is built and shown in the root caption.
-        Dim cntSv_trs As Integer = CType(psm_Global.psm_Vars.SvTrasses, Trasses).Count
+        Dim cntSv_trs As Integer = psm_Global.psm_Vars.SvTrasses.Count
         Try
             Dim NodeTrs As TreeNode = Fmain_.Forms_CreateOrGetRoot("SV_TRS", "Профили других пользователей[" & cntSv_trs & "]", "trs (2).bmp")
             NodeTrs.Nodes.Clear()

@@ -13,7 +13,7 @@ Namespace psm_Cmd
 
             'функции AutoCAD2014
             If Not Fmain_ Is Nothing AndAlso psm_Vars.CURR_PLAN_ZAKAZ <> "" Then
-                Fmain_.Lst_Comms_Add(CDate(Now).ToString & "  ________________________________")
+                Fmain_.Lst_Comms_Add(Now.ToString & "  ________________________________")
                 Fmain_.Lst_Comms_Add("Загрузка 3d-решений других пользователей")
                 ' The list is cleared first, so a reload replaces the previous remote solutions
                 ' instead of adding to them.
@@ -269,7 +269,7 @@ Namespace psm_Cmd
 
             '- сортировка проектов по имени
             Try
-                sorted_trassa_ByName(psm_Vars.PrTrasses, 0, CType(psm_Vars.PrTrasses, Trasses).Count - 1)
+                sorted_trassa_ByName(psm_Vars.PrTrasses, 0, psm_Vars.PrTrasses.Count - 1)
             Catch ex As Exception
 
             End Try
@@ -336,7 +336,7 @@ Namespace psm_Cmd
         Public Shared Sub COMM_RELOAD_GEOLOGY()
             If Fmain_ Is Nothing Then Exit Sub
 
-            Fmain_.Lst_Comms_Add(CDate(Now).ToString & "  ________________________________")
+            Fmain_.Lst_Comms_Add(Now.ToString & "  ________________________________")
             Fmain_.Lst_Comms_Add("Считывание объектов для геологии с чертежа AutoCAD")
 
             ' This only logs the count of GeologyPikes as already loaded; nothing is read here.

@@ -26,7 +26,7 @@ Namespace psm_Cmd
                 psm_acad_Global.Fmain_.Lst_Comms_Add(Now.ToString & "  ________________________________")
                 psm_acad_Global.Fmain_.Lst_Comms_Add("Загрузка примитивов элементов границ дорог с чертежа AutoCAD")
                 acad_load_Dorogs_FromPrimitive()
-                psm_acad_Global.Fmain_.Lst_Comms_Add("Считано: " & CType(psm_Vars.Dorogs, arrPikets).Count & " элементов")
+                psm_acad_Global.Fmain_.Lst_Comms_Add("Считано: " & psm_Vars.Dorogs.Count & " элементов")
             End If
         End Sub
 
@@ -331,7 +331,7 @@ Namespace psm_Cmd
             End If
             ' The new axis takes the next index after the current list, before the list is reread
             ' below.
-            newTrass.ListIndex = CType(psm_Vars.PrTrasses, psm_knl.psm_Kernel.Trasses).Count
+            newTrass.ListIndex = psm_Vars.PrTrasses.Count
             newTrass.AutoUpdate = frmAdd.Server_Auto_Refresh
             newTrass.Server_Lock = frmAdd.Server_Lock_solution
 

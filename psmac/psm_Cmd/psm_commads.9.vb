@@ -46,7 +46,7 @@ Namespace psm_Cmd
             Else
                 ' Taken before the reload below, so the index equals the number of routes held
                 ' before this one was added.
-                trs.ListIndex = CType(psm_Vars.PrTrasses, Trasses).Count
+                trs.ListIndex = psm_Vars.PrTrasses.Count
                 If FrmADDT IsNot Nothing Then
                     trs.AutoUpdate = FrmADDT.Server_Auto_Refresh
                     trs.Server_Lock = FrmADDT.Server_Lock_solution
