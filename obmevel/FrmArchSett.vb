@@ -23,7 +23,7 @@ Public Class FrmArchSett
     '==========================================
     Private Sub arch_Set_all_profil()
         Dim i As Integer
-        With DirectCast(psm_Global.psm_Vars.PrTrasses, psm_Kernel.Trasses)
+        With psm_Global.psm_Vars.PrTrasses
             For i = 0 To .Count - 1
                 ' Every profile gets the same string from the current dialog and is saved on its
                 ' own.

@@ -5,7 +5,7 @@ Public Class FrmExportSolution
     Private Sub FrmExportSolution_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         If Not psm_Global.psm_Vars.PrTrasses Is Nothing Then
 
-            Dim lstTrassa = CType(psm_Vars.PrTrasses, psm_knl.psm_Kernel.Trasses).ToList()
+            Dim lstTrassa = psm_Vars.PrTrasses.ToList()
             If lstTrassa Is Nothing Then Return
 
             Dim lstTypeComm As New HashSet(Of String)

@@ -6,7 +6,7 @@ Public Class FrmGrProfil
     Private Sub FrmGrProfil_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         LstTrs.Items.Clear()
         If psm_Vars.PrTrasses Is Nothing Then Exit Sub
-        With DirectCast(psm_Vars.PrTrasses, Trasses)
+        With psm_Vars.PrTrasses
             For i As Integer = 0 To .Count - 1
                 LstTrs.Items.Add(.Item(i).SolutionName, False)
             Next
@@ -21,7 +21,7 @@ Public Class FrmGrProfil
         Dim frm As FrmMain = CType(Me.Owner, FrmMain)
         Dim grp As New Trasses
         For Each ind As Integer In LstTrs.CheckedIndices
-            grp.Add(DirectCast(psm_Vars.PrTrasses, Trasses).Item(ind))
+            grp.Add(psm_Vars.PrTrasses.Item(ind))
         Next
         flag_AsLine = chAsLine.Checked
         frm.OutTrasses.Clear()

@@ -56,7 +56,7 @@ Public Class FrmList
             End Try
         End If
         Label1.Text = If(forbAtts, "Атрибуты блоков:", If(forblockName_ Or forblockName_red, "Имена блоков:", "Слои чертежа:"))
-        Dim chosen() As String = CStr(ListValue & "").Split(";"c)
+        Dim chosen() As String = (ListValue & "").Split(";"c)
         For Each s As String In chosen
             If s.Trim <> "" And Not names.Contains(s) Then names.Add(s)
         Next

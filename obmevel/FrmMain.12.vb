@@ -23,7 +23,7 @@ Partial Public Class FrmMain
         End Try
 
         Dim i As Integer
-        With CType(psm_Global.psm_Vars.mggtPiketsAll, psm_Kernel.arrPikets)
+        With psm_Global.psm_Vars.mggtPiketsAll
             For i = 0 To .Count - 1
                 pnt(i) = New psm_atm.obmevel.psm_point2d(.Item(i).x, .Item(i).y)
                 ' An error on one station leaves that point with its coordinates only, and the

@@ -116,9 +116,9 @@ Partial Public Class FrmMain
                     Dim SizeStrLen As SizeF = gr.MeasureString(StrLen, BFB.Font)
                     ' Centres the label between the segment start and end pixels. For example,
                     ' xpix1 = 100, xpix2 = 300 and width 40 give 180.
-                    Dim xpos As Integer = CInt(xpix1 + CSng((xpix2 - xpix1 - SizeStrLen.Width) / 2))
+                    Dim xpos As Integer = CInt(xpix1 + (xpix2 - xpix1 - SizeStrLen.Width) / 2)
                     If xpos > 60 Then gr.DrawString(StrLen, BFB.Font, Brushes.Black, xpos, X + 2 * Delta - SizeStrLen.Height)
-                    xpos = CInt(xpix1 + CSng((xpix2 - xpix1 - SizeStrUkl.Width) / 2))
+                    xpos = CInt(xpix1 + (xpix2 - xpix1 - SizeStrUkl.Width) / 2)
                     If xpos > 60 Then gr.DrawString(StrUkl, BFB.Font, Brushes.Black, xpos, X + 3 * Delta - SizeStrUkl.Height)
                 End If
 

@@ -113,7 +113,7 @@ Partial Public Class FrmMain
         Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(30)
 
         ' Dots become commas before conversion, so "0.5" and "0,5" reach _CDBL in the same form.
-        Dim L As Double = psm_sys._CDBL(Replace(CStr(Me.txtZal.Text), ".", ","))
+        Dim L As Double = psm_sys._CDBL(Replace(Me.txtZal.Text, ".", ","))
         ' The box is rewritten with two decimals even when the routine exits on the next line.
         Me.txtZal.Text = Format(L, "#0.00")
         If (L = 0) Or (psm_Global.psm_Vars.ActiveTrassa Is Nothing) Then Exit Sub

@@ -192,7 +192,7 @@ Partial Public Class FrmMain
     Private Sub SelectNodeByTrassaActiveIndex()
         Try
             Dim Trssa As Trassa
-            Trssa = CType(PrTrasses.item(ActiveTrassaIndex), Trassa)
+            Trssa = PrTrasses.item(ActiveTrassaIndex)
             Dim nodes() As TreeNode
             ' The tree is searched at every depth by the axis ID; when no node matches, indexing
             ' the empty result throws and the catch leaves the tree selection as it was.

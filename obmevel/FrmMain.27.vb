@@ -94,13 +94,13 @@ Partial Public Class FrmMain
             ' so the remaining triangles are not tried.
             For ni As Integer = 0 To .Count - 1
                 Try
-                    pnt0 = DirectCast(.Item(ni), piket)
+                    pnt0 = .Item(ni)
                     pnt1 = MakeLine(pnt0, .Item(ni).base)
 
-                    pntrez = DirectCast(.Item(ni).base, piket)
+                    pntrez = .Item(ni).base
                     pnt2 = MakeLine(pntrez, .Item(ni).base.base)
 
-                    pntrez = DirectCast(.Item(ni).base.base, piket)
+                    pntrez = .Item(ni).base.base
                     pntrez = MakeLine(pntrez, .Item(ni))
 
                     ' Q is reset per triangle so a hit returns only the point from this triangle's
@@ -226,19 +226,19 @@ Partial Public Class FrmMain
     ''' not moved past the ends.
     ''' </summary>
     Private Sub MoveItmTree(Vec As Integer)
-        Dim trs As Trassa = DirectCast(psm_Vars.PrTrasses, Trasses).FindByName(dTree.SelectedNode.Text)
+        Dim trs As Trassa = psm_Vars.PrTrasses.FindByName(dTree.SelectedNode.Text)
 
         If trs IsNot Nothing And dTree.SelectedNode.Parent IsNot Nothing Then
 
             ' Taken before the swap: the tree is reloaded and reselected only when the route was
             ' neither first nor last.
-            Dim blockUpdate = (trs.ListIndex > 0) And (trs.ListIndex < DirectCast(psm_Vars.PrTrasses, Trasses).Count - 1)
+            Dim blockUpdate = (trs.ListIndex > 0) And (trs.ListIndex < psm_Vars.PrTrasses.Count - 1)
 
             Try
                 If Vec = -1 And (trs.ListIndex > 0) Then
                     'fare swap '
                     UpdIndexesTrasses(trs, True)
-                ElseIf (Vec = 1) And (trs.ListIndex < DirectCast(psm_Vars.PrTrasses, Trasses).Count - 1) Then
+                ElseIf (Vec = 1) And (trs.ListIndex < psm_Vars.PrTrasses.Count - 1) Then
                     'fare swap '
                     UpdIndexesTrasses(trs, False)
                 End If
@@ -261,7 +261,7 @@ Partial Public Class FrmMain
     Private Sub UpdIndexesTrasses(ByRef trs As Trassa, up As Boolean)
         Dim index, i As Integer
 
-        With DirectCast(psm_Vars.PrTrasses, Trasses)
+        With psm_Vars.PrTrasses
             index = -1
             For i = 0 To .Count - 1
                 Dim t As Trassa = .Item(i)

@@ -18,7 +18,7 @@ Partial Public Class FrmMain
         Try
             psm_Vars.AutoSaveTicMinute += 1
 
-            Dim trss = DirectCast(psm_Vars.PrTrasses, Trasses)
+            Dim trss = psm_Vars.PrTrasses
             For trscount = 0 To trss.Count - 1
                 Dim trs = trss(trscount)
                 ' Arch_Settings is read as "flag-interval". "1-5" saves this route on ticks 5, 10,

@@ -360,7 +360,7 @@ Partial Public Class FrmMain
         For jk As Integer = 0 To arr_chbx.Length - 1
             If arr_chbx(jk).Checked Then ts1(jk) = ts3(jk)
         Next
-        Dim prhs As HashSet(Of String) = CType(PrTrasses, Trasses).AddTabs(ts1)
+        Dim prhs As HashSet(Of String) = PrTrasses.AddTabs(ts1)
         For Each st1 As String In prhs
             Tabs.cTabs.Add(New COL_TAB(st1))
         Next

@@ -289,7 +289,7 @@ Partial Public Class FrmMain
                Next
 
 
-               everyColod_pt = New Point(CInt(wBeg + 200), 70)
+               everyColod_pt = New Point(wBeg + 200, 70)
 
             End If
 

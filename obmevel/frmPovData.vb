@@ -74,9 +74,9 @@ Partial Public Class FrmPovData
         Dim povs() As String = {psm_Vars.LastEditPov.PovLeft, psm_Vars.LastEditPov.PovRight}
         For i As Integer = 0 To 1
             Dim r As New Rectangle(sides(i).X - pRM, sides(i).Y - pRM, 2 * pRM, 2 * pRM)
-            gr.FillEllipse(GetColorPov(CStr(povs(i) & "")), r)
+            gr.FillEllipse(GetColorPov(povs(i) & ""), r)
             gr.DrawEllipse(Pens.Black, r)
-            gr.DrawString(CStr(povs(i) & ""), Me.Font, Brushes.Black, sides(i).X + pRM, sides(i).Y - pRM)
+            gr.DrawString(povs(i) & "", Me.Font, Brushes.Black, sides(i).X + pRM, sides(i).Y - pRM)
         Next
         gr.Dispose()
         cBox.Image = BitMaket
