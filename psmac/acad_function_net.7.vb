@@ -58,8 +58,7 @@ Partial Public Class acad_function_net
     End Function
 
     Public Shared Function acadnet_Hatch_create(Optional Angle As Double = 0) As Hatch
-        Dim hatchObj As Hatch = New Hatch()
-        Return hatchObj
+        Return New Hatch()
     End Function
 
     Shared Function acad_add_Hatch_multi(Outer As ObjectIdCollection,

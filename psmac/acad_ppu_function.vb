@@ -950,8 +950,7 @@ Public Class acad_ppu_function
 
         For j = 0 To otvods.Length - 1
             If otvods(j).Split(":")(0).Trim = dia.Trim Then
-                Dim L = CInt(otvods(j).Split(":")(4))
-                Return L
+                Return CInt(otvods(j).Split(":")(4))
             End If
         Next
 

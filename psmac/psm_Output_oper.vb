@@ -166,8 +166,7 @@ Partial Public Class psm_out
         Try
             ' Union drops duplicates and keeps first-seen order: {1,2,2} and {2,3} give 1,2,3. A
             ' Nothing array makes it return Nothing.
-            Dim query = int1.Union(int2)
-            Return query
+            Return int1.Union(int2)
         Catch ex As Exception
             Return Nothing
         End Try
@@ -175,8 +174,7 @@ Partial Public Class psm_out
     '********************************Unicum_String***************************************************
     Public Function Unicum_String(ByVal str1() As String, ByVal str2() As String) As IEnumerable
         Try
-            Dim query = str1.Union(str2)
-            Return query
+            Return str1.Union(str2)
         Catch ex As Exception
             Return Nothing
         End Try

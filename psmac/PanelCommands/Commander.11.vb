@@ -301,8 +301,7 @@ Partial Public Class Commander
 
     End Sub
     Public Function psm_Colodec_GetImageType(col As DataColdec) As Integer
-        Dim r = 1
-        Return r
+        Return 1
     End Function
     Public Function COMM_PLAN_INSERT_COLODEC(col As DataColdec, trb As Communic, db As Teigha.DatabaseServices.Database, PosPlan As piket) As String
 
