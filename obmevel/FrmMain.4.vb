@@ -114,13 +114,12 @@ Partial Public Class FrmMain
 
         nHwnd = Me.Handle
         'Extended styles
-        nCurValue = GetWindowLong(nHwnd, -20)
-        ' Index -20 is GWL_EXSTYLE and &H80000 is WS_EX_LAYERED. The existing extended style bits
-        ' are OR-ed in, so the other bits are kept.
-        SetWindowLong(nHwnd, -20, nCurValue Or &H80000)
-        ' Flag 2 is LWA_ALPHA, so x is the opacity of the whole window: 0 is fully transparent and
+        nCurValue = GetWindowLong(nHwnd, GWL_EXSTYLE)
+        ' The existing extended style bits are OR-ed in, so the other bits are kept.
+        SetWindowLong(nHwnd, GWL_EXSTYLE, nCurValue Or WS_EX_LAYERED)
+        ' With LWA_ALPHA, x is the opacity of the whole window: 0 is fully transparent and
         ' 255 is opaque.
-        SetLayeredWindowAttributes(nHwnd, 0, x, 2)
+        SetLayeredWindowAttributes(nHwnd, 0, x, LWA_ALPHA)
 
     End Sub
 
