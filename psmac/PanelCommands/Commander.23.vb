@@ -152,7 +152,6 @@ Partial Public Class Commander
             End If
         End If
 
-        Dim vert_height As Double = vert_Htxt
         Dim mdiActiveDocument As HostMgd.ApplicationServices.Document = HostMgd.ApplicationServices.Application.DocumentManager.MdiActiveDocument
         Dim db As Teigha.DatabaseServices.Database = Nothing
 
@@ -186,7 +185,7 @@ Partial Public Class Commander
                         psm_commads.acadnet_add_MLeader(stxt,
                                                         Trs.AXE.Current,
                                                         layer,
-                                                        vert_height, "0.6", 1, Nothing, 0, 10, db)
+                                                        vert_Htxt, "0.6", 1, Nothing, 0, 10, db)
 
                     End If
 
@@ -200,7 +199,7 @@ Partial Public Class Commander
                             psm_commads.acadnet_add_MLeader(stxt1,
                                                             Trs.AXE.Current.base,
                                                             layer,
-                                                            vert_height, "0.6", 1, Nothing, 0, 10, db)
+                                                            vert_Htxt, "0.6", 1, Nothing, 0, 10, db)
                         End If
 
                     End If
