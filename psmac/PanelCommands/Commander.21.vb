@@ -23,7 +23,6 @@ Partial Public Class Commander
         COMM_BIM_LESTNICA_1 = False
 
         Dim prof_handle As ObjectId
-        Dim dasd As ObjectId
 
         Dim prof_Hid As String = ""
 
@@ -136,7 +135,7 @@ Partial Public Class Commander
         ' frame corner and raised by h / 2 - d_s_r to cut away the underside below the steps.
         boxxyu.CreateWedge((gab0.base.y - gab0.y) - d_s_r, gab0.base.x - gab0.x, h + d_s_r)
         acadnet_Primitive_Rotate_ByRefEnt(boxxyu, 90, New piket(0, 0))
-        Dim gab4 As piket = acadnet_Primitive_GetExtents_ByID_or_Ent(dasd, True, boxxyu)
+        Dim gab4 As piket = acadnet_Primitive_GetExtents_ByID_or_Ent(ObjectId.Null, True, boxxyu)
         Dim delta3 As New piket(gab0.x - gab4.x, gab0.y - gab4.y)
         acadnet_Primitive_move_3D_byEnt(boxxyu, delta3, h / 2 - d_s_r)
         frame_obj.BooleanOperation(BooleanOperationType.BoolSubtract, boxxyu)
