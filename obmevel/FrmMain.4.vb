@@ -155,10 +155,10 @@ Partial Public Class FrmMain
             sol3dWarn.Visible = False
 
             If psm_Vars.ActiveTrassa IsNot Nothing Then
-                Dim visitbarn1 As Boolean = False
-                visitbarn1 = (psm_Vars.ActiveTrassa.AutoUpdate <> "Обновлять автоматически (при каждом изменении сети)" Or
+                Dim showSol3dWarn As Boolean = False
+                showSol3dWarn = (psm_Vars.ActiveTrassa.AutoUpdate <> "Обновлять автоматически (при каждом изменении сети)" Or
                                   psm_Vars.ActiveTrassa.AutoUpdate <> "Обновлять по команде с панели") And psm_Vars.ActiveTrassa.ZakName <> "" And psm_Vars.ActiveTrassa.flLastEdit <> ""
-                sol3dWarn.Visible = visitbarn1 And psm_Vars.ActiveTrassaIndex <> -1
+                sol3dWarn.Visible = showSol3dWarn And psm_Vars.ActiveTrassaIndex <> -1
 
 
                 If psm_Vars.ActiveTrassa.GetEditPeresID = "-1" Or (psm_Vars.ActiveTrassa.GetEditPeresID.Trim = "") Then
@@ -421,10 +421,10 @@ Partial Public Class FrmMain
             sol3dWarn.Visible = False
 
             If psm_Vars.ActiveTrassa IsNot Nothing Then
-                Dim visitbarn1 As Boolean = False
-                visitbarn1 = (psm_Vars.ActiveTrassa.AutoUpdate <> "Обновлять автоматически (при каждом изменении сети)" Or
+                Dim showSol3dWarn As Boolean = False
+                showSol3dWarn = (psm_Vars.ActiveTrassa.AutoUpdate <> "Обновлять автоматически (при каждом изменении сети)" Or
                                   psm_Vars.ActiveTrassa.AutoUpdate <> "Обновлять по команде с панели") And psm_Vars.ActiveTrassa.ZakName <> "" And psm_Vars.ActiveTrassa.flLastEdit <> ""
-                sol3dWarn.Visible = visitbarn1 And psm_Vars.ActiveTrassaIndex <> -1
+                sol3dWarn.Visible = showSol3dWarn And psm_Vars.ActiveTrassaIndex <> -1
 
 
                 If psm_Vars.ActiveTrassa.GetEditPeresID = "-1" Or (psm_Vars.ActiveTrassa.GetEditPeresID.Trim = "") Then

@@ -60,12 +60,12 @@ Partial Public Class FrmMain
         Dim ResTRubi As Object = My.Resources.Resources.diametr
 
 
-        Dim Asdf_23 As ToolStripMenuItem = Add_MenuItem(sender, "MENU_SET_DIA", "Диаметр трубы...", applClck_set_dia_trubo, True, 0, ResTRubi, False)
-        Dim Asdf_24 As ToolStripMenuItem = Add_MenuItem(sender, "MENU_SET_DIAF", "Диаметр футляра...", applClck_set_dia_trubo, True, 0, ResTRubi, False)
-        Dim Asdf_25 As ToolStripMenuItem = Nothing
+        Dim mnuPipeDia As ToolStripMenuItem = Add_MenuItem(sender, "MENU_SET_DIA", "Диаметр трубы...", applClck_set_dia_trubo, True, 0, ResTRubi, False)
+        Dim mnuCasingDia As ToolStripMenuItem = Add_MenuItem(sender, "MENU_SET_DIAF", "Диаметр футляра...", applClck_set_dia_trubo, True, 0, ResTRubi, False)
+        Dim mnuTanks As ToolStripMenuItem = Nothing
 
         If psm_Vars.ActiveTrassa.isNVK() Then
-            Asdf_25 = Add_MenuItem(sender, "MENU_SET_RSV", "Резервуары...", applClck_set_dia_trubo, True, 0, ResTRubi, False)
+            mnuTanks = Add_MenuItem(sender, "MENU_SET_RSV", "Резервуары...", applClck_set_dia_trubo, True, 0, ResTRubi, False)
         End If
         '---вывести трубу из каталога труб
         Dim catlos_name_fut As New List(Of String)
@@ -75,7 +75,7 @@ Partial Public Class FrmMain
         For Each lsD As String In catlos_name_fut
 
 
-            Dim fntNew As ToolStripMenuItem = Add_MenuSubItem(Asdf_24.DropDownItems, "MUNE_CATLOG_FUT_" & lsD, lsD, Nothing, True, 0, ResTRubi, "")
+            Dim fntNew As ToolStripMenuItem = Add_MenuSubItem(mnuCasingDia.DropDownItems, "MUNE_CATLOG_FUT_" & lsD, lsD, Nothing, True, 0, ResTRubi, "")
             Dim listD As New List(Of String)
             LOAD_LIST_TRUB_DIAMETRS_BYCATOLOGNAME(listD, lsD, False)
             For Each lsFD As String In listD
@@ -89,7 +89,7 @@ Partial Public Class FrmMain
         catlos_name = LOAD_LIST_TRUB_CATALOG_BYNAME(False)
         For Each ls As String In catlos_name
 
-            Dim fntNew As ToolStripMenuItem = Add_MenuSubItem(Asdf_23.DropDownItems, "MUNE_CATLOGTRB_" & ls, ls, Nothing, True, 0, ResTRubi, "")
+            Dim fntNew As ToolStripMenuItem = Add_MenuSubItem(mnuPipeDia.DropDownItems, "MUNE_CATLOGTRB_" & ls, ls, Nothing, True, 0, ResTRubi, "")
             Dim listD As New List(Of String)
             LOAD_LIST_TRUB_DIAMETRS_BYCATOLOGNAME(listD, ls, False)
             For Each lsD As String In listD

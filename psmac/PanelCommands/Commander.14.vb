@@ -124,10 +124,10 @@ Partial Public Class Commander
 
             ' Names are compared by their upper-cased text before the first "?". Because the list
             ' was sorted first, equal names sit next to each other.
-            Dim _1 As String = ListBlocks(CInt(i)).ToUpper().Split(CChar("?"))(0)
-            Dim _2 As String = ListBlocks(CInt(i + 1)).ToUpper().Split(CChar("?"))(0)
+            Dim thisName As String = ListBlocks(CInt(i)).ToUpper().Split(CChar("?"))(0)
+            Dim nextName As String = ListBlocks(CInt(i + 1)).ToUpper().Split(CChar("?"))(0)
 
-            If _1 = _2 Then
+            If thisName = nextName Then
                 ' In a run of equal names every entry except the last gets "?" and a counter. The
                 ' counter is never reset, so three equal names become "X?..?0", "X?..?1" and an
                 ' unchanged last entry.

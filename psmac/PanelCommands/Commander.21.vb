@@ -130,15 +130,15 @@ Partial Public Class Commander
             frame_obj.BooleanOperation(BooleanOperationType.BoolSubtract, step_obj.Clone)
         Next
 
-        Dim boxxyu As New Solid3d()
+        Dim wedge As New Solid3d()
         ' CreateWedge builds the wedge centred on the origin. It is turned 90°, aligned to the
         ' frame corner and raised by h / 2 - d_s_r to cut away the underside below the steps.
-        boxxyu.CreateWedge((gab0.base.y - gab0.y) - d_s_r, gab0.base.x - gab0.x, h + d_s_r)
-        acadnet_Primitive_Rotate_ByRefEnt(boxxyu, 90, New piket(0, 0))
-        Dim gab4 As piket = acadnet_Primitive_GetExtents_ByID_or_Ent(ObjectId.Null, True, boxxyu)
+        wedge.CreateWedge((gab0.base.y - gab0.y) - d_s_r, gab0.base.x - gab0.x, h + d_s_r)
+        acadnet_Primitive_Rotate_ByRefEnt(wedge, 90, New piket(0, 0))
+        Dim gab4 As piket = acadnet_Primitive_GetExtents_ByID_or_Ent(ObjectId.Null, True, wedge)
         Dim delta3 As New piket(gab0.x - gab4.x, gab0.y - gab4.y)
-        acadnet_Primitive_move_3D_byEnt(boxxyu, delta3, h / 2 - d_s_r)
-        frame_obj.BooleanOperation(BooleanOperationType.BoolSubtract, boxxyu)
+        acadnet_Primitive_move_3D_byEnt(wedge, delta3, h / 2 - d_s_r)
+        frame_obj.BooleanOperation(BooleanOperationType.BoolSubtract, wedge)
 
         Dim l4 As String = ""
         Dim l4_id As ObjectId = acadnet_add_entity(frame_obj, l4)

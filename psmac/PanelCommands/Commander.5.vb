@@ -56,9 +56,9 @@ Partial Public Class Commander
         Dim p As Point3d = pla.GetPointAtDist(pla.Length / 2)
 
 
-        Dim xxx As Double = p.X
+        Dim xMid As Double = p.X
 
-        Dim lin_clash As New Line(New Point3d(xxx, pnt.Y + 10000, 0), New Point3d(xxx, pnt.Y - 10000, 0))
+        Dim lin_clash As New Line(New Point3d(xMid, pnt.Y + 10000, 0), New Point3d(xMid, pnt.Y - 10000, 0))
 
         Dim p0 As Point2d = pla.GetPoint2dAt(1)
         Dim p1 As Point2d = pla.GetPoint2dAt(pla.NumberOfVertices - 2)
@@ -77,7 +77,7 @@ Partial Public Class Commander
             dy_s = DirectCast(xx(0), psm_Kernel.psm_point2d).y - pnt.Y
         End If
 
-        Dim pik_insert As New piket(xxx, pnt.Y - upor_b.X * scale / 2 - 200 - d_new_trub / 2 + dy_s, Nothing, Nothing, Nothing, Nothing)
+        Dim pik_insert As New piket(xMid, pnt.Y - upor_b.X * scale / 2 - 200 - d_new_trub / 2 + dy_s, Nothing, Nothing, Nothing, Nothing)
         Dim ent As Entity = Box_upor
         acadnet_Primitive_move_3D_byEnt(ent, pik_insert)
         Box_upor = ent
@@ -118,7 +118,7 @@ Partial Public Class Commander
         pl_zag.Closed = True
 
         ' The two box half-widths cancel, so Y is pnt.Y - 200 - d_new_trub/2 + dy_s.
-        Dim pik_insert1 As New piket(xxx, pnt.Y - upor_b.X * scale / 2 - 200 - d_new_trub / 2 + upor_b.X * scale / 2 + dy_s, Nothing, Nothing, Nothing, Nothing)
+        Dim pik_insert1 As New piket(xMid, pnt.Y - upor_b.X * scale / 2 - 200 - d_new_trub / 2 + upor_b.X * scale / 2 + dy_s, Nothing, Nothing, Nothing, Nothing)
         ent = pl_zag
         acadnet_Primitive_move_3D_byEnt(ent, pik_insert1)
         pl_zag = ent

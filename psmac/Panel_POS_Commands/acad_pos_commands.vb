@@ -1164,7 +1164,7 @@ nextelemLINE:
         tr.TypeComm = "Решение ПОС"
 
         Dim list1 = POS_List_Uchastok()
-        Dim xxx As String
+        Dim groupName As String
         ' With DefGrName set, as for a split section, no dialog is shown.
         If DefGrName = "" Then
             Dim F As New obmevel.Frm_pos_add_grupa(list1, LastSelectGrName)
@@ -1176,23 +1176,23 @@ nextelemLINE:
                 F.Dispose()
                 Exit Sub
             End If
-            xxx = F.GrName
-            If xxx.Trim = "" Then
+            groupName = F.GrName
+            If groupName.Trim = "" Then
                 If drawnAxis Then acadnet_Primitive_Delete(H)
                 F.Dispose()
                 Exit Sub
             End If
             F.Dispose()
         Else
-            xxx = DefGrName
+            groupName = DefGrName
         End If
         ' Passed to the group form as the preselected name next time.
-        LastSelectGrName = xxx
+        LastSelectGrName = groupName
 
-        tr.GrName = xxx
+        tr.GrName = groupName
         ' A new route has no POS data yet; it is created here as the Xdata reader does.
         If tr.posData Is Nothing Then tr.posData = New pos_Data(tr)
-        Dim lastNUM_u As Integer = POS_Last_Num_UchastokByGrName(xxx)
+        Dim lastNUM_u As Integer = POS_Last_Num_UchastokByGrName(groupName)
         tr.posData.posName = "Участок " & (lastNUM_u + 1).ToString
         tr.posData.IndexToList = lastNUM_u
 

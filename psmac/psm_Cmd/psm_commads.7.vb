@@ -81,21 +81,21 @@ Namespace psm_Cmd
                                             Dim ff As String = lst_PRO(i13)
                                             'прогрузка трасс в случае если трасса уже загружена в этот проект то и не прогружать ее
                                             CountAllSolutions += 1
-                                            Dim aaa As Trassa = psm_Server_Solution_load(ff, asRemote)
-                                            If Not aaa Is Nothing Then
-                                                aaa.PublicFile = ff
-                                                aaa.RemoteSolution = True
+                                            Dim srvTrs As Trassa = psm_Server_Solution_load(ff, asRemote)
+                                            If Not srvTrs Is Nothing Then
+                                                srvTrs.PublicFile = ff
+                                                srvTrs.RemoteSolution = True
                                                 ' A solution with no Trubs counts as attempted but
                                                 ' is neither added nor listed among failed files, so
                                                 ' the two totals can differ without a file name
                                                 ' shown.
-                                                If Not aaa.Trubs Is Nothing Then
-                                                    For Each cm As Communic In aaa.Trubs
+                                                If Not srvTrs.Trubs Is Nothing Then
+                                                    For Each cm As Communic In srvTrs.Trubs
                                                         ' Each pipe gets a back-reference to its solution
                                                         ' before the solution joins SvTrasses.
-                                                        cm.MyTrassa = aaa
+                                                        cm.MyTrassa = srvTrs
                                                     Next
-                                                    psm_Vars.SvTrasses.Add(aaa)
+                                                    psm_Vars.SvTrasses.Add(srvTrs)
                                                     CountNeLoadSolutions += 1
                                                     AllCountSolution += 1
                                                 End If
