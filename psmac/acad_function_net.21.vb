@@ -84,7 +84,7 @@ Partial Public Class acad_function_net
         If p.H2 Is Nothing = False And p.H2 Is Nothing = False Then
             ' When heights are present, the result is pi * H1 * H1 * H2 plus the two base
             ' areas.
-            Return p.H2.H * (3.141592653589793 * p.H1.H * p.H1.H) + area_osn_bet + area_osn_pes
+            Return p.H2.H * (Math.PI * p.H1.H * p.H1.H) + area_osn_bet + area_osn_pes
         Else
 
             Dim pl As Polyline = acadnet_create_polyLine2d(p, True, False, 1, 0, 0)
