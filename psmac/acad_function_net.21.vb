@@ -461,7 +461,7 @@ Partial Public Class acad_function_net
             If _LSEL.Items.IndexOf(Layer.ToUpper) <> -1 Then
                 Dim handle As String = piket
                 Dim dd As psm_Kernel.piket = Nothing
-                Dim AddDdteigdaPoint = False
+                Dim addTriangle = False
                 If TypeOf ent Is Face Then
                     Dim face As Face = ent
                     Dim watch As Point3d
@@ -475,8 +475,8 @@ Partial Public Class acad_function_net
                             End If
                             ' A 3D face counts only when all four vertices were read. Any read
                             ' failure leaves the flag False and no triangle is produced.
-                            AddDdteigdaPoint = j = 3
-                            If AddDdteigdaPoint Then Exit For
+                            addTriangle = j = 3
+                            If addTriangle Then Exit For
                         Catch ex As Exception
                             Exit For
                         End Try
@@ -497,7 +497,7 @@ Partial Public Class acad_function_net
                                 dd.Add(New psm_Kernel.piket(watch.X, watch.Y, New descrH(watch.Z, "не определен"), Nothing, Nothing, Nothing, "", False))
                             End If
                             j += 1
-                            AddDdteigdaPoint = j = 3
+                            addTriangle = j = 3
                             If j = 3 Then Exit For
                         Catch ex As Exception
                             Exit For
@@ -508,7 +508,7 @@ Partial Public Class acad_function_net
                 End If
 
                 If Not dd Is Nothing Then
-                    If AddDdteigdaPoint Then
+                    If addTriangle Then
                         Dim dd2 As psm_Kernel.piket = dd.Copy(True)
                         dd2.Add(dd.base.Copy(True))
                         dd2.Add(dd.base.base.Copy(True))

@@ -412,11 +412,11 @@ Partial Public Class acad_function_outprofil
                 ents.Add(img)
 
 
-                Dim hhhPPLLIITTAA As Double = 0
+                Dim hPlita As Double = 0
                 If .GKanal.kHPER.h0 > 0 Then
                     firstpic.y = hVerhKanal + hPliVer1
                     ' This is the full slab height used to centre the slab label vertically.
-                    hhhPPLLIITTAA = .GKanal.kHPER.h1 + hPliVer1
+                    hPlita = .GKanal.kHPER.h1 + hPliVer1
                     Dim pt1 = New piket(wKan / 2 - .GKanal.kHPER.w0 / 2, hVerhKanal)
 
                     pt1.Add(New piket(wKan / 2 - .GKanal.kHPER.w0 / 2, hVerhKanal + hPliVer1))
@@ -429,7 +429,7 @@ Partial Public Class acad_function_outprofil
                     pt1.Add(New piket(pt1.x, pt1.y))
                     ents.Add(acadnet_createImage_polyLine2d(pt1, True, False, "_PSM_SECHENIE_PLITA_PER", 0, 1, LineWeight.ByLayer, 0, 0, -1))
                 Else
-                    hhhPPLLIITTAA = .GKanal.kHPER.h1
+                    hPlita = .GKanal.kHPER.h1
                     Dim pt1 = New piket((wKan - .GKanal.kHPER.w1) / 2, hVerhKanal)
                     pt1.Add(New piket((wKan - .GKanal.kHPER.w1) / 2, hVerhKanal + .GKanal.kHPER.h1))
                     pt1.Add(New piket((wKan + .GKanal.kHPER.w1) / 2, hVerhKanal + .GKanal.kHPER.h1))
@@ -439,7 +439,7 @@ Partial Public Class acad_function_outprofil
                 ' The slab name is the text before the first "("; without one, the whole string is
                 ' used. sHPER must not be Nothing, because this part is not inside a Try.
                 Dim kanalName = sec.GKanal.sHPER.Split("("c)(0)
-                Dim textPos = New piket(wKan / 2, hVerhKanal + hhhPPLLIITTAA / 2)
+                Dim textPos = New piket(wKan / 2, hVerhKanal + hPlita / 2)
                 PanelCommands.Commander.txtCloneHndl = ""
                 ents.Add(acadnet_CreateImage_Text(textPos, kanalName, 2.5 * sec.masOut, 0, TextHorizontalMode.TextCenter, TextVerticalMode.TextVerticalMid, 0, "_PSM_SECHENIE_PLITA_PER_NAME", True, True))
             End If

@@ -23,7 +23,7 @@ Namespace psm_Cmd
                 Dim PatPROLEG As String = "*.PSL"
                 Dim CountAllSolutions As Integer = 0
                 Dim AllCountSolution As Integer = 0
-                Dim ShowMesRRR As String = ""
+                Dim failedFiles As String = ""
                 Dim CountNeLoadSolutions As Integer = 0
                 ' The server folder for the current order must exist, since this call is not
                 ' inside a Try.
@@ -100,7 +100,7 @@ Namespace psm_Cmd
                                                     AllCountSolution += 1
                                                 End If
                                             Else
-                                                ShowMesRRR &= ff & vbCrLf
+                                                failedFiles &= ff & vbCrLf
                                             End If
                                         Next
                                         psm_Vars.CurrTypeObjLoad = ""
@@ -116,7 +116,7 @@ Namespace psm_Cmd
                 ' The summary appears only when some files gave no solution and the ForTets
                 ' setting is "Да".
                 If CountAllSolutions <> AllCountSolution And psm_Vars.psmSettings.ForTets = "Да" Then
-                    psm_Msg_Box("Загруженно 3d-решений других участников " & AllCountSolution.ToString & " из " & CountAllSolutions.ToString & "." & vbCr & "Файлы, из которых не были загружены решения:" & vbCrLf & ShowMesRRR, MsgBoxStyle.OkOnly, "ПС Профиль")
+                    psm_Msg_Box("Загруженно 3d-решений других участников " & AllCountSolution.ToString & " из " & CountAllSolutions.ToString & "." & vbCr & "Файлы, из которых не были загружены решения:" & vbCrLf & failedFiles, MsgBoxStyle.OkOnly, "ПС Профиль")
                 End If
 
                 Try
@@ -276,10 +276,10 @@ Namespace psm_Cmd
 
             Dim NeNodes_ As List(Of TreeNode) = Nothing
             '- Создание групп проектируемый сетей
-            For Each asd As Trassa In psm_Vars.PrTrasses
+            For Each prTrs As Trassa In psm_Vars.PrTrasses
                 ' Stripping "_AUTO" puts automatic and manual networks of the same type into one
                 ' group.
-                Dim ff As String = asd.TypeComm.Replace("_AUTO", "")
+                Dim ff As String = prTrs.TypeComm.Replace("_AUTO", "")
 
                 ' Groups are created in the order their type first appears in the sorted list, one
                 ' node per distinct type.
@@ -287,12 +287,12 @@ Namespace psm_Cmd
                     NeNodes_ = New List(Of TreeNode)
                     Dim NewPRTRS As New TreeNode(ff, 31, 31)
                     NeNodes_.Add(NewPRTRS)
-                    asd.MyTreeNode = NewPRTRS
+                    prTrs.MyTreeNode = NewPRTRS
                 Else
                     Dim FlCrt As Boolean = True
                     For Each nn In NeNodes_
                         If nn.Text = ff Then
-                            asd.MyTreeNode = nn
+                            prTrs.MyTreeNode = nn
                             FlCrt = False
                             Exit For
                         End If
@@ -300,7 +300,7 @@ Namespace psm_Cmd
                     If FlCrt Then
                         Dim NewPRTRS As New TreeNode(ff, 31, 31)
                         NeNodes_.Add(NewPRTRS)
-                        asd.MyTreeNode = NewPRTRS
+                        prTrs.MyTreeNode = NewPRTRS
                     End If
                 End If
             Next
