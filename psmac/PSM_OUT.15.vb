@@ -200,8 +200,7 @@ Partial Public Class psm_out
         If perp Then pn3 = New Point3d(pc.x, pc.y, 0)
 
         Dim _idR As ObjectId = acadnet_Block_GetdimStyleByName_fromDatabase(stName, dbDoc)
-        Dim rrr As New AlignedDimension(pn1, pn2, pn3, ss, _idR)
-        res.Ent = rrr
+        res.Ent = New AlignedDimension(pn1, pn2, pn3, ss, _idR)
         res.LayerName = Sloy
         Return res
     End Function
