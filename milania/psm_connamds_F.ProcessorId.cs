@@ -17,7 +17,7 @@ using Color = Autodesk.AutoCAD.Colors.Color;
 
     public partial class psm_connamds_F
     {
-#if PSM_REPEAT // repeated in psm_connamds_F.3.2.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.DrawingTools.cs, whose fuller copy is built
         [CommandMethod("PSM_METALL")]
         public void COMM_METALL()
         {
@@ -113,7 +113,7 @@ using Color = Autodesk.AutoCAD.Colors.Color;
             MessageBox.Show(crp);
         }
 
-#if PSM_REPEAT // repeated in psm_connamds_F.3.2.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.DrawingTools.cs, whose fuller copy is built
         [CommandMethod("PSM_FROM_IMAGE")]
         public void PMS_ADD_FROM_IMAGE()
         {

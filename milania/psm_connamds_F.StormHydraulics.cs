@@ -95,7 +95,7 @@ public partial class psm_connamds_F
 
         }
 
-#if PSM_REPEAT // repeated in psm_connamds_F.2.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.DepthsRoutesCartogram.cs, whose fuller copy is built
         [Autodesk.AutoCAD.Runtime.CommandMethod("PSM_PZM")]
         public void PSM_CARTOGRAMMA() {
             try {
@@ -120,7 +120,7 @@ public partial class psm_connamds_F
             ftc.ShowDialog();
         }
 
-#if PSM_REPEAT // repeated in psm_connamds_F.2.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.DepthsRoutesCartogram.cs, whose fuller copy is built
         public void PSM_COL_DRAW_TEBLE(bool isDk, bool isMg) {
             Trasses trasses = (Trasses)psm_Vars.PrTrasses;
             trasses.GET_DATABASE_COLODEC_ALL();

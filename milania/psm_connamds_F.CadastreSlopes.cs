@@ -75,7 +75,7 @@ public partial class psm_connamds_F
 
     }
 
-#if PSM_REPEAT // repeated in psm_connamds_F.5.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.CoordsNumbers.cs, whose fuller copy is built
     /// <summary>
     /// This is an in-place quicksort on StartLen between indices First and Last inclusive. The
     /// middle element is the pivot. Elements equal to the pivot may end up on either side.
@@ -502,7 +502,7 @@ public partial class psm_connamds_F
     
     }
 
-#if PSM_REPEAT // repeated in psm_connamds_F.5.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.CoordsNumbers.cs, whose fuller copy is built
     public void SetCell(Table t, int row, int col, string val)
     {
         t.Cells[row, col].Value = val;
@@ -596,7 +596,7 @@ public partial class psm_connamds_F
         acad_Func.add_Ent(table);
     }
     
-#if PSM_REPEAT // repeated in psm_connamds_F.5.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.CoordsNumbers.cs, whose fuller copy is built
     [CommandMethod("PSM_TXT_INC")]
     public void acad_comm_text_increment()
     {
@@ -793,7 +793,7 @@ public partial class psm_connamds_F
         
     }
 
-#if PSM_REPEAT // repeated in psm_connamds_F.5.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.CoordsNumbers.cs, whose fuller copy is built
     public bool Get_ControlPoint(Polyline pl,
                        ref Point3d p1,
                        ref Point3d p2,

@@ -19,7 +19,7 @@ using milania;
 
 public partial class psm_connamds_F
 {
-#if PSM_REPEAT // repeated in psm_connamds_F.5.2.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.CadastreSlopes.cs, whose fuller copy is built
     [CommandMethod("PSM_MAKE_STRUCT_LINE")]
     public void acad_comm_make_str_line()
     {
@@ -387,7 +387,7 @@ public partial class psm_connamds_F
 
 
     #region PSM_KADASTR_POINTS
-#if PSM_REPEAT // repeated in psm_connamds_F.5.2.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.CadastreSlopes.cs, whose fuller copy is built
     [CommandMethod("PSM_KADASTR_POINTS")]
     public void acad_comm_kadastr_pnt()
     {
@@ -560,7 +560,7 @@ public partial class psm_connamds_F
         t.Cells[row, col].Value = val;
      }
 
-#if PSM_REPEAT // repeated in psm_connamds_F.5.2.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.CadastreSlopes.cs, whose fuller copy is built
     /// <summary>
     /// Each line of s is "name\tY\tX\n", so the split always ends with an empty element, and the
     /// data loop stops at Length-2. Rows 1-3 are fixed: the parcel numbers, the coordinate headings
@@ -672,7 +672,7 @@ public partial class psm_connamds_F
 
 	
 	
-#if PSM_REPEAT // repeated in psm_connamds_F.5.2.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.CadastreSlopes.cs, whose fuller copy is built
 	[CommandMethod("PSM_BERG")]
     public void acad_comm_berg()
 	{

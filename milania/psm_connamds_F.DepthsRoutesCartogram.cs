@@ -201,7 +201,7 @@ public partial class psm_connamds_F
         return double.TryParse(txt.Trim(), out v);
     }
 
-#if PSM_REPEAT // repeated in psm_connamds_F.6.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.StormHydraulics.cs, whose fuller copy is built
     //checking method intersert rectangle
     [CommandMethod("PSM_TEST_RECT_INTERSECT")]
     public void COMM_TEST_INSERTSECT_RTECT()
@@ -297,7 +297,7 @@ public partial class psm_connamds_F
         catch(System.Exception e) { MessageBox.Show("Ошибка 193 " + e.Message); }
     }
 
-#if PSM_REPEAT // repeated in psm_connamds_F.6.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.StormHydraulics.cs, whose fuller copy is built
     [CommandMethod("PSM_TK_DIA")]
     public void PSM_TK_DIA()
     {
