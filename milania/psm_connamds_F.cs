@@ -146,11 +146,9 @@ public partial class psm_connamds_F
 		Entity ax = null;
 		bool flag = false;
 		acad_Func.get_ent("Select obj", out flag, out ax);
-		bool flag2 = !flag;
-		if (!flag2)
+		if (flag)
 		{
-			bool flag3 = !(ax is Autodesk.AutoCAD.DatabaseServices.Polyline);
-			if (!flag3)
+			if (ax is Autodesk.AutoCAD.DatabaseServices.Polyline)
 			{
 				List<Entity> ents = new List<Entity>();
 				int val = 1000;

@@ -78,8 +78,7 @@ namespace BackgroundProcess
         public void ProcessBackground()
         {
             asRed = false;
-            bool flag = MyFrm == null;
-            if (flag)
+            if (MyFrm == null)
             {
                 MyFrm = new FrmProc();
             }
@@ -95,8 +94,7 @@ namespace BackgroundProcess
         public void ProcessBackground_RED()
         {
             asRed = true;
-            bool flag = MyFrm == null;
-            if (flag)
+            if (MyFrm == null)
             {
                 MyFrm = new FrmProc();
             }
@@ -111,8 +109,7 @@ namespace BackgroundProcess
         {
             Adoc = Application.DocumentManager.MdiActiveDocument;
             ActiveDB = getDB();
-            bool flag = ActiveDB == null;
-            if (!flag)
+            if (ActiveDB != null)
             {
                 // The faces are picked with the prompt of the other face commands; nothing picked
                 // starts no pass.
@@ -179,8 +176,7 @@ namespace BackgroundProcess
         /// </summary>
         public void process_SetColors()
         {
-            bool flag = psm_Vars.SelectionFace == null;
-            if (!flag)
+            if (psm_Vars.SelectionFace != null)
             {
                 ObjectId[] objectIds = (psm_Vars.SelectionFace as SelectionSet).GetObjectIds();
                 MyFrm.ProgBar.Maximum = objectIds.Count<ObjectId>();
@@ -191,20 +187,17 @@ namespace BackgroundProcess
                 foreach (ObjectId id in objectIds)
                 {
                     Entity objByID = getObjByID(id, ActiveDB, Adoc);
-                    bool flag2 = objByID != null;
-                    if (flag2)
+                    if (objByID != null)
                     {
                         // Progress is updated every 100 objects, starting with the first one, to
                         // limit UI updates.
-                        bool flag3 = num % 100 == 0;
-                        if (flag3)
+                        if (num % 100 == 0)
                         {
                             MyFrm.label1.Text = "Обработано " + num + " объектов";
                             MyFrm.ProgBar.Value = num;
                         }
                         CurrObj = objByID;
-                        bool invokeRequired = MyFrm.InvokeRequired;
-                        if (invokeRequired)
+                        if (MyFrm.InvokeRequired)
                         {
                             MyFrm.Invoke(new SetColorDelegate(Set_Color_obj));
                         }
@@ -253,13 +246,11 @@ namespace BackgroundProcess
                     CurrPik = p;
                     // The form sets Ext to cancel; it is checked once per point and cleared when
                     // the run ends.
-                    bool ext = MyFrm.Ext;
-                    if (ext)
+                    if (MyFrm.Ext)
                     {
                         break;
                     }
-                    bool flag = num % 100 == 0;
-                    if (flag)
+                    if (num % 100 == 0)
                     {
                         MyFrm.label1.Text = "Обработано " + num + " отметок";
                         MyFrm.ProgBar.Value = num;
@@ -287,14 +278,12 @@ namespace BackgroundProcess
                                         // MasterH selects the slot: 0 fills vector1/text1 and 1
                                         // fills vector2/text2. When several texts match, the last
                                         // one wins.
-                                        bool flag2 = pik_v.MasterH == 0;
-                                        if (flag2)
+                                        if (pik_v.MasterH == 0)
                                         {
                                             CurrPik.ID_vector1 = pik_v.ID;
                                             CurrPik.IDtext1 = current.ID;
                                         }
-                                        bool flag3 = pik_v.MasterH == 1;
-                                        if (flag3)
+                                        if (pik_v.MasterH == 1)
                                         {
                                             CurrPik.ID_vector2 = pik_v.ID;
                                             CurrPik.IDtext2 = current.ID;
@@ -305,8 +294,7 @@ namespace BackgroundProcess
                         }
                         // The null check on Where always passes, so xdata is written for every
                         // point, even when no vector matched.
-                        bool invokeRequired = MyFrm.InvokeRequired;
-                        if (invokeRequired)
+                        if (MyFrm.InvokeRequired)
                         {
                             MyFrm.Invoke(new SetrefpiketDelegate(Set_ref_piket));
                         }
@@ -323,8 +311,7 @@ namespace BackgroundProcess
             // shows them through Invoke.
             MyFrm.Ext = false;
             MyFrm.Invoke(new MethodInvoker(MyFrm.Hide));
-            bool flag4 = obmevel.psm_knl.psm_acad_Global.Fmain_ != null;
-            if (flag4)
+            if (obmevel.psm_knl.psm_acad_Global.Fmain_ != null)
             {
                 MyFrm.Invoke(new MethodInvoker(((Form)obmevel.psm_knl.psm_acad_Global.Fmain_).Show));
             }
@@ -344,13 +331,11 @@ namespace BackgroundProcess
         {
             double num = -1.0;
             double num2 = -1.0;
-            bool flag = p.H1 != null;
-            if (flag)
+            if (p.H1 != null)
             {
                 num = p.H1.H;
             }
-            bool flag2 = p.H2 != null;
-            if (flag2)
+            if (p.H2 != null)
             {
                 num2 = p.H2.H;
             }
@@ -384,13 +369,11 @@ namespace BackgroundProcess
         {
             double num = -1.0;
             double num2 = -1.0;
-            bool flag = p.H1 != null;
-            if (flag)
+            if (p.H1 != null)
             {
                 num = p.H1.H;
             }
-            bool flag2 = p.H2 != null;
-            if (flag2)
+            if (p.H2 != null)
             {
                 num2 = p.H2.H;
             }
@@ -425,22 +408,18 @@ namespace BackgroundProcess
         private void BackgroundProcessTRG()
         {
             int num = 0;
-            int num2 = 0;
-            int num3 = ((psm_Kernel.arrPikets)psm_Vars.Treangles).Count<psm_Kernel.piket>();
-            MyFrm.ProgBar.Maximum = num3;
+            MyFrm.ProgBar.Maximum = ((psm_Kernel.arrPikets)psm_Vars.Treangles).Count<psm_Kernel.piket>();
             using (List<psm_Kernel.piket>.Enumerator enumerator = ((List<psm_Kernel.piket>)psm_Vars.Treangles).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     psm_Kernel.piket trg = enumerator.Current;
-                    bool ext = MyFrm.Ext;
-                    if (ext)
+                    if (MyFrm.Ext)
                     {
                         break;
                     }
                     CurrTrg = trg;
-                    bool flag = num % 100 == 0;
-                    if (flag)
+                    if (num % 100 == 0)
                     {
                         MyFrm.label1.Text = "Обработано " + num + " треугольников";
                         MyFrm.ProgBar.Value = num;
@@ -463,12 +442,10 @@ namespace BackgroundProcess
                     {
                         foreach (psm_Kernel.piket r in Aroundpiket)
                         {
-                            psm_Kernel.piket[] array = t3;
-                            for (int i = 0; i < array.Length; i++)
+                            for (int i = 0; i < t3.Length; i++)
                             {
-                                psm_Kernel.piket t = array[i];
-                                bool flag2 = r.PntEqual2D(t, 3, 0.0);
-                                if (flag2)
+                                psm_Kernel.piket t = t3[i];
+                                if (r.PntEqual2D(t, 3, 0.0))
                                 {
                                     // This overwrites the vertex ID in the shared triangle data,
                                     // not in a copy.
@@ -480,11 +457,9 @@ namespace BackgroundProcess
                                     break;
                                 }
                             }
-                            bool flag3 = Count == 3;
-                            if (flag3)
+                            if (Count == 3)
                             {
-                                bool invokeRequired = MyFrm.InvokeRequired;
-                                if (invokeRequired)
+                                if (MyFrm.InvokeRequired)
                                 {
                                     MyFrm.Invoke(new FinishedProcessingDelegate(FinishedProcessing));
                                 }
@@ -492,7 +467,6 @@ namespace BackgroundProcess
                                 {
                                     FinishedProcessing();
                                 }
-                                num2++;
                                 break;
                             }
                         }
@@ -502,8 +476,7 @@ namespace BackgroundProcess
             }
             MyFrm.Ext = false;
             MyFrm.Invoke(new MethodInvoker(MyFrm.Hide));
-            bool flag4 = obmevel.psm_knl.psm_acad_Global.Fmain_ != null;
-            if (flag4)
+            if (obmevel.psm_knl.psm_acad_Global.Fmain_ != null)
             {
                 MyFrm.Invoke(new MethodInvoker(((Form)obmevel.psm_knl.psm_acad_Global.Fmain_).Show));
             }
@@ -515,22 +488,18 @@ namespace BackgroundProcess
         private void BackgroundProcessTRG_RED()
         {
             int num = 0;
-            int num2 = 0;
-            int num3 = ((psm_Kernel.arrPikets)psm_Vars.RedTreangles).Count<psm_Kernel.piket>();
-            MyFrm.ProgBar.Maximum = num3;
+            MyFrm.ProgBar.Maximum = ((psm_Kernel.arrPikets)psm_Vars.RedTreangles).Count<psm_Kernel.piket>();
             using (List<psm_Kernel.piket>.Enumerator enumerator = ((List<psm_Kernel.piket>)psm_Vars.RedTreangles).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     psm_Kernel.piket trg = enumerator.Current;
-                    bool ext = MyFrm.Ext;
-                    if (ext)
+                    if (MyFrm.Ext)
                     {
                         break;
                     }
                     CurrTrg = trg;
-                    bool flag = num % 100 == 0;
-                    if (flag)
+                    if (num % 100 == 0)
                     {
                         MyFrm.label1.Text = "Обработано " + num + " треугольников";
                         MyFrm.ProgBar.Value = num;
@@ -549,23 +518,19 @@ namespace BackgroundProcess
                     {
                         foreach (psm_Kernel.piket r in Aroundpiket)
                         {
-                            psm_Kernel.piket[] array = t3;
-                            for (int i = 0; i < array.Length; i++)
+                            for (int i = 0; i < t3.Length; i++)
                             {
-                                psm_Kernel.piket t = array[i];
-                                bool flag2 = r.PntEqual2D(t, 3, 0.0);
-                                if (flag2)
+                                psm_Kernel.piket t = t3[i];
+                                if (r.PntEqual2D(t, 3, 0.0))
                                 {
                                     t.ID = r.ID;
                                     Count++;
                                     break;
                                 }
                             }
-                            bool flag3 = Count == 3;
-                            if (flag3)
+                            if (Count == 3)
                             {
-                                bool invokeRequired = MyFrm.InvokeRequired;
-                                if (invokeRequired)
+                                if (MyFrm.InvokeRequired)
                                 {
                                     MyFrm.Invoke(new FinishedProcessingDelegate(FinishedProcessing));
                                 }
@@ -573,7 +538,6 @@ namespace BackgroundProcess
                                 {
                                     FinishedProcessing();
                                 }
-                                num2++;
                                 break;
                             }
                         }
@@ -583,8 +547,7 @@ namespace BackgroundProcess
             }
             MyFrm.Ext = false;
             MyFrm.Invoke(new MethodInvoker(MyFrm.Hide));
-            bool flag4 = obmevel.psm_knl.psm_acad_Global.Fmain_ != null;
-            if (flag4)
+            if (obmevel.psm_knl.psm_acad_Global.Fmain_ != null)
             {
                 MyFrm.Invoke(new MethodInvoker(((Form)obmevel.psm_knl.psm_acad_Global.Fmain_).Show));
             }
@@ -612,10 +575,8 @@ namespace BackgroundProcess
                     ObjectId objectId = database.GetObjectId(false, handle, 0);
                     // The last argument, true, also opens entities on locked layers, so those
                     // triangles are recoloured too.
-                    DBObject dBObject = transaction.GetObject(objectId, OpenMode.ForWrite, false, true);
-                    Entity entity = (Entity)dBObject;
-                    bool flag = entity != null;
-                    if (flag)
+                    Entity entity = (Entity)transaction.GetObject(objectId, OpenMode.ForWrite, false, true);
+                    if (entity != null)
                     {
                         entity.UpgradeOpen();
                         if (asRed)
@@ -715,8 +676,7 @@ namespace BackgroundProcess
                 using (Transaction transaction = database.TransactionManager.StartTransaction())
                 {
                     RegAppTable regAppTable = (RegAppTable)transaction.GetObject(database.RegAppTableId, OpenMode.ForRead, false);
-                    bool flag = !regAppTable.Has(name);
-                    if (flag)
+                    if (!regAppTable.Has(name))
                     {
                         regAppTable.UpgradeOpen();
                         RegAppTableRecord regAppTableRecord = new RegAppTableRecord();
