@@ -154,10 +154,10 @@ public partial class psm_connamds_F
 				int val = 1000;
 				for (int i = 0; i < count; i++)
 				{
-					double x1 = (double)r.Next(val);
-					double y1 = (double)r.Next(val);
-					double x2 = (double)r.Next(val);
-					double y2 = (double)r.Next(val);
+					double x1 = r.Next(val);
+					double y1 = r.Next(val);
+					double x2 = r.Next(val);
+					double y2 = r.Next(val);
 					Point3d pt1 = new Point3d(x1, y1, 0.0);
 					Point3d pt2 = new Point3d(x2, y2, 0.0);
 					Autodesk.AutoCAD.DatabaseServices.Line line1 = new Autodesk.AutoCAD.DatabaseServices.Line(pt1, pt2);

@@ -237,8 +237,8 @@ namespace BackgroundProcess
         private void Piket_Remont_process()
         {
             int num = 0;
-            MyFrm.ProgBar.Maximum = ((psm_Kernel.arrPikets)psm_Vars.mggtPiketsAll).Count<psm_Kernel.piket>();
-            using (List<psm_Kernel.piket>.Enumerator enumerator = ((List<psm_Kernel.piket>)psm_Vars.mggtPiketsAll).GetEnumerator())
+            MyFrm.ProgBar.Maximum = psm_Vars.mggtPiketsAll.Count<psm_Kernel.piket>();
+            using (List<psm_Kernel.piket>.Enumerator enumerator = psm_Vars.mggtPiketsAll.GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
@@ -269,7 +269,7 @@ namespace BackgroundProcess
                             while (enumerator2.MoveNext())
                             {
                                 psm_Kernel.piket pik_v = enumerator2.Current;
-                                IEnumerable<psm_Kernel.piket> texts = ((psm_Kernel.arrPikets)psm_Vars.Source_PiketHVal_Black).Cast<psm_Kernel.piket>();
+                                IEnumerable<psm_Kernel.piket> texts = psm_Vars.Source_PiketHVal_Black.Cast<psm_Kernel.piket>();
                                 IEnumerable<psm_Kernel.piket> enumerable2;
                                 if ((enumerable2 = texts.Where((psm_Kernel.piket txt) => pik_v.GetBase().PntEqual2D(txt, 1, 0.0))) != null)
                                 {
@@ -408,8 +408,8 @@ namespace BackgroundProcess
         private void BackgroundProcessTRG()
         {
             int num = 0;
-            MyFrm.ProgBar.Maximum = ((psm_Kernel.arrPikets)psm_Vars.Treangles).Count<psm_Kernel.piket>();
-            using (List<psm_Kernel.piket>.Enumerator enumerator = ((List<psm_Kernel.piket>)psm_Vars.Treangles).GetEnumerator())
+            MyFrm.ProgBar.Maximum = psm_Vars.Treangles.Count<psm_Kernel.piket>();
+            using (List<psm_Kernel.piket>.Enumerator enumerator = psm_Vars.Treangles.GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
@@ -434,7 +434,7 @@ namespace BackgroundProcess
                     };
                     int Count = 0;
                     psm_Kernel.piket CR = trg.ClientRect(1.01);
-                    IEnumerable<psm_Kernel.piket> allPikets = ((psm_Kernel.arrPikets)psm_Vars.mggtPiketsAll).Cast<psm_Kernel.piket>();
+                    IEnumerable<psm_Kernel.piket> allPikets = psm_Vars.mggtPiketsAll.Cast<psm_Kernel.piket>();
                     IEnumerable<psm_Kernel.piket> Aroundpiket;
                     // Fewer than three nearby points cannot match all three vertices, so such
                     // triangles are skipped.
@@ -488,8 +488,8 @@ namespace BackgroundProcess
         private void BackgroundProcessTRG_RED()
         {
             int num = 0;
-            MyFrm.ProgBar.Maximum = ((psm_Kernel.arrPikets)psm_Vars.RedTreangles).Count<psm_Kernel.piket>();
-            using (List<psm_Kernel.piket>.Enumerator enumerator = ((List<psm_Kernel.piket>)psm_Vars.RedTreangles).GetEnumerator())
+            MyFrm.ProgBar.Maximum = psm_Vars.RedTreangles.Count<psm_Kernel.piket>();
+            using (List<psm_Kernel.piket>.Enumerator enumerator = psm_Vars.RedTreangles.GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
@@ -512,7 +512,7 @@ namespace BackgroundProcess
                     };
                     int Count = 0;
                     psm_Kernel.piket CR = trg.ClientRect(1.01);
-                    IEnumerable<psm_Kernel.piket> allPikets = ((psm_Kernel.arrPikets)psm_Vars.RedPiketsAll).Cast<psm_Kernel.piket>();
+                    IEnumerable<psm_Kernel.piket> allPikets = psm_Vars.RedPiketsAll.Cast<psm_Kernel.piket>();
                     IEnumerable<psm_Kernel.piket> Aroundpiket;
                     if ((Aroundpiket = allPikets.Where((psm_Kernel.piket pik) => CR.InRect(pik))) != null && Aroundpiket.Count<psm_Kernel.piket>() >= 3)
                     {

@@ -69,7 +69,7 @@ namespace cartogramma_Earth_AutoCAD {
         /// </summary>
         public void GET_OTMETKY() {
             psm_Kernel.arrPikets arr= obmevel.psm_knl.psm_Global.psm_Vars.Treangles;
-            psm_Kernel.arrPikets arr1 = (psm_Kernel.arrPikets)(object)obmevel.psm_knl.psm_Global.psm_Vars.RedTreangles;
+            psm_Kernel.arrPikets arr1 = obmevel.psm_knl.psm_Global.psm_Vars.RedTreangles;
             nodes.Clear();
             foreach (Polyline pl in pls) {
                 for (int i = 0; i < pl.NumberOfVertices; i++) {

@@ -819,7 +819,7 @@ namespace milania
             // Cancelling leaves SelectedPath empty, and the current root is kept.
             if (dlg.SelectedPath != "")
             {
-                PathRoot.Text = (string)dlg.SelectedPath;
+                PathRoot.Text = dlg.SelectedPath;
             }
         }
         Label label2;

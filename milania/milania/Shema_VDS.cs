@@ -357,13 +357,13 @@ namespace milania
         {
             // Checks whether the next diameter step really increased the size; only then is a new
             // slope applied.
-            int oldD = (int)pot.Mytrb.GetProjectDia(false);
+            int oldD = pot.Mytrb.GetProjectDia(false);
             del = pot.Mytrb.Select_And_SetNextDia();
-            bool grew = (int)oldD < (int)pot.Mytrb.GetProjectDia(false);
+            bool grew = oldD < pot.Mytrb.GetProjectDia(false);
             plusD = plusD || grew;
             if (grew)
             {
-                double newU = SelectUklon((int)pot.Mytrb.GetProjectDia(false));
+                double newU = SelectUklon(pot.Mytrb.GetProjectDia(false));
                 pot.Mytrb.SET_UKLON(newU, resetReport: false);
             }
             if (del == "") vds_res = true;

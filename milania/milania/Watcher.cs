@@ -208,7 +208,7 @@ namespace milania
                             // Keys and counts are stored as 16-bit values, so diameters above
                             // 32767 do not survive a save and reload.
                             wrt.Write((short)kvp.Key);
-                            wrt.Write((double)kvp.Value);
+                            wrt.Write(kvp.Value);
                         }
                     }
                 }
@@ -245,7 +245,7 @@ namespace milania
                         for(int y = 0; y < bb;y++)
                         {
                             
-                            doubles1.Add((int)rdr.ReadInt16(), (double)rdr.ReadDouble());
+                            doubles1.Add((int)rdr.ReadInt16(), rdr.ReadDouble());
                         }
                         pr.Add(new PraviloUklonov(fn_, doubles1));
                         

@@ -281,7 +281,7 @@ namespace milania
             List<Point2d> retLst = new List<Point2d>();
             retLst.AddRange(vertex);
             //create point mirror relative to X axes
-            for (int i = (int)(vertex.Count - 1); i >= 0; i--)
+            for (int i = vertex.Count - 1; i >= 0; i--)
             {
                 Point2d pnt = vertex[i];
                 Point2d point2d = new Point2d(-pnt.X, vertex[i].Y);

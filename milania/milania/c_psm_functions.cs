@@ -22,9 +22,9 @@ public class c_psm_functions
         {
  Arc a = (Arc)(pik.ArcData);
 
- Autodesk.AutoCAD.Geometry.Point3d pnt = new Point3d((Double)(pik.x), (Double)(pik.y), 0.0);
+ Autodesk.AutoCAD.Geometry.Point3d pnt = new Point3d(pik.x, pik.y, 0.0);
 
- return (double)a.GetDistAtPoint(pnt);
+ return a.GetDistAtPoint(pnt);
         }
 	public static bool DivideArc2(Arc arc, out Arc arc1, out Arc arc2)
     {
@@ -190,7 +190,7 @@ public class c_psm_functions
        {
        ent.UpgradeOpen();
             //1  центр масштабирования
-       Point3d pntBase = new Point3d((double)0,(double)0,(double)0);
+       Point3d pntBase = new Point3d(0,0,0);
             //  матрица трансформации
        Matrix3d mScale = Matrix3d.Scaling(val, pntBase);
        ent.TransformBy(mScale);
@@ -364,7 +364,7 @@ public class c_psm_functions
 
 
         
-        arrPikets Treangles = (arrPikets)obmevel.psm_knl.psm_Global.psm_Vars.Treangles;
+        arrPikets Treangles = obmevel.psm_knl.psm_Global.psm_Vars.Treangles;
         // Ground triangles must be loaded before a well can be placed on the ground surface.
         if (Treangles == null) { MessageBox.Show("Ошибка 104 Отметка земли не получена."); return; }
         piket btemp = milevo.acad_Func.Get_H_By_Pnt(new piket(pos.X, pos.Y, null, null), Treangles);
@@ -406,8 +406,8 @@ public class c_psm_functions
     }
     public static piket Get_Zem_From_Pnt(piket pnt) 
         {
-        arrPikets Treangles = (arrPikets)obmevel.psm_knl.psm_Global.psm_Vars.Treangles;
-        arrPikets RedTreangles = (arrPikets)obmevel.psm_knl.psm_Global.psm_Vars.RedTreangles;
+        arrPikets Treangles = obmevel.psm_knl.psm_Global.psm_Vars.Treangles;
+        arrPikets RedTreangles = obmevel.psm_knl.psm_Global.psm_Vars.RedTreangles;
         piket zem = milevo.acad_Func.Get_H_By_Pnt(pnt, Treangles);
         descrH d = null;
         descrH d2 = null;

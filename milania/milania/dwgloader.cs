@@ -21,7 +21,7 @@ namespace milania
             Database db = new Database(false, true);
             try
             {
-                db.ReadDwgFile(dwgFileMame, (FileShare)FileShare.ReadWrite, false, (string)null);
+                db.ReadDwgFile(dwgFileMame, FileShare.ReadWrite, false, (string)null);
                 return db;
             }
             catch { db.Dispose(); return null; }

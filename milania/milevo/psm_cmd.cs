@@ -216,8 +216,8 @@ namespace milevo
                                             y2 = y2 + 1;
                                         }
                                     }
-                                    var upList = CreateText(new Point3d(-17, y1, 0), string.Format("{0:0.00}", (double)find_pt.X), x1kol);
-                                    var upVoda = CreateText(new Point3d(-17, y2, 0), string.Format("{0:0.00}", (double)find_pt.Y), x1kol);
+                                    var upList = CreateText(new Point3d(-17, y1, 0), string.Format("{0:0.00}", find_pt.X), x1kol);
+                                    var upVoda = CreateText(new Point3d(-17, y2, 0), string.Format("{0:0.00}", find_pt.Y), x1kol);
                                     // The bar spans the unshifted positions y1_u and y2_v, so it
                                     // marks the true levels even when the labels were pushed
                                     // apart. With a nonzero stripe width the rectangle becomes a
