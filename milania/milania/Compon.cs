@@ -22,8 +22,7 @@ namespace milania
     public static class StdList
     {
         /// <summary>
-        /// ZapasH and ZapasW are the margins for the frame and title block; Make repeats them as
-        /// the literals 75 and 40.
+        /// ZapasH and ZapasW are the margins for the frame and title block that Make leaves.
         /// </summary>
         public const int ZapasH = 75;
         public const int ZapasW = 40;
@@ -146,7 +145,7 @@ namespace milania
                 SumW += gr.profiles[i].Width;
                 // A single profile wider than the sheet is put on a sheet of its own, so Start
                 // always moves.
-                if (SumW > stdL.Width - 40)
+                if (SumW > stdL.Width - StdList.ZapasW)
                 {
                     Companovka comp = new Companovka(stdL);
                     if (i == Start) i++;
@@ -200,7 +199,7 @@ namespace milania
             {
                 // Demands strictly more than 40 mm to spare, e.g. 590 wide of profiles fits 630
                 // only because 590 + 40 < 630.
-                if (s.Width + 40 < ls.Width)
+                if (s.Width + StdList.ZapasW < ls.Width)
                 {
                     Companovka comp1 = new Companovka(ls);
                     for (int i = St; i < End; i++)
@@ -222,29 +221,29 @@ namespace milania
             float H = gr.Gabarit(0, gr.profiles.Length).Height;
             // The sheet family is chosen by total height with a 75 mm margin, e.g. height 200 <
             // 297 - 75 picks A4; profiles taller than 1114 get no layout.
-            if (H < StdList.A4.Height - 75)
+            if (H < StdList.A4.Height - StdList.ZapasH)
             {
 
                 CreateList(gr, StdList.LA4, StdList.A4_8);
                 return;
             }
-            if (H < StdList.A3.Height - 75)
+            if (H < StdList.A3.Height - StdList.ZapasH)
             {
                 CreateList(gr, StdList.LA3, StdList.A3_7);
                 return;
             }
-            if (H < StdList.A2.Height - 75)
+            if (H < StdList.A2.Height - StdList.ZapasH)
             {
                 CreateList(gr, StdList.LA2, StdList.A2_5);
                 return;
             }
 
-            if (H < StdList.A1.Height - 75)
+            if (H < StdList.A1.Height - StdList.ZapasH)
             {
                 CreateList(gr, StdList.LA1, StdList.A1_4);
                 return;
             }
-            if (H < StdList.A0.Height - 75)
+            if (H < StdList.A0.Height - StdList.ZapasH)
             {
                 CreateList(gr, StdList.LA0, StdList.A0_3);
                 return;
