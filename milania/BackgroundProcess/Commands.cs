@@ -341,13 +341,13 @@ namespace BackgroundProcess
             }
             int[] dataType = new int[]
             {
-                1001,
-                1040,
-                1040,
-                1000,
-                1000,
-                1000,
-                1000
+                (int)DxfCode.ExtendedDataRegAppName,
+                (int)DxfCode.ExtendedDataReal,
+                (int)DxfCode.ExtendedDataReal,
+                (int)DxfCode.ExtendedDataAsciiString,
+                (int)DxfCode.ExtendedDataAsciiString,
+                (int)DxfCode.ExtendedDataAsciiString,
+                (int)DxfCode.ExtendedDataAsciiString
             };
             object[] data = new object[]
             {
@@ -379,13 +379,13 @@ namespace BackgroundProcess
             }
             int[] dataType = new int[]
             {
-                1001,
-                1040,
-                1040,
-                1000,
-                1000,
-                1000,
-                1000
+                (int)DxfCode.ExtendedDataRegAppName,
+                (int)DxfCode.ExtendedDataReal,
+                (int)DxfCode.ExtendedDataReal,
+                (int)DxfCode.ExtendedDataAsciiString,
+                (int)DxfCode.ExtendedDataAsciiString,
+                (int)DxfCode.ExtendedDataAsciiString,
+                (int)DxfCode.ExtendedDataAsciiString
             };
             object[] data = new object[]
             {
