@@ -329,15 +329,15 @@ namespace BackgroundProcess
         /// </summary>
         public void acadnet_Piket_SetXdata(ref psm_Kernel.piket p, ref Document doc)
         {
-            double num = -1.0;
-            double num2 = -1.0;
+            double h1 = -1.0;
+            double h2 = -1.0;
             if (p.H1 != null)
             {
-                num = p.H1.H;
+                h1 = p.H1.H;
             }
             if (p.H2 != null)
             {
-                num2 = p.H2.H;
+                h2 = p.H2.H;
             }
             int[] dataType = new int[]
             {
@@ -352,8 +352,8 @@ namespace BackgroundProcess
             object[] data = new object[]
             {
                 "ОТМЕТКА v 3.0",
-                num,
-                num2,
+                h1,
+                h2,
                 p.ID_vector1,
                 p.ID_vector2,
                 p.IDtext1,
@@ -367,15 +367,15 @@ namespace BackgroundProcess
         /// </summary>
         public void acadnet_RedPiket_SetXdata(ref psm_Kernel.piket p, ref Document doc)
         {
-            double num = -1.0;
-            double num2 = -1.0;
+            double h1 = -1.0;
+            double h2 = -1.0;
             if (p.H1 != null)
             {
-                num = p.H1.H;
+                h1 = p.H1.H;
             }
             if (p.H2 != null)
             {
-                num2 = p.H2.H;
+                h2 = p.H2.H;
             }
             int[] dataType = new int[]
             {
@@ -390,8 +390,8 @@ namespace BackgroundProcess
             object[] data = new object[]
             {
                 "ОТМ.ПЛ v3.0",
-                num,
-                num2,
+                h1,
+                h2,
                 p.ID_vector1,
                 p.ID_vector2,
                 p.IDtext1,
