@@ -70,7 +70,7 @@ using milania;
             double yDiff = p2.Y - p1.Y;
             return Math.Atan2(yDiff, xDiff);
         }
-#if PSM_REPEAT // repeated in milania/psm_connamds_F.RouteCommands.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.RouteCommands.cs, whose fuller copy is built
         [CommandMethod("PSM_CIR_ANG")]
         public void COMM_ANG()
         {

@@ -756,7 +756,7 @@ using milania;
 
 
 
-#if PSM_REPEAT // repeated in milania/psm_connamds_F.ImportWellLeaders.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.ImportWellLeaders.cs, whose fuller copy is built
         [CommandMethod("PSM_ADD_FROM_FILE")]
         public void COMM_MAKE_CIRCLE()
         {
@@ -852,7 +852,7 @@ using milania;
 
 
 
-#if PSM_REPEAT // repeated in milania/psm_connamds_F.ImportWellLeaders.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.ImportWellLeaders.cs, whose fuller copy is built
           /// <summary>
           /// Ввывод панели со всеми RX объектами на них
           /// </summary>
@@ -1007,7 +1007,7 @@ using milania;
 
           }
 
-#if PSM_REPEAT // repeated in milania/psm_connamds_F.ImportWellLeaders.cs, whose fuller copy is built
+#if PSM_REPEAT // repeated in psm_connamds_F.ImportWellLeaders.cs, whose fuller copy is built
           public List<Entity> getMLS()
           {
               bool cancel = false;
