@@ -327,26 +327,26 @@ Partial Public Class acad_function_net
                     ' 1000 takes a string, each 1040 a Double, and each 1070 a 16-bit integer,
                     ' which is why those values go through CShort. To add or move a field, change
                     ' both arrays at the same position.
-                    Dim masx1() As Integer = {1001, ' sysreg=1001
-                                          1000,
-                                          1040, 1040, 1070, 1000,
-                                          1040, 1000, 1040, 1000,
-                                          1000, 1070, 1000, 1000,
-                                          1000, 1000, 1000, 1000,
-                                          1000, 1000, 1000, 1000,
-                                          1000, 1070, 1000, 1000,
-                                          1040, 1040, 1040, 1070,
-                                          1040, 1070, 1040, 1000,
-                                          1070, 1000, 1000, 1000,
-                                          1040, 1000, 1000, 1000,
-                                          1070, 1070, 1070, 1000,
-                                          1000, 1070, 1070, 1070,
-                                          1040, 1040, 1040, 1040,
-                                          1040, 1000, 1000, 1040,
-                                          1000, 1000, 1040, 1000,
-                                          1070, 1070, 1070, 1000,
-                                          1070, 1000, 1000, 1000,
-                                          1000, 1040, 1040, 1040
+                    Dim masx1() As Integer = {XD_APP, ' sysreg=1001
+                                          XD_STR,
+                                          XD_DBL, XD_DBL, XD_16B, XD_STR,
+                                          XD_DBL, XD_STR, XD_DBL, XD_STR,
+                                          XD_STR, XD_16B, XD_STR, XD_STR,
+                                          XD_STR, XD_STR, XD_STR, XD_STR,
+                                          XD_STR, XD_STR, XD_STR, XD_STR,
+                                          XD_STR, XD_16B, XD_STR, XD_STR,
+                                          XD_DBL, XD_DBL, XD_DBL, XD_16B,
+                                          XD_DBL, XD_16B, XD_DBL, XD_STR,
+                                          XD_16B, XD_STR, XD_STR, XD_STR,
+                                          XD_DBL, XD_STR, XD_STR, XD_STR,
+                                          XD_16B, XD_16B, XD_16B, XD_STR,
+                                          XD_STR, XD_16B, XD_16B, XD_16B,
+                                          XD_DBL, XD_DBL, XD_DBL, XD_DBL,
+                                          XD_DBL, XD_STR, XD_STR, XD_DBL,
+                                          XD_STR, XD_STR, XD_DBL, XD_STR,
+                                          XD_16B, XD_16B, XD_16B, XD_STR,
+                                          XD_16B, XD_STR, XD_STR, XD_STR,
+                                          XD_STR, XD_DBL, XD_DBL, XD_DBL
                    }
 
                     If current.posID Is Nothing Then current.posID = "-1"

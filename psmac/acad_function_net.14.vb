@@ -121,7 +121,7 @@ Partial Public Class acad_function_net
 
     Public Shared Sub acadnet_KonturObjTC_SetXdata(ByVal trs As Trassa, ByRef Hobj As String)
         Try
-            Dim codes As Integer() = {1001, 1000}
+            Dim codes As Integer() = {XD_APP, XD_STR}
             ' Code 1001 holds the application name and 1000 holds the route axis ID as text.
             Dim vals As Object() = {"ПР.КОНТУР", trs.AXE.ID}
             acadnet_primitive_write_Xdata(Hobj, codes, vals, True)

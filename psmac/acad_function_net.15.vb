@@ -266,13 +266,13 @@ Partial Public Class acad_function_net
         If Not p.H2 Is Nothing Then d2 = p.H2.H
         Dim type(6) As Integer
 
-        type(0) = 1001
-        type(1) = 1040
-        type(2) = 1040
-        type(3) = 1000
-        type(4) = 1000
-        type(5) = 1000
-        type(6) = 1000
+        type(0) = XD_APP
+        type(1) = XD_DBL
+        type(2) = XD_DBL
+        type(3) = XD_STR
+        type(4) = XD_STR
+        type(5) = XD_STR
+        type(6) = XD_STR
         Dim args(6) As Object
         args(0) = "ОТМ.ПЛ v3.0"
         args(1) = d1
@@ -293,13 +293,13 @@ Partial Public Class acad_function_net
         If Not p.H2 Is Nothing Then d2 = p.H2.H
         Dim type(6) As Integer
 
-        type(0) = 1001
-        type(1) = 1040
-        type(2) = 1040
-        type(3) = 1000
-        type(4) = 1000
-        type(5) = 1000
-        type(6) = 1000
+        type(0) = XD_APP
+        type(1) = XD_DBL
+        type(2) = XD_DBL
+        type(3) = XD_STR
+        type(4) = XD_STR
+        type(5) = XD_STR
+        type(6) = XD_STR
         Dim args(6) As Object
         args(0) = "ОТМЕТКА v 3.0"
         args(1) = d1
@@ -318,8 +318,8 @@ Partial Public Class acad_function_net
     Public Shared Sub acadnet_vertikalka_SetXdata(ByVal H As String, ByVal Hpl As String)
         Dim type(1) As Integer
 
-        type(0) = 1001
-        type(1) = 1000
+        type(0) = XD_APP
+        type(1) = XD_STR
 
         Dim args(1) As Object
         args(0) = "Высота планировки"
@@ -452,8 +452,8 @@ Partial Public Class acad_function_net
         If poPrimitiv Is Nothing Then Return False
         Dim type(1) As Integer
 
-        type(0) = 1001
-        type(1) = 1000
+        type(0) = XD_APP
+        type(1) = XD_STR
         Dim args(1) As Object
         args(0) = "ВЫНОСКА ПИКЕТА В ПЛАНЕ.v3.0"
         args(1) = p.IDtext1

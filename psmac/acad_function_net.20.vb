@@ -73,7 +73,7 @@ Partial Public Class acad_function_net
         ' The group codes follow DXF: 1001 is the application name, 1000 a string, 1040 a real and
         ' 1070 a 16-bit integer. Each code must line up with the value at the same position in
         ' val.
-        xdt = {1001, 1040, 1040, 1040, 1000, 1040, 1000, 1040, 1040, 1040, 1000, 1040, 1000, 1000, 1000, 1040, 1040, 1040, 1070, 1070, 1070, 1070, 1070, 1070, 1000, 1000, 1070, 1000, 1000, 1070, 1000, 1000, 1070, 1070, 1070, 1000, 1000}
+        xdt = {XD_APP, XD_DBL, XD_DBL, XD_DBL, XD_STR, XD_DBL, XD_STR, XD_DBL, XD_DBL, XD_DBL, XD_STR, XD_DBL, XD_STR, XD_STR, XD_STR, XD_DBL, XD_DBL, XD_DBL, XD_16B, XD_16B, XD_16B, XD_16B, XD_16B, XD_16B, XD_STR, XD_STR, XD_16B, XD_STR, XD_STR, XD_16B, XD_STR, XD_STR, XD_16B, XD_16B, XD_16B, XD_STR, XD_STR}
         Dim wS As Int16
         Dim hS As Int16
         wS = 0
@@ -213,7 +213,7 @@ Partial Public Class acad_function_net
         End If
 
         ' Zd_EtazhCount goes under code 1070, so it is cast to Int16.
-        xdt = {1001, 1000, 1000, 1000, 1000, 1040, 1070, 1000, 1000, 1000}
+        xdt = {XD_APP, XD_STR, XD_STR, XD_STR, XD_STR, XD_DBL, XD_16B, XD_STR, XD_STR, XD_STR}
         val = {"ПОВ. ОБ.", pov.Name, pov.opNum, PL(0), PL(1), pov.Hpodval, CType(pov.Zd_EtazhCount, Int16), pov.Zd_Type, pov.Zd_Mater, pov.SubTypeObj}
         acadnet_primitive_write_Xdata(pov.AXE.ID, xdt, val, True)
     End Sub
@@ -240,7 +240,7 @@ Partial Public Class acad_function_net
             PL(1) = fut.PovLeft
         End If
 
-        xdt = {1001, 1000, 1000, 1000, 1000, 1000}
+        xdt = {XD_APP, XD_STR, XD_STR, XD_STR, XD_STR, XD_STR}
         '                                    1          2                     3                   4          5           6                     
         val = {"ПР.ФУТЛЯР", fut._TypeObj, MyTrassa.AXE.ID, PL(0), PL(1), DF_real.ToString}
         acadnet_primitive_write_Xdata(fut.AXE.ID, xdt, val, True)
@@ -263,7 +263,7 @@ Partial Public Class acad_function_net
         PL(0) = prFut.RX.ToString
         PL(1) = prFut.LX.ToString
 
-        xdt = {1001, 1000, 1000, 1000, 1000, 1000}
+        xdt = {XD_APP, XD_STR, XD_STR, XD_STR, XD_STR, XD_STR}
         '                                    1          2                     3                   4          5           6                     
         val = {"ПР.ФУТЛЯР", "ПР.ФУТЛЯР", MyTrassa.AXE.ID, PL(0), PL(1), prFut.DF}
         acadnet_primitive_write_Xdata(p, xdt, val, True)

@@ -212,7 +212,7 @@ Partial Public Class acad_function_net
     Public Shared Function acad_Primitive_PiketClearXdata(ByVal obj As Teigha.DatabaseServices.Entity, ByVal Hobj As String) As Boolean
         If obj Is Nothing Then Return False
         ' 1001 is the xdata application-name group. This record holds that name and no values.
-        Dim keys(0) As Integer : keys(0) = 1001
+        Dim keys(0) As Integer : keys(0) = XD_APP
         Dim vals(0) As Object : vals(0) = "ОТМЕТКА v 3.0"
         Try
             acadnet_primitive_write_Xdata(Hobj, keys, vals, True)
@@ -225,7 +225,7 @@ Partial Public Class acad_function_net
 
     Public Shared Function acad_Primitive_PiketClearXdata_RED(ByVal obj As Teigha.DatabaseServices.Entity, ByVal Hobj As String) As Boolean
         If obj Is Nothing Then Return False
-        Dim keys(0) As Integer : keys(0) = 1001
+        Dim keys(0) As Integer : keys(0) = XD_APP
         Dim vals(0) As Object : vals(0) = "ОТМ.ПЛ v3.0"
         Try
             acadnet_primitive_write_Xdata(Hobj, keys, vals, True)
@@ -245,8 +245,8 @@ Partial Public Class acad_function_net
             If obj Is Nothing Then Exit Sub
             ' Keys and vals pair by index: 1001 is the name, 1000 holds strings, and 1040 holds
             ' the reals posKStren and posPostSval. Both arrays must change together.
-            Dim keys(7) As Integer : keys(0) = 1001 : keys(1) = 1000 : keys(2) = 1040 : keys(3) = 1040
-            keys(4) = 1000 : keys(5) = 1000 : keys(6) = 1000 : keys(7) = 1000
+            Dim keys(7) As Integer : keys(0) = XD_APP : keys(1) = XD_STR : keys(2) = XD_DBL : keys(3) = XD_DBL
+            keys(4) = XD_STR : keys(5) = XD_STR : keys(6) = XD_STR : keys(7) = XD_STR
 
             Dim vals(7) As Object : vals(0) = "ПР. СЕТЬ ДЛЯ ПОС" : vals(1) = trs.posAutor : vals(2) = trs.posKStren : vals(3) = trs.posPostSval : vals(4) = trs.posTimeSval : vals(5) = trs.posTypeComm : vals(6) = trs.posZakaz : vals(7) = act_trs
             acadnet_primitive_write_Xdata(trs.AXE.ID, keys, vals, True)
@@ -264,7 +264,7 @@ Partial Public Class acad_function_net
         Try
             Dim obj As Object = acadnet_Primitive_GetByHandle(HObj, Nothing, False)
             If obj Is Nothing Then Exit Sub
-            Dim keys(1) As Integer : keys(0) = 1001 : keys(1) = 1000
+            Dim keys(1) As Integer : keys(0) = XD_APP : keys(1) = XD_STR
             ' The time is stored as text in the current culture's format.
             Dim vals(1) As Object : vals(0) = "НОМ.КОЛ" : vals(1) = Now.ToString
             acadnet_primitive_write_Xdata(HObj, keys, vals, True)
@@ -293,7 +293,7 @@ Partial Public Class acad_function_net
         With psm_Global.psm_Vars.ActiveTrassa
             Try
                 Dim ID As String = .AXE.ID
-                Dim keys(1) As Integer : keys(0) = 1001 : keys(1) = 1000
+                Dim keys(1) As Integer : keys(0) = XD_APP : keys(1) = XD_STR
                 ' This pairs the tag with the axis ID that acad_vinoska_plan_activetrassa_isXdata
                 ' compares against.
                 Dim vals(1) As Object : vals(0) = "ПР. ПИКЕТ" : vals(1) = ID

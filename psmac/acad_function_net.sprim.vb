@@ -128,7 +128,7 @@ Partial Public Class acad_function_net
                         ' Readers take the values back by index: 0 is the name, 1-2 are the
                         ' piket's own ID and MasterH, 3-4 are those of base, 5-6 are those of
                         ' base.base, and 7 is ManualAdd.
-                        Dim dataType() As Int32 = {1001, 1000, 1070, 1000, 1070, 1000, 1070, 1070}
+                        Dim dataType() As Int32 = {XD_APP, XD_STR, XD_16B, XD_STR, XD_16B, XD_STR, XD_16B, XD_16B}
                         ' Code 1000 holds strings and code 1070 holds 16-bit integers, so each
                         ' MasterH must fit in -32768..32767. ManualAdd is stored as 0 for False
                         ' and -1 for True.
@@ -357,7 +357,7 @@ Partial Public Class acad_function_net
     ''' </summary>
     Public Shared Sub acadnet_Treang_SetXdata(ByVal trg As piket, _
                                               ByVal flRed As Boolean)
-        Dim dataType() As Int32 = {1001, 1000, 1070, 1000, 1070, 1000, 1070, 1070}
+        Dim dataType() As Int32 = {XD_APP, XD_STR, XD_16B, XD_STR, XD_16B, XD_STR, XD_16B, XD_16B}
         Dim data() As Object = {IIf(flRed, "ЭЛ.ПОВ.ПЛ.", "ЭЛ.ПОВ."),
                     trg.ID,
                     trg.MasterH,
@@ -475,7 +475,7 @@ Partial Public Class acad_function_net
     Public Shared Sub acadnet_NumCol_SetXdata(ByVal ID_LnObj As String, _
                                                 ByVal ID_trassa As String, _
                                                 ByVal ID_NumColObj As String)
-        Dim dataType() As Int32 = {1001, 1000, 1000}
+        Dim dataType() As Int32 = {XD_APP, XD_STR, XD_STR}
         Dim data() As Object = {"PSM_NUM_COL_LINE", ID_trassa, ID_NumColObj}
         acadnet_primitive_write_Xdata(ID_LnObj, dataType, data, True)
         Dim data2() As Object = {"PSM_NUM_COL_TEXT", ID_trassa, ID_LnObj}

@@ -581,7 +581,7 @@ Public Class acad_ppu_function
             ' elevation as a real (1040). The app name must stay identical to the one
             ' acadnet_PPU_Troinik_GetXdata reads. The value order must match its valArr indices 1
             ' to 4.
-            Dim tCode1() As Integer = {1001, 1000, 1000, 1000, 1040}
+            Dim tCode1() As Integer = {XD_APP, XD_STR, XD_STR, XD_STR, XD_DBL}
             Dim tVal1() As Object = {"ТРОЙНИК.ОТВ.ППУ.v3.0", TrnOtv.AXE.ID_vector1,
                                      TrnOtv.AXE.ID_vector2,
                                      TrnOtv.PositionLog, TrnOtv.CurrOtmH}

@@ -520,7 +520,7 @@ Partial Public Class Commander
                     ' These are DXF group codes: 1001 for the registered application name and 1000
                     ' for a string. The label gets the mark's ID under the application name given
                     ' for its level.
-                    Dim xdata() As Integer = {1001, 1000}
+                    Dim xdata() As Integer = {XD_APP, XD_STR}
                     Dim xd() As Object = {"ВЫСОТА ОТМЕТКИ 1", psm.ID}
                     Dim xd2() As Object = {"ВЫСОТА ОТМЕТКИ 2", psm.ID}
                     If psm.IDtext1 <> "" Then

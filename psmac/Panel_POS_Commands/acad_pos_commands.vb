@@ -764,13 +764,13 @@ nextelemLINE:
     Public Sub acadnet_pos_kontur_SetXdata(p As piket, trsID As String)
         ' Group 1001 holds the application name and 1000 the value; acadnet_pos_pokr_GetXdata
         ' reads the value back as val(1).
-        Dim index() As Integer = {1001, 1000}                                'вообще то 1000 тоже не нужно
+        Dim index() As Integer = {XD_APP, XD_STR}                                'вообще то 1000 тоже не нужно
         Dim valnew() As Object = {"ПОС.КОНТУР", trsID}
         Dim pID As String = p.ID
         acadnet_primitive_write_Xdata(pID, index, valnew, True)
     End Sub
     Public Sub acadnet_pos_pokr_SetXdata(p As piket)
-        Dim index() As Integer = {1001, 1000}                                'вообще то 1000 тоже не нужно
+        Dim index() As Integer = {XD_APP, XD_STR}                                'вообще то 1000 тоже не нужно
         Dim valnew() As Object = {"ПОКРЫТИЕ", p.Name}
         Dim pID As String = p.ID
         acadnet_primitive_write_Xdata(pID, index, valnew, True)

@@ -296,9 +296,9 @@ Partial Public Class psm_commads
             Exit Sub
         End If
 
-        aryIds(0) = 1001
-        aryIds(1) = 1000
-        aryIds(2) = 1000
+        aryIds(0) = XD_APP
+        aryIds(1) = XD_STR
+        aryIds(2) = XD_STR
 
         ObjStr = IIf(forRedObj, "ГРАНЬ ПЛ.З", "ГРАНЬ НТ.З")
 
