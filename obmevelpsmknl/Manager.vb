@@ -229,7 +229,12 @@ Namespace psm_pos
         <DisplayName("Врем. свалка км.")>
         Public Property posTimeSval As String
             Set(value As String)
-                _posTimeSval = value
+                ' Parsed under the current culture first, then with a dot read as a comma; text
+                ' that fails both is dropped and the old value stays.
+                Dim parsed As Double
+                If Double.TryParse(value, parsed) OrElse Double.TryParse(value.Replace(".", ","), parsed) Then
+                    _posTimeSval = parsed
+                End If
             End Set
             Get
                 Return _posTimeSval
