@@ -44,9 +44,10 @@ Namespace Sec_Clsses
             ' The statistic is recorded before writing, so it counts failed saves too.
             psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(50)
             Try
-                ' Written in code page 1251; a write error is swallowed and nothing is reported.
+                ' Written in code page 1251; a write error is shown to the user.
                 File.WriteAllText(FileName, _ToxmlString(), System.Text.Encoding.GetEncoding(1251))
             Catch ex As Exception
+                psm_function_system.psm_Msg_Box("Ошибка записи данных в файл " & FileName & "." & vbNewLine & ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
             End Try
         End Sub
 
