@@ -133,15 +133,15 @@ Namespace Sec_Clsses
                 With sec
 
                     ' This runs only when the width is bound. The width is every pipe's
-                    ' DIST_AXE.Right plus DIST_AXE.Left of the last pipe, so Right 500, 600, 400
-                    ' and last Left 300 give 1800. Height is never recomputed here; the stored
+                    ' DIST_AXE.Right plus DIST_AXE.Left of the first pipe, so Right 500, 600, 400
+                    ' and first Left 300 give 1800. Height is never recomputed here; the stored
                     ' _InН is returned.
                     If Not (Me.isVisInW) Then
                         In_w = 0
                         Dim tsec() As SecTruba = .GetArrayTrub
                         For i As Integer = 0 To .uTCount - 1
                             In_w = In_w + tsec(i).DIST_AXE.Right
-                            If i = .uTCount - 1 Then
+                            If i = 0 Then
                                 In_w = In_w + tsec(i).DIST_AXE.Left
                             End If
                         Next
@@ -460,8 +460,9 @@ Namespace Sec_Clsses
                         Try
                             mc.GabaritCol = New piket(CInt(_sm(1).Trim), CInt(_sm(1).Trim), New descrH(CInt(_sm(2).Trim), "не определен"), Nothing, Nothing, Nothing, "")
                         Catch ex As Exception
-                            ' The row is still added below, with GabaritCol left as Nothing.
+                            ' The row is skipped and not added below.
                             MsgBox("Ошибка 652: " & ex.Message & " len = " & _sm.Length)
+                            Continue For
                         End Try
 
                     End If
