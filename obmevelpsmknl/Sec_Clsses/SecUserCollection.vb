@@ -73,7 +73,7 @@ Namespace Sec_Clsses
         Public Sub Remove(ByVal Index As Integer)
             ' Only indexes 0..Count-1 are accepted.
             If Index > Count - 1 Or Index < 0 Then
-                Throw New ArgumentOutOfRangeException("Индекс вне диапазона")
+                Throw New ArgumentOutOfRangeException("Index", "Индекс вне диапазона")
             End If
             List.RemoveAt(Index)
         End Sub
