@@ -75,6 +75,7 @@ Public Module psm_History
                             Fmain_.btn_Undo.Enabled = (MyHistoryList.Count > 0)
                         End If
                         Izm_Show(MyHistoryList, False)
+                        Redo_History = True
                     End If
                 End If
             End If
