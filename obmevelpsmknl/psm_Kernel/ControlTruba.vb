@@ -332,7 +332,7 @@ Namespace psm_Kernel
 
                 ' The sign of the count sets which way the extra taps step, and its magnitude sets
                 ' how many are drawn.
-                Dim klap As Integer = CInt(KranCount / Math.Abs(KranCount))
+                Dim klap As Integer = Math.Sign(KranCount)
                 Dim dox As Double = klap * 0.25
                 Dim toch2 As Double = 0.1
                 Dim iLast As Integer = Math.Abs(KranCount) - 1
