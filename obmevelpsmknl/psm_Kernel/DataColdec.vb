@@ -241,7 +241,7 @@ Namespace psm_Kernel
                         _cDno = Value - cH / 1000.0
 
                         _cZaz = (Me.Ymin - cDno) * 1000
-                        _hgorlovina = Me.Hzem0.H1.H - (Value / 1000.0)
+                        _hgorlovina = (Me.Hzem0.H1.H - Value) * 1000
                     End If
                 Catch ex As Exception
 
@@ -590,8 +590,8 @@ Namespace psm_Kernel
         Private _typeCol As String = ""
         Public Property typeCol_() As String
             Get
-                ' Called for the right pipe, then the left, each call seeing the type left by the
-                ' previous one. A missing pipe only skips its call.
+                ' Called for the right pipe, then for the left pipe only while the type is still
+                ' "Инд.". A missing pipe only skips its call.
                 If _typeCol = "Инд." Then
                     Try
                         Set_DefaultColodecType(Me._RightTrb.MyTrassa.TypeComm)
@@ -599,7 +599,7 @@ Namespace psm_Kernel
 
                     End Try
                     Try
-                        Set_DefaultColodecType(Me._LeftTrb.MyTrassa.TypeComm)
+                        If _typeCol = "Инд." Then Set_DefaultColodecType(Me._LeftTrb.MyTrassa.TypeComm)
                     Catch ex As Exception
 
                     End Try
