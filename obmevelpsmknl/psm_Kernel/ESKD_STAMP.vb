@@ -32,11 +32,13 @@ Public Class ESKD_LIST
 
             ' Sizes are in millimetres and m scales them to drawing units; the products are
             ' converted to Integer for Rectangle.
-            gr.DrawRectangle(New Pen(Brushes.Black, 2), New Rectangle(pos.x, pos.y, f_s.x * m, f_s.y * m))
+            Using p As New Pen(Brushes.Black, 2)
+            gr.DrawRectangle(p, New Rectangle(pos.x, pos.y, f_s.x * m, f_s.y * m))
             ' A 185 x 55 title block sits in the lower-right corner, with its origin at the sheet
             ' size minus the block size. At the default 297 x 210 and m = 1 it starts at (112,
             ' 155).
-            gr.DrawRectangle(New Pen(Brushes.Black, 2), New Rectangle(pos.x + (f_s.x - 185) * m, pos.y + (f_s.y - 55) * m, 185 * m, 55 * m))
+            gr.DrawRectangle(p, New Rectangle(pos.x + (f_s.x - 185) * m, pos.y + (f_s.y - 55) * m, 185 * m, 55 * m))
+            End Using
         Catch ex As Exception
 
         End Try
