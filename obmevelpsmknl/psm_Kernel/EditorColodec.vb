@@ -83,7 +83,7 @@ Namespace psm_Kernel
                         EditObj.cH = (CType(Value, Double) - EditObj.cDno) * 1000
                         EditObj.Hgorlovina = (EditObj.Hzem0.H1.H - CType(Value, Double)) * 1000
                     Else
-                        EditObj.cDno = CType(Value, Double) - EditObj.cH / 1000
+                        EditObj.cDno = CType(Value, Double) - (EditObj.cH + EditObj.HPlit) / 1000
                         EditObj.cZazor = (EditObj.Ymin - EditObj.cDno) * 1000
                         EditObj.Hgorlovina = (EditObj.Hzem0.H1.H - CType(Value, Double)) * 1000
                     End If
