@@ -15,10 +15,10 @@ Public Class EleMufta
         End Set
     End Property
     ''' <summary>
-    ''' Integer backing fields hold whole metres. Defaults are a 10 m working zone, a 1 m radius and
+    ''' Length and radius backing fields hold metres. Defaults are a 10 m working zone, a 1 m radius and
     ''' a count of 1.
     ''' </summary>
-    Private _w As Integer = 10
+    Private _w As Double = 10
     <Description("Длина рабочей зоны, м."), DisplayName("Длина")> Public Property W As String
         Get
             Return StdVal_ToString(_w, "##0.00")
@@ -28,7 +28,7 @@ Public Class EleMufta
         End Set
     End Property
 
-    Private _rk As Integer = 1
+    Private _rk As Double = 1
     <Description("Радиус компенсирующей зоны, м."), DisplayName("Радиус компенс.")> Public Property RK As String
         Get
             Return StdVal_ToString(_rk, "##0.00")
