@@ -66,6 +66,8 @@ Namespace psm_Kernel
         End Function
         Sub Reset()
             Items.Clear()
+            IndexMarker = 0
+            RefreshButtons()
             obmevel.psm_knl.psm_Global.psm_Vars.Fmain.LHT.Items.Clear()
         End Sub
 
