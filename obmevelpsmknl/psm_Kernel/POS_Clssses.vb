@@ -53,6 +53,9 @@ Public Class pos_Data
     ''' </summary>
     Public Property Pokrytia2 As New pos_Pokrytia
 
+    Public Sub New()
+    End Sub
+
     Public Sub New(ByVal _tr As Trassa)
         MyTrass = _tr
     End Sub
