@@ -171,9 +171,8 @@ Public Module psm_connector_nodes
                         If X = X0 And y = y0 Then
 
                             res &= ctrb.GetProjectDia(False).ToString & " "
-                            ' Levels here are rounded to 2 decimals, not to rnd_I, before InfoConn
-                            ' rounds them to 3.
-                            Dim ot0 As Double = Math.Round(ctrb.AXE.H1.H + ctrb.sw / 1000, 2)
+                            ' Levels here are rounded to 3 decimals, as InfoConn rounds them.
+                            Dim ot0 As Double = Math.Round(ctrb.AXE.H1.H + ctrb.sw / 1000, Rnd)
                             Dim nfo0 As New InfoConn(ot0, ctrb.GetProjectDia(False), Rnd)
                             info.Add(nfo0)
                         End If
@@ -183,7 +182,7 @@ Public Module psm_connector_nodes
                         If X1 = X0 And y1 = y0 Then
 
                             res &= ctrb.GetProjectDia(False).ToString & " "
-                            Dim ot As Double = Math.Round(ctrb.AXE.base.H1.H + ctrb.sw / 1000, 2)
+                            Dim ot As Double = Math.Round(ctrb.AXE.base.H1.H + ctrb.sw / 1000, Rnd)
                             Dim nfo As New InfoConn(ot, ctrb.GetProjectDia(False), Rnd)
                             info.Add(nfo)
                         End If
