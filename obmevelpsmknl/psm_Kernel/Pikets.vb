@@ -148,7 +148,7 @@ queqCell:
             Dim br As BinaryReader = Nothing
             Dim f As FileStream
             Try
-                f = New FileStream(FileName, FileMode.OpenOrCreate, FileAccess.Read)
+                f = New FileStream(FileName, FileMode.Open, FileAccess.Read)
             Catch ex As Exception
                 psm_function_system.psm_Msg_Box("Не могу открыть файл с треугольниками " & FileName, MsgBoxStyle.OkOnly, "ПС Профиль")
                 Exit Sub
@@ -186,6 +186,7 @@ queqCell:
                 Dim DL As Double = Me(index).y - Me(index - 1).y
                 Dim GL As Double = Me(index).x - Me(index - 1).x
                 Try
+                    If GL = 0 Then Return 0
                     Return DL / GL * 100
                 Catch ex As Exception
                     Return 0
