@@ -59,6 +59,7 @@ Namespace psm_Kernel
         End Get
         Set(ByVal value As String)
 
+            Dim OldLX = _LX
             If value < 0 Then LZ = -1 Else LZ = 1
             ' While loading, the value is stored as is, with no neighbour checks and no width
             ' recompute.
@@ -66,7 +67,6 @@ Namespace psm_Kernel
                 StdVal_SetHval(value, _LX, True, True)
             Else
 
-                Dim OldLX = _LX
                 StdVal_SetHval(value, _LX, True, True)
 
                 ' A negative offset extends the slab into the previous section. This is kept only
@@ -108,12 +108,12 @@ Namespace psm_Kernel
         End Get
         Set(ByVal value As String)
 
+            Dim OldRX = _RX
             If value < 0 Then RZ = -1 Else RZ = 1
             If psm_Vars.INIT_LOAD Then
                 StdVal_SetHval(value, _RX, True, True)
             Else
 
-                Dim OldRX = _RX
                 StdVal_SetHval(value, _RX, True, True)
 
                 If _RX < 0 Then
@@ -281,7 +281,7 @@ Namespace psm_Kernel
             psm_Msg_Box("Ошибка в функции XmlToString:" & vbNewLine & ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
         End Try
 
-        Return Nothing
+        Return sb.ToString
     End Function
 End Class
 
