@@ -412,14 +412,15 @@ Namespace psm_Kernel
                     Dim x2 As Double = x0 + strivka_Widht
                     Dim hatchingStep As Double = 0.5
                     Dim hatching As Pen = Fore_BW_Pen(2)
-                    ' Lines run from Niz + 0.5 + h up to Niz + newNiz in steps of h, all unscaled.
+                    ' Lines run from Niz * ms.y + 0.5 + h up to Niz * ms.y + newNiz in steps of h.
                     ' For h = 0.3 and newNiz = 2.0 they fall at 0.8, 1.1, 1.4, 1.7 and, within
-                    ' rounding, 2.0 above Niz.
+                    ' rounding, 2.0 above Niz * ms.y.
+                    Dim nizScaled As Double = Niz * masstab2
                     For yts As Double = hatchingStep + pntUstanHeight To newNiz Step pntUstanHeight
-                        Fmain_._DrawLine(x1, Niz + yts, x2, Niz + yts, color, gr, hatching)
+                        Fmain_._DrawLine(x1, nizScaled + yts, x2, nizScaled + yts, color, gr, hatching)
                     Next
-                    Dim y_start As Double = Niz + hatchingStep
-                    Dim y_end As Double = Niz + newNiz
+                    Dim y_start As Double = nizScaled + hatchingStep
+                    Dim y_end As Double = nizScaled + newNiz
                     Fmain_._DrawLine(x1, y_start, x1, y_end, color, gr, hatching)
                     Fmain_._DrawLine(x2, y_start, x2, y_end, color, gr, hatching)
 
