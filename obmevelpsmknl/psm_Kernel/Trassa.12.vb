@@ -38,10 +38,10 @@ Partial Public Class Trassa
             Try
                 bRes = GNB_GetDistantion_Pikets(gnbPikDist, MASH)
                 ' gnbPikDist.x and gnbPikDist.y are used below as the start and end of an interval
-                ' along the line, so both are divided back out of the horizontal and vertical
+                ' along the line, so both are divided back out of the horizontal
                 ' scale.
                 gnbPikDist.x = gnbPikDist.x / MASH
-                gnbPikDist.y = gnbPikDist.y / MASHy
+                gnbPikDist.y = gnbPikDist.y / MASH
             Catch ex As Exception
             End Try
 
@@ -343,6 +343,10 @@ Partial Public Class Trassa
         para.pos_Left_2 = New piket(T2.AXE.base.base.base.x, T2.AXE.base.base.base.y, Nothing, Nothing, Nothing, Nothing, "")
 
         Dim ps As piket
+        T1.Trb_master = Nothing
+        T2.Trb_master = Nothing
+        T1.Trb_slave = Nothing
+        T2.Trb_slave = Nothing
         With para
             With .trsMaster
 
@@ -371,9 +375,9 @@ Partial Public Class Trassa
             End With
         End With
 
-        ' Trb_master and Trb_slave are not cleared first, so a pipe set before this call also
-        ' makes the result True.
-        Return T1.Trb_master IsNot Nothing Or T1.Trb_slave IsNot Nothing
+        ' Trb_master and Trb_slave are cleared first, so the result is True only when both
+        ' pipes are found in this call.
+        Return T1.Trb_master IsNot Nothing AndAlso T1.Trb_slave IsNot Nothing
 
     End Function
 
