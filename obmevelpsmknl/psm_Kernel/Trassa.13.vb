@@ -30,6 +30,8 @@ Partial Public Class Trassa
                 If Not Prj.IsProject Then Continue For
                 Dim T As Trassa = Prj.MyTrassa
                 If T.TypeComm <> "Теплосеть" OrElse Prj.AXE.PlanSegment Is Nothing Then Continue For
+                Cnt = 0
+                Trn1 = Nothing
 
                 With izSpec_TroynikOtvPPU
                     For z = 0 To .Count - 1
