@@ -58,7 +58,7 @@ Partial Public Class Trassa
                             End If
                         End If
 
-                        If .TrbControl.ShowObj = "Да" And .prFut.GetDF > 0 Then
+                        If .TrbControl.ShowObj = "Да" AndAlso .prFut IsNot Nothing AndAlso .prFut.GetDF > 0 Then
                             .TrbControl.Ctrb_Draw(gr, Trubs(C))
                         End If
                         ' A failure here skips only the tee markers; the valve, slab and
@@ -368,8 +368,8 @@ Partial Public Class Trassa
                         Dim Three As Point = New Point(Xk, Y2 - 2 * Dkvadr)
                         Dim One_ As Point = New Point(Xn, Y1)
                         Dim Three_ As Point = New Point(Xk, Y2)
-                        gp.AddLine(One, Three)
-                        gp.AddLine(One, Three)
+                        gp.AddLine(Three_, One_)
+                        gp.AddLine(One_, One)
                         gp.AddLine(One, Three)
                         gp.AddLine(Three, Three_)
                         SetPen(Fore_BW_Color, ProjectWithPen)
@@ -588,7 +588,7 @@ Partial Public Class Trassa
                         If Not .prSecSt Is Nothing And Not .prSecEn Is Nothing Then
                             Dim proPolLowt, proPolHight As Double
                             proPolLowt = Trubs(C).GetOtmPolaKanala(False, secSt)
-                            proPolHight = Trubs(C).GetOtmPolaKanala(True, secSt)
+                            proPolHight = Trubs(C).GetOtmPolaKanala(True, .prSecEn)
 
                             Picture_Draw_Specif_Teploset(gr, Xn, Xk, axef, DD, basePnt, m, .prSecSt, .prSecEn, proPolHigth, proPolLow, .DHLeft, .DHRight, kannPr, kannf, proPolLowt, proPolHight, prSH, Nothing, Trubs(C).DrawDia)
                         Else
