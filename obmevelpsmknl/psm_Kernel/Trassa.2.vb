@@ -455,7 +455,7 @@ repeatstep:
                                 End If
 
                                 If Not rz_lst(3) Is Nothing Then
-                                    If rz_lst(3).isParallelLine(rz_lst(1), rz_lst(1).base, False) Then
+                                    If Not rz_lst(1) Is Nothing AndAlso rz_lst(3).isParallelLine(rz_lst(1), rz_lst(1).base, False) Then
                                         Comm.cmmNext = OuterComm.Copy
                                         idx = idx_outer
                                         GoTo repeatstep
