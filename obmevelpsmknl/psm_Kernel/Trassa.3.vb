@@ -824,9 +824,11 @@ Partial Public Class Trassa : Inherits sys_filter_propertyBase
         Get
             Try
 
-                For i As Integer = 0 To RelefLines.Count - 1
-                    ' Each read appends the current relief lines to _xmlRL without clearing it
-                    ' first. If RelefLines or _xmlRL is Nothing, the exception is swallowed and
+                Dim rlCount As Integer = RelefLines.Count
+                _xmlRL.Clear()
+                For i As Integer = 0 To rlCount - 1
+                    ' Each read refills _xmlRL with the current relief lines after clearing it.
+                    ' If RelefLines or _xmlRL is Nothing, the exception is swallowed and
                     ' whatever _xmlRL holds is returned.
                     _xmlRL.Add(RelefLines(i))
                 Next
