@@ -353,6 +353,7 @@ Namespace psm_Kernel
                         ControlSPnt.Add(New piket(0, 0, Nothing, Nothing, Nothing, Nothing, ""))
                     Next
                 Else
+                    ControlSPnt.Clear()
                     lastIdx = .Count - 1
                     fullLen = Get_Len_Full()
                     ' Each pipe adds its start point and the last pipe also adds its end, so N
@@ -466,6 +467,9 @@ Namespace psm_Kernel
             ' kept and only the control points are rebuilt from them.
             If Not autocalc AndAlso (Trubs.Count > 0 And index = -1) Then
                 GNB_SET_CONTROLPNTS_FROM_TRUBS(False)
+                If psm_acad_Global.Fmain_ IsNot Nothing Then
+                    psm_acad_Global.Fmain_.L_Spec.Visible = False
+                End If
                 Exit Sub
             End If
             pnts = New arrPikets
@@ -488,7 +492,7 @@ Namespace psm_Kernel
             End If
             isUp = False
             ' isUp compares point index with point index - 1, so it needs index of at least 1.
-            If index <> -1 Then
+            If index >= 1 Then
                 yCur = ControlSPnt(index).y
                 yPrev = ControlSPnt(index - 1).y
                 isUp = yCur > yPrev
@@ -541,7 +545,7 @@ Namespace psm_Kernel
                     uklon -= dir * ustavka
                 End If
                 pCur = pNew
-                If pNew.y >= pEnd.y Or pNew.x > lenGnb Then
+                If pNew.y >= pEnd.y Or pNew.x > pEnd.x Then
                     Exit Do
                 End If
             Loop
