@@ -177,7 +177,7 @@ Namespace psm_Kernel
                             End If
                         End If
                     Catch ex As Exception
-
+                        If SelCount > 0 Then psm_Msg_Box("Ошибка задания заложения трубы " & (i + 1).ToString & vbNewLine & "Описание ошибки: " & ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
                     End Try
                 End With
             Next
@@ -225,7 +225,7 @@ Namespace psm_Kernel
                         If i = .Trubs.Count - 1 Then
                             .Trubs.Item(i).RColVis = Vis(i + 1)
                         Else
-                            .Trubs.Item(i).RColVis = Vis(i)
+                            .Trubs.Item(i).RColVis = Vis(i + 1)
                         End If
 
                     Catch ex As Exception
@@ -266,11 +266,11 @@ Namespace psm_Kernel
         Sub Trassa_To_Bin(ByVal fn As String)
             Try
                 Dim serial As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter 'создаём сериализатор
-                Using FS As New System.IO.FileStream(fn, IO.FileMode.OpenOrCreate) 'создаём файловый поток
+                Using FS As New System.IO.FileStream(fn, IO.FileMode.Create) 'создаём файловый поток
                     serial.Serialize(FS, Me) 'сериализуем объект
                 End Using
             Catch ex As Exception
-
+                Call psm_Msg_Box("Ошибка записи данных в файл " & fn & "." & vbNewLine & ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
             End Try
         End Sub
 
