@@ -92,7 +92,7 @@ Partial Public Class Trassa
             End If
             ' A missed lookup exactly at the centre is retried 0.01 to the left, which covers a
             ' point at the very end of a line.
-            If cP Is Nothing Then cP = RelefLines(0).pGetCurrentH(Kxaxe * m - 0.01, False)
+            If cP Is Nothing AndAlso RelefLines(0) IsNot Nothing Then cP = RelefLines(0).pGetCurrentH(Kxaxe * m - 0.01, False)
         End If
 
         Try
@@ -302,7 +302,7 @@ Partial Public Class Trassa
                         ' kept.
                         If cZU > HErrVAl() And zL <> 0 Then
                             cZU = Min(zL, cZU)
-                        Else
+                        ElseIf cZU <= HErrVAl() Then
                             cZU = zL
                         End If
                         PredZL = Trb.AXE.pGetCurrentH(BegP, False).H1.H
@@ -348,7 +348,7 @@ Partial Public Class Trassa
                     ' in Hzem0, so Hzem0 changes as well.
                     If Not flLastCol And Trb.L_SelectZemValForColodec > HErrVAl() Then
                         cP.H1.H = Trb.L_SelectZemValForColodec
-                    ElseIf Trb.R_SelectZemValForColodec > HErrVAl() Then
+                    ElseIf flLastCol And Trb.R_SelectZemValForColodec > HErrVAl() Then
                         cP.H1.H = Trb.R_SelectZemValForColodec
                     End If
                     ' The bottom is rebuilt from ground, neck height and body height. Example:
