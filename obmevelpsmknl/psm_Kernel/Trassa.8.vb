@@ -34,7 +34,7 @@ Namespace psm_Kernel
             End If
             Dim yx1 As Double = Math.Min(yxx1, yxx2)
             Dim yx2 As Double = Math.Max(yxx1, yxx2)
-            Dim dlina As Double = yx2 - NZ
+            Dim dlina As Double = yx2 - yx1
             If dlina >= 1 Then
                 Dim h As Double = 0.15
                 Dim hw As Double = 0.6
@@ -55,6 +55,7 @@ Namespace psm_Kernel
                         End If
                     End If
                 Next
+                pm23.Dispose()
             End If
         End Sub
 
