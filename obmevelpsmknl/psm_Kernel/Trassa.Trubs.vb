@@ -29,7 +29,7 @@ Partial Public Class Trassa
 
         Const DLYA_PODSTUPENKA As Double = 0.1
         Dim mash As Double = Me.ms.x
-        ' Any exception skips the drawing for this tee without an error.
+        ' Any exception stops the drawing for this tee and is passed on to the caller.
         Try
 
             Dim TrbMain As Communic = trn.Trb_master
@@ -104,7 +104,7 @@ Partial Public Class Trassa
                 Dim Zad_Yotm As Double = otm_y
                 ' Only the left tee works out the elevation. The right tee always draws at the
                 ' value the left one handed over. SetY is left unchanged when no height zone is
-                ' found or an exception is swallowed.
+                ' found or an exception is raised.
                 If right Then Zad_Yotm = GetY Else SetY = otm_y
 
                 Dim pn As New Pen(Fore_BW_Color(), 1)
@@ -195,7 +195,7 @@ Partial Public Class Trassa
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
