@@ -213,10 +213,10 @@ Partial Public Class Trassa
                 Trubs(cc).AXE.x = oldTrass.Trubs(i).AXE.base.x
                 Trubs(cc).AXE.base.x = oldTrass.Trubs(i).AXE.x
 
-                Trubs(cc).LColVis = Trubs(i).RColVis
-                Trubs(cc).RColVis = Trubs(i).LColVis
+                Trubs(cc).LColVis = oldTrass.Trubs(i).RColVis
+                Trubs(cc).RColVis = oldTrass.Trubs(i).LColVis
                 If TypeComm = "Теплосеть" Then
-                    Trubs(i).prSecSt = oldTrass.Trubs(i).prSecSt
+                    Trubs(cc).prSecSt = oldTrass.Trubs(i).prSecSt
                 End If
                 cc = cc + 1
             Next
