@@ -19,6 +19,7 @@ Public Class Troinik_otvetvlenie
 
             ObjAcfPPU.acadnet_PPU_Troinik_SetXdata(Me)
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
