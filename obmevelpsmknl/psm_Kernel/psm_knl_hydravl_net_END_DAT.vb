@@ -234,7 +234,7 @@ Namespace psm_Kernel
                     ' positive value from the setter is never recomputed.
                     If _CountDT = 0 Then
                         _CountDT = IIf(Kreplenie_type = "Деревянное", 1, 1)
-                        _CountDT = IIf(NumDvutavr = _NumDT > 30, 2, 1)
+                        _CountDT = IIf(NumDvutavr > 30, 2, 1)
                     End If
                     Return _CountDT
                 End Get
