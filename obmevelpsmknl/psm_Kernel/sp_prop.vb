@@ -22,9 +22,14 @@ Namespace psm_Kernel
             End Get
             Set(ByVal value As String)
                 StdVal_SetHval(value, _val, True, True)
-                ' Setting Val replaces medescrH with a new descrH, so a handler registered on
-                ' the previous descrH is not carried over.
-                medescrH = New descrH(_val, _typ)
+                ' Setting Val updates medescrH in place, so a handler registered on it
+                ' is kept and runs when the height changes.
+                If medescrH Is Nothing Then
+                    medescrH = New descrH(_val, _typ)
+                Else
+                    medescrH.type = _typ
+                    medescrH.H = _val
+                End If
 
             End Set
         End Property
@@ -38,9 +43,14 @@ Namespace psm_Kernel
             End Get
             Set(ByVal value As String)
                 _typ = value
-                ' Changing the type also replaces medescrH, with the same loss of any
+                ' Changing the type also updates medescrH in place, keeping any
                 ' registered handler.
-                medescrH = New descrH(_val, _typ)
+                If medescrH Is Nothing Then
+                    medescrH = New descrH(_val, _typ)
+                Else
+                    medescrH.type = _typ
+                    medescrH.H = _val
+                End If
             End Set
         End Property
 
