@@ -48,14 +48,13 @@ Partial Public Class Trassa
         Hzem1 = zd.Hzem1
         Hzem2 = zd.Hzem2
 
-        ' For a left well whose own override is unset, the right-side override still applies,
-        ' because the ElseIf does not test flLastCol. Hzem0..Hzem2 are the same objects held by
+        ' Each ground override applies only to the well on its own side. Hzem0..Hzem2 are the same objects held by
         ' zd, so the override is written into the well's stored ground levels.
         If (flLastCol = False And trb.L_SelectZemValForColodec > obmevel.psm_knl.psm_function_system.HErrVAl) Then
             Hzem0.H1.H = trb.L_SelectZemValForColodec
             Hzem1.H1.H = trb.L_SelectZemValForColodec
             Hzem2.H1.H = trb.L_SelectZemValForColodec
-        ElseIf trb.R_SelectZemValForColodec > obmevel.psm_knl.psm_function_system.HErrVAl Then
+        ElseIf flLastCol And trb.R_SelectZemValForColodec > obmevel.psm_knl.psm_function_system.HErrVAl Then
             Hzem0.H1.H = trb.R_SelectZemValForColodec
             Hzem1.H1.H = trb.R_SelectZemValForColodec
             Hzem2.H1.H = trb.R_SelectZemValForColodec
@@ -213,7 +212,7 @@ Partial Public Class Trassa
                     ' A zero height from the axis is treated as invalid.
                     If Dno > obmevel.psm_knl.psm_function_system.HErrVAl And Not dno_2 = 0 Then
                         Dno = Min(dno_2, Dno)
-                    Else
+                    ElseIf Not dno_2 = 0 Then
                         Dno = dno_2
                     End If
                     Dnof_2 = trb.AXE.pGetCurrentH(PBeg, False).H1.H
