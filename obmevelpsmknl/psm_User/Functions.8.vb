@@ -108,6 +108,7 @@ Partial Public Class functions
                     Next
                     '----выберем только нужные тройники---
                     For k = 0 To TMP_LIST.Count - 1
+                        If TMP_LIST(k).Split(":").Length < 3 Then Continue For
                         For r = 0 To Trs_List.Count - 1
                             Dim tr As String = TMP_LIST(k).Split(":")(2).Trim
                             If tr.ToUpper = Trs_List(r).Trim.ToUpper Then
@@ -243,6 +244,7 @@ Partial Public Class functions
             ' Overwrites the whole file with the current contents of trb_Maters.
             System.IO.File.WriteAllLines(PATH, S, System.Text.Encoding.GetEncoding(1251))
         Catch ex As Exception
+            psm_function_system.psm_Msg_Box("Не удалось сохранить материалы: " + ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
 
         End Try
     End Sub
@@ -262,7 +264,7 @@ Partial Public Class functions
         Try
             Dim cat As psm_dbCatalog = psm_Vars.GlobalDB_.GetListGlobalCatalogs(indexGlobalCatalog)
 
-            Dim index As Integer = 0
+            Dim index As Integer = -1
             Dim Str As String = ""
             ' Catalogue records alternate between an element name at an even index and its data at
             ' the next odd index.
@@ -273,7 +275,8 @@ Partial Public Class functions
                     Exit For
                 End If
             Next
-            ' If no name matches, index stays 0 and the first element's data is read.
+            ' If no name matches, Nothing is returned.
+            If index = -1 Then Return Nothing
             Dim data_ As String = cat.RecordsCatalog(index + 1)
             Dim DIA() As String = data_.Split(vbLf)
 
@@ -393,7 +396,6 @@ Partial Public Class functions
                         End If
                     Next
                     If IsNum Then
-                        psm_function_system.psm_Msg_Box("Add params = " + PRM, MsgBoxStyle.OkOnly, "ПС Профиль")
                         ParamList.Add(PRM)
                     End If
                 Catch ex As Exception
