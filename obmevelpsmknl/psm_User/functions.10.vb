@@ -241,8 +241,8 @@ Partial Public Class functions
             End If
         Loop
 
-        ' lastPlanPik only flags that some node had a base. The item added is whatever AXE.Current
-        ' holds after MoveNext returned False.
+        ' lastPlanPik only flags that some node had a base. Once MoveNext has returned False,
+        ' AXE.Current holds the last point of the axis, and that is added.
         If Not lastPlanPik Is Nothing Then 'последний пикет
             Results.Add(trs.AXE.Current)
         End If
@@ -280,10 +280,10 @@ Partial Public Class functions
         Dim str4 As String = OtherNamePiket(trs, trb, pknum)
         Trassa_Generate_PiketName = arg3 + "^" + Trassa_Generate_PiketName + "^" + arg4 + str4
 
-        ' In this layout str4 is dropped, so casing, transition and joint notes never appear in
-        ' the name.
+        ' In this layout the index comes before the station expression, and str4 still follows
+        ' it.
         If Not psm_Global.psm_Vars.psmSettings Is Nothing AndAlso psm_Global.psm_Vars.psmSettings.Oforml_piket_index = "перед выражением ПК" Then
-            Trassa_Generate_PiketName = trs.INDEX_PIK + "ПК" + pknum_int.ToString + arg4
+            Trassa_Generate_PiketName = trs.INDEX_PIK + "ПК" + pknum_int.ToString + arg4 + str4
         End If
 
     End Function
