@@ -131,7 +131,7 @@ Namespace psm_User
                                         ' The first label of the next group is spaced only on the
                                         ' last step of the last start index, so this happens once
                                         ' per group.
-                                        If ik = pks.Length - 2 And ipp = CooResD.Count - 1 AndAlso im + 1 < Locs.Count - 1 Then
+                                        If ik = pks.Length - 2 And ipp = CooResD.Count - 1 AndAlso im + 1 < Locs.Count Then
                                             Try
                                                 Dim dpc = Locs(im + 1)
                                                 Dim pkk = dpc(0)
@@ -140,8 +140,8 @@ Namespace psm_User
                                                     If pr.offData.offX < 0 Then
                                                         Dim len2 = GetLenText(pr, gr)
                                                         Dim len1 = GetLenText(pcur, gr)
-                                                        If len2 < len2 Or len2 + pp.offData.offY > len1 Then
-                                                            pr.offData.offY = len2 + pcur.offData.offY - len1
+                                                        If len2 < len1 Or len1 + pcur.offData.offY > len2 Then
+                                                            pr.offData.offY = len1 + pcur.offData.offY - len2
                                                         End If
                                                     End If
                                                 End If
