@@ -68,11 +68,12 @@ Partial Public Class functions
         Dim NewSec As psm_uni_Sec.psm_Universal_Sec = Nothing
         Try
             ' The copy comes from Source, but the name check is made against lb. Errors are
-            ' dropped silently, and a Nothing copy ends the call.
+            ' shown to the user, and a Nothing copy ends the call.
             NewSec = Source.Secs.Item(psm_Vars.ActiveSecIndex).Copy
 
             NewSec.Name = NewSec.Name & CopyAddName
         Catch ex As Exception
+            psm_Msg_Box(ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
         End Try
         If NewSec Is Nothing Then Exit Sub
         If CanAddSec(lb, NewSec.Name) = False Then Exit Sub
@@ -406,6 +407,9 @@ Partial Public Class functions
                 End If
             End If
         Next
+        If msg2 <> "" Then
+            psm_Msg_Box(msg & msg1 & msg2, MsgBoxStyle.OkOnly, "ПС Профиль")
+        End If
 
     End Sub
     Public Shared Function SetRangeToLocalSpace(ByRef RetLocal(,) As LocalRect, ByVal min As piket, ByVal max As piket) As Boolean
