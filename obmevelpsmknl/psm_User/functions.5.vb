@@ -253,10 +253,9 @@ Partial Public Class functions
         For ix = indRange.x To indRange.base.x
             For iy = indRange.y To indRange.base.y
                 If psm_Vars.LocalRange(ix, iy) IsNot Nothing Then
-                    cell = psm_Vars.LocalRange(ix, iy).pos
+                    cell = psm_Vars.LocalRange(ix, iy).pos.Copy(True)
                     cell.Add(New psm_Kernel.piket(cell.x + sizeLocal, cell.y + sizeLocal))
-                    ' A segment filed in several crossed cells can be added once per cell when
-                    ' source is 2 or 3, since only source 1 checks result.
+                    ' A segment filed in several crossed cells is added to result only once.
                     If cell.Rect_UnionLine(Line) Then
                         cellComms = Nothing
                         If source = 1 Then cellComms = psm_Vars.LocalRange(ix, iy).eCmm
@@ -296,6 +295,9 @@ Partial Public Class functions
                                     ElseIf ActID = cmmID And Not (source = 3) Then
                                         isNew = False
                                     End If
+                                    For ri = 0 To result.Count - 1
+                                        If result(ri) Is cmm Then isNew = False
+                                    Next
                                 End If
 
                                 If isNew Then result.Add(cellComms(ci))
