@@ -346,13 +346,13 @@ Namespace psm_User
             ln.CrossLine(trg.base, trg.base.base, part2, 0, True)
             ln.CrossLine(trg.base.base, trg, part3, 0, True)
 
-            If part1 Is Nothing = False And part2 Is Nothing = False Then
+            If part1(0) Is Nothing = False And part2(0) Is Nothing = False Then
                 RemovePnt(SelectPntFrom2Pnt(ln, part1(0), part2(0), newp, c, a))
             Else
-                If part2 Is Nothing = False And part3 Is Nothing = False Then
+                If part2(0) Is Nothing = False And part3(0) Is Nothing = False Then
                     RemovePnt(SelectPntFrom2Pnt(ln, part2(0), part3(0), newp, a, b))
                 Else
-                    If part3 Is Nothing = False And part1 Is Nothing = False Then
+                    If part3(0) Is Nothing = False And part1(0) Is Nothing = False Then
                         RemovePnt(SelectPntFrom2Pnt(ln, part3(0), part1(0), newp, b, c))
                     Else
                         If newp Is Nothing Then
