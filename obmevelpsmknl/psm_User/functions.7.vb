@@ -197,7 +197,8 @@ Partial Public Class functions
 
                         countEndp += 1
                         flg_Setpovch = False
-                        firstIndex = -1
+                        firstIndex = LastIndex
+                        LastIndex = -1
                     End If
                 Next
 
@@ -226,8 +227,8 @@ Partial Public Class functions
         For i = 0 To (a.Length - 1)
             If a(i).H1.H = psm_function_system.HErrVAl Then
                 For i1 = i - 1 To (a.Length - 1)
-                    If i > 0 Then
-                        a(i1).H1.H = a(i - 1).H1.H
+                    If i > 0 AndAlso a(i1).H1.H = psm_function_system.HErrVAl Then
+                        a(i1).H1.H = a(i1 - 1).H1.H
 
                     End If
 
@@ -344,7 +345,7 @@ Partial Public Class functions
         For i As Integer = 0 To tldr.Count - 1
 
 
-            If i = 0 Then PntS(2 * i + 1) = New piket(tldr(i).AXE.x, 0, tldr(i).AXE.base.H1)
+            If i = 0 Then PntS(2 * i + 1) = New piket(tldr(i).AXE.base.x, 0, tldr(i).AXE.base.H1)
             If (i > 0) And (i < tldr.Count - 1) Then
                 PntS(2 * i) = New piket(tldr(i).AXE.x, 0, tldr(i).AXE.H1)
                 PntS(2 * i + 1) = New piket(tldr(i).AXE.base.x, 0, tldr(i).AXE.base.H1)
