@@ -232,7 +232,7 @@ Namespace psm_User
                     If (right = True) Then LK = trb.DHRight
                     Faceplast_LOT = R + (SecObj.Fniz + SecObj.GKanal.KHpol + SecObj.Osnovanie.gH) / 1000 - LK
                 ElseIf (SecObj.Log_Pov = True) Then
-                    Faceplast_LOT = (R + SecObj.Fniz + trb.Podsypka) / 1000
+                    Faceplast_LOT = R + (SecObj.Fniz + trb.Podsypka) / 1000
                 End If
             End If
 
