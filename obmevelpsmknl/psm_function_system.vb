@@ -591,7 +591,8 @@ Public Class psm_function_system
     Public Shared Function sys_Lib_Load() As Libs
         Dim loadLib As New Libs
         Try
-            Dim fs = New FileStream(loadLib.FileName, FileMode.Open, FileAccess.Read)
+            Using fs = New FileStream(loadLib.FileName, FileMode.Open, FileAccess.Read)
+            End Using
             Dim txt As String = System.IO.File.ReadAllText(loadLib.FileName, System.Text.Encoding.GetEncoding(1251))
             loadLib = Libs.FromXmlString(txt)
         Catch ex As Exception
@@ -745,7 +746,7 @@ Public Class psm_function_system
     Public Function GetLenArcByHorda(ByVal R As Double, ByVal AB As Double)
         Dim pTan As piket = GetDxDyByLenHorda(R, AB)
         Try
-            Dim angle = Math.Atan(pTan.y / pTan.x)
+            Dim angle = 2 * Math.Atan2(pTan.x, pTan.y)
 
             Return (R * angle)
         Catch ex As Exception
@@ -944,9 +945,9 @@ Lblre:
             If Mid(retS, i, 2) = "%%" Then
                 Dim retcode As String = ""
                 ' retS is indexed from zero while i comes from the one-based Mid, so retS(i + 1)
-                ' is the character right after "%%". All three digits must be present. And
-                ' evaluates every call, so three characters must follow "%%" in the string.
-                Dim kk As Boolean = str_isByte(retS(i + 1), retcode) And str_isByte(retS(i + 2), retcode) And str_isByte(retS(i + 3), retcode)
+                ' is the character right after "%%". All three digits must be present. The length
+                ' is checked first, and then And evaluates every call.
+                Dim kk As Boolean = i + 3 <= retS.Length - 1 AndAlso (str_isByte(retS(i + 1), retcode) And str_isByte(retS(i + 2), retcode) And str_isByte(retS(i + 3), retcode))
                 If kk Then
                     ' Five characters ("%%" plus three digits) become one character. For example,
                     ' "a%%065b" turns into "a" & Chr(65) & "b". A code above 255 makes CByte
@@ -1082,7 +1083,7 @@ Lblre:
                 If distH1 > distH2 Then
                     HOut = p1.H2.H - distH2 / 2
                 Else
-                    HOut = p2.H2.H - distH2 / 2
+                    HOut = p2.H2.H - distH1 / 2
                 End If
             Else
                 If distH1 > distH2 Then
