@@ -81,6 +81,7 @@ Public Class psm_pos_function
                         i = x2 + pr1
                         n = 0
                         trba = trb1
+                        u1 = u2
                         sum1 = 0
                         ringFlag = False
                         x1 = x2
