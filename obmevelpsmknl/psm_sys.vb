@@ -231,19 +231,25 @@ Public Class psm_sys
         End Try
     End Function
     ''' <summary>
-    ''' sdiams is changed for the caller. Example: "100;150;100" with dia "100" gives N1 = 11 and N2
-    ''' = 5, so it returns 6 / 3 = 2 and leaves ";150;". An empty dia returns 0.
+    ''' sdiams is changed for the caller. Example: "100;150;100" with dia "100" matches two whole
+    ''' items, so it returns 2 and leaves ";150;". An empty dia returns 0.
     ''' </summary>
     Public Shared Function Str_GetCountDia(ByRef sdiams As String, ByVal dia As String, ByVal delim As String) As Integer
         Try
-            Dim N1 As Integer = sdiams.Length
-            Dim N2 As Integer = sdiams.Replace(dia, "").Length
+            If dia = "" Then Return 0
             ' Double delimiters are collapsed before dia is removed, so removal can leave new
             ' ones: "150;100;200" with dia "100" becomes "150;;200".
             sdiams = sdiams.Replace(delim + delim, delim)
-            Dim N As Integer = (N1 - N2)
-            sdiams = sdiams.Replace(dia, "")
-            Return (N / dia.Length)
+            Dim parts() As String = sdiams.Split(New String() {delim}, StringSplitOptions.None)
+            Dim N As Integer = 0
+            For i As Integer = 0 To parts.Length - 1
+                If parts(i).Trim() = dia.Trim() Then
+                    parts(i) = ""
+                    N += 1
+                End If
+            Next
+            sdiams = String.Join(delim, parts)
+            Return N
         Catch ex As Exception
             Return 0
         End Try
