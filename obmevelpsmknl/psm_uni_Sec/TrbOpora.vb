@@ -34,23 +34,23 @@ Namespace psm_uni_Sec
         ''' Установить в пути на свежем проекте ВСЕ мои обьекты
         ''' </summary>
         Private Sub SetAllMyObj(ByVal sec As psm_Universal_Sec)
-            ' Points the OPORA of each of the six pipes back to its own pipe. With no section
+            ' Points the OPORA of each of the six pipes back to its own pipe and section. With no section
             ' given, the active section is used instead.
             Try
                 If sec Is Nothing Then sec = psm_Global.psm_Vars.uActiveSec
 
                 sec.Truba1.OPORA._myTrb = sec.Truba1
-                sec.Truba1.OPORA._myTrb = sec.Truba1
+                sec.Truba1.OPORA.MySec = sec
                 sec.Truba2.OPORA._myTrb = sec.Truba2
-                sec.Truba2.OPORA._myTrb = sec.Truba2
+                sec.Truba2.OPORA.MySec = sec
                 sec.Truba3.OPORA._myTrb = sec.Truba3
-                sec.Truba3.OPORA._myTrb = sec.Truba3
+                sec.Truba3.OPORA.MySec = sec
                 sec.Truba4.OPORA._myTrb = sec.Truba4
-                sec.Truba4.OPORA._myTrb = sec.Truba4
+                sec.Truba4.OPORA.MySec = sec
                 sec.Truba5.OPORA._myTrb = sec.Truba5
-                sec.Truba5.OPORA._myTrb = sec.Truba5
+                sec.Truba5.OPORA.MySec = sec
                 sec.Truba6.OPORA._myTrb = sec.Truba6
-                sec.Truba6.OPORA._myTrb = sec.Truba6
+                sec.Truba6.OPORA.MySec = sec
 
 
             Catch ex As Exception
@@ -108,6 +108,7 @@ Namespace psm_uni_Sec
                 ' bottom minus half of trbD(1). For example, oH 300, trbD(0) 200 and trbD(1) 220
                 ' give axis 400 and clearance 290. The halves are rounded to whole millimetres.
                 Try
+                    Call f_myTrb(Nothing)
                     If MySec.Log_Pov() Then
                         Dim against As Integer = f_myTrb(Nothing).trbD(0, False) / 2
                         Dim against1 As Integer = f_myTrb(Nothing).trbD(1, False) / 2
