@@ -57,6 +57,7 @@ Namespace sys_prFilter
                         End If
 
                     End If
+                    If Not fr.isOK Then Return value
                     Dim Result1 As String = fr.MT.Text
                     Result1 = Result1.Replace(vbCrLf, "@")
                     Return Result1
