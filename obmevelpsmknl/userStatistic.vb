@@ -134,7 +134,7 @@ Namespace userStat
 
 
         Public Function IsNextDAY(ByVal dt As DateTime) As Boolean
-            If Now.Month = dt.Month Then
+            If Now.Year = dt.Year AndAlso Now.Month = dt.Month Then
                 Return Now.Day > dt.Day
             ElseIf Now.Month > dt.Month Then
                 Return True
