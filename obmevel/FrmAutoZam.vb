@@ -12,6 +12,7 @@ Public Class FrmAutoZam
         ' Set directly as well, since an unchanged Text raises no TextChanged.
         Ret_Find = Me.txtFind.Text
         Ret_Replace = Me.txtReplace.Text
+        SetStatusBtn()
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
@@ -32,6 +33,7 @@ Public Class FrmAutoZam
     End Sub
     Private Sub txtReplace_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtReplace.TextChanged
         Ret_Replace = Me.txtReplace.Text
+        SetStatusBtn()
     End Sub
 
     Private Sub SetStatusBtn()
