@@ -57,6 +57,7 @@ Public Class FrmCreatePiket
         If e.KeyCode = Keys.Up Then inc_val(sender, 1)
         If e.KeyCode = Keys.Down Then inc_val(sender, -1)
         If e.KeyCode = Keys.Return And Button1.Enabled = True Then
+            e.SuppressKeyPress = True
             PostOK()
         End If
     End Sub
@@ -130,7 +131,7 @@ Public Class FrmCreatePiket
             box_sender = CType(sender, TextBox)
             str_sender = box_sender.Text
 
-            For i = 1 To str_sender.Length
+            For i = 0 To str_sender.Length - 1
                 ' For "123.45" the dot is at index 3, so characters 4 and 5 ("45") get selected;
                 ' text without a dot keeps its selection.
                 If str_sender.Chars(i) = "." Then
