@@ -105,7 +105,7 @@ Public Class FrmEditGroupe
         Me.TopMost = False
         Try
             Dim i As Integer = LG.SelectedIndex
-            Dim O As String = LG.Items(i).ToString.Trim
+            Dim O As String = LG.Items(i).ToString
             Dim N As String = InputBox("Введите другое имя", "ПС Профиль", O)
             If N.Trim <> "" AndAlso O.Trim <> N.Trim Then
                 Dim RecC As List(Of String) = psm_Vars.ActiveDBGlobalCatalog.RecordsCatalog
@@ -128,7 +128,7 @@ Public Class FrmEditGroupe
     Private Sub bDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bDel.Click
         Try
             Dim i As Integer = LG.SelectedIndex
-            Dim O As String = LG.Items(i).ToString.Trim
+            Dim O As String = LG.Items(i).ToString
 
             Dim RecC As List(Of String) = psm_Vars.ActiveDBGlobalCatalog.RecordsCatalog
             Dim ind As Integer = RecC.IndexOf(O)
@@ -240,7 +240,7 @@ Public Class FrmEditGroupe
 
         ' A record is created for a type that has none yet. IndexOf keeps the material from being
         ' listed twice in one record.
-        For Each M As Object In LB.SelectedItems
+        For Each M As Object In LB.CheckedItems
             Dim UMX As String = M
             Dim UM As UsedMaterials = Nothing
             For Each UU As UsedMaterials In psm_Vars.GlobalDB_.UsedMaterials
