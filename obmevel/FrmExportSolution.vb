@@ -18,6 +18,7 @@ Public Class FrmExportSolution
 
             For Each nm As String In lstTypeComm
                 Dim tn As New TreeNode
+                tn.Text = nm
                 tn.Checked = True
 
                 Dim Ind As Integer = TreeSolution.Nodes.Add(tn)
@@ -80,7 +81,7 @@ Public Class FrmExportSolution
 
 
         If fname <> "" Then
-            Dim expName As String = "\EXPORT_" & Format(Date.Now.Year, "0000") & "_" & Format(Date.Now.Day, "00") & "_" & Format(Date.Now.Hour, "00") & "_" & Format(Date.Now.Minute, "00") & "_" & Format(Date.Now.Second, "00") & "_" & Format(Date.Now.Millisecond, "000")
+            Dim expName As String = "\EXPORT_" & Format(Date.Now.Year, "0000") & "_" & Format(Date.Now.Month, "00") & "_" & Format(Date.Now.Day, "00") & "_" & Format(Date.Now.Hour, "00") & "_" & Format(Date.Now.Minute, "00") & "_" & Format(Date.Now.Second, "00") & "_" & Format(Date.Now.Millisecond, "000")
             flname = fname & expName & ".PSM"
             System.IO.File.WriteAllText(flname, streams)
 
@@ -106,8 +107,8 @@ Public Class FrmExportSolution
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         Dim fname As String = psm_knl.psm_function_system.GET_FOLDER_FILE_CONTAINER(psm_Vars.CURR_PLAN_ZAKAZ)
 
-        ' Clipboard.SetText throws on an empty string, so this fails when the order has no folder.
-        Clipboard.SetText(fname)
+        ' Clipboard.SetText throws on an empty string, so nothing is copied when the order has no folder.
+        If fname <> "" Then Clipboard.SetText(fname)
 
     End Sub
 End Class
