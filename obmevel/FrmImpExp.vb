@@ -223,8 +223,10 @@ Public Class FrmImpExp
             End If
         Next
 
-        psm_acad_Global.SRV_LDR.acad_Save("", "")
-        psm_acad_Global.SRV_LDR.acad_Load() ' Загрузка данных из сетей пользователя на сторону АвтоКада
+        If psm_acad_Global.SRV_LDR IsNot Nothing Then
+            psm_acad_Global.SRV_LDR.acad_Save("", "")
+            psm_acad_Global.SRV_LDR.acad_Load() ' Загрузка данных из сетей пользователя на сторону АвтоКада
+        End If
 
         ' Функция загрузки с Сервера
         COMM_IMPEXP_SERVER_SOURCE()
@@ -262,8 +264,10 @@ Public Class FrmImpExp
             Next
         End With
 
-        psm_acad_Global.SRV_LDR.acad_Save("", "")
-        psm_acad_Global.SRV_LDR.acad_Load() ' Загрузка данных из сетей пользователя на сторону АвтоКада
+        If psm_acad_Global.SRV_LDR IsNot Nothing Then
+            psm_acad_Global.SRV_LDR.acad_Save("", "")
+            psm_acad_Global.SRV_LDR.acad_Load() ' Загрузка данных из сетей пользователя на сторону АвтоКада
+        End If
         ' Отобразить в списке 
         ' Функция загрузки с Сервера
         COMM_IMPEXP_SERVER_SOURCE()
