@@ -302,6 +302,7 @@ Public Class FrmLoadTrg
 
         End Try
         UPDATE_LIST_COUNT(RedList, red_selCount, red_CountAll)
+        UPDATE_LIST_COUNT(BlkList, blk_selCount, blk_CountAll)
     End Sub
 
     ''' <summary>
@@ -328,6 +329,7 @@ Public Class FrmLoadTrg
     Private Sub FrmLoadTrg_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' The selection set is released only when the form really closes.
         ObjAcfNet.SelSet_Dispose(ObjAcfNet.TRG_SS)
+        ObjAcfNet.SelSet_Dispose(ObjAcfNet.TRG_SSP)
     End Sub
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles tOpen.Click
