@@ -63,6 +63,7 @@ Met_1:
         ' The label is rotated a quarter turn and written 0.025 left of the line at its midpoint.
         ' CStr gives the raw millimetre value without rounding.
         Me._DrawText_(New psm_knl.psm_Kernel.piket(tgp.x - 0.025, tgp.y + (tgp2.y - tgp.y) / 2, Nothing, Nothing, Nothing, Nothing, ""), CStr((tgp2.y - tgp.y) * 1000), color, gr, _gkfnt, Math.PI / 2, 0, False, False, False, 0, Nothing, False, False, Nothing, False, Nothing, False)
+        _gkfnt.Dispose()
     End Sub
 
     'Рисование линии размера в профиле секции
@@ -93,6 +94,7 @@ Met_1:
             Me._DrawLine(tgp.x - 0.05, tgp2.y, xRight, tgp2.y, bScnd, gr, Nothing, False, False, Nothing)
             Dim _gkfnt As Font = New Font(psm_Vars.DEFAULT_FONT_NAME, 0.05 * CSng(mas_Global), FontStyle.Regular, GraphicsUnit.Pixel)
             Me._DrawText_(New psm_knl.psm_Kernel.piket(tgp.x - 0.025, tgp.y + (tgp2.y - tgp.y) / 2, Nothing, Nothing, Nothing, Nothing, ""), CStr((tgp2.y - tgp.y) * 1000), bScnd, gr, _gkfnt, Math.PI / 2, 0, False, False, False, 0, Nothing, False, False, Nothing, False, Nothing, False)
+            _gkfnt.Dispose()
         End If
     End Sub
 
@@ -191,14 +193,22 @@ Met_1:
         Dim rr As psm_knl.psm_Kernel.piket = New psm_knl.psm_Kernel.piket(range.base.x - range.x, range.base.y - range.y, Nothing, Nothing, Nothing, Nothing, "") 'Размер чертежа
         PntCentrImage = New psm_knl.psm_Kernel.piket(range.x + rr.x / 2, range.y + rr.y / 2, Nothing, Nothing, Nothing, Nothing, "") '--точка центра картинки  картинки в глоб координатах
         '-- Масштаб ------------------------------------ 
-        Try : Me.mas_Global = Math.Min(WH.X / rr.x, WH.Y / rr.y) : Catch : End Try
+        Try
+            Dim mg As Double = Math.Min(WH.X / rr.x, WH.Y / rr.y)
+            If Not Double.IsInfinity(mg) AndAlso Not Double.IsNaN(mg) Then Me.mas_Global = mg
+        Catch
+        End Try
         '-- Шрифт --------------------------------------
         Try
             Dim hgtxth As Single = gHtxt * CSng(mas_Global)
             ' Font rejects a size of zero, so a zero text height falls back to 0.01 px.
             If hgtxth = 0 Then hgtxth = 0.01
+            Dim oldFnt As Font = Me.gkfnt
+            Dim oldFntMini As Font = Me.gkfnt_mini
             Me.gkfnt = New Font(psm_Vars.DEFAULT_FONT_NAME, hgtxth, FontStyle.Regular, GraphicsUnit.Pixel)
             Me.gkfnt_mini = New Font(psm_Vars.DEFAULT_FONT_NAME, hgtxth / 5, FontStyle.Regular, GraphicsUnit.Pixel) 'Маленький 
+            If oldFnt IsNot Nothing Then oldFnt.Dispose()
+            If oldFntMini IsNot Nothing Then oldFntMini.Dispose()
         Catch ex As Exception
         End Try
         '-- Перенос центра картинки в центр окна --------------------------------------------------------
