@@ -144,6 +144,7 @@ Partial Public Class FrmMain
                 gr.DrawLine(psm_Global.psm_Vars.global_BlackPen, 0, WH.Y - 60 + i, WH.X, WH.Y - 60 + i)
                 gr.DrawLine(psm_Global.psm_Vars.global_BlackPen, 60 - i - 1, 0, 60 - i - 1, WH.Y)
             Next
+            bmp.Dispose()
 
             Dim p() As System.Drawing.Point = {New Point(60, 0), New Point(60, WH.Y - 60), New Point(WH.X, WH.Y - 60)}
             gr.DrawLines(System.Drawing.Pens.Black, p)
@@ -219,7 +220,7 @@ Partial Public Class FrmMain
                 gr.DrawLine(Pens.Black, X, WH.Y - 60, X, WH.Y - 60 + 5)
 
                 str = Replace(Format(POP, "##0"), ",", ".")
-                gr.DrawString(str, BF1.Font, Brushes.Black, CSng(X) - gr.MeasureString(str, BF.Font).Width / 2, WH.Y - 60 + 5)
+                gr.DrawString(str, BF1.Font, Brushes.Black, CSng(X) - gr.MeasureString(str, BF1.Font).Width / 2, WH.Y - 60 + 5)
 
                 POP = POP + SH_AXE_PIKET
 
@@ -245,6 +246,7 @@ Partial Public Class FrmMain
 
                     Dim p As New System.Drawing.Pen(Color.Magenta, 2)
                     _DrawLine(pr.x, pr.y, ob.x, ob.y, 6, gr, p, False, False, Nothing)
+                    p.Dispose()
 
                     ' Each ruler end gets a cross 0.08 wide in drawing units.
                     sz = 0.04
