@@ -117,6 +117,7 @@ Partial Public Class FrmMain
 
         Dim FP As New Font(psm_Vars.DEFAULT_FONT_NAME, _
                   (HeightText / 2) * CSng(mas_Global), FontStyle.Regular, GraphicsUnit.Pixel)
+        Try
 
         Dim pF As piket
         Dim s1 As arrPikets = psm_User.functions.Trassa_Generate_planPikets( _
@@ -249,7 +250,7 @@ Partial Public Class FrmMain
             ' Only the last pipe also gets a label at its end point. Its connection is checked at
             ' that end (True).
             If t = psm_Vars.ActiveTrassa.Trubs.Count - 1 Then
-                If pF.base IsNot Nothing Then
+                If pF IsNot Nothing AndAlso pF.base IsNot Nothing Then
                     Dim NAme As String = ""
 
                     If psm_Vars.ActiveTrassa.Trubs.Item(t).PROJECT_PIKET_RIGHT = "" Then
@@ -292,8 +293,10 @@ Partial Public Class FrmMain
             End If
         Next
 
+        Finally
         F.Dispose()
         FP.Dispose()
+        End Try
     End Sub
     '##########################################################################################################################
     Private Sub Picture_Draw_Green_Hole(ByRef gr As Graphics)
