@@ -102,6 +102,7 @@ Partial Public Class FrmMain
             Dim logic_MatGrunt As Boolean
             Dim logic_MatSamotek As Boolean
             Dim logic_MatNapor As Boolean
+            Try
             For i = 0 To tr.Trubs.Count - 1
                 If Not tr.IsGNB Then
                     Dim xpix1 As Single = PntCentr.X + CSng(tr.Trubs(i).AXE.x * mas_Global * psm_Global.psm_Vars.ActiveTrassa.ms.x)
@@ -274,7 +275,9 @@ Partial Public Class FrmMain
                 End If
 
             Next
-            TableFont.Dispose()
+            Finally
+                TableFont.Dispose()
+            End Try
 
             ' Characteristic point names are drawn only for gas, water and pressure sewer routes.
             Dim log_Harakt As Boolean = (tr.TypeComm = "Газопровод" Or tr.TypeComm = "Водопровод" Or tr.TypeComm = "Напорная канализация")
@@ -356,7 +359,7 @@ Partial Public Class FrmMain
                             Dim SizeStr As SizeF = gr.MeasureString(HName, BF.Font)
 
                             Dim Rd As Bitmap = My.Resources.RadiusHarPnt
-                            If log_NoName Then Rd = My.Resources.RadiusHarPnttNF
+                            If log_NoName Then Rd.Dispose() : Rd = My.Resources.RadiusHarPnttNF
                             If LogDrawCircle Then
                                 ' Row r of the bitmap's first column colours the ring of radius r
                                 ' + 1, which builds a shaded disc. For example, a bitmap 10 px
@@ -367,6 +370,7 @@ Partial Public Class FrmMain
                                     gr.DrawEllipse(psm_Global.psm_Vars.global_BlackPen, New RectangleF(xpix1 - ind, X + 2 * Delta - ind, 2 * ind, 2 * ind))
                                 Next
                             End If
+                            Rd.Dispose()
                             ' Drawn after the rings so the number stays on top.
                             _DrawText_(New psm_Kernel.piket(xpix1 - SizeStr.Width / 2, X + 2 * Delta - SizeStr.Height / 2, Nothing, Nothing, Nothing, Nothing, ""),
                                     HName, 7, gr, BF.Font, 0, 0, False, False, False, 0, Nothing, False, False, Nothing, True, BF_I.Font, True)
