@@ -293,7 +293,7 @@ Partial Public Class FrmMain
             'Draw main string
             Dim Pn As Object
             Dim pn1, pn2 As Point
-            Pn = IIf(FL, New Drawing.Pen(wR, w), New Drawing.Pen(wR, w))
+            Pn = New Drawing.Pen(wR, w)
             pn1 = New Point(x - RedWidth \ 2, y - i * xx)
             pn2 = New Point(x + RedWidth \ 2, y - i * xx)
             gr.DrawLine(Pn, pn1, pn2)
