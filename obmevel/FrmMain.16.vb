@@ -176,13 +176,22 @@ Partial Public Class FrmMain
        If Not aPath Is Nothing Then
            Dim fontFamily As New FontFamily(DEFAULT_FONT_NAME)
            Dim stringFormat = New StringFormat
-           ' The path does not use the Graphics transform. The string is added at (x, y) without
-           ' rotation, and rFill keeps its value from the caller.
-           aPath.AddString(txt, fontFamily, _
-           CInt(Me.FontPlan.Font.Style), _
-           _font.Height, _
-           New System.Drawing.PointF(x, y), _
+           ' The path does not use the Graphics transform, so the string is added to a separate
+           ' path that is rotated about (x, y). rFill keeps its value from the caller.
+           Dim txtPath As New GraphicsPath
+           Dim txtMatrix As New Matrix
+           txtMatrix.Translate(x, y)
+           txtMatrix.Rotate(-angle)
+           txtPath.AddString(txt, fontFamily, _
+           CInt(_font.Style), _
+           _font.GetHeight(gr) * _font.FontFamily.GetEmHeight(_font.Style) / _font.FontFamily.GetLineSpacing(_font.Style), _
+           New System.Drawing.PointF(0, 0), _
            stringFormat)
+           txtPath.Transform(txtMatrix)
+           aPath.AddPath(txtPath, False)
+           txtMatrix.Dispose()
+           txtPath.Dispose()
+           stringFormat.Dispose()
            fontFamily.Dispose()
        Else
 
