@@ -219,6 +219,8 @@ Partial Public Class FrmMain
         ' earlier calls.
         If typeZem = 2 Then
             psm_Vars.ActiveTrassa.allgeoLines = New List(Of piket)
+        ElseIf typeZem = 3 Then
+            psm_Vars.ActiveTrassa.allingLines = New List(Of piket)
         Else
             psm_Vars.ActiveTrassa.allredLines = New List(Of piket)
         End If
@@ -241,7 +243,7 @@ Partial Public Class FrmMain
                             If Not ret Is Nothing Then
 
                                 If typeZem = 3 Then
-                                    .Current.GeoProfLines = ret
+                                    .Current.ingProfLines = ret
                                     For i = 0 To .Current.ingProfLines.Count - 1
                                         psm_Vars.ActiveTrassa.allingLines.Add(.Current.ingProfLines(i))
                                     Next
@@ -413,7 +415,7 @@ Partial Public Class FrmMain
                                 Dim dpr As Double = (FullP + i) * 100
                                 Comm = get_StandartPikNum_ByLen(psm_Vars.ActiveTrassa, psm_Vars.ActiveTrassa.AXE.Current.Name, dpr, False, 0)
                                 If psm_Vars.ActiveTrassa.TypeComm = "Метрополитен" Then
-                                    Comm = "ПК" & CInt(CUM_DIST / 100)
+                                    Comm = "ПК" & CInt(dpr / 100)
                                 End If
                                 ' dobavkaLEN is subtracted before scaling, so the mark lands at
                                 ' the stationed length minus that offset.
