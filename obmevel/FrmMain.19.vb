@@ -28,6 +28,19 @@ Partial Public Class FrmMain
 
 
             Dim d As System.ComponentModel.PropertyDescriptor = e.NewSelection.PropertyDescriptor
+            ' A category row has no descriptor, so no selection flag applies to it.
+            If d Is Nothing Then
+                IsSelPiks_ = False
+                IsSelPiks_RED = False
+                IsSelList = False
+                IsSelDorg = False
+                IsSelBlok_ = False
+                IsSelBlok_red = False
+                IsSelBAtt = False
+                IsSelcadT = False
+                IsSelectPSL = False
+                Exit Try
+            End If
             ' All six pipes receive the same size-type marker.
             If uActiveSec IsNot Nothing Then
 
@@ -325,6 +338,7 @@ Partial Public Class FrmMain
         End Try
         ' The add-process flag is reset whether or not COMM_ADD_EXIST threw.
         If Not LastEditComm Is Nothing Then LastEditComm.CommAddProcess() = False
+        Me.Show()
         TIMER_SET(True)
     End Sub
 
