@@ -138,14 +138,14 @@ Partial Public Class FrmMain
 
                 Try
                     ' Segments and main data are saved only when the grid holds an EditorCommunic.
-                    ' Save errors are ignored, so a failed save gives no message.
+                    ' A failed save is reported to the user.
                     If TypeOf Me.PropObj.SelectedObject Is EditorCommunic Then
                         ActiveTrassa.SaveLocal_Data_Segments(True, True)
 
                         ActiveTrassa.SaveLocal_MainData()
                     End If
                 Catch ex As Exception
-
+                    psm_Msg_Box("Ошибка сохранения данных сети: " & vbNewLine & ex.Message, 0 + 0 + 0, "ПС Профиль")
                 End Try
             End If
         Catch ex As Exception
