@@ -47,7 +47,7 @@ Partial Public Class FrmMain
         _DrawLine(p1.x, p1.y, p2.x, p2.y, 0, gr, psm_Vars.global_BlackPen, False, False, Nothing)
         If vert Then
             ' Both end ticks extend h1 drawing units beyond the measured span.
-            _DrawLine(p1.x - h1, p1.y, p2.x + h1, p1.y, 0, gr, psm_Vars.global_BlackPen, False, False, Nothing)
+            _DrawLine(p1.x - h1, p1.y, p1.x + h1, p1.y, 0, gr, psm_Vars.global_BlackPen, False, False, Nothing)
             _DrawLine(p2.x - h1, p2.y, p2.x + h1, p2.y, 0, gr, psm_Vars.global_BlackPen, False, False, Nothing)
         Else
             _DrawLine(p1.x, p1.y + h1, p1.x, p2.y - h1, 0, gr, psm_Vars.global_BlackPen, False, False, Nothing)
@@ -159,7 +159,7 @@ Partial Public Class FrmMain
 
         If FlStrartSecSelEditLeft Or FlStrartSecSelEditRight Or FlStrartSecSelEditAll Then
             ' With EditAll, the end section takes the start section so both ends match.
-            If FlStrartSecSelEditAll Then GetEditTrub.prSecEn = GetEditTrub.prSecSt
+            If FlStrartSecSelEditAll Then GetEditTrub.prSecEn = psm_User.functions.Usec_Copy(GetEditTrub.prSecSt)
 
             psm_Vars.ActiveTrassa.SaveLocal_Data_Segments(True, True)
         End If
@@ -350,8 +350,8 @@ Partial Public Class FrmMain
     Private Sub SetVal(SourceTxt As String, ByRef val As Integer)
         val = 0
         ' Non-numeric text, zero or negative values leave 0. For example, "abc" and "-5" give 0,
-        ' and "150" gives 150. A number beyond Integer range makes CInt throw.
-        If IsNumeric(SourceTxt) AndAlso CInt(SourceTxt) > 0 Then val = SourceTxt
+        ' and "150" gives 150. A number beyond Integer range also gives 0.
+        If IsNumeric(SourceTxt) AndAlso CDbl(SourceTxt) > 0 AndAlso CDbl(SourceTxt) <= Integer.MaxValue Then val = SourceTxt
         SelectSecFiletr(False)
         SelectSecFiletr(True)
     End Sub
