@@ -38,17 +38,17 @@ Partial Public Class FrmMain
         ' running past the end of either line. With 3 and 3 points this gives 4 triangles.
         While (True)
             Try
-                Dim trg1 As piket = piks1(i)
-                trg1.Add(piks2(j))
-                trg1.Add(piks2(j + 1))
+                Dim trg1 As piket = piks1(i).Copy(True)
+                trg1.Add(piks2(j).Copy(True))
+                trg1.Add(piks2(j + 1).Copy(True))
                 ObjAcfNet.acadnet_add_Treangle(trg1, True)
             Catch ex As Exception
                 Exit While
             End Try
             Try
-                Dim trg2 As piket = piks2(j + 1)
-                trg2.Add(piks1(i))
-                trg2.Add(piks1(i + 1))
+                Dim trg2 As piket = piks2(j + 1).Copy(True)
+                trg2.Add(piks1(i).Copy(True))
+                trg2.Add(piks1(i + 1).Copy(True))
                 ObjAcfNet.acadnet_add_Treangle(trg2, True)
             Catch ex As Exception
                 Exit While
@@ -136,7 +136,7 @@ Partial Public Class FrmMain
                 ObjAcfNet.acadnet_add_Treangle(trg1, True)
             Next
         Else
-            For x = i + 1 To piks1.Count - 2
+            For x = i To piks1.Count - 2
                 Dim trg1 As piket = piks2(piks2.Count - 1).Copy(True)
                 trg1.Add(piks1(x))
                 trg1.Add(piks1(x + 1))
