@@ -56,6 +56,7 @@ Partial Public Class FrmMain
         ActiveTrassa.PPU_troynik_OTV_CALC_AND_FIND()
 
         TmrCalcProfil.Enabled = False
+        L_Spec.Visible = False
         LSelectObj.Text = ""
     End Sub
 
@@ -246,11 +247,14 @@ Partial Public Class FrmMain
             If (RETURN_CODE = False) Then Exit Do
             ObjAcCmd.COMM_CREATE_POINT_MARKER(S)
             FORM_PIKET.CurrentPik = S
-            FORM_PIKET.ShowDialog()
-
-            ObjAcCmd.COMM_DELETE_POINT_MARKER()
+            Try
+                FORM_PIKET.ShowDialog()
+            Finally
+                ObjAcCmd.COMM_DELETE_POINT_MARKER()
+            End Try
 
         Loop
+        FORM_PIKET.Dispose()
 
 
         Me.Show()
@@ -414,7 +418,7 @@ Partial Public Class FrmMain
                 MessageBox.Show("Не могу опубликовать данные. Заказ не выбран", "ПС Профиль", System.Windows.Forms.MessageBoxButtons.OK)
             End If
         Catch ex As Exception
-
+            MessageBox.Show("Не могу опубликовать данные. " & ex.Message, "ПС Профиль", System.Windows.Forms.MessageBoxButtons.OK)
         End Try
 
     End Sub
