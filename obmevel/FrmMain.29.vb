@@ -239,8 +239,8 @@ Partial Public Class FrmMain
         Try
             DwgBrowser.Clear()
 
-            ' If ListFiles returned Nothing, this throws after Clear. The list stays empty and the
-            ' tab caption keeps its old text.
+            ' If ListFiles returned Nothing (a missing folder), this throws after Clear. The list
+            ' stays empty and the tab caption shows its count.
             For i = 0 To FileEnum.Count - 1
                 str = FileEnum(i)
                 ' Mid is 1-based, so this takes the last four characters. For "a.dwg" (length 5)
@@ -255,7 +255,7 @@ Partial Public Class FrmMain
 
             tabDwgs.Text = "Профили в файлах AutoCAD [" & DwgBrowser.Items.Count & "]"
         Catch ex As Exception
-
+            tabDwgs.Text = "Профили в файлах AutoCAD [" & DwgBrowser.Items.Count & "]"
         End Try
     End Sub
 
@@ -340,6 +340,7 @@ Partial Public Class FrmMain
 
         '' Разрешение на вывод как одной полилинии
         Dim outAsLines As Boolean = FrmP.flag_AsLine
+        FrmP.Dispose()
 
         If CanPrint Then
             Profil_Multy_Out = True
