@@ -65,7 +65,7 @@ Partial Public Class FrmMain
                 RedZEM = d.RedUserSelect
 
 
-                If n = 3 Then
+                If n = 3 AndAlso d.ResetInput = False Then
                     ObjAcCmd.COMM_ADD_TREANG_AUTO(p(0), p(1), p(2), RedZEM)
                     TRG = ttr.CreateTreang(p(0), p(1), p(2))
                 End If
@@ -217,7 +217,7 @@ Partial Public Class FrmMain
                 Me.Hide()
                 ObjAcCmd.COMM_PLAN_INSERT_FUTLAR(ActiveTrassa, False)
                 Me.Show()
-                Me.TIMER_SET(False)
+                Me.TIMER_SET(True)
             End If
         End If
     End Sub
@@ -254,7 +254,7 @@ Partial Public Class FrmMain
             End If
         End If
         A = DiaOpen.ShowDialog(Me)
-        LastFolder = DiaOpen.InitialDirectory
+        LastFolder = If(A = System.Windows.Forms.DialogResult.OK, IO.Path.GetDirectoryName(DiaOpen.FileName), DiaOpen.InitialDirectory)
         If (A = System.Windows.Forms.DialogResult.OK) Then
             ' Each file is handled on its own; a failed copy still lets the project axis reload
             ' run.
