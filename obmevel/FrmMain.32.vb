@@ -135,7 +135,7 @@ Partial Public Class FrmMain
         If psm_Vars.ActiveTrassa Is Nothing = True Then Exit Sub
         Dim res As MsgBoxResult = psm_Msg_Box("Удалить пр. сеть """ + psm_Vars.ActiveTrassa.SolutionName + """?" + vbCrLf + _
                                               "Если на сервере есть файл проектного решения, то и он будет удален!", _
-                                              MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.Question, "ПС Профиль")
+                                              MsgBoxStyle.YesNo + MsgBoxStyle.Critical, "ПС Профиль")
         ' Only an explicit No cancels, because the box offers Yes and No only.
         If res = MsgBoxResult.No Then Exit Sub
 
@@ -333,6 +333,7 @@ Partial Public Class FrmMain
                     ' The horizontal shift is the height change divided by the previous
                     ' segment's slope. For example, dy 0.1 on a slope of 0.02 gives dx 5.
                     dx = dy_Zadanie / PrevTrb.func_Uklon
+                    If Double.IsNaN(dx) Or Double.IsInfinity(dx) Then Throw New ArithmeticException()
                 Catch ex As Exception
                     psm_Msg_Box("Не могу выполнить операцию для такого значения уклона", MsgBoxStyle.OkOnly, "ПС Профиль")
                     GoTo MoveEnd
@@ -372,6 +373,7 @@ Partial Public Class FrmMain
                     ' The right-hand shift uses the next segment's slope. A negative dx2
                     ' shortens this segment and a positive dx2 shortens the next one.
                     dx2 = dy_Zadanie / nextTrb.func_Uklon
+                    If Double.IsNaN(dx2) Or Double.IsInfinity(dx2) Then Throw New ArithmeticException()
                 Catch ex As Exception
                     psm_Msg_Box("Не могу выполнить операцию для такого значения уклона", MsgBoxStyle.OkOnly, "ПС Профиль")
                     GoTo MoveEnd
@@ -382,7 +384,7 @@ Partial Public Class FrmMain
 
                 If dx2 < 0 Then
                     Dim tx As Double
-                    tx = (.AXE.base.x - .AXE.x) - Math.Abs(dx2)
+                    tx = (.AXE.base.x - .AXE.x) - Math.Abs(dx2) - Math.Max(dx, 0)
                     If tx < 0.01 Then
                         psm_Msg_Box("Не могу переместить точку справа на " & dxText & " м.", MsgBoxStyle.OkOnly, "ПС Профиль")
                         GoTo MoveEnd
