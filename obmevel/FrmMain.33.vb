@@ -16,8 +16,8 @@ Partial Public Class FrmMain
 #Region "*ПЕРЕМЕЩЕНИЕ точки оси сети"
 
     ''' <summary>
-    ''' Both neighbours (indexTrb - 1 and indexTrb + 1) are read before anything else, so the moved
-    ''' point needs a segment on each side. Right = False moves the start vertex of segment
+    ''' The neighbours (indexTrb - 1 and indexTrb + 1) that exist are read before anything else.
+    ''' Right = False moves the start vertex of segment
     ''' indexTrb; Right = True moves its end vertex.
     ''' </summary>
     Private Sub MOVE_PLAN_PNT(ByVal trs As Trassa, ByVal indexTrb As Integer, _
@@ -29,10 +29,10 @@ Partial Public Class FrmMain
         Dim Ltmp As Double = 0
         Dim i As Integer = 0
         Dim Trub_Cur As psm_knl.psm_kernel.Communic = trs.Trubs(indexTrb)
-        ' Slopes of the moved segment and both neighbours are kept before the vertex changes.
+        ' Slopes of the moved segment and each existing neighbour are kept before the vertex changes.
         psm_Vars.Buf_Communic_old_Uklon_master = trs.Trubs(indexTrb).func_Uklon
-        psm_Vars.Buf_Communic_old_Uklon_LF = trs.Trubs(indexTrb - 1).func_Uklon
-        psm_Vars.Buf_Communic_old_Uklon_RT = trs.Trubs(indexTrb + 1).func_Uklon
+        If indexTrb > 0 Then psm_Vars.Buf_Communic_old_Uklon_LF = trs.Trubs(indexTrb - 1).func_Uklon
+        If indexTrb + 1 < trs.Trubs.Count Then psm_Vars.Buf_Communic_old_Uklon_RT = trs.Trubs(indexTrb + 1).func_Uklon
         '
         If Right = False Then
             psm_Vars.Buf_Communic1 = trs.Trubs(indexTrb - 1).XmlToString
@@ -248,8 +248,9 @@ ResetMoveFlags:
             ' automatic placement, and "По всей сети" covers the whole network.
             Dim flmany As Boolean = Not op_for_many.opMode = "Вручную, от заданной точки"
             '
-            If Not trs.IsNapor() Then Call psm_Msg_Box("Тип сети не соотв. типу для возможности расстановки опор.", , "ПС Профиль")
-            If flmany Then
+            If Not trs.IsNapor() Then
+                Call psm_Msg_Box("Тип сети не соотв. типу для возможности расстановки опор.", , "ПС Профиль")
+            ElseIf flmany Then
                 Call psm_acad_Global.ObjAcCmd.COMM_ADD_OPORA_AUTO_ALL(trs, FrmPS.PropObj.SelectedObject, (op_for_many.opMode = "По всей сети"))
             Else
                 Dim BoolRepeat As Boolean = False
@@ -263,6 +264,7 @@ ResetMoveFlags:
         Try
             BufLastPov = CType(FrmPS.PropObj.SelectedObject, ObjPoverh)
             FrmPS.Visible = False
+            FrmPS.Dispose()
             FrmPS = Nothing
         Catch Exp As Exception
         End Try
@@ -451,6 +453,7 @@ ResetMoveFlags:
         Call Me.Hide()
         Dim del = New FrmWizData()
         del.ShowDialog()
+        del.Dispose()
         Call Me.Show()
         '
     End Sub
