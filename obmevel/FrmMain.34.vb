@@ -21,6 +21,7 @@ Partial Public Class FrmMain
             Dim trss = psm_Vars.PrTrasses
             For trscount = 0 To trss.Count - 1
                 Dim trs = trss(trscount)
+                Try
                 ' Arch_Settings is read as "flag-interval". "1-5" saves this route on ticks 5, 10,
                 ' 15 and so on. A first field other than 1 turns autosave off for the route.
                 Dim par As String() = trs.Arch_Settings.Split("-")
@@ -28,8 +29,7 @@ Partial Public Class FrmMain
                 If isAutoSave = 1 Then
                     Dim TIC_MINUTS As Integer = par(1)
                     ' An interval of 0, a missing second field or a non-numeric field throws here.
-                    ' The Catch below then ends this tick for every remaining route, not only this
-                    ' one.
+                    ' The Catch below then skips only this route; the remaining routes still save.
                     If psm_Vars.AutoSaveTicMinute Mod TIC_MINUTS = 0 Then
                         'AUTOSAVE
                         trs.Arch_Save()
@@ -41,6 +41,9 @@ Partial Public Class FrmMain
                         End If
                     End If
                 End If
+                Catch ex As Exception
+
+                End Try
             Next
 
             trss = Nothing
@@ -154,7 +157,7 @@ Partial Public Class FrmMain
             '------------------анализ смещения -------------------------------
             Dim Zal As Double = txtZal.Text
             ' Text that is not a number fails the conversion above, and the outer Catch ends the
-            ' command without a message.
+            ' command with a message.
             If Zal = 0 Then
                 psm_Msg_Box("Значение вертикального смещения трубы = 0!", MsgBoxStyle.OkOnly, "ПС Профиль")
                 Exit Sub
@@ -188,7 +191,7 @@ Partial Public Class FrmMain
                 psm_Msg_Box("Не могу выполнить операцию для такого значения уклона", MsgBoxStyle.OkOnly, "ПС Профиль")
             End Try
         Catch ex As Exception
-
+            psm_Msg_Box("Ошибка" + vbCrLf + ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
         End Try
 
     End Sub
@@ -235,7 +238,7 @@ Partial Public Class FrmMain
                 psm_Msg_Box("Не могу выполнить операцию для такого значения уклона", MsgBoxStyle.OkOnly, "ПС Профиль")
             End Try
         Catch ex As Exception
-
+            psm_Msg_Box("Ошибка" + vbCrLf + ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
         End Try
 
     End Sub
@@ -249,8 +252,14 @@ Partial Public Class FrmMain
 
         '------------------анализ смещения -------------------------------
         psm_Vars.Buf_Communic_As_move_LR = True
-        ' This handler has no Try, so non-numeric text here raises out of the click handler.
-        Dim Zal As Double = txtZal.Text
+        ' Non-numeric text here shows a message and ends the command.
+        Dim Zal As Double
+        Try
+            Zal = txtZal.Text
+        Catch ex As Exception
+            psm_Msg_Box("Ошибка" + vbCrLf + ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
+            Exit Sub
+        End Try
         If Zal = 0 Then
             psm_Msg_Box("Значение вертикального смещения трубы = 0!", MsgBoxStyle.OkOnly, "ПС Профиль")
             Exit Sub
@@ -306,7 +315,7 @@ Partial Public Class FrmMain
         Hide()
         ObjAcCmd.COMM_PPU_SET_TROINIK_OTV()
         Show()
-        TIMER_SET(False)
+        TIMER_SET(True)
     End Sub
 
     ''' <summary>
