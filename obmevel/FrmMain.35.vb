@@ -84,7 +84,7 @@ Partial Public Class FrmMain
                             ' Only pipes marked as branches (OTVOD) are matched against the end
                             ' points of the other routes.
                             If AxeSeg.PntEqual2D(arr_P_Dia(I), 2, 0) Then
-                                Dim currMater As String = AxeTrMater
+                                Dim currMater As String = arr_p_Mater(I).Mater
                                 If AxeTrMater.Trim = currMater.Trim Then
                                     Dim db As SpecifData
                                     ' The tee name combines the main pipe diameter with the
