@@ -23,7 +23,7 @@ Partial Public Class FrmMain
         ''' </summary>
         Public ReadOnly Property IsSet() As Boolean
             Get
-                Return Not (Me.ObjectName = "nil") And Not (Me.ObjectName = "nil")
+                Return Not (Me.ObjectName = "nil") And Not (Me.ParamName = "nil")
             End Get
         End Property
 
@@ -308,7 +308,7 @@ Partial Public Class FrmMain
             ObjAcCmdPanel.PSM_MONITOR_FILL_DATA(frm.ListBox1)
             frm.Show()
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "ПС Профиль")
         End Try
     End Sub
 
