@@ -106,7 +106,7 @@ Partial Public Class FrmMain
             Dim TopVal As Double = IIf(sec.Log_KanOp, hVerh + .Fverh(False) / 1000, 2 * VerhDiam + .Fverh(False) / 1000)
             If .GKanal.kHPER.h0 > 0 Then
                 Dim dV As Double = IIf(.GKanal.kHPER.h0 > 0, (.GKanal.kHPER.h1 - .GKanal.kHPER.h0) / 1000, 0)
-                Dim p1 As piket = New piket(Klen / 2 - .GKanal.kHPER.w0 / 2000, TopVal + dV)
+                Dim p1 As piket = New piket(Klen / 2 - .GKanal.kHPER.w0 / 2000, TopVal)
                 p1.Add(New piket(Klen / 2 + .GKanal.kHPER.w0 / 2000, TopVal + dV))
 
                 Dim p11 As piket = New piket(Klen / 2 - .GKanal.kHPER.w1 / 2000, TopVal + dV)
