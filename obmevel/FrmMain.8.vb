@@ -12,6 +12,7 @@ Partial Public Class FrmMain
     Private Sub InitMenuElementsColodec(ByVal TypeComm As String)
         ' Clearing the field forces a fresh menu on every call, so the gas-only entry and the K7
         ' check state always follow the current trench and element.
+        If ColodecMenu IsNot Nothing Then ColodecMenu.Dispose()
         ColodecMenu = Nothing
         Dim Colodec = Get_ActiveColodec()
         ' Execution continues after the message and the menu is still built. The only later use of
@@ -176,7 +177,7 @@ Partial Public Class FrmMain
 
             Arr_Hcol_10 = {"10"}
             ArrType_10 = {14}
-            ArrParam_10 = {"99;100"}
+            ArrParam_10 = {"120;100"}
             mnu_Fill_items(mnu_4K_Kolc_12, Arr_Hcol_10, ArrType_10, mnu_colodec_kolich, ArrParam_10, True)
 
             Arr_Hcol_10 = {"10", "9", "6", "5", "3"}
