@@ -357,15 +357,15 @@ Partial Public Class FrmMain
     ''' Reading and writing the extended style go together. Read it with GWL_EXSTYLE, OR in
     ''' WS_EX_LAYERED and write the result back, so the other extended bits stay as they were.
     ''' </summary>
-    Private Declare Function GetWindowLong Lib "user32" Alias "GetWindowLongA" (ByVal hWnd As Long, ByVal nIndex As Long) As Long
-    Private Declare Function SetWindowLong Lib "user32" Alias "SetWindowLongA" (ByVal hWnd As Long, ByVal nIndex As Long, ByVal dwNewLong As Long) As Long
+    Private Declare Function GetWindowLong Lib "user32" Alias "GetWindowLongA" (ByVal hWnd As IntPtr, ByVal nIndex As Integer) As Integer
+    Private Declare Function SetWindowLong Lib "user32" Alias "SetWindowLongA" (ByVal hWnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
     ''' <summary>
     ''' Alpha and color-key settings only take effect once WS_EX_LAYERED is in the window's extended
     ''' style, so the GetWindowLong and SetWindowLong step on GWL_EXSTYLE has to come first. bAlpha
     ''' runs from 0, fully transparent, to 255, opaque, so 128 gives about half. crKey is a COLORREF
     ''' laid out as &amp;H00BBGGRR, so pure red is &amp;HFF, not &amp;HFF0000.
     ''' </summary>
-    Private Declare Function SetLayeredWindowAttributes Lib "user32" (ByVal hWnd As Long, ByVal crKey As Long, ByVal bAlpha As Byte, ByVal dwFlags As Long) As Long
+    Private Declare Function SetLayeredWindowAttributes Lib "user32" (ByVal hWnd As IntPtr, ByVal crKey As Integer, ByVal bAlpha As Byte, ByVal dwFlags As Integer) As Integer
     ''' <summary>
     ''' Returns the handle of the active window attached to the calling thread's message queue, or
     ''' zero when that thread has no active window.
