@@ -138,7 +138,7 @@ Partial Public Class FrmMain
                 If CurPK.y >= ActiveTrassa._UGor Then
                     gr.DrawLine(Color_Marker, New Point(60 + maxXWidth.Width + 4, PntCoord.Y), New Point(WH.X, PntCoord.Y))
 
-                    If tbInPnt.Checked = False Or TbInPnt_withoutColod.Checked = False Then
+                    If tbInPnt.Checked = False And TbInPnt_withoutColod.Checked = False Then
                         gr.DrawLine(Color_Marker, New Point(60, PntCoord.Y), New Point(63, PntCoord.Y))
                     End If
 
@@ -258,6 +258,7 @@ Partial Public Class FrmMain
             Dim Font_MarkedMedium As New Font(BF.Font, FontStyle.Bold)
             Dim Font_MarkedSmall As New Font(FN_MARK.Font, FontStyle.Bold)
 
+            Try
             With ActiveTrassa.Trubs
                 For i As Integer = 0 To .Count - 1
 
@@ -359,9 +360,9 @@ Partial Public Class FrmMain
                                 ' верхняя точка
 
                                 Me._DrawLine(ProjectMarkX,
-                                                         ReduceMarkPoint_Down.H1.H,
+                                                         ReduceMarkPoint_Down.H1.H * ext,
                                                          ProjectMarkX + 0.2,
-                                                         (ReduceMarkPoint_Down.H1.H + 0.2),
+                                                         (ReduceMarkPoint_Down.H1.H * ext + 0.2),
                                                          0, gr, Nothing, False, False, Nothing)
 
                                 Try
@@ -391,9 +392,9 @@ Partial Public Class FrmMain
                             If Not (ReduceMarkPoint_Up Is Nothing) Then
 
                                 Me._DrawLine(ProjectMarkX,
-                                                         ReduceMarkPoint_Up.H1.H,
+                                                         ReduceMarkPoint_Up.H1.H * ext,
                                                          ProjectMarkX + 0.2,
-                                                         (ReduceMarkPoint_Up.H1.H - 0.2),
+                                                         (ReduceMarkPoint_Up.H1.H * ext - 0.2),
                                                          0, gr, Nothing, False, False, Nothing)
 
                                 Try
@@ -423,7 +424,7 @@ Partial Public Class FrmMain
 
                             ' отметка проектного дна для набивок и засыпок с подсыпкой
 
-                            If ActiveTrassa.Trubs(i).Podsypka > 0 Then
+                            If ActiveTrassa.Trubs(i).Podsypka > 0 AndAlso ReduceMarkPoint_Up IsNot Nothing Then
                                 ' Divided by 1000, e.g. 100 gives 0.1.
                                 Dim podsypkaSM = ActiveTrassa.Trubs(i).Podsypka / 1000
 
@@ -443,14 +444,13 @@ Partial Public Class FrmMain
                                 End If
 
 
-                                Me._DrawLine(ProjectMarkX, (dvHDno.H), ProjectMarkX + 0.2, (dvHDno.H - 0.2), 0, gr, Nothing, False, False, Nothing)
+                                Me._DrawLine(ProjectMarkX, (dvHDno.H * ext), ProjectMarkX + 0.2, (dvHDno.H * ext - 0.2), 0, gr, Nothing, False, False, Nothing)
 
 
                                 Try
                                     Der = "(" & StdVal_ToString(
                                                CurrShowFasad.H1.H -
-                                                (ReduceMarkPoint_Up.H1.H) +
-                                                podsypkaSM, "#0.00") & ")"
+                                                (dvHDno.H), "#0.00") & ")"
                                 Catch ex As Exception
                                     Der = ""
                                 End Try
@@ -477,10 +477,10 @@ Partial Public Class FrmMain
                     End If
                 Next
             End With
-
-
+            Finally
             Font_MarkedSmall.Dispose()
             Font_MarkedMedium.Dispose()
+            End Try
 
             BarImage = My.Resources.BarImage
 
@@ -497,6 +497,8 @@ Partial Public Class FrmMain
 
 
             Next
+
+            BarImage.Dispose()
 
         Catch ex As Exception
         End Try
