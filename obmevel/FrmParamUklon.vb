@@ -40,6 +40,7 @@ Public Class FrmParamUklon
   Private Sub LP_SelectedIndexChanged(sender As Object, e As EventArgs) Handles LP.SelectedIndexChanged
     Dim SelVal As String = DirectCast(sender, ListBox).SelectedItem
     Dim item = GET_ITEM_LP(SelVal)
+    If item Is Nothing Then Return
     selectlem.Text = "Выбран элемент: " + item.name
     ' FlLoad stops LV_TextChanged from parsing the text back into the rule while it is being
     ' filled.
@@ -185,14 +186,20 @@ Public Class FrmParamUklon
       retVal = (Math.Abs(inputDbl))
     End If
 
-    ' Only the box just edited decides whether Save is enabled.
-    bOK.Enabled = res
-    If bOK.Enabled Then
+    ' Save is enabled only when all four boxes hold valid numbers.
+    bOK.Enabled = res AndAlso IsValidInput(Tp1) AndAlso IsValidInput(Tp2) AndAlso IsValidInput(Tp3) AndAlso IsValidInput(Tp4)
+    If res Then
       txt.BackColor = SystemColors.Window
     Else
       txt.BackColor = colorRed
     End If
   End Sub
+
+  Private Function IsValidInput(txt As TextBox) As Boolean
+    Dim sept As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+    Dim d As Double
+    Return Double.TryParse(txt.Text.Replace(".", sept).Replace(",", sept), d)
+  End Function
 
 #End Region
 End Class
