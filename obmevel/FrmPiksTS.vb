@@ -12,10 +12,9 @@ Public Class FrmPiksTS
         psmSettings.SL_Ellipce = Fld(2)
         psmSettings.SL_Arc = Fld(3)
         psmSettings.SL_Poly = Fld(4)
-        psmSettings.NO_COLNLOR_SLOY = _NotLoad
+        If _NotLoad IsNot Nothing Then psmSettings.NO_COLNLOR_SLOY = _NotLoad
 
         psmSettings.Save()
-        If _NotLoad IsNot Nothing Then psmSettings.NO_COLNLOR_SLOY = _NotLoad
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub
