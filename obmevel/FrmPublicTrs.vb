@@ -202,13 +202,15 @@ Public Class FrmPublicTrs
 
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
 
+        ActiveTrassa.ZakName = LOCAL_ZAK
+
         'Проверяем заполение критических полей
         SetOK()
 
         Dim DName As String = __WorkDoc.Name
 
         'Имя файла публикации 
-        ActiveTrassa.SetPublicFile(LOCAL_ZAK, DName)
+        PUB_FILE_NAME = ActiveTrassa.SetPublicFile(LOCAL_ZAK, DName)
 
         ' Turns the timer off so each burst of edits gives one refresh. Handlers only re-enable
         ' the 30 ms timer, so several changes within that time are validated once.
@@ -222,10 +224,6 @@ Public Class FrmPublicTrs
             "Тип пр. сети: " + ActiveTrassa.TypeComm + finalOK(ActiveTrassa.TypeComm, "(не установлен)") + Chr(13) + Chr(10) + _
             "  Обновление: " + ActiveTrassa.AutoUpdate + DEF_OK + Chr(13) + Chr(10) + _
             "  Размещение: " + PUB_FILE_NAME + DEF_OK
-
-        ' Assigned after the summary, so SetOK at the start of a tick sees the order name stored
-        ' by the previous tick.
-        ActiveTrassa.ZakName = LOCAL_ZAK
 
     End Sub
 
