@@ -28,7 +28,7 @@ Public Class FrmServFolders
         TxtUserProj.Enabled = Bool
         txtUserStat.Enabled = Bool
         CheckPath.Enabled = Bool
-        OK_Button.Enabled = Bool
+        OK_Button.Enabled = Bool And txtSrvProj.Text <> ""
         AddSrvString.Enabled = Bool
     End Sub
 
@@ -38,6 +38,13 @@ Public Class FrmServFolders
     ''' </summary>
     Private Sub txtSrvProj_TextChanged(sender As Object, e As EventArgs) Handles txtSrvStat.TextChanged, txtSrvBase.TextChanged, txtSrvUsers.TextChanged, TxtUserProj.TextChanged, txtUserStat.TextChanged
         OK_Button.Enabled = OKPost() And (TextBox1.Text = Passw)
+    End Sub
+
+    ''' <summary>
+    ''' An empty root is never saved: the folders derived from it would become "\STAT" and so on.
+    ''' </summary>
+    Private Sub txtSrvRoot_TextChanged(sender As Object, e As EventArgs) Handles txtSrvProj.TextChanged
+        OK_Button.Enabled = (TextBox1.Text = Passw) And txtSrvProj.Text <> ""
     End Sub
 
     Private Sub CheckPath_CheckedChanged(sender As Object, e As EventArgs) Handles CheckPath.CheckedChanged
