@@ -9,7 +9,7 @@ Public Class FrmTestQuery
     Dim Qu1 As Boolean = True
     Dim Qu2 As Boolean = False
     ''' <summary>
-    ''' Holds the text that Button1 sends; it is set by the last text edit or radio switch.
+    ''' Holds the text that Button1 sends; it is set from the selected query on a text edit or radio switch.
     ''' </summary>
     Dim txt As String = ""
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
@@ -30,29 +30,37 @@ Public Class FrmTestQuery
     End Sub
 
     Private Sub txtQ1_TextChanged(sender As Object, e As EventArgs) Handles txtQ1.TextChanged
-        txt = CType(sender, TextBox).Text
-        Button1.Enabled = Qu1 And txt <> ""
+        If Qu1 Then
+            txt = CType(sender, TextBox).Text
+            Button1.Enabled = txt <> ""
+        End If
         ' Kept in psm_Vars so the Load handler can restore both queries the next time the form
         ' opens.
-        psm_Global.psm_Vars.TestQ1 = txt
+        psm_Global.psm_Vars.TestQ1 = CType(sender, TextBox).Text
     End Sub
 
     Private Sub txtQ2_TextChanged(sender As Object, e As EventArgs) Handles txtQ2.TextChanged
-        txt = CType(sender, TextBox).Text
-        Button1.Enabled = Qu2 And txt <> ""
-        psm_Global.psm_Vars.TestQ2 = txt
+        If Qu2 Then
+            txt = CType(sender, TextBox).Text
+            Button1.Enabled = txt <> ""
+        End If
+        psm_Global.psm_Vars.TestQ2 = CType(sender, TextBox).Text
     End Sub
 
     Private Sub Q1_CheckedChanged(sender As Object, e As EventArgs) Handles Q1.CheckedChanged
-        Qu1 = True
-        txt = txtQ1.Text
-        Button1.Enabled = txt <> ""
+        Qu1 = Q1.Checked
+        If Qu1 Then
+            txt = txtQ1.Text
+            Button1.Enabled = txt <> ""
+        End If
     End Sub
 
     Private Sub Q2_CheckedChanged(sender As Object, e As EventArgs) Handles Q2.CheckedChanged
-        Qu2 = True
-        txt = txtQ2.Text
-        Button1.Enabled = txt <> ""
+        Qu2 = Q2.Checked
+        If Qu2 Then
+            txt = txtQ2.Text
+            Button1.Enabled = txt <> ""
+        End If
     End Sub
 
     Private Sub FrmTestQuery_Load(sender As Object, e As EventArgs) Handles MyBase.Load
