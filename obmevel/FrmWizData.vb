@@ -178,7 +178,7 @@ Public Class FrmWizData
                 Dim Row As String = alLists(I)(J)
                 ' Entries that are empty once "@" is removed are never added.
                 If Not Str_FindSubStr(dest_Vals(I), Row, True, 3) AndAlso Not Row.Replace("@", "").Trim = "" Then
-                    dest_Vals(I) &= ";" & Row
+                    dest_Vals(I) &= If(dest_Vals(I) = "", "", ";") & Row
                 End If
             Next
         Next
