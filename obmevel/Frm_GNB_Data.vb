@@ -64,7 +64,7 @@ Public Class Frm_GNB_Data
     Private Sub Fill_Procol_data(ByVal p As psm_knl.psm_Kernel.GNB_Data)
         Me.GridGNB.Rows.Clear()
         For i As Integer = 0 To p.Data.Count - 1
-            Me.GridGNB.Rows.Add((i + 1).ToString, p.Data(i).ToString)
+            Me.GridGNB.Rows.Add((i + 1).ToString, p.Data(i).ToString, p.DataZem(i).ToString)
         Next
     End Sub
 
@@ -94,10 +94,11 @@ Public Class Frm_GNB_Data
 
             Dim a() As String = S.Split(ControlChars.CrLf)
             Dim pp As String
-            ' The last piece after splitting is never read. Clipboard text copied from a table
-            ' ends with a line break, so that piece is the empty remainder.
-            For i As Integer = 0 To a.Length - 2
+            ' The last piece after splitting is read only when it holds text. Clipboard text copied
+            ' from a table ends with a line break, so that piece is then the empty remainder.
+            For i As Integer = 0 To a.Length - 1
                 pp = a(i).Trim.Replace(",", ".")
+                If i = a.Length - 1 AndAlso pp = "" Then Exit For
 
                 If IsNumeric(pp) Then
                     data1.Add(pp)
@@ -138,6 +139,7 @@ Public Class Frm_GNB_Data
 
             GetFromDataTable()
         Catch ex As Exception
+            MsgBox(ex.Message, , "ПС Профиль")
 
 
         End Try
@@ -208,6 +210,10 @@ Public Class Frm_GNB_Data
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         ' The list is assigned before recalculation so that the profile is computed from these
         ' logs.
+        If psm_knl.psm_Global.psm_Vars.ActiveTrassa Is Nothing Then
+            Me.Close()
+            Exit Sub
+        End If
         psm_knl.psm_Global.psm_Vars.ActiveTrassa.gnb_Datas = gdata
         psm_knl.psm_Global.psm_Vars.ActiveTrassa.GNB_CALC_FROM_PROTOCOL()
         Me.Close()
