@@ -161,7 +161,7 @@ Public Class Frm_POS_Piktes
         Try
             ObjAcCmd_Panel_POS.COMM_POS_IMPORT()
         Catch ex As Exception
-
+            psm_Msg_Box("Ошибка:" & ex.Message)
         End Try
 
     End Sub
