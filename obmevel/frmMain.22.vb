@@ -378,6 +378,7 @@ Partial Public Class FrmMain
         Dim FL_RSV As Boolean = CType(sender, ToolStripMenuItem).Tag = "RSV"
         ' The parent catalogue item's text is stored as the material. For casings the "{фут}"
         ' marker is stripped.
+        If CType(sender, ToolStripMenuItem).OwnerItem Is Nothing Then Exit Sub
         Dim str_matrial As String = CType(sender, ToolStripMenuItem).OwnerItem.Text
 
         ' Text without a separator returns Nothing and nothing is changed. Example: "160X9" gives
@@ -388,6 +389,7 @@ Partial Public Class FrmMain
         Dim d As Integer = prms(0).Trim()
         Dim sw As String = "0" : If prms.Length > 1 Then sw = prms(1)
         If Not IsNumeric(d) Then Exit Sub
+        If FL_FUT And psm_Vars.trbEdit.prFut Is Nothing Then Exit Sub
         If (Not psm_Vars.trbEdit.prFut Is Nothing And FL_FUT) Then
             psm_Vars.trbEdit.prFut.DF = str_diametr
             psm_Vars.trbEdit.prFut.futMater = str_matrial.Replace("{фут}", "")
