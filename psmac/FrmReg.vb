@@ -47,6 +47,9 @@ Public Class FrmReg
       RegCursKey.SetValue("LOADER", path, RegistryValueKind.String)
       ' Тип сборки. 0-неуправляемая(Native sys modules). 1-управляемая
       RegCursKey.SetValue("MANAGED", 1, RegistryValueKind.DWord)
+      RegCursKey.Close()
+      ApplicationSKey.Close()
+      RegionalKey.Close()
     End Sub
 
     Private Sub FrmReg_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
