@@ -182,8 +182,8 @@ Partial Public Class psm_out
         ' The dimension line is offset by th from p1: along x for vertical dimensions, along y
         ' otherwise.
         Dim p3 As psm_Kernel.piket = IIf(vert,
-                                        New psm_Kernel.piket(p1.x + th, Abs(p2.y - p1.y) / 2),
-                                        New psm_Kernel.piket((p2.x - p1.x) / 2, p1.y + th))
+                                        New psm_Kernel.piket(p1.x + th, (p1.y + p2.y) / 2),
+                                        New psm_Kernel.piket((p1.x + p2.x) / 2, p1.y + th))
         ' Nothing is returned when the two points are within 0.01 of each other along the measured
         ' direction.
         If vert Then If Abs(p1.y - p2.y) < 0.01 Then Return Nothing
