@@ -44,8 +44,6 @@ Partial Public Class Commander
     ' Min plus half the span equals the midpoint of p1 and p2.
     Dim pCent As New piket(Min(p1.x, p2.x) + length_ / 2, Min(p1.y, p2.y) + width_ / 2)
 
-    p2.Add(New piket(p2.x + 100, p2.y))
-
     Dim len = Atan2(p2.y - p1.y, p2.x - p1.x)
     Dim varRotation = len * 180 / PI
 
