@@ -33,9 +33,9 @@ Partial Public Class Commander
 
                     For Each acSSObj1 As HostMgd.EditorInput.SelectedObject In user_choice_id_objects
 
-                        ' Each pair is processed in both orders, A with B and B with A. Every
-                        ' crossing therefore gets an ellipse per order and is counted twice in k.
-                        If acSSObj.ObjectId <> acSSObj1.ObjectId Then
+                        ' Each pair is processed once, in the order of ascending handles, so every
+                        ' crossing gets one ellipse and is counted once in k.
+                        If acSSObj.ObjectId.Handle.Value < acSSObj1.ObjectId.Handle.Value Then
 
 
                             Dim acObj1 As Teigha.DatabaseServices.Polyline
@@ -256,11 +256,12 @@ Partial Public Class Commander
                 For Each trub As Communic In trb.Trubs
                     Dim IdColLeft As String = ""
                     Dim IdColRight As String = ""
+                    Dim IdOld As String = trub.IDObjPlan_elemColodec
                     ' The previous left manhole is deleted before the new one is inserted, and its
                     ' handle replaces the stored ID.
                     If trub.LColVis Then
                         ' удаляем блок колодца левого
-                        acad_function_net.acadnet_Primitive_Delete(trub.IDObjPlan_elemColodec)
+                        acad_function_net.acadnet_Primitive_Delete(Split(IdOld, ":")(0))
                         'вставляем блок основаный на размерах колодца
 
                         Dim dt As DataColdec = trub.dtColLeft
@@ -271,12 +272,12 @@ Partial Public Class Commander
 
                     End If
                     ' GetNextTrb(1) returning Nothing marks the last pipe of a route. Here the
-                    ' stored ID is expected as "left:right". With no colon, the index (1) throws
+                    ' ID stored before this pass is expected as "left:right". With no colon, the index (1) throws
                     ' after the first delete has already run, and the Try swallows it.
                     If trub.GetNextTrb(1) Is Nothing Then
                         Try
-                            acad_function_net.acadnet_Primitive_Delete(trub.IDObjPlan_elemColodec.Split(":")(0))
-                            acad_function_net.acadnet_Primitive_Delete(trub.IDObjPlan_elemColodec.Split(":")(1))
+                            acad_function_net.acadnet_Primitive_Delete(IdOld.Split(":")(0))
+                            acad_function_net.acadnet_Primitive_Delete(IdOld.Split(":")(1))
                         Catch ex As Exception
 
                         End Try
