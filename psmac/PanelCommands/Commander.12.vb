@@ -179,7 +179,7 @@ Partial Public Class Commander
                     TextDone = True
                     pl2d = temp2d
                 Else
-                    pl2d = CType(ret, Polyline)
+                    pl2d = TryCast(ret, Polyline)
                 End If
 
                 If Not (pl2d Is Nothing) Then
@@ -441,7 +441,7 @@ Partial Public Class Commander
             mOtm = Math.Min(mOtm, Math.Truncate(coll(i).BaseOtm))
         Next
         Dim xmin As Double = pik.x
-        Dim ymin As Double = pik.y + mOtm
+        Dim ymin As Double = pik.y + mOtm * h2
 
         For i As Integer = 0 To coll.Count - 1
             Dim _Otm As Double = Math.Truncate(coll(i).BaseOtm)
@@ -468,7 +468,7 @@ Partial Public Class Commander
             acadnet_add_text(New piket(xmin + _percent * h2 + 4 * h1, ytxt1, Nothing, Nothing, Nothing, Nothing, "", False), Format(coll(i).Area, formod) & " м2", h1 / 2, 0, levelSloy, TextHorizontalMode.TextLeft, TextVerticalMode.TextVerticalMid, 7)
             ' The total line is written once, after the last band, on that band's layer.
             If i = coll.Count - 1 Then
-                acadnet_add_text(New piket(xmin + 40, ymin + 2 * h2, Nothing, Nothing, Nothing, Nothing, "", False), "Итого: площадь участка " & Format(allArea, formod) & " м2", h1 / 2, 0, levelSloy, TextHorizontalMode.TextLeft, TextVerticalMode.TextVerticalMid, 7)
+                acadnet_add_text(New piket(xmin + 40, pik.y + 2 * h2, Nothing, Nothing, Nothing, Nothing, "", False), "Итого: площадь участка " & Format(allArea, formod) & " м2", h1 / 2, 0, levelSloy, TextHorizontalMode.TextLeft, TextVerticalMode.TextVerticalMid, 7)
             End If
 
         Next
