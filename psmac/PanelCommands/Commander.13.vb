@@ -146,10 +146,11 @@ Partial Public Class Commander
                                     VNTP = VODT(1).Split(New Char() {"-"c})
                                     If VNTP IsNot Nothing AndAlso VNTP.Length = 2 Then
                                         countRec += 1
-                                        ' Both parts must convert to Integer. CType raises an
-                                        ' exception otherwise, and nothing here catches it.
-                                        Dim nt_str = CType(VNTP(0).Trim, Integer)
-                                        Dim kp_str = CType(VNTP(1).Trim, Integer)
+                                        ' Both parts must convert to Integer. Labels whose parts
+                                        ' do not are skipped.
+                                        Dim nt_str As Integer
+                                        Dim kp_str As Integer
+                                        If Not Integer.TryParse(VNTP(0).Trim, nt_str) OrElse Not Integer.TryParse(VNTP(1).Trim, kp_str) Then Continue For
                                         ' kp_str_norm holds the number before the hyphen ("12"
                                         ' above). Tables are grouped by it.
                                         Dim kp_str_norm As String = nt_str
@@ -214,9 +215,9 @@ Partial Public Class Commander
                             tabl.IsHeaderSuppressed = False
                             tabl.IsTitleSuppressed = False
                             tabl.NumColumns = 3
-                            ' Row 0 holds the column headers. With N points, rows 1..N-1 take
-                            ' points 0..N-2.
-                            tabl.NumRows = mod_t.recs.Count
+                            ' Row 0 holds the column headers. With N points, rows 1..N take
+                            ' points 0..N-1.
+                            tabl.NumRows = mod_t.recs.Count + 1
 
                             Dim GripPoint As New Point3d(tableX, vstPoint.y, 0)
                             tabl.Position = GripPoint
@@ -231,16 +232,15 @@ Partial Public Class Commander
                             SetTextTabl(tabl, 0, 1, "X")
                             SetTextTabl(tabl, 0, 2, "Y")
                             Dim idTable As String
-                            For j = 1 To mod_t.recs.Count - 1
+                            For j = 1 To mod_t.recs.Count
                                 Dim curPiketTable As piket = mod_t.recs(j - 1)
                                 tabl.Cells(j, 0).TextString = curPiketTable.Name
                                 ' Column X receives the point's y and column Y its x.
                                 tabl.Cells(j, 1).TextString = Format(CType(curPiketTable, psm_point2d).y, "0.000")
                                 tabl.Cells(j, 2).TextString = Format(CType(curPiketTable, psm_point2d).x, "0.000")
                                 If msg = MsgBoxResult.Yes Then
-                                    ' tableX has already been advanced, so control lines start at
-                                    ' the top of the next table's slot, not at this table.
-                                    Dim line_P1 As New piket(tableX, vstPoint.y, Nothing, Nothing, Nothing, Nothing, "", False)
+                                    ' Control lines start at the top left corner of this table.
+                                    Dim line_P1 As New piket(GripPoint.X, GripPoint.Y, Nothing, Nothing, Nothing, Nothing, "", False)
                                     Dim entLine As Entity = Nothing
                                     Dim idLine As String = ""
                                     acad_function_net.acadnet_add_Line(line_P1, curPiketTable, 5, LineWeight.ByLayer, "_PSM_LINE_TABLE", "", entLine, idLine)
