@@ -139,6 +139,11 @@ Partial Public Class Commander
         Dim FILE_ERROR As String = ""
         Dim FILE_TXT As String = "При сборке были ошибки в файлах"
 
+        If Sborka IsNot Nothing Then
+            For Each oldDb As Database In Sborka
+                oldDb.Dispose()
+            Next
+        End If
         Sborka = New List(Of Database)()
 
         For i As Integer = 0 To _Files.Count - 1
@@ -164,11 +169,13 @@ Partial Public Class Commander
                     Dim NewName As String = fName.Replace(DirPath, "")
                     If Not IO.Directory.Exists(NewPath) Then psm_function_system.PSM_CREATE_DIRECTORY(NewPath)
                     db.SaveAs(NewPath + NewName, DwgVersion.AC1032)
+                    db.Dispose()
                 Else
                     Sborka.Add(db)
                 End If
             Catch ex As Exception
                 MsgBox("Ошибка 77 " & ex.Message)
+                db.Dispose()
                 FILE_ERROR = FILE_ERROR + fName & vbCrLf
             End Try
         Next
@@ -342,8 +349,8 @@ Partial Public Class Commander
         If srch_ = "" Or rpl_ = "" Then Return
 
         For Each item_ As String In LayersBase
-            If item_.ToUpper.IndexOf(srch_) <> -1 Then
-                acadnet_Layer_Rename(item_, item_.Replace(srch_, rpl_))
+            If item_.ToUpper.IndexOf(srch_.ToUpper) <> -1 Then
+                acadnet_Layer_Rename(item_, Microsoft.VisualBasic.Strings.Replace(item_, srch_, rpl_, 1, -1, CompareMethod.Text))
             End If
         Next
     End Sub
@@ -360,7 +367,9 @@ Partial Public Class Commander
         Dim Status As Boolean = acadnet_Primitive_GetUserEnt(Hobj, "Укажите элемент втавки блока", "", False, False)
         If Status Then
             Tmp_Ename = acadnet_Primitive_GetByHandle(Hobj, Nothing, False)
-            acadnet_blockRemaneByBlockRef(psm_Cmd.psm_commads._WorkDoc.Database, CType(Tmp_Ename, BlockReference))
+            If TypeOf Tmp_Ename Is BlockReference Then
+                acadnet_blockRemaneByBlockRef(psm_Cmd.psm_commads._WorkDoc.Database, CType(Tmp_Ename, BlockReference))
+            End If
         End If
     End Sub
 
@@ -373,7 +382,7 @@ Partial Public Class Commander
         Dim DistLocal As Integer = psm_Global.psm_Vars.psmSettings.DIST_LOCAL
         If DistLocal <= 0 Then Exit Sub
         ' DIST_LOCAL stays 0 while the command runs, so a nested call returns at the check above.
-        ' It is restored only after the point list is rebuilt.
+        ' It is restored after the point list is rebuilt, or when the command fails.
         psm_Global.psm_Vars.psmSettings.DIST_LOCAL = 0
 
         Try
@@ -402,6 +411,7 @@ Partial Public Class Commander
                         ' route axis. Only flagged points are kept below.
                         pkt.FlRemove = True
                         LocPkts.Add(pkt)
+                        Exit For
                     End If
                 Next
 
@@ -436,6 +446,9 @@ Partial Public Class Commander
                 acadnet_primitive_SetLayer(ptk.IDtext2, "_PSM_PIKET_LOCAL")
             Next
         Catch ex As Exception
+            MsgBox(ex.Message)
+        Finally
+            psm_Global.psm_Vars.psmSettings.DIST_LOCAL = DistLocal
         End Try
 
     End Sub
