@@ -294,10 +294,12 @@ Partial Public Class Commander
             Dim entType As String = ""
             Dim handle As String = ""
             Dim cancel As Boolean = False
-            acad_function_net.acadnet_Primitive_GetUserEnt(handle, "Укажите элемент на чертеже", "", False, cancel)
+            If Not acad_function_net.acadnet_Primitive_GetUserEnt(handle, "Укажите элемент на чертеже", "", False, cancel) Then Exit Sub
             ent = acad_function_net.acadnet_Primitive_GetByHandle(handle, Nothing, False)
+            If ent Is Nothing Then Continue Do
             If TypeOf ent Is DBText Then entType = "TEXT"
             If TypeOf ent Is Polyline Then entType = "LWPOLYLINE"
+            If entType = "" Then Continue Do
             If types.IndexOf(entType) = -1 Then
                 types.Add(entType)
                 layers.Add(ent.Layer)
