@@ -315,7 +315,7 @@ Partial Public Class Commander
     ''' </summary>
     Public Function is10(z As Double)
         z *= 10
-        Return Math.Abs(z - Math.Truncate(z)) < 0.001
+        Return Math.Abs(z - Math.Round(z)) < 0.001
     End Function
 
     <CommandMethod("PSM_REMOVE_FROM_CONTUR")>
@@ -348,7 +348,7 @@ Partial Public Class Commander
                     Dim ent1 As Entity
                     Dim errMsg As String = ""
                     ent1 = acadnet_Primitive_GetByID(objID, Nothing, errMsg, Nothing)
-                    If Not ent1 Is Nothing Then
+                    If TypeOf ent1 Is Ellipse Then
                         Dim pkt As piket
                         Dim el As Ellipse = ent1
                         pkt = New piket(el.Center.X, el.Center.Y, Nothing, Nothing, Nothing, Nothing, "", False)
