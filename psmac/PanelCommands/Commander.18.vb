@@ -79,14 +79,18 @@ Partial Public Class Commander
             Next
 
             Try
-                ' Both files are written in code page 1251, and a failed write is ignored.
+                ' Both files are written in code page 1251, and a failed write is reported and ends the command.
                 System.IO.File.WriteAllText(file_name_XYZ, s_str_XYZ, System.Text.Encoding.GetEncoding(1251))
             Catch ex As Exception
+                obmevel.psm_knl.psm_function_system.psm_Msg_Box("Не удалось записать файл:" + vbCrLf + file_name_XYZ + vbCrLf + ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
+                Exit Sub
             End Try
 
             Try
                 System.IO.File.WriteAllText(file_name_YXZ, s_str_YXZ, System.Text.Encoding.GetEncoding(1251))
             Catch ex As Exception
+                obmevel.psm_knl.psm_function_system.psm_Msg_Box("Не удалось записать файл:" + vbCrLf + file_name_YXZ + vbCrLf + ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
+                Exit Sub
             End Try
 
             ' The message is shown only when both files exist.
