@@ -114,9 +114,10 @@ Namespace PanelCommands
             If psm_Global.psm_Vars.PrTrasses IsNot Nothing Then
                 Dim lstTrs As List(Of psm_Kernel.Trassa) = psm_Global.psm_Vars.PrTrasses.ToList
                 If lstTrs.Count = 0 Then Exit Sub
-                ' The empty check runs before this filter, so a project with no storm-sewer routes
-                ' still builds a BIM_Model from an empty list.
+                ' The empty check runs again after this filter, so a project with no storm-sewer
+                ' routes ends the command without a report.
                 lstTrs = lstTrs.FindAll(Function(x) x.TypeComm = "Дождевая канализация")
+                If lstTrs.Count = 0 Then Exit Sub
                 Dim bimmod As New BIM_Model(lstTrs)
                 Dim pos As Integer = 1
                 bimmod.Add_Materials(1, pos)
@@ -312,11 +313,12 @@ Namespace PanelCommands
                                     Dim strRow As String = GetRecTrn(trs.Trubs(0), Nothing)
                                     If strRow <> "" Then
                                         pous.Add(obmevel.psm_knl.psm_function_system.NormalizeRec(strRow, "."))
+                                        kounIt = 1
                                     End If
                                 End If
                             End If
                         End If
-                        ' kounIt is 1 only when the first pipe's well row was already written, so
+                        ' kounIt is 1 only when a row for the first pipe was already written, so
                         ' the loop then starts at the second pipe.
                         For i As Integer = kounIt To trs.Trubs.Count - 1
                             Dim trb As psm_Kernel.Communic = trs.Trubs(i)
