@@ -49,9 +49,9 @@ Partial Public Class Commander
         Dim ins As New Point3d(0, 0, 0)
         Dim ins_top As New Point3d(0, 0, Rost)
         Dim dBias As Double = 0
-        ' Colour 1 centres the path on zero and stretches it by dBias. Example: Rost 3 becomes
+        ' Colour 1 with a zero hSrez centres the path on zero and stretches it by dBias. Example: Rost 3 becomes
         ' 2.8, and the path runs from -1.6 to 1.6, a length of 3.2.
-        If pr.ColorIndex = 1 Then
+        If pr.ColorIndex = 1 And hSrez = 0 Then
 
 
             dBias = 0.2
@@ -84,9 +84,18 @@ Partial Public Class Commander
             acadnet_Primitive_Rotate(prf, -ff, shp_insert)
         End If
 
-        Dim swp As Solid3d = milania.c_psm_functions.Solid_Sweep(prof.ObjectId, ln_id, Nothing, uc.Database, False, 0, Nothing, Nothing)
+        ' A failed sweep throws; swp then stays Nothing and is undone below.
+        Dim swp As Solid3d = Nothing
+        Try
+            swp = milania.c_psm_functions.Solid_Sweep(prof.ObjectId, ln_id, Nothing, uc.Database, False, 0, Nothing, Nothing)
+        Catch ex As Exception
+        End Try
 
         If swp Is Nothing Then
+            acadnet_Primitive_Delete(ln_handl)
+            If pr.ColorIndex = 1 Or hSrez <> 0 Then
+                acadnet_Primitive_Rotate(prf, ff, shp_insert)
+            End If
             Return False
         End If
         Dim shp As String = ""
@@ -109,6 +118,7 @@ Partial Public Class Commander
             acadnet_Primitive_move_3D_byEnt(wedg, mvct, Rost - dBias + dBias / 2)
 
             swp.BooleanOperation(Teigha.DatabaseServices.BooleanOperationType.BoolSubtract, wedg)
+            wedg.Dispose()
 
             acadnet_Primitive_Rotate(prf, ff, shp_insert)
             psm_out.acadnet_Primitive_Rotate_ByRefEnt(swp, ff, New piket(0, 0))
@@ -145,6 +155,8 @@ Partial Public Class Commander
             acadnet_Primitive_move_3D_byEnt(wedg, mvct2, +dBias / 2)
             swp.BooleanOperation(Teigha.DatabaseServices.BooleanOperationType.BoolSubtract, wedg2)
             swp.BooleanOperation(Teigha.DatabaseServices.BooleanOperationType.BoolSubtract, wedg)
+            wedg2.Dispose()
+            wedg.Dispose()
 
             acadnet_Primitive_Rotate(prf, ff, shp_insert)
             psm_out.acadnet_Primitive_Rotate_ByRefEnt(swp, ff, New piket(0, 0))
