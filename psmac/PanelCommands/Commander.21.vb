@@ -35,7 +35,11 @@ Partial Public Class Commander
             prof_Hid = prof.Handle.ToString()
         End If
 
-        Dim pl As Teigha.DatabaseServices.Polyline = prof
+        Dim pl As Teigha.DatabaseServices.Polyline = TryCast(prof, Teigha.DatabaseServices.Polyline)
+        If pl Is Nothing Then
+            MsgBox("Контур лестницы должен быть полилинией")
+            Exit Function
+        End If
 
         Dim p As piket = New piket(pl.GetPoint2dAt(0).X, pl.GetPoint2dAt(0).Y)
         p.Add(New piket(pl.GetPoint2dAt(1).X, pl.GetPoint2dAt(1).Y))
@@ -89,19 +93,31 @@ Partial Public Class Commander
         ' in from the frame.
         acadnet_Primitive_move(handProf, New piket(0, s_r))
         Dim prof1 As Curve = acadnet_Primitive_GetByHandle(handProf)
-        Dim sol1 As Solid3d = c_psm_functions.Solid_Sweep(acadnet_Primitive_GetByHandle(handProf).ObjectId,
+        Dim profS As Curve = acadnet_Primitive_GetByHandle(prof_Hid)
+        ' A failed sweep throws; its solid then stays Nothing and is undone below.
+        Dim sol1 As Solid3d = Nothing
+        Dim sol As Solid3d = Nothing
+        Try
+            sol1 = c_psm_functions.Solid_Sweep(acadnet_Primitive_GetByHandle(handProf).ObjectId,
                                                           line_id, Nothing, prof1.Database, False, 0,
                                                           Nothing, Nothing, 0, 0)
-        Dim profS As Curve = acadnet_Primitive_GetByHandle(prof_Hid)
-        Dim sol As Solid3d = c_psm_functions.Solid_Sweep(prof_id, line_id, Nothing, profS.Database, False, 0,
+            sol = c_psm_functions.Solid_Sweep(prof_id, line_id, Nothing, profS.Database, False, 0,
                                                          Nothing, Nothing, 0, 0)
+        Catch ex As System.Exception
+        End Try
 
         'контроль
         If IsNothing(sol) Then
+            acadnet_Primitive_Rotate(prof_Hid, angle, p)
+            acadnet_Primitive_Delete(line_Hid)
+            acadnet_Primitive_Delete(handProf)
             Return False
         End If
 
         If IsNothing(sol1) Then
+            acadnet_Primitive_Rotate(prof_Hid, angle, p)
+            acadnet_Primitive_Delete(line_Hid)
+            acadnet_Primitive_Delete(handProf)
             Return False
         End If
 
