@@ -66,8 +66,8 @@ Namespace PanelCommands
             If acadnet_Primitive_GetUserEnt(strTableHandle, "Укажите таблицу спецификации", "", False, False) Then
                 tblSpec = CType(acadnet_Primitive_GetByHandle(strTableHandle, db), Table)
             End If
-            Dim rec_width = 220
-            If RISOWATX.ToUpper() = "ДA" Then
+            Dim rec_width As Double = 220
+            If RISOWATX.ToUpper() = "ДА" Then
                 If A_BOOLEAN = 1 Then rec_width = 307
                 A_BOOLEAN = acadnet_getDistance("Укажите тип листа: 0-Книга, 1-Альбом")
                 If A_BOOLEAN = 1 Then rec_width = 307
