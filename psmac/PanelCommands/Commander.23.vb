@@ -15,11 +15,13 @@ Partial Public Class Commander
             Dim backup_path As String = localServer & "\PROJ.PBAK"
             If IO.File.Exists(public_path) Then
                 Try
-                    ' File.Move throws when PROJ.PBAK already exists or the file is locked; the
-                    ' empty Catch swallows that, and the plan data is reset below either way.
-                    IO.File.Move(public_path, backup_path)
+                    ' PROJ.PBAK is overwritten when it already exists; if the file is locked the
+                    ' error is shown and nothing is reset.
+                    IO.File.Copy(public_path, backup_path, True)
                     IO.File.Delete(public_path)
                 Catch ex As Exception
+                    MsgBox(ex.Message)
+                    Exit Sub
                 End Try
             End If
             ' The plan data is reset before GET_GUID_FILE_PLAN is read, so the check below sees
@@ -144,8 +146,8 @@ Partial Public Class Commander
             AllTrs = psm_Vars.PrTrasses.ToList
         Else
             ' Both sides of Or are evaluated. The command ends silently unless an active trace is
-            ' set and ActiveTrassaIndex equals -1.
-            If psm_Vars.ActiveTrassa Is Nothing Or psm_Vars.ActiveTrassaIndex <> -1 Then
+            ' set and ActiveTrassaIndex is not -1.
+            If psm_Vars.ActiveTrassa Is Nothing Or psm_Vars.ActiveTrassaIndex = -1 Then
                 Exit Sub
             Else
                 AllTrs.Add(psm_Vars.ActiveTrassa)
