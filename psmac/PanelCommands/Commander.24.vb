@@ -432,7 +432,7 @@ Partial Public Class Commander
     If vertex Is Nothing Then Return -1
     Dim index = -1
     For i = 0 To vertex.Count - 2
-      Dim iSeg = vertex(i)
+      Dim iSeg = vertex(i).Copy(True)
       ' Each segment is vertex i joined to vertex i+1, so a returned i means the point lies
       ' between those two vertices. With fewer than two vertices the loop never runs and the
       ' result is -1.
