@@ -140,6 +140,7 @@ Partial Public Class Commander
                                     entity.ColorIndex = 1
                                 End If
                             Catch ex As Exception
+                                acadnet_document_Get().Editor.WriteMessage(vbLf & "Не удалось выделить текст " & txt & ": " & ex.Message)
                             End Try
                         End If
                     End If
@@ -358,7 +359,7 @@ Partial Public Class Commander
 
                     ' This is a substring test, so a padded number also matches inside a longer
                     ' one: "007" is found in "1007".
-                    If NormTxt(txt_st(1)).IndexOf(uzel_num) <> -1 Then
+                    If txt_st.Length > 1 AndAlso NormTxt(txt_st(1)).IndexOf(uzel_num) <> -1 Then
                         is_vh_camera = True
                         Exit For
                     End If
