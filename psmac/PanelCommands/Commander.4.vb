@@ -604,9 +604,10 @@ Partial Public Class Commander
 
         ' The start point is always added, so source must have at least one vertex.
         res.AddVertexAt(res.NumberOfVertices, source.GetPoint2dAt(0), 0.0#, 0.0#, 0.0#)
-        ' The loop has no other exit. It stops only when GetPointAtDist throws for a distance it
-        ' cannot place on the curve, normally once cur_leng passes the end.
+        ' The loop stops at once for a zero step. Otherwise it stops only when GetPointAtDist throws
+        ' for a distance it cannot place on the curve, normally once cur_leng passes the end.
         While (True)
+            If step_leng = 0 Then Exit While
             Try
                 Dim test As Point3d = source.GetPointAtDist(cur_leng)
                 res.AddVertexAt(res.NumberOfVertices, New Point2d(test.X, test.Y), 0.0#, 0.0#, 0.0#)
