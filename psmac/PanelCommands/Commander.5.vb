@@ -178,8 +178,8 @@ Partial Public Class Commander
 
 
         ' Piece 1 of pla cut at the two leg points is closed through base corners 0 and 3 to form
-        ' the support outline.
-        Dim pl_clash0 As Polyline = acadnet_polyline_podrezka(pla, u_pnts)(1)
+        ' the support outline. A cut that gives no second piece leaves it Nothing.
+        Dim pl_clash0 As Polyline = acadnet_polyline_podrezka(pla, u_pnts).Cast(Of DBObject)().ElementAtOrDefault(1)
 
         If pl_clash0 IsNot Nothing Then
             pl_clash0.ColorIndex = 1
@@ -229,9 +229,11 @@ Partial Public Class Commander
                 Dim peregib_line As New Line(New Point3d(pnt.X, pnt.Y, (d_new_trub / 2) + 50), New Point3d(pnt.X, pnt.Y, -d_new_trub / 2))
                 Dim tmph As String = ""
                 Dim pathPl As ObjectId = acadnet_add_entity(peregib_line, tmph, "")
-                SweepB = milania.c_psm_functions.Solid_Sweep(pl_clash_id0, pathPl, Nothing, ad, False, 0, Nothing, Nothing, 0, 0)
-
-                acadnet_Primitive_Delete_ByID(pathPl, ad)
+                Try
+                    SweepB = milania.c_psm_functions.Solid_Sweep(pl_clash_id0, pathPl, Nothing, ad, False, 0, Nothing, Nothing, 0, 0)
+                Finally
+                    acadnet_Primitive_Delete_ByID(pathPl, ad)
+                End Try
                 Dim cir_Sweep As New Circle()
                 cir_Sweep.Diameter = d_new_trub - 3
                 Dim tmpR As String = ""
@@ -314,6 +316,9 @@ Partial Public Class Commander
 
             acadnet_Primitive_Delete_ByID(pokr_podr_upor_id, ad)
             acadnet_Primitive_Delete_ByID(pl_clash_id0, ad)
+        Else
+            acadnet_Primitive_Delete(tmp_handle)
+            acadnet_Primitive_Delete_ByID(pl_clash_id, ad)
         End If
 
     End Sub
