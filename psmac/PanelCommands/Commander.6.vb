@@ -306,7 +306,6 @@ Namespace PanelCommands
                     ' The next diameter starts twice the bend's height higher, so neither the
                     ' frames nor the solids overlap.
                     piket_x_h += 2 * Math.Abs(otvod_geom_ext_CLN.MaxPoint.Y - otvod_geom_ext.MinPoint.Y)
-                    acadnet_add_RectByCenterX(piket_desH, 6, New piket(2 * rang, 2 * ugol, Nothing, Nothing, Nothing, Nothing, "", False), "", desH)
 
                     acadnet_add_entity(Sweep_38, Handle_razrezenaya, Layer_Otvod)
                     temp_obj_otvod_by.Add(Handle_razrezenaya)
