@@ -56,8 +56,8 @@ Partial Public Class Commander
         End If
     End Function
     Public Function cross_Ln_2(ByVal p1 As Point2d, ByVal p2 As Point2d, ByVal p3 As Point2d, ByVal p4 As Point2d, ByRef ret2dPnt As Point2d) As Boolean
-        Dim ln1 As New Line(pnt2dto3d(p1), pnt2dto3d(p2))
-        Dim ln2 As New Line(pnt2dto3d(p3), pnt2dto3d(p4))
+        Using ln1 As New Line(pnt2dto3d(p1), pnt2dto3d(p2))
+        Using ln2 As New Line(pnt2dto3d(p3), pnt2dto3d(p4))
         Dim Pnts As New Point3dCollection
         ' Modes are tried in this order, and the first one that yields a point wins. Only the
         ' first point found is returned, with Z dropped.
@@ -71,6 +71,8 @@ Partial Public Class Commander
                 Return True
             End If
         Next
+        End Using
+        End Using
         ' ret2dPnt is left unchanged when no mode gives a point.
         Return False
     End Function
@@ -149,10 +151,12 @@ Partial Public Class Commander
         For Each s In rez
             clip_str += s + vbCrLf
         Next
-        ' Clipboard.SetText rejects an empty string, so the report needs at least one counted
-        ' label.
-        Windows.Forms.Clipboard.SetText(clip_str)
-        MsgBox("Отчет в буфере обмена")
+        ' Clipboard.SetText rejects an empty string, so the report is copied only when at least
+        ' one label was counted.
+        If clip_str <> "" Then
+            Windows.Forms.Clipboard.SetText(clip_str)
+            MsgBox("Отчет в буфере обмена")
+        End If
     End Sub
     Sub ADDS_L(addRect As Boolean)
         ' The prefix is asked for even when only rectangles are drawn.
@@ -365,6 +369,7 @@ Partial Public Class Commander
                     MsgBox("Выполнено " & cnt & " замен текстов!")
                 End If
             Catch ex As System.Exception
+                MsgBox("Ошибка выполнения комнады " & vbCr & ex.Message)
             End Try
         End If
 
