@@ -131,6 +131,7 @@ lnStart:
         Dim db As Database = acadnet_document_GetDatabase()
         Dim dc As Document = acadnet_document_Get()
         Dim [iS] As Integer = 0
+        Dim lstRunInfo As New List(Of Trsinfo)
         For Each sObj As SelectedObject In ss
             Dim objId = sObj.ObjectId
             Dim sPik As piket
@@ -164,9 +165,11 @@ lnStart:
                 ' A route needs at least two distinct plan points.
                 If sPik.Count > 1 Then
                     Dim strPolyHandle = acadnet_add_polyLine2d(sPik, False, False, , pl.Layer, 5, 1, 0, 0)
-                    ' TRS_INFO is appended to and not cleared here, so the loop below walks every
-                    ' entry it holds, not only those added in this run.
-                    TRS_INFO.Add(New Trsinfo(strPolyHandle, sPik))
+                    ' TRS_INFO is appended to and not cleared here; the loop below walks only the
+                    ' entries added in this run.
+                    Dim newInfo As New Trsinfo(strPolyHandle, sPik)
+                    TRS_INFO.Add(newInfo)
+                    lstRunInfo.Add(newInfo)
                     [iS] += 1
                 End If
             End If
@@ -182,7 +185,7 @@ lnStart:
         ' Snapshot of the route count, so the number of routes LOAD_AXE_PR_TRASSA actually added
         ' can be compared with the number of polylines built.
         Dim iCount = PrTrasses.Count
-        For Each itm In TRS_INFO
+        For Each itm In lstRunInfo
             Dim trsEnt = acadnet_Primitive_GetByHandle(itm.trsHandle)
             If trsEnt IsNot Nothing Then
                 ' The route name is taken from the layer of the source polyline.
@@ -380,6 +383,7 @@ lnStart:
                     ' remain.
                     milania.fnc.acadnet_primitive_Create3dPolyline(dtrs, ArrP)
                 Catch ex As Exception
+                    MsgBox(ex.Message)
 
                 End Try
 
@@ -407,7 +411,7 @@ lnStart:
         Next
         Dim sp = GetAppPath() & "\export"
         If Not IO.Directory.Exists(sp) Then IO.Directory.CreateDirectory(sp)
-        Dim strFile As String = sp & "\points+from3d_face" & Now.Year & "_" & Now.Month & "_" & Now.Day & Now.Hour & "_" & Now.Minute & ".txt"
+        Dim strFile As String = sp & "\points+from3d_face" & Now.Year & "_" & Now.Month & "_" & Now.Day & "_" & Now.Hour & "_" & Now.Minute & ".txt"
         ' An existing file is never overwritten, so a second export in the same minute writes
         ' nothing.
         If System.IO.File.Exists(strFile) = False Then System.IO.File.WriteAllText(strFile, strOut)
