@@ -282,6 +282,9 @@ Partial Public Class Commander
 
                 num += 1
 
+                Dim step_H As Double = 0
+                If num > 1 Then step_H = Abs(y_start - pred_H)
+
                 pred_H = y_end ''Если вытянем труб по предыдущей трубе то - перепад
 
                 Dim v_st As New Point3d(pt_start.x, pt_start.y, y_start)
@@ -290,6 +293,8 @@ Partial Public Class Commander
                 ' no duplicate vertices. A height step keeps both points.
                 If Not pred_pnt.IsEqualTo(v_st) Then
                     lst.Add(v_st)
+                    lst_b.Add(v_st)
+                ElseIf lst_b.Count = 0 Then
                     lst_b.Add(v_st)
                 End If
 
@@ -345,17 +350,18 @@ Partial Public Class Commander
                 End If
 
                 If vtrc.IsSamotek(False) Then
-                    Dim perepad As Double = Abs(y_start - pred_H)
+                    Dim perepad As Double = step_H
 
+                    ' The drop from the previous pipe is labelled at the joint, this pipe's start.
                     ' Drops of 1 m or more and drops from 0.5 m up to 1 m go to separate layers
                     ' and colours. Smaller drops get no label.
                     If perepad >= 1 Then
-                        acadnet_add_text(pt_end, Format(perepad, "0.0"),
+                        acadnet_add_text(pt_start, Format(perepad, "0.0"),
                                      6, 0, "_PSM_PEREPAD_от_1_метра_" & vtrc.TypeComm, TextHorizontalMode.TextLeft, TextVerticalMode.TextTop, 1)
                     End If
 
                     If perepad < 1 And perepad >= 0.5 Then
-                        acadnet_add_text(pt_end, Format(perepad, "0.0"),
+                        acadnet_add_text(pt_start, Format(perepad, "0.0"),
                      6, 0, "_PSM_PEREPAD_от_05_метров_" & vtrc.TypeComm, TextHorizontalMode.TextLeft, TextVerticalMode.TextTop, 6)
                     End If
 
@@ -364,7 +370,7 @@ Partial Public Class Commander
                 Dim txt1 As String = "о.тр."
                 If vtrc.IsSamotek(False) Then txt1 = "лот."
 
-                acadnet_add_text(pt_end, Format(y_end, "000.00") & txt1,
+                acadnet_add_text(pt_end, Format(vvtrb.AXE.base.H1.H, "000.00") & txt1,
                    flgSz, 45, "_PSM_END_PIKET" & vtrc.TypeComm, TextHorizontalMode.TextLeft, TextVerticalMode.TextTop, vtrc.color)
 
             Next
