@@ -275,17 +275,19 @@ Partial Public Class Commander
                         If allents.Count > 0 Then
                             ' The database is built with default tables and has no document.
                             ' Append_Ents needs the model space that the default build provides.
-                            Dim ndb As New Database(True, True)
+                            Using ndb As New Database(True, True)
                             Append_Ents(allents, ndb)
                             ndb.CloseInput(False)
                             alldbs.Add(ndb)
 
-                            ' The file name depends only on the boundary's layer, so boundaries on
-                            ' one layer share one file name.
+                            ' The file name holds the boundary's layer and handle, so boundaries on
+                            ' one layer get separate files.
                             Dim fileFullPath As String =
-                                "C:\WORK\14\учаcток_" & ent1.Layer & ".DWG"
+                                "C:\WORK\14\учаcток_" & ent1.Layer & "_" & ent1.Handle.ToString & ".DWG"
 
+                            System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(fileFullPath))
                             ndb.SaveAs(fileFullPath, DwgVersion.Current)
+                            End Using
                         End If
                     End If
                 Next
@@ -397,7 +399,7 @@ kodsupr:
                         ' asked for a level. Input that is not a number, or a value at or below
                         ' HErrVAl, ends the command.
                         If pl.Elevation <= HErrVAl Then
-                            Dim s As String = InputBox("ГеоПлан Профиль", "Введите уровень:", pl.Elevation, -1, -1)
+                            Dim s As String = InputBox("Введите уровень:", "ГеоПлан Профиль", pl.Elevation, -1, -1)
                             Try
                                 lev = _CDBL(s)
                                 If lev <= HErrVAl Then
