@@ -22,9 +22,12 @@ Public Class acad_Loaders
             If OldName.Trim <> "" Or NewName.Trim <> "" Then
                 If OldName.Trim <> NewName.Trim Then
                     For i = 0 To Names.Count - 1
-                        ' Replace swaps every occurrence of OldName inside the path, not only
-                        ' whole matches.
-                        Names(i) = Names(i).Replace(OldName, NewName)
+                        ' Only a path equal to OldName, or one in the folder OldName, is renamed.
+                        If Names(i) = OldName Then
+                            Names(i) = NewName
+                        ElseIf Names(i).StartsWith(OldName & "\") Then
+                            Names(i) = NewName & Names(i).Substring(OldName.Length)
+                        End If
                     Next
                 End If
             End If
