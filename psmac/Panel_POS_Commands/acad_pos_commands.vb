@@ -111,7 +111,7 @@ Public Class acad_pos_commands
             ' selected.
             Dim t As TreeNode() = Fmain_.dTree.Nodes.Find(tr.AXE.ID, True)
 
-            If Not t Is Nothing Then
+            If Not t Is Nothing AndAlso t.Length > 0 Then
 
                 Fmain_.dTree.SelectedNode = t(0)
 
@@ -253,6 +253,7 @@ Public Class acad_pos_commands
 				' depth.
 				For ik As Integer = 0 To ListPntH.Count - 1
 					CType(Col(ik), Entity).ColorIndex = ListPntH(ik).DrawColor
+					acadnet_add_entity(Col(ik), SERR, "")
 
 					Dim pnt As piket = New piket(1, 1, Nothing, Nothing, Nothing, Nothing, "", False)
 					Dim r_ = IIf(CType(Col(ik), Entity).ColorIndex = 1, RadUp3, RadDown3)
@@ -263,12 +264,16 @@ Public Class acad_pos_commands
 						pl = obj
 						comm_pos_draw_trubs(pl, pnt.y, pnt.x, trs, HNach, ListPntH(ik).H1.H)
 						obj = pl
+
+						acadnet_add_entity(obj, SERR, "")
 					Next
 
 					For Each obj As DBObject In col2
 						pl = obj
 						comm_pos_draw_trubs(pl, pnt.y, pnt.x, trs, HNach, ListPntH(ik).H1.H)
 						obj = pl
+
+						acadnet_add_entity(obj, SERR, "")
 					Next
 
 					' HNach is the axis length before the next piece, so comm_pos_draw_trubs looks
@@ -287,7 +292,7 @@ Public Class acad_pos_commands
 			' The last position is clamped to pl.Length, so an element is always placed at the
 			' end. Example: length 2.5 and step 1 give positions 0, 1, 2 and 2.5. h must be above
 			' zero or the loop never ends.
-			isEnd = curLen > pl.Length
+			isEnd = curLen >= pl.Length
 			If isEnd Then
 				curLen = pl.Length
 			End If
@@ -566,6 +571,7 @@ nextelemLINE:
 		Do
 			Dim pntStatus1 As Integer = -1
 			Dim PntEnd1 As piket = Nothing
+			LastColor = -1
 
 			' Repeats until a pick falls on the axis or is cancelled.
 			Do : Loop Until Select_point_ForTrassa(Trs, pntStatus1, PntEnd1, LastColor, False) = 0
@@ -864,7 +870,7 @@ nextelemLINE:
 			acadnet_pos_add_trassa(IDGot, TRS.GrName)
 			COMM_POS_SHOW()
 		End If
-		' 0 ends the PSM_POS_RAZREZ loop; -1 (a cancelled pick or a refused cut) repeats it.
+		' 0 (including a cancelled pick) ends the PSM_POS_RAZREZ loop; -1 (a refused cut) repeats it.
 		COMM_POS_RAZREZ = retCode
 	End Function
 	''' <summary>
@@ -898,7 +904,7 @@ nextelemLINE:
 	Public Function COMM_POS_GET_PNT_ISAXIS(ByRef vertex As Integer, ByRef v2 As Integer, ByRef pnt As piket, ByRef retCode As Integer) As Trassa
 		pnt = acadnet_GetPoint("Укажите точку на оси траншеи", "", False)
 		If pnt Is Nothing Then
-			retCode = -1
+			retCode = 0
 			COMM_POS_GET_PNT_ISAXIS = Nothing
 			Exit Function
 		End If
@@ -1117,10 +1123,11 @@ nextelemLINE:
 
                     If Not TypeOf ent Is Polyline Then
                         If psm_Msg_Box("Выбранный элемент должен быть полилинией" & vbCrLf & _
-                                       "Желаете указать ось по точкам?", MsgBoxStyle.YesNo, "ПС Профиль") <> 0 Then
+                                       "Желаете указать ось по точкам?", MsgBoxStyle.YesNo, "ПС Профиль") = MsgBoxResult.Yes Then
                             POS_ADD_AXIS(modeAdd.point)
                             Exit Sub
                         End If
+                        Exit Sub
                     End If
                 ElseIf amode = modeAdd.point Then
                     Dim numP As Integer = 0
