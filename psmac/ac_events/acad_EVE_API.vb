@@ -79,12 +79,13 @@ Public Class acad_EVE_API
         Else
             For i = 0 To psm_Global.psm_Vars.Buf_data_trasses.Count - 1
                 ' Matches on the axis ID, not HObj. Only the first match is replaced. With no
-                ' match, nothing is added.
+                ' match, a new entry is added.
                 If trs.AXE.ID = psm_Global.psm_Vars.Buf_data_trasses(i).Hdl Then
                     psm_Global.psm_Vars.Buf_data_trasses(i) = trs.Set_buffer_Data_trubs
-                    Exit For
+                    Exit Sub
                 End If
             Next
+            psm_Global.psm_Vars.Buf_data_trasses.Add(trs.Set_buffer_Data_trubs)
         End If
     End Sub
 End Class
