@@ -113,7 +113,9 @@ Partial Public Class acad_function_net
                         ent.UpgradeOpen()
                     ' A handle that is not a multileader throws here. It is caught, and the
                     ' multileader text keeps its rotation.
-                    DirectCast(ent, MLeader).MText.Rotation = rot
+                    Dim mlText As MText = DirectCast(ent, MLeader).MText
+                    mlText.Rotation = rot
+                    DirectCast(ent, MLeader).MText = mlText
                     tr.Commit()
                 Catch ex As System.Exception
                     tr.Commit()
@@ -221,7 +223,15 @@ Partial Public Class acad_function_net
                         Dim ent As DatabaseServices.Entity
                         ent = DirectCast(tr.GetObject(ID, OpenMode.ForWrite, False, True), Teigha.DatabaseServices.Entity)
                         ent.UpgradeOpen()
-                        ent.Explode(Nothing)
+                        Dim DBObjNewCol As New DBObjectCollection()
+                        ent.Explode(DBObjNewCol)
+                        Dim bt As Teigha.DatabaseServices.BlockTable = tr.GetObject(db.BlockTableId, OpenMode.ForRead)
+                        Dim btr As Teigha.DatabaseServices.BlockTableRecord = tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
+                        For Each objNew As Teigha.DatabaseServices.Entity In DBObjNewCol
+                            btr.AppendEntity(objNew)
+                            tr.AddNewlyCreatedDBObject(objNew, True)
+                        Next
+                        acadnet_Primitive_DeleteByID(ID, db)
 
                     Catch ex As System.Exception
                     End Try
@@ -428,6 +438,8 @@ Partial Public Class acad_function_net
         Using tr As Transaction = db.TransactionManager.StartTransaction()
             Try
                 psm_Vars.GetMLinesNorm.Clear()
+                psm_Vars.GetMLinesUP.Clear()
+                OldLoc = Nothing
                 Dim pent_opts As New HostMgd.EditorInput.PromptEntityOptions(vbCrLf & Usermsg)
                 Dim pent_res As HostMgd.EditorInput.PromptEntityResult
                 pent_res = Application.DocumentManager.MdiActiveDocument.Editor.GetEntity(pent_opts)
