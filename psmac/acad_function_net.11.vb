@@ -171,7 +171,7 @@ Partial Public Class acad_function_net
         ' as a form.
         Using acDoc.LockDocument()
             Using tr As Transaction = acCurDb.TransactionManager.StartTransaction()
-                Dim tmtxt As Teigha.DatabaseServices.MText = tr.GetObject(id, OpenMode.ForWrite, False, True)
+                Dim tmtxt As Teigha.DatabaseServices.MText = tr.GetObject(id, OpenMode.ForRead, False, True)
                 tmtxt.UpgradeOpen()
 
                 tmtxt.Contents = setText
