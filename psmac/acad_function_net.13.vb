@@ -187,8 +187,9 @@ Partial Public Class acad_function_net
                 If Not acBlkTblRec Is Nothing Then
                     Name = acBlkTblRec.Name
                 End If
-                If Not acBlkTblRec Is Nothing Then
-                    Name2 = acBlkTblRec.Name
+                Dim dynBlkTblRec As BlockTableRecord = TryCast(tr.GetObject(blockRef.DynamicBlockTableRecord, OpenMode.ForRead), BlockTableRecord)
+                If Not dynBlkTblRec Is Nothing Then
+                    Name2 = dynBlkTblRec.Name
                 End If
 
                 ' When no block record was found, the result stays "".
