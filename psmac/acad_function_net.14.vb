@@ -125,9 +125,10 @@ Partial Public Class acad_function_net
             ' Code 1001 holds the application name and 1000 holds the route axis ID as text.
             Dim vals As Object() = {"ПР.КОНТУР", trs.AXE.ID}
             acadnet_primitive_write_Xdata(Hobj, codes, vals, True)
-            ' Reached only when writing did not throw; failures are silently ignored.
+            ' Reached only when writing did not throw; failures are shown in a message box.
             psm_Vars.MsgStart = True
         Catch ex As System.Exception
+            psm_Msg_Box("err = " & ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
         End Try
     End Sub
 
