@@ -238,8 +238,8 @@ Partial Public Class acad_function_net
             End If
             Dim ii As Entity = LayerArr.Item(i).Ent
             Dim iPik As piket = LayerArr.Item(i).pik
-            If Not LayerArr.Item(i).IsRemove Then
-                For j As Int32 = 0 To trsArr.Count - 1
+            If Not LayerArr.Item(i).IsRemove AndAlso Not ii Is Nothing Then
+                For j As Int32 = 0 To trss.Count - 1
                     ' The point is tested against the region of the corridor, not against the axis
                     ' line itself.
                     Dim isIn As Boolean = trss.Item(j).GET_REGION_W(40).InPolygon(iPik.x, iPik.y)
