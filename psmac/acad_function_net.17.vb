@@ -329,8 +329,12 @@ Partial Public Class acad_function_net
 
         End Try
 
+        For Each obj As DBObject In bCollection
+            If obj IsNot Nothing Then obj.Dispose()
+        Next
+
         Dim namevyn As String = acadnet_primitive_GetAttributeValFromBlockRef(blk)
-        net_piket.Name = namevyn
+        If net_piket IsNot Nothing Then net_piket.Name = namevyn
 
         Return net_piket
 
@@ -341,7 +345,7 @@ Partial Public Class acad_function_net
         Try
             ' An index that does not fit in a Short makes CShort throw, and the function then
             ' returns Nothing.
-            Return Color.FromColorIndex(ColorMethod.ByLayer, CShort(indexColor))
+            Return Color.FromColorIndex(ColorMethod.ByAci, CShort(indexColor))
         Catch ex As Exception
             Return Nothing
         End Try
@@ -471,7 +475,8 @@ Partial Public Class acad_function_net
 
                             If TypeOf TEnt Is AttributeDefinition Then
                                 Dim dadat As AttributeDefinition = TEnt
-
+                                newAttr = New AttributeReference
+                                newAttr.TextString = SetTextVal
 
                                 btblock.AppendEntity(newAttr)
                                 blkRef.AttributeCollection.AppendAttribute(newAttr)
