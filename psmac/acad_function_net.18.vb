@@ -177,9 +177,7 @@ Partial Public Class acad_function_net
         acadnet_add_polyLine2d(pos_cl, True, False, "", "0", color, 1.0, 0.0, 0.0)
     End Sub
     Public Shared Function acad_primitive_OwnerIsModelSpace(acadEnt As Teigha.DatabaseServices.Entity) As Boolean
-        Dim owner As ObjectId = acadEnt.ObjectId
-
-        Return acadnet_Primitive_GetByID(owner, Nothing, "", Nothing) IsNot Nothing
+        Return acadEnt.OwnerId = SymbolUtilityServices.GetBlockModelSpaceId(acadEnt.Database)
     End Function
 
 
@@ -239,6 +237,7 @@ Partial Public Class acad_function_net
             ' True only when at least one pipe was restored. History is added only in that case.
             Return trs.Trubs.Count > 0
         Catch ex As Exception
+            INIT_LOAD = False
             Return False
         End Try
 

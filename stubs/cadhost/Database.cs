@@ -75,6 +75,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ObjectId ObjectId => db == null ? ObjectId.Null : new ObjectId(this);
         public ObjectId Id => ObjectId;
+        public ObjectId OwnerId => ownerId;
         public Handle Handle => new Handle(handle);
         public Database Database => db;
         public bool IsErased => erased;
