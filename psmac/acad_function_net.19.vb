@@ -276,10 +276,10 @@ Partial Public Class acad_function_net
 
 
             If s.Length > 0 Then
-                ' Every text is appended with CR LF, and this drops only the last character of the
-                ' accumulated string. If nothing was appended, s is still Nothing, and the
+                ' Every text is appended with CR LF, and this drops the last character of the
+                ' accumulated string and any carriage return left before it. If nothing was appended, s is still Nothing, and the
                 ' exception that follows is caught, leaving the result Nothing.
-                acad_ExComm_GetValues = Trim(Mid(s, 1, s.Length - 1))
+                acad_ExComm_GetValues = Trim(Mid(s, 1, s.Length - 1).TrimEnd(Chr(13)))
             End If
 
         Catch ex As Exception
@@ -323,9 +323,9 @@ Partial Public Class acad_function_net
     End Sub
     Public Shared Sub acad_Primitive_Load_TextfromBlkRef(ByVal blkref As BlockReference, ByRef rets As String, Optional ByRef retblk As BlockReference = Nothing)
 
+        Dim acadobjs As New DBObjectCollection
         Try
             Dim acadblkref As BlockReference = blkref
-            Dim acadobjs As New DBObjectCollection
             ' Explode yields the block's contents as separate entities, so nested blocks are read
             ' through acad_Primitive_Get_Texts in turn.
             acadblkref.Explode(acadobjs)
@@ -344,6 +344,10 @@ Partial Public Class acad_function_net
 
         Catch ex As Exception
 
+        Finally
+            For Each acadobj As DBObject In acadobjs
+                If Not acadobj Is Nothing Then acadobj.Dispose()
+            Next
         End Try
 
 
@@ -405,14 +409,17 @@ Partial Public Class acad_function_net
     Public Shared Sub acad_Primitive_ReplaceTextsInBlkRef(ByRef blkref As BlockReference, ByRef rCount As Integer)
         If Not blkref Is Nothing Then
             Try
-                Dim acadobjs As New DBObjectCollection
-                blkref.Explode(acadobjs)
-                For Each acadobj As Entity In acadobjs
-                    If Not acadobj Is Nothing Then
-                        acad_Primitive_Replace_multiText(acadobj, rCount)
+                Using tr As Transaction = blkref.Database.TransactionManager.StartTransaction()
+                    Dim btr As BlockTableRecord = CType(tr.GetObject(blkref.BlockTableRecord, OpenMode.ForRead), BlockTableRecord)
+                    For Each id As ObjectId In btr
+                        Dim acadobj As Entity = TryCast(tr.GetObject(id, OpenMode.ForRead), Entity)
+                        If Not acadobj Is Nothing Then
+                            acad_Primitive_Replace_multiText(acadobj, rCount)
 
-                    End If
-                Next
+                        End If
+                    Next
+                    tr.Commit()
+                End Using
             Catch ex As Exception
 
             End Try
