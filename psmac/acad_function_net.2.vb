@@ -87,7 +87,7 @@ Partial Public Class acad_function_net
     If intersectPiketSide1.CrossLine(intersectPiketSide2, intersectPiketSide2.base, intersectPiket, 0, True) = 0 Then
      RetPIket.Add(intersectPiket(0))
     Else
-     RetPIket.Add(inRetSeg1Plus.base.base.base)
+     RetPIket.Add(inRetSeg1Plus.base)
     End If
 
     ' This adds the final point next to the start so the outline closes.
@@ -200,7 +200,7 @@ Partial Public Class acad_function_net
     If intersectPiketSide1.CrossLine(intersectPiketSide2, intersectPiketSide2.base, intersectPiket, 0, True) = 0 Then
      RetPIket.Add(intersectPiket(0))
     Else
-     RetPIket.Add(inRetSeg1Plus.base.base.base)
+     RetPIket.Add(inRetSeg1Plus.base)
     End If
 
     If i = 2 Then
