@@ -52,7 +52,7 @@ Partial Public Class acad_function_net
         If IsNothing(c.AXE.base.H2) = False Then
             H22 = c.AXE.base.H2
         End If
-        c.acadColor = CType(axe, Teigha.DatabaseServices.Entity).Color.ColorValue.ToArgb
+        c.acadColor = CType(axe, Teigha.DatabaseServices.Entity).ColorIndex
         Dim dw, dh As Double
         dw = 0
         dh = 0
