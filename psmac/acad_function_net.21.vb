@@ -81,7 +81,7 @@ Partial Public Class acad_function_net
     Public Function getAreaSec(t As psm_Kernel.Communic, ByRef area_osn_bet As Double, ByRef area_osn_pes As Double, ByRef apes_bk As Double, ByRef atrb_bk As Double) As Double
         Dim p As psm_Kernel.piket = t.psm_konstruction_getContur(area_osn_bet, area_osn_pes, apes_bk, atrb_bk)
         If p Is Nothing Then Return atrb_bk + apes_bk
-        If p.H2 Is Nothing = False And p.H2 Is Nothing = False Then
+        If p.H1 Is Nothing = False And p.H2 Is Nothing = False Then
             ' When heights are present, the result is pi * H1 * H1 * H2 plus the two base
             ' areas.
             Return p.H2.H * (Math.PI * p.H1.H * p.H1.H) + area_osn_bet + area_osn_pes
@@ -226,7 +226,7 @@ Partial Public Class acad_function_net
                 btr = trans.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForRead)
 
                 For Each id As ObjectId In btr
-                    Dim e As DBObject = trans.GetObject(id, OpenMode.ForWrite)
+                    Dim e As DBObject = trans.GetObject(id, OpenMode.ForRead)
                     If TypeOf e Is BlockReference Then
                         Dim ent As Entity = e
                         ' Проверяем тип примитива и его принадлежность к слою 
@@ -263,7 +263,7 @@ Partial Public Class acad_function_net
 
     End Sub
     Sub acadnet_Project_XRec_Crear(ByVal trs As psm_Kernel.Trassa)
-        acadnet_Xrecord_Clear("PSM_DIC_OBJ_" & trs.AXE.ID, 0)
+        acadnet_Xrecord_Clear("PSM_DIC_OBJ_" & trs.AXE.ID, -1)
 
     End Sub
     ''' <summary>
