@@ -112,6 +112,8 @@ Partial Public Class acad_function_net
                 acadnet_Xrecord_Set_String(dictName, CStr(i), dvalue, False)
 
             Next
+            ' Records left from a longer earlier list are removed.
+            acadnet_Xrecord_Clear(dictName, .Count - 1)
 
         End With
 
@@ -195,7 +197,7 @@ Partial Public Class acad_function_net
                 Dim dict As TV.DBDictionary
                 ' When the dictionary is absent, nothing is committed and nothing is changed.
                 If ThisDict.Contains(DictName) Then
-                    dict = CType(myT.GetObject(ThisDict.GetAt(DictName), TV.OpenMode.ForWrite), TV.DBDictionary)
+                    dict = CType(myT.GetObject(ThisDict.GetAt(DictName), TV.OpenMode.ForRead), TV.DBDictionary)
                     Dim idRec As TV.ObjectId
                     ' A missing key makes GetAt throw. That is swallowed, and the transaction
                     ' still commits with nothing changed.
@@ -443,7 +445,7 @@ Partial Public Class acad_function_net
         XY.Add(New piket(p1.X + PLACED.x, p1.Y - PLACED.y, Nothing, Nothing, Nothing, Nothing, "", False))
 
         Dim cH = acadnet_add_polyLine2d(XY, True, False, "", "_PSM_OBJECTS_POVERH", 0, 1, 0, 0)
-        acadnet_Layer_SetLW("_PSM_PR_FUTLARS", TV.LineWeight.LineWeight030)
+        acadnet_Layer_SetLW("_PSM_OBJECTS_POVERH", TV.LineWeight.LineWeight030)
         acadnet_Primitive_GetByHandle(cH, Nothing, False)
 
         acadnet_primitive_SetLineWeight(cH, TV.LineWeight.ByLayer)
