@@ -382,9 +382,9 @@ Partial Public Class acad_function_net
         Dim ret As String
 
         If TypeOf ent Is Teigha.DatabaseServices.Polyline2d Then
-            ret = "LWPOLYLINE"
-        ElseIf TypeOf ent Is Teigha.DatabaseServices.Polyline Then
             ret = "POLYLINE"
+        ElseIf TypeOf ent Is Teigha.DatabaseServices.Polyline Then
+            ret = "LWPOLYLINE"
         ElseIf TypeOf ent Is Teigha.DatabaseServices.Circle Then
             ret = "CIRCLE"
         ElseIf TypeOf ent Is Teigha.DatabaseServices.Ellipse Then
