@@ -87,6 +87,7 @@ Partial Public Class acad_function_net
             End If
 
         Catch ex As Exception
+            psm_Msg_Box(ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
 
         End Try
     End Sub
@@ -202,9 +203,8 @@ Partial Public Class acad_function_net
         If Not fl And msg <> "" Then
             psm_Msg_Box(msg, MsgBoxStyle.OkOnly, "ПС Профиль")
         End If
-        ' VB And evaluates both sides, so the layer check and its message run even when the value
-        ' failed to parse.
-        Return fl And acad_Piket_isLayer(acadObj, "Объект должен находиться в нужном слое для отметок.", asRed)
+        ' AndAlso skips the layer check and its message when the value failed to parse.
+        Return fl AndAlso acad_Piket_isLayer(acadObj, "Объект должен находиться в нужном слое для отметок.", asRed)
 
     End Function
 
@@ -297,7 +297,7 @@ Partial Public Class acad_function_net
                 ' This pairs the tag with the axis ID that acad_vinoska_plan_activetrassa_isXdata
                 ' compares against.
                 Dim vals(1) As Object : vals(0) = "ПР. ПИКЕТ" : vals(1) = ID
-                acadnet_primitive_write_Xdata(ID, keys, vals, True)
+                acadnet_primitive_write_Xdata(obj.Handle.ToString(), keys, vals, True)
                 psm_Vars.MsgStart = True
             Catch ex As Exception
 
@@ -315,7 +315,7 @@ Partial Public Class acad_function_net
 
         Dim vals As Object = Nothing
         Try
-            acadnet_primitive_read_Xdata(ID, vals, "ПР. ПИКЕТ", Nothing)
+            acadnet_primitive_read_Xdata(obj.Handle.ToString(), vals, "ПР. ПИКЕТ", Nothing)
             Return vals(1) = ID
         Catch ex As Exception
             Return False
@@ -365,6 +365,7 @@ Partial Public Class acad_function_net
 
             objEntity = acadnet_Primitive_GetByHandle(acadObj, Nothing, False)
             Dim piket As obmevel.psm_knl.psm_Kernel.piket = Nothing
+            Dim useH2 As Boolean = False
             If acad_Primitive_IsPiket(objEntity, "Выбранный объект должен быть: ЭЛЛИПСОМ, " & vbNewLine & "ОКРУЖНОСТЬЮ, БЛОКОМ, ДУГОЙ, ШТРИХОВКОЙ" & vbNewLine & "(имя блока должно быть задано, в настройках программы Профиль).", True, False, "", piket) Then
                 ' A piket returned by acad_Primitive_IsPiket skips the collection lookup, the
                 ' duplicate check and the height choice, and is added with H1.
@@ -374,11 +375,11 @@ Partial Public Class acad_function_net
                     Else
                         piket = pridefenPiketsAll.FindById(acadObj)
                     End If
-                    ' The toggled asRed stays in force for every later pick in this call, so the
-                    ' next lookup searches the other collection.
+                    ' asRed is toggled only for the message and restored before the next pick.
                     If piket Is Nothing Then asRed = Not asRed
                     If piket Is Nothing Then
                         psm_Msg_Box(STD_MSG_PIKET_ERROR_115(objEntity, asRed, acadObj), MsgBoxStyle.OkOnly, "ПС Профиль")
+                        asRed = Not asRed
                         Continue Do
                     End If
                     Dim fl_exit_whike As Boolean = False
@@ -401,11 +402,10 @@ Partial Public Class acad_function_net
                         End If
                     Next
                     If fl_exit_whike Then Continue Do
-                    ' This edits H1/H2 on the found piket object itself. A value of 1 keeps H1, 2
-                    ' moves H2 into H1, and any other value keeps both.
+                    ' This chooses H1 or H2 without changing the found piket. A value of 2 takes
+                    ' H2, and any other value takes H1.
                     If Not piket.H1 Is Nothing And Not piket.H2 Is Nothing Then
-                        If LastFixedValPiketH1orH1 = 1 Then piket.H2 = Nothing
-                        If LastFixedValPiketH1orH1 = 2 Then piket.H1 = piket.H2 : piket.H2 = Nothing
+                        If LastFixedValPiketH1orH1 = 2 Then useH2 = True
                     End If
 
                     ' The dialog appears only while no height choice is fixed (-1). Its FixVal
@@ -434,15 +434,16 @@ Partial Public Class acad_function_net
                             SelectFl12(rets.Count - 1) = piket.H2.H <= piket.H1.H
                             flMax = piket.H2.H >= piket.H1.H
                         End If
-                        ' If the dialog returns neither 1 nor 2, nothing is added to rets, yet the
-                        ' piket still goes to origPik and the same prompt repeats.
+                        ' If the dialog returns neither 1 nor 2, nothing is added to rets or
+                        ' origPik and the same prompt repeats.
+                        If dia.RES_H_SELECT <> 1 And dia.RES_H_SELECT <> 2 Then Continue Do
                         GoTo isFounded
                     End If
                 End If
 
-                rets.Add(New obmevel.psm_knl.psm_Kernel.piket(piket.x, piket.y, New obmevel.psm_knl.psm_Kernel.descrH(piket.H1.H, "не определен"), Nothing, Nothing, Nothing, "", False))
+                rets.Add(New obmevel.psm_knl.psm_Kernel.piket(piket.x, piket.y, New obmevel.psm_knl.psm_Kernel.descrH(If(useH2, piket.H2.H, piket.H1.H), "не определен"), Nothing, Nothing, Nothing, "", False))
                 rets(rets.Count - 1).ID = piket.ID
-                rets(rets.Count - 1).MasterH = 0
+                rets(rets.Count - 1).MasterH = If(useH2, 1, 0)
                 ' This value survives only if the user cancels a later prompt, because Exit Sub
                 ' skips the final recomputation of retFl12.
                 retFl12 = True
