@@ -79,11 +79,13 @@ Partial Public Class acad_function_net
             psm_Msg_Box(STD_MSG_PIKET_ERROR_115(acadObj, forRed, Hobj), MsgBoxStyle.OkOnly, "ПС Профиль")
             Return Nothing
         Else
+            Dim cntSame As Integer = 0
             For I As Integer = 0 To rets.Count - 1
                 ' A repeat pick of an ID already in rets is allowed only when the stored mark has
                 ' two heights, so each height can be taken once.
                 If rets(I).ID = pp.ID Then
-                    If psm_piket_Is2H(rets(I), forRed) = False Then
+                    cntSame += 1
+                    If psm_piket_Is2H(rets(I), forRed) = False OrElse cntSame >= 2 Then
                         psm_Msg_Box("Отметка уже указана.", MsgBoxStyle.OkOnly, "ПС Профиль")
                         Return Nothing
                     End If
@@ -171,7 +173,7 @@ Partial Public Class acad_function_net
                 rets.Add(pH1)
                 rets.Add(pH2)
             Else
-                Dim SDC As New obmevel.FrmHDia()
+                Using SDC As New obmevel.FrmHDia()
                 SDC.SELECT_PNT = p
                 SDC.SelectPiketForTreang = True
 
@@ -205,6 +207,7 @@ Partial Public Class acad_function_net
                     rets(rets.Count - 1).ID = p.ID
                     rets(rets.Count - 1).MasterH = 1
                 End If
+                End Using
             End If
         ElseIf p.H1 IsNot Nothing Then
             ' In dialog-free mode a mark with only H1 is rejected. If H1 is also Nothing, neither
