@@ -63,7 +63,8 @@ Partial Public Class acad_function_net
 
     ''' <summary>
     ''' Inserts a block reference into model space at pos with Z = 0 and returns its ObjectId.
-    ''' Rotation and scaling are applied about pos after the commit.
+    ''' The layer (made when missing), then rotation and scaling about pos, are applied after the
+    ''' commit.
     ''' </summary>
     Public Shared Function acadnet_add_BlockReference(ByVal pos As piket, blkName As String, x_scl As Double, y_scl As Double, z_scl As Double, rot As Double, Namesloy As String) As Teigha.DatabaseServices.ObjectId
         Dim db As Teigha.DatabaseServices.Database = acadnet_document_GetDatabase()
@@ -99,6 +100,7 @@ Partial Public Class acad_function_net
                 transaction.Commit()
             End Using
         End Using
+        acadnet_primitive_SetLayerByID(acadnet_add_BlockReference, Namesloy)
         'set block reference rotation
         If rot <> 0.0 And BlkRefH <> "" Then acadnet_Primitive_Rotate(BlkRefH, rot, pos)
 
@@ -223,6 +225,7 @@ Partial Public Class acad_function_net
                         Teigha.DatabaseServices.BlockTableRecord)
                     Catch ex As Exception
                         psm_function_system.psm_Msg_Box(ex.Message + vbCrLf + "Iinsert to block Name " + BName, MsgBoxStyle.OkOnly, "ПС Профиль")
+                        Exit Sub
                     End Try
 
                 Else
@@ -293,6 +296,7 @@ Partial Public Class acad_function_net
                         tr.AddNewlyCreatedDBObject(mahLayerTableRecord, True)
                     Catch ex As Exception
                         MsgBox("Err add layer 899 " + ex.Message + vbCr + NewName)
+                        Return False
                     End Try
 
                 End If
@@ -475,7 +479,8 @@ Partial Public Class acad_function_net
                         acadnet_primitive_SetLayerByID(acadnet_add_Ellipse, sloy)
                         transaction.Commit()
                     Catch ex As Exception
-                        transaction.Commit()
+                        acadnet_add_Ellipse = ObjectId.Null
+                        transaction.Abort()
                     End Try
                 End Using
             End Using

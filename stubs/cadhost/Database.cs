@@ -257,6 +257,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
             End(true);
         }
 
+        public void Abort()
+        {
+            if (ended) throw new Exception(ErrorStatus.NoActiveTransactions);
+            End(false);
+        }
+
         void End(bool commit)
         {
             ended = true;
