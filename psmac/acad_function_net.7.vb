@@ -47,6 +47,7 @@ Partial Public Class acad_function_net
                     ' The transaction is committed on failure as well, and the caller gets a null
                     ' ObjectId; an unknown block name ends up here after its own message.
                     tr.Commit()
+                    If myCircle.ObjectId.IsNull Then myCircle.Dispose()
                     psm_Msg_Box("Ошибка 34" + vbCrLf + ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
                     Return New ObjectId
                 End Try
@@ -77,7 +78,7 @@ Partial Public Class acad_function_net
                 Dim entHatch As Hatch = acadnet_Hatch_create(Angel)
                 Dim retHobj As String = ""
                 Dim id = acadnet_add_Hath_LoopsObj(blkName, entHatch, Outer, Inner, HName, retHobj)
-                acadnet_primitive_SetLayerByID(id, LayerName) : acadnet_Primitive_SetColorByID(id, 0)
+                acadnet_primitive_SetLayerByID(id, LayerName) : acadnet_Primitive_SetColorByID(id, IColor)
                 Return id
             Catch ex As System.Exception
                 HScale += 0.01 : c += 1
@@ -152,13 +153,14 @@ Partial Public Class acad_function_net
 
                     entH.SetHatchPattern(HatchPatternType.PreDefined, Hname)
                     entH.UpgradeOpen()
-                    ' Each loop is appended in its own Try, so a failing outer boundary does not
-                    ' stop the inner one from being tried.
+                    ' Each loop is appended in its own Try; a failing boundary is passed on to the
+                    ' outer Catch.
                     Try
                         If Not IDColl_Outer Is Nothing Then
                             entH.AppendLoop(HatchLoopTypes.Default, IDColl_Outer)
                         End If
                     Catch ex As System.Exception
+                        Throw
                     End Try
 
                     Try
@@ -166,14 +168,17 @@ Partial Public Class acad_function_net
                             entH.AppendLoop(HatchLoopTypes.Default, IDColl_Inner)
                         End If
                     Catch ex As System.Exception
+                        Throw
                     End Try
 
                     entH.EvaluateHatch(True)
                 Catch ex As System.Exception
+                    tr.Abort()
+                    retHobj = ""
+                    Return New ObjectId
                 End Try
 
-                ' Commit runs even after a failure above, so an appended hatch stays in the
-                ' drawing in whatever state it reached.
+                ' Commit runs only when the hatch was built without a failure above.
                 tr.Commit()
             End Using
         End Using
@@ -196,7 +201,9 @@ Partial Public Class acad_function_net
                 ' Setting DIMBLK to _DOT makes the host load the _DOT arrow block into the block
                 ' table, so the lookup below finds it.
                 If Not bt.Has("_DOT") Then
+                    Dim oldDimBlk As String = CStr(HostMgd.ApplicationServices.Application.GetSystemVariable("DIMBLK"))
                     HostMgd.ApplicationServices.Application.SetSystemVariable("DIMBLK", "_DOT")
+                    HostMgd.ApplicationServices.Application.SetSystemVariable("DIMBLK", If(oldDimBlk = "", ".", oldDimBlk))
                 End If
                 newStyle.ArrowSymbolId = bt("_DOT")
                 ' The new style must also be added to the transaction before the commit.
