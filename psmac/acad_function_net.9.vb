@@ -171,7 +171,7 @@ Partial Public Class acad_function_net
     ''' isErased is passed to both lookups so erased objects can be found too. An object that is not
     ''' an Entity fails on assignment to res, the error is swallowed, and Nothing is returned.
     ''' </summary>
-    Shared Function acadnet_Primitive_GetByHandle(ByVal H As String, Optional ByVal retId As ObjectId = Nothing, Optional ByVal isErased As Boolean = False) As Entity
+    Shared Function acadnet_Primitive_GetByHandle(ByVal H As String, Optional ByRef retId As ObjectId = Nothing, Optional ByVal isErased As Boolean = False) As Entity
         Dim res As Entity = Nothing
         If H <> "" Then
             Dim doc As Document = acadnet_document_Get()
