@@ -124,6 +124,7 @@ Partial Public Class acad_function_net
             Using Tr_Db As Transaction = ActDb.TransactionManager.StartTransaction
                 Try
                     For Each trg As psm_Kernel.piket In trgs
+                        Try
 
                         ' Readers take the values back by index: 0 is the name, 1-2 are the
                         ' piket's own ID and MasterH, 3-4 are those of base, 5-6 are those of
@@ -144,7 +145,6 @@ Partial Public Class acad_function_net
                         Dim acEntid As Int64 = Convert.ToInt64(trg.ID_trg, 16)
                         Dim acEntH As New Teigha.DatabaseServices.Handle(acEntid)
                         Dim ObjID As ObjectId = ActDb.GetObjectId(False, acEntH, 0)
-                        Try
                             Dim acEnt As DBObject = Tr_Db.GetObject(ObjID,OpenMode.ForRead)
                             If Not (acEnt Is Nothing) Then
 
@@ -602,6 +602,8 @@ Partial Public Class acad_function_net
                     acBlkTbl.UpgradeOpen()
                     acadnet_Blocks_AddByName = acBlkTbl.Add(newBkRec)
                     Tr_Db.AddNewlyCreatedDBObject(newBkRec, True)
+                Else
+                    newBkRec.Dispose()
                 End If
                 Tr_Db.Commit()
             End Using
@@ -623,6 +625,8 @@ Partial Public Class acad_function_net
                             acBlkTbl.UpgradeOpen()
                             acadnet_Blocks_AddByName = acBlkTbl.Add(newBkRec)
                             tr_db.AddNewlyCreatedDBObject(newBkRec, True)
+                        Else
+                            newBkRec.Dispose()
                         End If
                         tr_db.Commit()
                     Catch ex As Exception
