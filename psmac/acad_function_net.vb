@@ -68,6 +68,7 @@ fohg:
                 Dim hb = acadnet_createImage_polyLine2d(p, False, False, , , 1)
 
                 Dim c = acadnet_primitive_PLCrossPL(plan_, hb.Ent)
+                hb.Ent.Dispose()
                 If c IsNot Nothing Then
                     For Each cp As piket In c
                         l.Add(cp)
@@ -81,12 +82,13 @@ fohg:
 
         ' The ends are padded to station 0 and to the full length, using the Y of the first and
         ' last vertex of the route polyline.
-        If l(0).x > 0 Then l.Insert(0, New piket(0, plan_.GetPoint2dAt(0).Y))
+        If l.Count = 0 OrElse l(0).x > 0 Then l.Insert(0, New piket(0, plan_.GetPoint2dAt(0).Y))
         Dim tfl = trs.Get_Len_Full()
-        If l(l.Count - 1).x < tfl Then
+        If l(l.Count - 1).x < tfl * trs.ms.x Then
             l.Add(New piket(tfl * trs.ms.x, plan_.GetPoint2dAt(plan_.NumberOfVertices - 1).Y))
         End If
         ' *** END Reales Pnts
+        plan_.Dispose()
         Return l
     End Function
 #End Region
@@ -216,6 +218,7 @@ fohg:
                     btr = CType(tr.GetObject(bt(BlockName), OpenMode.ForWrite, False), BlockTableRecord)
                 Catch ex As System.Exception
                     psm_Msg_Box(ex.Message & vbCrLf & "Iinsert to block Name " & BlockName, MsgBoxStyle.OkOnly, "ПС Профиль")
+                    Return Nothing
                 End Try
             Else
                 btr = CType(tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite, False), BlockTableRecord)
