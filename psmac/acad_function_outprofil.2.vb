@@ -155,7 +155,7 @@ Partial Public Class acad_function_outprofil
                 ' A user-defined format widens or narrows the frame by its width minus 841.
                 dx = psm_Global.psm_Vars.prof_UserFormat.x - 841
             End If
-            COMM_FORMATKA_SET_X(dx, Nothing)
+            COMM_FORMATKA_SET_X(dx, HostApplicationServices.WorkingDatabase)
             Try
                 Dim sel As SelectionSet = acadnet_primitive_Select("psm_str_Y1", "LINE", "", Nothing)
                 If Not (sel Is Nothing) Then
@@ -308,7 +308,7 @@ Partial Public Class acad_function_outprofil
                         If ent1.Layer.ToUpper = ("psm_str_Y").ToUpper Or ent1.Layer.ToUpper = ("psm_str_Y1").ToUpper Then
                             llpoint = New Point3d(llpoint.X, llpoint.Y + Hy, 0)
                         End If
-                        acadnet_Primitive_LineSetPoints(lin.ObjectId, lin.StartPoint, lin.EndPoint, acRefDef.Database)
+                        acadnet_Primitive_LineSetPoints(lin.ObjectId, lin.StartPoint, llpoint, acRefDef.Database)
                         If ent1.Layer.ToUpper = ("psm_str_Y1").ToUpper Then
                             maxy = Max(maxy, lin.EndPoint.Coordinate(1) - lin.StartPoint.Coordinate(1))
                             ' miny starts at 0, so ResFormatka.y never goes above 0 here.
