@@ -360,14 +360,14 @@ Partial Public Class acad_function_outprofil
                                                     Dim in_dia As Integer = CInt(.MyTrbProfil.innerDia)
                                                     Dim arrd As New List(Of String)
                                                     Dim arrd_in As New List(Of String)
-                                                    ' Each pipe adds two entries, outer then inner, so
-                                                    ' both arrays hold 2×GetTrbCount equal lists.
+                                                    ' Each pipe adds one outer and one inner entry, so
+                                                    ' both arrays hold GetTrbCount entries.
                                                     For iii = 0 To .MyTrbProfil.GetTrbCount - 1
                                                         arrd.Add(out_dia.ToString)
-                                                        arrd.Add(in_dia.ToString)
+                                                        arrd_in.Add(in_dia.ToString)
                                                     Next
                                                     arr_diams_out = arrd.ToArray
-                                                    arr_diams_in = arrd.ToArray
+                                                    arr_diams_in = arrd_in.ToArray
                                                     dia_axes_left = .GetTrbDistans
                                                 Else
                                                     Dim out_dia As Integer = .MyTrbProfil.GetProjectDia()
