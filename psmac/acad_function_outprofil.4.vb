@@ -307,8 +307,8 @@ Partial Public Class acad_function_outprofil
         Dim MS As Double = trs.ms.x
 
         If trs.TypeComm = "Газопровод" Then
-            ' Pairs start at index 1, so the joint between pipes 0 and 1 is never checked.
-            For Ntrb As Integer = 1 To trbs.Count - 2
+            ' Pairs start at index 0, so every joint from pipes 0 and 1 onward is checked.
+            For Ntrb As Integer = 0 To trbs.Count - 2
                 Dim axe1 As obmevel.psm_knl.psm_Kernel.piket = trbs(Ntrb).AXE.PlanSegment
                 Dim axe2 As obmevel.psm_knl.psm_Kernel.piket = trbs(Ntrb + 1).AXE.PlanSegment
                 Try
