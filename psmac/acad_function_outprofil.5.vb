@@ -54,9 +54,10 @@ Partial Public Class acad_function_outprofil
                 curIndexKamera = i
                 For j As Integer = i To PR.Count - 1
                     ' A run ends at the first non-chamber segment or at the last index; at the
-                    ' last index StartLength is bumped so that segment is counted in the run.
+                    ' last index StartLength is bumped when that segment is a chamber, so it is
+                    ' counted in the run.
                     If PR(j).IsKamera = False Or j = PR.Count - 1 Then
-                        If j = (PR.Count - 1) Then
+                        If j = (PR.Count - 1) And PR(j).IsKamera = True Then
                             StartLength += 1
                         End If
 
@@ -262,10 +263,11 @@ Partial Public Class acad_function_outprofil
                 ' right by 0.5 * X0.
                 Dim lpiklex As Double = xPos(0) + LR * X0
                 Dim rpiklex As Double = xPos(1) - RR * X0
-                Dim llox As Double = 0
-                Dim rlox As Double = 0
+                Dim llox As Double = pTru.AXE.H1.H
+                Dim rlox As Double = pTru.AXE.base.H1.H
                 Try
-                    ' Heights are taken at the cut points. If the lookup fails they stay 0.
+                    ' Heights are taken at the cut points. If the lookup fails they keep the
+                    ' segment end heights.
                     llox = pTru.AXE.pGetCurrentH(pTru.AXE.x + LR, False).H1.H
                 Catch ex As Exception
                 End Try
