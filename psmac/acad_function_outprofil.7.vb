@@ -89,7 +89,7 @@ Partial Public Class acad_function_outprofil
 
             For c As Int32 = 0 To grpTrs.Count - 1
                 Dim all_Trees() As TreeNode = CType(Fmain_, obmevel.FrmMain).dTree.Nodes.Find(grpTrs(c).AXE.ID, True)
-                If Not all_Trees Is Nothing Then
+                If Not all_Trees Is Nothing AndAlso all_Trees.Length > 0 Then
                     Fmain_.dTree.SelectedNode = all_Trees(0)
                     If ActiveTrassa.IsGNB Then
                         psm_connamds_F.KOLTLOVAN_INFO_TOPLAN(ActiveTrassa)
@@ -177,7 +177,7 @@ Partial Public Class acad_function_outprofil
                             acadnet_CreateImage_Profil(ActiveTrassa, Smesh, db, True, True, Otstup, AsLine, dY, Model, c = 0)
                         End If
                     Catch ex As Exception
-                        MsgBox("Ошибка 567: Ошибка вывода профиля " & vbCrLf & "Имя сети:" & ActiveTrassa.SolutionName & vbCrLf & "Описание ошибки:" & ex.Message)
+                        MsgBox("Ошибка 567: Ошибка вывода профиля " & vbCrLf & "Имя сети:" & trss(c).SolutionName & vbCrLf & "Описание ошибки:" & ex.Message)
                     End Try
                 Next
 
