@@ -23,14 +23,15 @@ Partial Public Class acad_function_outprofil
 
             Dim s As String = CType(ent, DBText).TextString
 
-            ' Tries field 1 first, then field 2. Both checks use the extents measured before any
-            ' change.
+            ' Tries field 1 first, then field 2. The second check uses the extents measured after
+            ' field 1 is written.
             s = pov_select_name(pnt.x, x2 - x1, s, 1, origName)
             acadnet_Primitive_SetText_1(IDtxt, s, db)
+            ent = acad_function_net.acadnet_Primitive_GetByID(IDtxt, db, "", Nothing)
+            pnt = acad_function_net.acadnet_Primitive_GetExtents_ByID_or_Ent(IDtxt, True, ent)
 
-            s = pov_select_name(pnt.x, x2 - x1, s, 2, origName)
-            acadnet_Primitive_SetText_1(IDtxt, s, db)
-            NewText = s
+            NewText = pov_select_name(pnt.x, x2 - x1, s, 2, origName)
+            If NewText <> s Then acadnet_Primitive_SetText_1(IDtxt, NewText, db)
 
         Catch ex As Exception
         End Try
@@ -151,8 +152,10 @@ Partial Public Class acad_function_outprofil
                 With trs.Item(i_tr)
                     For i_trName = 0 To .Trubs.Count - 1
                         If .Trubs.Item(i_trName).IsKamera = False Then
-                            .Trubs.Item(i_trName).AXE.Name = m2(count)
-                            count = count + 1
+                            If .Trubs.Item(i_trName).prSecSt Is Nothing = False OrElse .prdefSec Is Nothing = False Then
+                                .Trubs.Item(i_trName).AXE.Name = m2(count)
+                                count = count + 1
+                            End If
                         Else
                             .Trubs.Item(i_trName).AXE.Name = "камера"
                         End If
@@ -205,7 +208,7 @@ Partial Public Class acad_function_outprofil
             rs = rs.Replace("@-@", "-")
             rs = rs.Replace("&", "")
             rs = rs.Replace("@", vbNewLine)
-            Return rs.Split(vbCr)
+            Return rs.Split(New String() {vbNewLine}, StringSplitOptions.RemoveEmptyEntries)
         Catch ex As Exception
             Return Nothing
         End Try
