@@ -257,6 +257,7 @@ Partial Public Class acad_function_outprofil
             acad_function_outprofil.COMM_PIKET_OUT_(nizShap, otstup1, trb, pos, col, lastOut, Hs2, text1, text2, otstup2, "_PSM_TABL_TXT_TRASSA", ents, OnlyFirst:=onlyFirst)
         End If
 
+        Dim otstupRow As Double = otstup
         'Добавляем в работу переключение и отображение отметок в плане на пикете
         '-----------------------------------------------------------------------------
         If (psm_Vars.psmSettings.Oforml_Out_pik_mode = "Отметка сооружения в приоритете" Or _
@@ -334,13 +335,13 @@ Partial Public Class acad_function_outprofil
 
             Dim shap = psm_Vars.ActiveTrassa.MyShapka
             Dim PikInvert = shap.GetStringByKey("PIK_DNO")
-            ' Only text2 is guarded. If the right column throws, text2 keeps the value set earlier
-            ' for the pipe row.
+            ' Only text2 is guarded. If the right column throws, text2 is left empty.
             text1 = (New descrH(trb.dtColLeft.cDno, "не определен")).FH(False, "#.00")
 
             Try
                 text2 = (New descrH(trb.dtColRight.cDno, "не определен")).FH(False, "#.00")
             Catch ex As Exception
+                text2 = ""
             End Try
 
             Dim Hs = 0.75
@@ -351,7 +352,7 @@ Partial Public Class acad_function_outprofil
 
             End Try
 
-            Dim otstup3 = -otstup
+            Dim otstup3 = -otstupRow
             ' Invert marks draw the end tick only on the last pipe, not on elevation shifts.
             lastOut = (index = CountTrb - 1)
             acad_function_outprofil.COMM_PIKET_OUT_(nizShap, otstup3, trb, PikInvert, col, lastOut, Hs, text1, text2, otstup2, "_PSM_TABL_TXT_TRASSA", ents)
@@ -426,7 +427,7 @@ Partial Public Class acad_function_outprofil
         psm_Vars.CurrPrTrsColor = trs.color
 
         ' If the template is missing, the current _WorkDoc is used. If opening it throws, the
-        ' command ends with no message.
+        ' command shows a message and ends.
         Dim fPath = _sys_GetAppPathWork(True) + "\RESOURCES\psm_profil.dwg"
 
         If System.IO.File.Exists(fPath) Then
@@ -434,6 +435,7 @@ Partial Public Class acad_function_outprofil
                 acad_function_net.acadnet_document_add_and_activate(fPath)
                 psm_commads._WorkDoc = PanelCommands.Commander.acadnet_Document_GetActive()
             Catch ex As Exception
+                psm_Msg_Box("Рисунок AutoCAD для вывода профиля не открыт!", , "ПС Профиль")
                 Exit Sub
             End Try
         End If
