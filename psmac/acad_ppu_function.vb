@@ -637,6 +637,9 @@ Public Class acad_ppu_function
                 ' multiplied by 1000; a 0.25 m segment reads back as 250. For an outline drawn
                 ' from dop_para1 the branch length includes the extra offset dist.
                 trn.Lmain = CInt(L_main_start.Len(L_main_end) * 1000)
+                ' Side-positioned outlines centre the main pipe on the junction, so vertices 2–3
+                ' span only half of it.
+                If CStr(trn.PositionLog).Contains("параллельно") Then trn.Lmain *= 2
                 trn.L_otv = CInt(L_otv_start.Len(L_otv_end) * 1000)
 
                 trn.Dmain = CInt(D_main_start.Len(D_main_end) * 1000)
