@@ -20,9 +20,11 @@ Module dwg_loader_data
         Catch ex As Exception
             Return Nothing
         End Try
+        Dim prevDb As Database = Nothing
         If Not db Is Nothing Then
             ' The new database becomes the working database before the file is read and stays so
-            ' after return.
+            ' after a successful return.
+            prevDb = HostApplicationServices.WorkingDatabase
             HostApplicationServices.WorkingDatabase = db
         End If
         Try
@@ -32,6 +34,7 @@ Module dwg_loader_data
             Return db
         Catch ex As Exception
             MsgBox("Не могу прочесть данные из файла " & dwgFileName & vbCr & ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
+            HostApplicationServices.WorkingDatabase = prevDb
             db.Dispose() : Return Nothing
         End Try
     End Function
@@ -45,13 +48,18 @@ Module dwg_loader_data
         Dim FileMyTrss As String = Trs.MyDWGPlanFileName
         Dim dbTarget As Database = dwg_loader_data.FUNC_OPEN_DATABASE(FileMyTrss, True)
         If dbTarget Is Nothing Then Exit Sub
-        acadnet_Trassa_SetXdata(Trs, "", dbTarget)
+        Try
+            acadnet_Trassa_SetXdata(Trs, "", dbTarget)
 
-        ' CloseInput(True) loads all objects and releases the file, so SaveAs can overwrite the
-        ' same path.
-        dbTarget.CloseInput(True)
+            ' CloseInput(True) loads all objects and releases the file, so SaveAs can overwrite the
+            ' same path.
+            dbTarget.CloseInput(True)
 
-        dbTarget.SaveAs(FileMyTrss, DwgVersion.Current)
+            dbTarget.SaveAs(FileMyTrss, DwgVersion.Current)
+        Finally
+            If HostApplicationServices.WorkingDatabase Is dbTarget Then HostApplicationServices.WorkingDatabase = Nothing
+            dbTarget.Dispose()
+        End Try
     End Sub
     ''' <summary>
     ''' Загрузить все элементы из списка файлов
