@@ -130,8 +130,10 @@ Namespace psm_Cmd
                         End If
                     End If
                 Next
-                l = psm_User.functions.MakeLine(New piket(xMin, yMin),
-                                                New piket(xMax, yMax))
+                If xMin <= xMax AndAlso yMin <= yMax Then
+                    l = psm_User.functions.MakeLine(New piket(xMin, yMin),
+                                                    New piket(xMax, yMax))
+                End If
             End If
             If l IsNot Nothing Then
                 Dim ds As Double = 0.1 'Коэф. увеличения (10%)
