@@ -23,11 +23,11 @@ Namespace psm_Cmd
         ''' <summary>
         ''' Builds the existing-ground profile segment by segment along the route axis. A segment
         ''' whose triangle selection, clipping or profile build throws is skipped silently, and
-        ''' DB_BLK is not advanced for it.
+        ''' DB_BLK is still advanced by its length.
         ''' </summary>
         Public Shared Sub COMM_CALC_BLACK_ZEM()
-            ' Running profile distance of the current segment's start; it grows only by the
-            ' lengths of segments that produced a profile.
+            ' Running profile distance of the current segment's start; it grows by the length
+            ' of every segment.
             Dim DB_BLK As Double = 0
             Dim kol_bld As Integer = 0
             Dim ac = psm_Vars.ActiveTrassa.AXE
@@ -76,9 +76,6 @@ Namespace psm_Cmd
                                 Next
                             End If
 
-                            If psm_Vars.ActiveTrassa.AXE.Current IsNot Nothing Then _
-                            DB_BLK += ac.Current.Len(Nothing)
-
                             ' kol_bld counts only segments that reached this point.
                             ac.Current.ProfLines = Profil_Ground_InsertZaplatka_(vGrBegin, vGrEnd, vBlack)
                             kol_bld += 1
@@ -88,6 +85,9 @@ Namespace psm_Cmd
                     End Try
 
                 End If
+
+                If psm_Vars.ActiveTrassa.AXE.Current IsNot Nothing Then _
+                DB_BLK += ac.Current.Len(Nothing)
 
             Loop
 
@@ -135,7 +135,7 @@ Namespace psm_Cmd
 
                 End With
             Catch ex As Exception
-
+                psm_Msg_Box("Ошибка в расчете профиля земли" & vbNewLine & ex.Message, vbOKOnly, "ПС Профиль")
             End Try
         End Sub
 
@@ -329,6 +329,7 @@ Namespace psm_Cmd
                 ' An end lying exactly on a boundary is looked up again 0.001 inside the range.
                 If v_pknt_e Is Nothing Then
                     For ii = 0 To v_redP_line.Count - 1
+                        If v_pknt_e Is Nothing Then _
                         v_pknt_e = v_redP_line(ii).pGetCurrentH(dd - 0.001, False)
                     Next
                 End If
