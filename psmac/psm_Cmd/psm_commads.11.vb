@@ -238,7 +238,12 @@ Namespace psm_Cmd
                                     Dim pik10 As Double = prevPik100 + del
                                     ' Заполнение точек ХТ по 100м
                                     While delxend < x1
-                                        Add_Piket_100(piks100, pik10, delxend)
+                                        Try
+                                            Add_Piket_100(piks100, pik10, delxend)
+                                        Catch ex As Exception
+                                            pik10 += 100
+                                            delxend += 100
+                                        End Try
                                     End While
                                 Else
                                     Continue For
