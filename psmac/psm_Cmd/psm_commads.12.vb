@@ -195,15 +195,19 @@ Partial Public Class psm_commads
                                     ' the first label found. For example, DistFndText = 4 tries 2,
                                     ' 2.5, 3, 3.5 and 4. If DistFndText is below 2, no search
                                     ' runs.
+                                    Dim hFound As Boolean = False
                                     For cnRad As Double = 2 To psmSettings.DistFndText Step 0.5
                                         If cnRad > psmSettings.DistFndText Then Exit For
                                         Dim pikH = Piket_find_HVal(BufferPiket.Item(cnt), CurrentContour, asRed, cnRad)
 
-                                        If pikH <> "" Then Exit For
+                                        If pikH <> "" Then
+                                            hFound = True
+                                            Exit For
+                                        End If
                                     Next
 
 
-                                    cntfnd += 1
+                                    If hFound Then cntfnd += 1
                                 End If
                             Else
                                 ' или существующих - записываем в XDATA 
