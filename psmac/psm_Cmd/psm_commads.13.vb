@@ -99,11 +99,11 @@ Partial Public Class psm_commads
                 Else
                     If Pts(0).H1.H < Pts(1).H1.H Then IndexMax = 1
                 End If
-                tt = Pts(IndexMax)
+                tt = Pts(IndexMax).Copy(True)
                 tt.MasterH = Pts(IndexMax).MasterH
-                tt.add(Pts(2))
+                tt.add(Pts(2).Copy(True))
                 tt.base.MasterH = Pts(2).MasterH
-                tt.add(Pts(3))
+                tt.add(Pts(3).Copy(True))
                 tt.base.base.MasterH = Pts(3).MasterH
                 FT = col
                 acad_Treang_Load_to_collecton(FT, acadnet_add_Treangle(tt, ForRed, False), ForRed, wC)
@@ -343,6 +343,7 @@ Partial Public Class psm_commads
         Dim sId As String = ""
         Dim pr = acadnet_Primitive_GetByID(vId, Nothing, sId, Nothing)
 
+        If pr IsNot Nothing Then
         Dim v As Point3d = CType(pr, BlockReference).Position
         Dim pN As New piket(v.X, v.Y, Nothing, Nothing, Nothing, Nothing, "", False)
         If RotatePik <> 0 Then
@@ -350,6 +351,7 @@ Partial Public Class psm_commads
         End If
         If asAdd Then _
         acadnet_Primitive_SetColor(sId, AttributeColor, Nothing, Nothing)
+        End If
 
         ' The caller's p is replaced by a new piket holding the heights and the marker's ID. The
         ' same object is appended and returned through retOtmetka.
@@ -360,7 +362,7 @@ Partial Public Class psm_commads
         pCollection.Add(p)
         retOtmetka = pCollection(pCollection.Count - 1)
         ' The looked-up entity is disposed after its position has been read.
-        CType(pr, Teigha.Runtime.DisposableWrapper).Dispose()
+        If pr IsNot Nothing Then CType(pr, Teigha.Runtime.DisposableWrapper).Dispose()
         '</uxs>
     End Sub
 
