@@ -106,7 +106,7 @@ Partial Public Class psm_commads
                             Dim sg_trbtr As obmevel.psm_knl.psm_Kernel.piket = inTruba.AXE.base.base.base.base.base.base.base
                             Dim res(1) As obmevel.psm_knl.psm_Kernel.piket
                             If sg_trbtr.CrossLine(sg_trb, sg_trb.base, res) = 0 Then
-                                Dim crs_trbtr As obmevel.psm_knl.psm_Kernel.piket = vTrs.AXE.PlanToProfil(psm_Vars.ActiveTrassa.ms, , , res(0))
+                                Dim crs_trbtr As obmevel.psm_knl.psm_Kernel.piket = vTrs.AXE.PlanToProfil(vTrs.ms, , , res(0))
                                 If Not crs_trbtr Is Nothing Then
                                     Dim com_trbtr As New obmevel.psm_knl.psm_Kernel.Communic(sg_trbtr, "Тройниковое ответвление")
                                     crs_trbtr = crs_trbtr.Copy(True)
@@ -136,7 +136,7 @@ Partial Public Class psm_commads
 
 
                 Dim cmm_push_segment As obmevel.psm_knl.psm_Kernel.piket = cmm.AXE.PlanSegment
-                If source = 2 And vTrs.TypeComm = cmm.MyTrassa.TypeComm Then
+                If source = 2 AndAlso Not cmm.MyTrassa Is Nothing AndAlso vTrs.TypeComm = cmm.MyTrassa.TypeComm Then
                     If Not ptb.GetPrevTrb(1) Is Nothing Then
                         Dim pnext As obmevel.psm_knl.psm_Kernel.piket = ptb.GetPrevTrb(1).AXE.PlanSegment
                     End If
@@ -161,12 +161,13 @@ Partial Public Class psm_commads
 
 
                     If r = 0 Then
-                        Dim kx As Double = cmm.MyTrassa.ms.x
+                        Dim kx As Double = 0
+                        If Not cmm.MyTrassa Is Nothing Then kx = cmm.MyTrassa.ms.x
                         For Each crdc As psm_Kernel.piket In res
 
                             ' res has two slots, and empty ones are skipped.
                             If Not crdc Is Nothing Then
-                                Dim crpersect As psm_Kernel.piket = psm_Vars.ActiveTrassa.AXE.PlanToProfil(psm_Vars.ActiveTrassa.ms,,, crdc)
+                                Dim crpersect As psm_Kernel.piket = vTrs.AXE.PlanToProfil(vTrs.ms,,, crdc)
 
 
                                 If Not crpersect Is Nothing And Not cmm.MyTrassa Is Nothing Then
@@ -405,14 +406,14 @@ Partial Public Class psm_commads
         Dim port1 As String = ""
         If Not TrbPr Is Nothing Then
 
-            ' dtColLeft must be set when LColVis is True, and dtColRight when RColVis is True, or
-            ' this throws.
+            ' dtColLeft must be set when LColVis is True, and the right well (the next pipe's
+            ' dtColLeft, or dtColRight on the last pipe) when RColVis is True, or this throws.
             If TrbPr.LColVis = True Then port1 = port1 & TrbPr.dtColLeft.Col_Number & " - " Else port1 = port1 & TrbPr.AXE.NameHar1() & " - "
             Dim nexttrb As obmevel.psm_knl.psm_Kernel.Communic = TrbPr.GetNextTrb(1)
             If nexttrb Is Nothing Then
                 If TrbPr.RColVis = True Then port1 = port1 & TrbPr.dtColRight.Col_Number Else port1 = port1 & TrbPr.AXE.base.NameHar1()
             Else
-                If TrbPr.RColVis = True Then port1 = port1 & nexttrb.dtColRight.Col_Number Else port1 = port1 & TrbPr.AXE.base.NameHar1()
+                If TrbPr.RColVis = True Then port1 = port1 & nexttrb.dtColLeft.Col_Number Else port1 = port1 & TrbPr.AXE.base.NameHar1()
             End If
         End If
         Return port1
