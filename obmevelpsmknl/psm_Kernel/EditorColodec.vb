@@ -62,14 +62,14 @@ Namespace psm_Kernel
             Set(ByVal Value As String)
                 Dim okVer As Boolean = False
                 ' Custom wells only need the top above Ymax plus the slab. Standard wells keep cH,
-                ' so the bottom (top minus cH) must also stay below Ymin. Non-numeric text throws
-                ' in CType before any check.
+                ' so the bottom (top minus cH and the slab) must also stay below Ymin. Non-numeric
+                ' text throws in CType before any check.
                 If EditObj.IsCustomColodec Then
                     okVer = CType(Value, Double) > EditObj.Ymax + EditObj.HPlit / 1000
 
                 Else
                     okVer = CType(Value, Double) > EditObj.Ymax + EditObj.HPlit / 1000 And _
-                      CType(Value, Double) - EditObj.cH / 1000 < EditObj.Ymin
+                      CType(Value, Double) - (EditObj.cH + EditObj.HPlit) / 1000 < EditObj.Ymin
 
                 End If
                 If Not okVer Then
