@@ -238,7 +238,7 @@ Namespace psm_Kernel
                         _cH = (Value - cDno) * 1000
                         _hgorlovina = (Me.Hzem0.H1.H - Value) * 1000
                     Else
-                        _cDno = Value - cH / 1000.0
+                        _cDno = Value - (cH + HPlit) / 1000.0
 
                         _cZaz = (Me.Ymin - cDno) * 1000
                         _hgorlovina = (Me.Hzem0.H1.H - Value) * 1000
