@@ -40,7 +40,12 @@ Public Class psm_IO
 
     Shared Sub LoadAsPnt(FileName As String, ByVal k As Integer)
         Dim fs As IO.FileStream
-        fs = New IO.FileStream(FileName, IO.FileMode.OpenOrCreate, IO.FileAccess.Read)
+        Try
+            fs = New IO.FileStream(FileName, IO.FileMode.Open, IO.FileAccess.Read)
+        Catch ex As Exception
+            psm_function_system.psm_Msg_Box("Не могу открыть файл с отметками " & FileName, MsgBoxStyle.OkOnly, "ПС Профиль")
+            Exit Sub
+        End Try
         Dim br As IO.BinaryReader
         br = New IO.BinaryReader(fs)
         ' Reads records until LoadPnt returns Nothing. End of file or any malformed record stops
