@@ -382,7 +382,7 @@ Namespace psm_Kernel
         Public Sub Remove(ByVal Index As Integer)
             'Проверка корректности индекса
             If Index > Count - 1 Or Index < 0 Then
-                Throw New ArgumentOutOfRangeException("Индекс вне диапазона")
+                Throw New ArgumentOutOfRangeException("Index", "Индекс вне диапазона")
             Else
                 'Удаление элемента
                 List.RemoveAt(Index)
@@ -604,7 +604,7 @@ Namespace psm_Kernel
         Public Sub Remove(ByVal Index As Integer)
             'Проверка корректности индекса
             If Index > Count - 1 Or Index < 0 Then
-                Throw New ArgumentOutOfRangeException("Индекс вне диапазона")
+                Throw New ArgumentOutOfRangeException("Index", "Индекс вне диапазона")
             Else
                 'Удаление элемента
                 List.RemoveAt(Index)
