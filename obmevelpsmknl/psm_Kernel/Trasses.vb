@@ -176,7 +176,7 @@ Namespace psm_Kernel
         ''' </summary>
         Public Sub Remove(ByVal Index As Integer)
             If Index > Count - 1 Or Index < 0 Then
-                Throw New ArgumentOutOfRangeException("Индекс вне диапазона")
+                Throw New ArgumentOutOfRangeException("Index", "Индекс вне диапазона")
             Else
                 List.RemoveAt(Index)
             End If
@@ -238,7 +238,7 @@ Namespace psm_Kernel
 
         Public Sub Remove(ByVal Index As Integer)
             If Index > Count - 1 Or Index < 0 Then
-                Throw New ArgumentOutOfRangeException("Индекс вне диапазона")
+                Throw New ArgumentOutOfRangeException("Index", "Индекс вне диапазона")
             Else
                 List.RemoveAt(Index)
             End If
