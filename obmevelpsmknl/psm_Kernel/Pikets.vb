@@ -252,7 +252,7 @@ queqCell:
         Sub Remove(Index As Integer)
             'Проверка, имеется ли Item с таким Индексом:   
             If (Index > Count - 1 Or (Index < 0)) Then
-                Throw New ArgumentOutOfRangeException("Индекс вне диапазона")
+                Throw New ArgumentOutOfRangeException("Index", "Индекс вне диапазона")
             End If
             List.RemoveAt(Index)
         End Sub
