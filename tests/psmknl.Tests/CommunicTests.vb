@@ -38,6 +38,38 @@ Public Class CommunicTests
     End Sub
 
     <Fact>
+    Public Sub Well_between_two_telephone_ducts_takes_the_duct_type()
+        Dim trs As Trassa = Route()
+        trs.TypeComm = "Телефонная канализация"
+        Dim w As New DataColdec(840, "", 0, 1000, trs.Trubs(0), trs.Trubs(1), "1")
+        Assert.Equal("ККСр-3-10", w.typeCol_)
+    End Sub
+
+    <Fact>
+    Public Sub Standard_well_top_set_puts_the_bottom_under_chamber_and_slab()
+        Dim trs As Trassa = Route()
+        trs.RelefLines = New arrPikets From {New piket(0, 0, New descrH(102), Nothing, New piket(120, 0, New descrH(102)))}
+        Dim w As New DataColdec(840, "", 0, 1000, trs.Trubs(0), trs.Trubs(1), "1")
+        w.typeCol_ = "ВГ-12"
+        w.cH = 1500
+        w.HPlit = 200
+        Dim ed As New EditorColodec(trs.Trubs(0), w)
+        ed.eVerh = "101"
+        ' Top 101 less the 1500 mm chamber and the 200 mm slab.
+        Assert.Equal(99.3, w.cDno, 6)
+    End Sub
+
+    <Fact>
+    Public Sub Slab_offset_that_would_cross_the_other_edge_keeps_the_old_one()
+        Dim p As New Plit(0, 40)
+        p.LoadPX12(Route().Trubs(0))
+        p.Edit_RX = "3"
+        p.Edit_LX = "2"
+        p.Edit_LX = "38"
+        Assert.Equal(2.0, p.LZ, 9)
+    End Sub
+
+    <Fact>
     Public Sub Slope_set_and_read_keeps_the_left_end()
         Dim trb As Communic = Route().Trubs(0)
         Assert.Equal(-0.005, trb.func_Uklon(), 9)

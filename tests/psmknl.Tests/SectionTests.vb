@@ -38,6 +38,13 @@ Public Class SectionTests
     End Sub
 
     <Fact>
+    Public Sub Channel_bound_to_the_pipes_is_as_wide_as_the_section()
+        Dim sec As psm_Universal_Sec = TwoPipes()
+        ' The leftmost pipe's outer gap 400, then 600 and 400 to the right.
+        Assert.Equal(1400.0, sec.GKanal.GET_INNER_SIZE_KANAL(sec).x, 9)
+    End Sub
+
+    <Fact>
     Public Sub Library_of_sections_read_back_from_xml()
         Dim lib_ As New Libs
         lib_.Secs.Add(TwoPipes())
