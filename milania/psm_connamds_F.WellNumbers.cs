@@ -644,13 +644,13 @@ public partial class psm_connamds_F
         double zzamlika = 0;
         if (z3 == "нет данных")
         {
-            // For a left point, an invalid left value falls through to the right value. A right
-            // point only uses the right value. Values at or below HErrVAl() don't count.
+            // A left point uses only the left value and a right point only the right value.
+            // Values at or below HErrVAl() don't count.
             if (!AsRight && trb.L_SelectZemValForColodec > obmevel.psm_knl.psm_function_system.HErrVAl())
             {
                 z3 = string.Format("{0:000.00}", trb.L_SelectZemValForColodec);
             }
-            else
+            else if (AsRight)
             {
                 if (trb.R_SelectZemValForColodec > obmevel.psm_knl.psm_function_system.HErrVAl())
                 {
