@@ -378,6 +378,9 @@ Namespace psm_Kernel
             End If
             If Trubs.Count > 0 And index = -1 Then
                 GNB_SET_CONTROLPNTS_FROM_TRUBS(True)
+                If psm_acad_Global.Fmain_ IsNot Nothing Then
+                    psm_acad_Global.Fmain_.L_Spec.Visible = False
+                End If
                 Exit Sub
             End If
             pnts = New arrPikets
