@@ -55,7 +55,7 @@ Namespace psm_User
             For i = minIndex.x To minIndex.base.x
                 For j = minIndex.y To minIndex.base.y
                     If LocalRange(i, j) Is Nothing = False Then
-                        trg1 = LocalRange(i, j).pos
+                        trg1 = LocalRange(i, j).pos.Copy(True)
                         ' Builds the cell square from its origin and the corner one SizeLocal
                         ' away, so the line is tested against the square before any of its
                         ' triangles.
