@@ -104,4 +104,9 @@ Public Class CommunicTests
         ' The route is not in the XML; it is set again when the route loads its segments.
         Assert.Null(back.MyTrassa)
     End Sub
+
+    <Fact>
+    Public Sub Specification_counts_each_diameter_by_whole_items()
+        Assert.Equal("d=2x100+1000", psm_function_system.Auto_default_SpecifDiametrs("100,1000,100", ","))
+    End Sub
 End Class

@@ -78,6 +78,15 @@ Public Class PiketTests
     End Sub
 
     <Fact>
+    Public Sub Line_leaves_a_triangle_where_it_crosses_last()
+        ' The line y = 4 misses the first edge (y = 0) and crosses the other two at x 6 and 0.
+        Dim t As piket = New piket().CreateTreang(New piket(0, 0), New piket(10, 0), New piket(0, 10))
+        Dim p As piket = psm_User.functions.GetLastCrossPnt(psm_User.functions.MakeLine(New piket(-1, 4), New piket(10, 4)), t)
+        Assert.Equal(6.0, p.x, 9)
+        Assert.Equal(4.0, p.y, 9)
+    End Sub
+
+    <Fact>
     Public Sub Delaunay_triangle_found_around_a_point()
         Dim pks As New arrPikets From {New piket(0, 0), New piket(10, 0), New piket(0, 10), New piket(10, 10), New piket(30, 30)}
         Dim i, j, l As Integer
@@ -123,6 +132,15 @@ Public Class PiketTests
         Dim p As piket = LAxis().PiketByLen(65)
         Assert.Equal(30.0, p.x, 9)
         Assert.Equal(55.0, p.y, 9)
+    End Sub
+
+    <Fact>
+    Public Sub Ground_gaps_take_the_line_between_the_known_heights_around_them()
+        ' Heights 10, -, 14, -, 20 at x 0 to 4: each gap is filled from its own two neighbours.
+        Dim e As Double = psm_function_system.HErrVAl()
+        Dim a() As piket = {10, e, 14, e, 20}.Select(Function(h, i) New piket(i, 0, New descrH(h))).ToArray()
+        psm_User.functions.CorrectArrayH(a)
+        Assert.Equal({10.0, 12.0, 14.0, 17.0, 20.0}, a.Select(Function(p) Math.Round(p.H1.H, 6)))
     End Sub
 
     <Fact>

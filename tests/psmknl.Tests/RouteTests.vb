@@ -166,6 +166,31 @@ Public Class RouteTests
     End Sub
 
     <Fact>
+    Public Sub Inverted_heat_route_keeps_each_pipes_wells_and_section()
+        Dim trs As Trassa = SmallRoute()
+        trs.TypeComm = "Теплосеть"
+        trs.Trubs(0).LColVis = True : trs.Trubs(0).RColVis = True : trs.Trubs(0).prSecSt = New psm_uni_Sec.psm_Universal_Sec("С1")
+        trs.Trubs(1).LColVis = False : trs.Trubs(1).RColVis = False : trs.Trubs(1).prSecSt = New psm_uni_Sec.psm_Universal_Sec("С2")
+        trs.PipeInvert()
+        ' The pipes run from the end now: the last one first (from 80 m), with its wells and section.
+        Assert.Equal(80.0, trs.Trubs(0).AXE.x, 6)
+        Assert.Equal({False, False, True, True}, {trs.Trubs(0).LColVis, trs.Trubs(0).RColVis, trs.Trubs(1).LColVis, trs.Trubs(1).RColVis})
+        Assert.Equal({"С2", "С1"}, {trs.Trubs(0).prSecSt.Name, trs.Trubs(1).prSecSt.Name})
+    End Sub
+
+    <Fact>
+    Public Sub Drawn_well_keeps_its_ground_when_only_the_next_well_has_one_entered()
+        Dim trs As Trassa = SmallRoute()
+        trs.SetVisColodec(True)
+        trs.Trubs(0).R_SelectZemValForColodec = 101 ' entered for the first pipe's right end only; the ground is 100 m
+        trs.COLODS_DEFAULT_CALC(Nothing, Nothing)
+        Using bmp As New Bitmap(10, 10), gr As Graphics = Graphics.FromImage(bmp)
+            trs.COMM_DRAW_ALL_COLODEC(gr, Pens.Black, New piket(0, 0))
+        End Using
+        Assert.Equal(100.0, trs.Trubs(0).dtColLeft.Hzem0.H1.H, 6)
+    End Sub
+
+    <Fact>
     Public Sub POS_sections_of_a_small_route()
         Dim trs As Trassa = SmallRoute()
         trs.prdefSec = New psm_uni_Sec.psm_Universal_Sec("Грунт")

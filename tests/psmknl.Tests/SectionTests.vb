@@ -70,4 +70,17 @@ Public Class SectionTests
         Assert.NotSame(sec, cp)
         Assert.Equal(sec.XmlToString, cp.XmlToString)
     End Sub
+
+    <Fact>
+    Public Sub Trench_bottom_under_a_surface_laid_pipe()
+        ' A 200 mm pipe, its axis at 100 m, 500 mm over the bottom of its section, on 100 mm bedding.
+        Dim sec As New psm_Universal_Sec("Н1")
+        sec.SecType = psm_constants.TP_POV_OP
+        sec.Truba1.DIST.SetSize(0, 0, 0, 500)
+        Dim trb As New Communic(New piket(0, 0, New descrH(100), Nothing, New piket(40, 0, New descrH(100))), True, True)
+        trb.Dia_project = 200
+        trb.Podsypka = 100
+        trb.prSecSt = sec
+        Assert.Equal(99.3, psm_User.functions.psm_GetNizTranshei(trb, False, False, False), 6)
+    End Sub
 End Class
