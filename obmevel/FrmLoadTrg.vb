@@ -287,6 +287,7 @@ Public Class FrmLoadTrg
 
         End Try
         UPDATE_LIST_COUNT(RedList, red_selCount, red_CountAll)
+        UPDATE_LIST_COUNT(BlkList, blk_selCount, blk_CountAll)
 
     End Sub
 
