@@ -131,15 +131,15 @@ Partial Public Class FrmMain
         If piks2.Count > piks1.Count Then
             For x = j + 1 To piks2.Count - 2
                 Dim trg1 As piket = piks1(piks1.Count - 1).Copy(True)
-                trg1.Add(piks2(x))
-                trg1.Add(piks2(x + 1))
+                trg1.Add(piks2(x).Copy(True))
+                trg1.Add(piks2(x + 1).Copy(True))
                 ObjAcfNet.acadnet_add_Treangle(trg1, True)
             Next
         Else
             For x = i To piks1.Count - 2
                 Dim trg1 As piket = piks2(piks2.Count - 1).Copy(True)
-                trg1.Add(piks1(x))
-                trg1.Add(piks1(x + 1))
+                trg1.Add(piks1(x).Copy(True))
+                trg1.Add(piks1(x + 1).Copy(True))
                 ObjAcfNet.acadnet_add_Treangle(trg1, True)
             Next
         End If
