@@ -328,6 +328,7 @@ Partial Public Class FrmMain
         If Not psm_Vars.LastEditComm Is Nothing Then
             psm_Vars.LastEditComm.CommAddProcess = False
         End If
+        Me.Show()
 
         TIMER_SET(True)
 
