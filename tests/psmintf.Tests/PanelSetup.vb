@@ -95,6 +95,16 @@ Module PanelSetup
         End Using
     End Function
 
+    ''' <summary>The entities of the drawing's model space on the layer.</summary>
+    Function Ents(ByVal host As CadHost.Host, ByVal layer As String) As List(Of Autodesk.AutoCAD.DatabaseServices.Entity)
+        Dim db = host.Database
+        Using tr = db.TransactionManager.StartTransaction()
+            Dim msp = CType(tr.GetObject(Autodesk.AutoCAD.DatabaseServices.SymbolUtilityServices.GetBlockModelSpaceId(db), Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead), Autodesk.AutoCAD.DatabaseServices.BlockTableRecord)
+            Return msp.Cast(Of Autodesk.AutoCAD.DatabaseServices.ObjectId)().Select(Function(id) CType(tr.GetObject(id, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead), Autodesk.AutoCAD.DatabaseServices.Entity)).
+                Where(Function(e) e.Layer = layer AndAlso Not e.IsErased).ToList()
+        End Using
+    End Function
+
     ''' <summary>A method of the object, by name.</summary>
     Function Call_(ByVal o As Object, ByVal name As String, ParamArray args() As Object) As Object
         Return o.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(o, args)

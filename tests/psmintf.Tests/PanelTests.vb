@@ -93,4 +93,103 @@ Public Class PanelTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A planned surface one metre above the ground under the route: the profile calculation, which
+    ''' runs the planned ground, the geology and the second planned ground in turn, keeps the planned
+    ''' ground's line along the route.
+    ''' </summary>
+    <Fact>
+    Public Sub PlannedGround_KeepsItsLineThroughTheProfileCalculation()
+        Dim host As CadHost.Host = NewHost("psm_ac")
+        Dim frm As FrmMain = StartPanel()
+        Try
+            psm_Vars.PrTrasses.Clear()
+            psm_Vars.RedTreangles.Clear()
+            Dim c() As piket = {New piket(-10, -10, New descrH(101), Nothing, Nothing, Nothing, ""), New piket(60, -10, New descrH(101.5), Nothing, Nothing, Nothing, ""),
+                                New piket(60, 90, New descrH(102), Nothing, Nothing, Nothing, ""), New piket(-10, 90, New descrH(101.5), Nothing, Nothing, Nothing, "")}
+            psm_Vars.RedTreangles.Add(New piket().CreateTreang(c(0), c(1), c(2)))
+            psm_Vars.RedTreangles.Add(New piket().CreateTreang(c(0), c(2), c(3))) ' indexed by Ground with the ground
+            Ground()
+            Dim trs As Trassa = WaterMain(AddPolyline(host, 0, 0, 30, 40, 30, 70))
+            trs.Trubs.Clear()
+            AddPipes(trs, 98, 50, 30)
+            Activate(frm, trs)
+            Assert.NotEmpty(trs.allredLines)
+            Assert.All(trs.allredLines, Sub(l) Assert.InRange(l.H1.H, 101, 102))
+        Finally
+            psm_Vars.RedTreangles.Clear()
+            frm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>An existing line added from the panel by two points and their levels: the panel comes back once it is drawn.</summary>
+    <Fact>
+    Public Sub AddExistingLine_ThePanelComesBack()
+        Dim host As CadHost.Host = NewHost("psm_ac")
+        Dim frm As FrmMain = StartPanel()
+        Dim answers As New Queue(Of String)({"10,10", "20,10", "99", "99.5"})
+        host.Input = Function() If(answers.Count > 0, answers.Dequeue(), Nothing)
+        Try
+            Dim n As Integer = psm_Vars.ExComms.Count
+            frm.btnCommLine.PerformClick()
+            Assert.Equal(n + 1, psm_Vars.ExComms.Count)
+            Assert.True(frm.Visible)
+        Finally
+            host.Input = Nothing
+            frm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>A level typed into the dialog of a picked point and confirmed by Enter: one level is added there.</summary>
+    <Fact>
+    Public Sub LevelDialog_EnterAddsOneLevel()
+        Dim host As CadHost.Host = NewHost("psm_ac")
+        Dim frm As FrmMain = StartPanel()
+        Try
+            Using f As New FrmCreatePiket With {.CurrentPik = New piket(5, 5)}
+                Dim h1 As TextBox = CType(f.Controls.Find("txtH1", True)(0), TextBox)
+                Dim tmr As New Timer With {.Interval = 50}
+                AddHandler tmr.Tick, Sub()
+                                         tmr.Stop()
+                                         h1.Text = "100.50"
+                                         ' Enter as the box receives it: key down, then its character
+                                         For Each m As Integer In {&H100, &H102}
+                                             Dim args() As Object = {Message.Create(h1.Handle, m, New IntPtr(13), IntPtr.Zero)}
+                                             GetType(TextBox).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(h1, args)
+                                         Next
+                                     End Sub
+                tmr.Start()
+                f.ShowDialog()
+            End Using
+            Assert.Equal(1, Ents(host, psm_Vars.psmSettings.wsAddPiket).Count)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Planned ground by lines: three picked lines of 2, 4 and 2 points, each joined to the one before
+    ''' by triangles, two less than the points of both; every triangle has three corners.
+    ''' </summary>
+    <Fact>
+    Public Sub PlannedGroundByLines_JoinsEachPairOfLinesByTriangles()
+        Dim host As CadHost.Host = NewHost("psm_ac")
+        Dim frm As FrmMain = StartPanel()
+        Dim answers As New Queue(Of String)({AddPolyline(host, 0, 0, 30, 0), "100", "0",
+                                             AddPolyline(host, 0, 10, 10, 10, 20, 10, 30, 10), "100.5",
+                                             AddPolyline(host, 0, 20, 30, 20), "101", "0"})
+        host.Input = Function() If(answers.Count > 0, answers.Dequeue(), Nothing)
+        psm_Vars.RedPiketsAll.Clear()
+        Try
+            frm.tb_red_trgs2.PerformClick()
+            Assert.Empty(answers)
+            Assert.Equal({3, 3, 3, 3, 3, 3, 3, 3}, Ents(host, "_PSM_RED_TREANG").OfType(Of Autodesk.AutoCAD.DatabaseServices.Polyline)().Select(Function(pl) pl.NumberOfVertices))
+            ' the planned levels laid along the lines stay single points
+            Assert.All(psm_Vars.RedPiketsAll, Sub(p) Assert.Null(p.base))
+        Finally
+            host.Input = Nothing
+            frm.Close()
+        End Try
+    End Sub
+
 End Class
