@@ -184,6 +184,7 @@ Partial Public Class FrmMain
                 ' The vertical offset is turned into a plan shift by dividing by the slope. An
                 ' offset of 0.5 with a slope of 0.01 gives 50.
                 pOfset = Zal / TR.func_Uklon
+                If Double.IsNaN(pOfset) Or Double.IsInfinity(pOfset) Then Throw New ArithmeticException()
                 MOVE_PLAN_PNT(psm_Vars.ActiveTrassa, ind_pnt, pOfset, False)
                 ' The section is selected again so that another click acts on the same section.
                 psm_Vars.ActiveTrassa.Trubs(ind_pnt).Selected = True
@@ -231,6 +232,7 @@ Partial Public Class FrmMain
             pOfset = 0
             Try
                 pOfset = Zal / TR.func_Uklon
+                If Double.IsNaN(pOfset) Or Double.IsInfinity(pOfset) Then Throw New ArithmeticException()
                 MOVE_PLAN_PNT(psm_Vars.ActiveTrassa, ind_pnt, pOfset, True)
                 psm_Vars.Buf_Communic_As_moveRight = True
                 psm_Vars.ActiveTrassa.Trubs(ind_pnt).Selected = True
