@@ -131,6 +131,30 @@ Public Class SettingsTests
     End Sub
 
     ''' <summary>
+    ''' FrmServFolders unlocked by its password: once the server folder typed is cleared, OK is off,
+    ''' so no folder is derived from an empty one.
+    ''' </summary>
+    <Fact>
+    Public Sub ServerFoldersDialog_WithTheServerFolderCleared_CannotBeAccepted()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelLoaded(Nothing, h, New List(Of String))
+        Try
+            frm.Cat_Settings.PerformClick()
+            Dim accepts As Boolean = True
+            EditItem(frm, "SettingsNet", Function(f)
+                                             Dialogs.All(f).OfType(Of TextBox)().Single(Function(t) t.Name = "TextBox1").Text = "Sett"
+                                             Dialogs.All(f).OfType(Of ComboBox)().Single().Text = "C:\psm_srv"
+                                             Dialogs.All(f).OfType(Of ComboBox)().Single().Text = ""
+                                             accepts = Dialogs.All(f).OfType(Of Button)().Single(Function(b) b.Name = "OK_Button").Enabled
+                                             Return False
+                                         End Function)
+            Assert.False(accepts)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' With the program's folders on a server, a local settings set made from the menu of "Общие"
     ''' is listed again under its own node once the panel is started anew.
     ''' </summary>
