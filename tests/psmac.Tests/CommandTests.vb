@@ -217,6 +217,34 @@ Public Class CommandTests
         Assert.NotEqual(1, outside.ColorIndex)
     End Sub
 
+    ''' <summary>
+    ''' The panel's "4 points and 2 triangles" with its fourth level mark cancelled: the triangle of
+    ''' the first three marks is made once.
+    ''' </summary>
+    <Fact>
+    Public Sub Triangles_FourPointsWithTheFourthCancelled_TheFirstTriangleMadeOnce()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As obmevel.FrmMain = OpenPanelOnGround(h)
+        Try
+            Dim before As Integer = psm_Vars.Treangles.Count
+            Dim answers As New Queue(Of String)({"100,100", "110,100", "100,110", "110,110"})
+            h.Input = Function() If(answers.Count > 0, answers.Dequeue(), Nothing)
+            Dim marks As Integer = 0
+            Using d As New Dialogs(Function(f)
+                                       marks += 1
+                                       If marks = 4 Then Return Dialogs.Click(f, "Отмена")
+                                       Dialogs.All(f).OfType(Of TextBox)().Single(Function(t) t.Name = "txtH1").Text = "100"
+                                       Return Dialogs.Click(f, "Создать")
+                                   End Function)
+                Ctl(Of ToolStripMenuItem)(frm, "psmAdd4pnt2trg").PerformClick()
+                Assert.True(d.Seen.Count = 4 AndAlso d.Seen.All(Function(s) s.StartsWith("FrmCreatePiket")), String.Join(" // ", d.Seen))
+            End Using
+            Assert.Equal(before + 1, psm_Vars.Treangles.Count)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
     ' ---- vertical planning --------------------------------------------------------------------
 
     <Fact>

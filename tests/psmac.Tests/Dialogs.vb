@@ -28,6 +28,8 @@ Public NotInheritable Class Dialogs
             For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
                 If Not f.Modal OrElse Not f.Visible OrElse handled.Contains(f) Then Continue For
                 handled.Add(f)
+                ' a form shown again once it has closed (a dialog reused) is answered again
+                AddHandler f.VisibleChanged, Sub() If Not f.Visible Then handled.Remove(f)
                 Seen.Add(Describe(f))
                 If answer Is Nothing OrElse Not answer(f) Then f.Close()
             Next
