@@ -232,6 +232,57 @@ Public Class NewRouteTests
     End Sub
 
     ''' <summary>
+    ''' A hump of three pipes, 20 m rising by 1:200, 30 m level and 30 m falling by 1:200: the
+    ''' middle pipe chosen and raised 0.1 m by "move both ends", which would shift each of its ends
+    ''' 20 m inwards, is refused with a message and keeps its length.
+    ''' </summary>
+    <Fact>
+    Public Sub BothEndsMove_PastThePipesLength_IsRefused()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelOnGround(h)
+        Try
+            Dim trs As Trassa = NewRoute(h, "В1", "Водопровод", 0, 0, 20, 0, 20, 30, 50, 30)
+            AddPipes(trs, 98.1, 20, 30, 30)
+            ChooseInTree(frm, trs.AXE.ID)
+            Dim lv() As Double = {98, 98.1, 98.1, 98.1, 98.1, 97.95}
+            For i As Integer = 0 To 2
+                psm_Vars.ActiveTrassa.Trubs(i).AXE.H1.H = lv(2 * i)
+                psm_Vars.ActiveTrassa.Trubs(i).AXE.base.H1.H = lv(2 * i + 1)
+            Next
+            Ctl(Of ToolStripButton)(frm, "tbSelected").PerformClick()
+            psm_Vars.ActiveTrassa.Trubs(1).Selected = True
+            Ctl(Of ToolStripTextBox)(frm, "txtZal").Text = CStr(0.1)
+            Using d As New Dialogs()
+                Ctl(Of ToolStripButton)(frm, "move_LR").PerformClick()
+                Assert.True(d.Seen.Count = 1 AndAlso d.Seen(0).Contains("Не могу переместить точку справа"), String.Join(" // ", d.Seen))
+            End Using
+            Assert.Equal(30, psm_Vars.ActiveTrassa.Trubs(1).Dist(), 6)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The tee and branch command and the casing copy of the plan toolbar, cancelled at their first
+    ''' prompt, give the panel back with its redraw timer running.
+    ''' </summary>
+    <Fact>
+    Public Sub PlanToolbarCommands_Cancelled_TheRedrawTimerRunsAgain()
+        Dim h As CadHost.Host = Nothing, axis As String = Nothing
+        Dim frm As FrmMain = OpenPanelWithNewRoute(h, axis, New Queue(Of String))
+        Try
+            For Each b As String In {"Add_trn_otv", "tbExCommCopy"}
+                Using d As New Dialogs()
+                    Ctl(Of ToolStripButton)(frm, b).PerformClick()
+                End Using
+                Assert.True(frm.TmrRedraw.Enabled, b)
+            Next
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A right click on a pipe of a typed heat network opens the pipe menu: "Диаметр трубы" sets
     ''' the pipe's diameter from the catalogue the network type uses, and "Указать общее сечение
     ''' всей сети", the channel section chosen and confirmed, gives the route its section, so that
