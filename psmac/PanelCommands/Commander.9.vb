@@ -401,6 +401,7 @@ Partial Public Class Commander
         ' A zero diameter draws nothing, which is how pipes without a casing are skipped.
         If dia <= 0 Then Exit Sub
 
+        Dim v1 As ObjectId = Nothing
         Try
             Dim objID_ As ObjectId = Nothing
             add_3dpolyFrom_Points(db, trs, plocal, objID_)
@@ -409,7 +410,7 @@ Partial Public Class Commander
 
             Dim r As Double = dia / 2
 
-            Dim v1 As ObjectId = acadnet_add_Ellipse(pc, r, trs.color, "", 1, "", "0", 0, 0)
+            v1 = acadnet_add_Ellipse(pc, r, trs.color, "", 1, "", "0", 0, 0)
 
             Dim mySlide As Solid3d = Solid_Sweep(v1, objID_, Nothing, db, False, CByte(alpha), Nothing, Nothing, 0, 0)
 
@@ -422,12 +423,11 @@ Partial Public Class Commander
             Dim clr As Object = IIf(color = -1, trs.color, color)
             acadnet_Primitive_SetColor(ss3d, CInt(clr), db, Nothing)
 
-            ' The profile circle is deleted only after the sweep has used it.
-            acadnet_Primitive_DeleteByID(v1, Nothing)
-
         Catch ex As System.Exception
 
         End Try
+        ' The profile circle is deleted only after the sweep has used it, or failed.
+        acadnet_Primitive_DeleteByID(v1, Nothing)
 
     End Sub
 
