@@ -178,6 +178,53 @@ Public Class CommandTests
         Assert.Equal("ПК2", tb.Cells(3, 0).TextString)
     End Sub
 
+    <Fact>
+    Public Sub RouteTable_ActiveRouteCoordinates_LabelledAtItsPoints()
+        Dim h As CadHost.Host = Start()
+        ActiveRoute()
+        Assert.True(h.Run("PSM_TRS_COORD_XY_ACTIVE"))
+        Dim labels As List(Of MLeader) = Ents(h).OfType(Of MLeader)().ToList()
+        Assert.Equal(3, labels.Count) ' the three points of the axis
+        Assert.Contains(labels, Function(m) m.MText.Text.Trim() = "X=40.00" & vbCrLf & "Y=30.00")
+    End Sub
+
+    ''' <summary>PSM_TAB_PNT: the leaders "1.group-point" on the picked one's layer, listed in a table per group.</summary>
+    <Fact>
+    Public Sub PointTables_EveryLeaderPointListed()
+        Dim h As CadHost.Host = Start()
+        Dim first As String = Nothing
+        For Each p In {New With {.T = "1.12-7", .X = 10.0}, New With {.T = "1.12-8", .X = 30.0}}
+            Dim ml As New MLeader With {.MText = New MText With {.Contents = p.T, .Location = New Point3d(p.X + 5, 25, 0)}}
+            ml.AddLeaderLine(New Point3d(p.X, 20, 0))
+            Dim hd As String = Add(h, ml, "ТОЧКИ")
+            If first Is Nothing Then first = hd
+        Next
+        Using d As New Dialogs() ' no control lines
+            Assert.True(h.Run("PSM_TAB_PNT", first, "100,100"))
+        End Using
+        Dim tb As Table = Assert.Single(Ents(h).OfType(Of Table)())
+        Assert.Equal(3, tb.NumRows) ' the header and both points
+        Assert.Equal("1.12-8", tb.Cells(2, 0).TextString)
+        Assert.Equal("30.000", tb.Cells(2, 2).TextString.Replace(",", "."))
+    End Sub
+
+    ''' <summary>PSM_TRS_TAB_V: the trench of the first pipe, a plain pipe longer than 3.2 m, is listed once.</summary>
+    <Fact>
+    Public Sub TrenchTable_FirstPipeListedOnce()
+        Dim h As CadHost.Host = Start()
+        Dim trs As Trassa = ActiveRoute()
+        For i As Integer = 0 To 1
+            Dim trb As Communic = trs.Trubs(i)
+            trb.dtColLeft = New DataColdec With {.Col_Number = "К" & (i + 1), .cDia = 1000}
+            trb.dtColRight = New DataColdec With {.Col_Number = "К" & (i + 2), .cDia = 1000}
+            trb.LColVis = True
+            trb.RColVis = True
+        Next
+        Assert.True(h.Run("PSM_TRS_TAB_V", "0,0", "200,0"))
+        Dim tb As Table = Ents(h).OfType(Of Table)().Single(Function(t) t.Position.X = 200)
+        Assert.Equal({"К1-К2", "К2-К3"}, Enumerable.Range(2, tb.NumRows - 3).Select(Function(r) tb.Cells(r, 0).TextString))
+    End Sub
+
     ' ---- pickets and levels -------------------------------------------------------------------
 
     <Fact>
@@ -192,6 +239,14 @@ Public Class CommandTests
         Assert.Equal(New Point3d(10, 10, 0), marks(2).Position)
         Assert.Contains("102", Attrs(marks(2))("H1"))
         Assert.Equal(3, psm_Vars.RedPiketsAll.Count)
+    End Sub
+
+    ''' <summary>PSM_HOR (levels onto contour lines) ends when its first pick is cancelled.</summary>
+    <Fact>
+    Public Sub Levels_ContourLevelsCancelledAtTheFirstPick_CommandEnds()
+        Dim h As CadHost.Host = Start()
+        Assert.True(h.Run("PSM_HOR"))
+        Assert.Empty(Ents(h))
     End Sub
 
     ' ---- surface triangles, 3DFACE, contours --------------------------------------------------
