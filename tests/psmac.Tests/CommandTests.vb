@@ -249,6 +249,34 @@ Public Class CommandTests
         Assert.Empty(Ents(h))
     End Sub
 
+    ''' <summary>
+    ''' PSM_TRS_FROM_3D run twice: the second run makes a project route of its own 3D polyline only,
+    ''' and the route of the first run keeps what was set on it since.
+    ''' </summary>
+    <Fact>
+    Public Sub Routes_From3dPolylines_SecondRunLeavesTheFirstRoute()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As obmevel.FrmMain = OpenPanelOnGround(h)
+        Try
+            Dim first As Trassa = Nothing
+            For Each x As Double In {0, 20}
+                Dim p3 As New Polyline3d(Poly3dType.SimplePoly, New Point3dCollection({New Point3d(x, 0, 100), New Point3d(x, 30, 99)}), False)
+                Using d As New Dialogs()
+                    Assert.True(h.Run("PSM_TRS_FROM_3D", Add(h, p3, "Т" & x)))
+                End Using
+                If first IsNot Nothing Then Continue For
+                first = Assert.Single(CType(psm_Vars.PrTrasses, Trasses).Cast(Of Trassa)())
+                first.TypeComm = "Бытовая канализация"
+                first.SaveLocal_MainData()
+            Next
+            Dim routes As List(Of Trassa) = CType(psm_Vars.PrTrasses, Trasses).Cast(Of Trassa)().ToList()
+            Assert.Equal(2, routes.Count)
+            Assert.Equal("Бытовая канализация", routes.Single(Function(t) t.AXE.ID = first.AXE.ID).TypeComm)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
     ' ---- surface triangles, 3DFACE, contours --------------------------------------------------
 
     <Fact>
