@@ -16,7 +16,7 @@ Public Class acad_Loaders
         Dim SName = "LOADERS"
         acad_function_net.acadnet_add_dict(SName)
         ' Clearing first means entries dropped from Names, or of unknown type, do not linger.
-        acad_function_net.acadnet_Xrecord_Clear(SName, 0)
+        acad_function_net.acadnet_Xrecord_Clear(SName, -1)
 
         Try
             If OldName.Trim <> "" Or NewName.Trim <> "" Then
