@@ -82,10 +82,10 @@ Partial Public Class acad_function_net
             Dim cntSame As Integer = 0
             For I As Integer = 0 To rets.Count - 1
                 ' A repeat pick of an ID already in rets is allowed only when the stored mark has
-                ' two heights, so each height can be taken once.
+                ' two heights and no choice of one is remembered, so each height can be taken once.
                 If rets(I).ID = pp.ID Then
                     cntSame += 1
-                    If psm_piket_Is2H(rets(I), forRed) = False OrElse cntSame >= 2 Then
+                    If psm_piket_Is2H(rets(I), forRed) = False OrElse cntSame >= 2 OrElse psm_Vars.LastFixedValPiketH1orH1 > 0 Then
                         psm_Msg_Box("Отметка уже указана.", MsgBoxStyle.OkOnly, "ПС Профиль")
                         Return Nothing
                     End If
@@ -143,16 +143,21 @@ Partial Public Class acad_function_net
     ''' </summary>
     Public Shared Function acad_Primitive_AddPiket_ForTrg(ByRef rets As arrPikets, ByVal forRed As Boolean, _
                                                             ByVal p As piket, ByVal WithOutDialogH2 As Boolean) As Boolean
-        ' A remembered choice turns a two-height mark into a single-height one before validation.
-        ' With 1 only H1 is kept. With 2 the value of H2 moves into H1.
+        ' A remembered choice turns a two-height mark into a single-height copy before validation;
+        ' the stored mark keeps both. With 1 only H1 is kept. With 2 the value of H2 moves into H1
+        ' and its entry gets MasterH 1.
+        Dim fixedH As Integer = 0
         If p.H1 IsNot Nothing And p.H2 IsNot Nothing Then
             If psm_Vars.LastFixedValPiketH1orH1 = 1 Then
+                p = p.Copy(True)
                 p.H2 = Nothing
             End If
 
             If psm_Vars.LastFixedValPiketH1orH1 = 2 Then
+                p = p.Copy(True)
                 p.H1 = p.H2
                 p.H2 = Nothing
+                fixedH = 1
             End If
         End If
 
@@ -219,7 +224,7 @@ Partial Public Class acad_function_net
 SETH1:
             rets.Add(New piket(p.x, p.y, New descrH(p.H1.H, "не определен"), Nothing, Nothing, Nothing, "", False))
             rets(rets.Count - 1).ID = p.ID
-            rets(rets.Count - 1).MasterH = 0
+            rets(rets.Count - 1).MasterH = fixedH
         End If
 
 
