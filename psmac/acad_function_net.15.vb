@@ -174,7 +174,7 @@ Partial Public Class acad_function_net
             Using lck As DocumentLock = doc.LockDocument()
                 Using tr As Transaction = db.TransactionManager.StartTransaction()
                     Try
-                        Dim mt As MText = tr.GetObject(ID, OpenMode.ForWrite, False, True)
+                        Dim mt As MText = tr.GetObject(ID, OpenMode.ForRead, False, True)
                         mt.UpgradeOpen()
                         mt.Contents = s
                         If s = "нет значения" Then mt.ColorIndex = -1
@@ -187,7 +187,7 @@ Partial Public Class acad_function_net
         End If
         Using tr As Transaction = db.TransactionManager.StartTransaction()
             Try
-                Dim mt As MText = tr.GetObject(ID, OpenMode.ForWrite, False, True)
+                Dim mt As MText = tr.GetObject(ID, OpenMode.ForRead, False, True)
                 mt.UpgradeOpen()
                 mt.Contents = s
                 If s = "нет значения" Then mt.ColorIndex = -1
