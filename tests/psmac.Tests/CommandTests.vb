@@ -145,6 +145,21 @@ Public Class CommandTests
         Assert.Equal(axis.Handle.ToString(), CStr(ids(1)))
     End Sub
 
+    <Fact>
+    Public Sub Pos_Cut_CancelledPick_EndsTheCommand()
+        Dim h As CadHost.Host = Start()
+        Dim asked As Integer = 0
+        ' the pick cancelled; were it asked again, a point off every trench
+        h.Input = Function()
+                      asked += 1
+                      Return If(asked = 1, Nothing, "500,500")
+                  End Function
+        Using d As New Dialogs()
+            Assert.True(h.Run("PSM_POS_RAZREZ"))
+        End Using
+        Assert.Equal(1, asked)
+    End Sub
+
     ' ---- wells --------------------------------------------------------------------------------
 
     <Fact>
@@ -370,6 +385,32 @@ Public Class CommandTests
                 Assert.True(bt.Has(name), name)
             Next
         End Using
+    End Sub
+
+    ' ---- the solution files kept with the drawing ------------------------------------------------
+
+    <Fact>
+    Public Sub Loaders_ServerMoved_OnlyTheFilesUnderItFollow()
+        Start()
+        Dim ldr As New acad_Loaders
+        ldr.Names = New List(Of String) From {"\\srv\PSM\PUBLIC\a.opsm", "\\srv\PSM2\PUBLIC\b.opsm"}
+        ldr.acad_Save("\\srv\PSM", "\\new\PSM")
+        Assert.Equal({"\\new\PSM\PUBLIC\a.opsm", "\\srv\PSM2\PUBLIC\b.opsm"}, CType(ldr.Names, List(Of String)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub Loaders_AllRemoved_NoneLoadedBack()
+        Start()
+        Dim file As String = Path.Combine(Path.GetTempPath(), "psm_loader_test.opsm")
+        IO.File.WriteAllText(file, "")
+        Dim ldr As New acad_Loaders
+        ldr.Names = New List(Of String) From {file}
+        ldr.acad_Save("", "")
+        ldr.Names.Clear() ' as the import dialog removes the checked ones
+        ldr.acad_Save("", "")
+        ldr.acad_Load()
+        IO.File.Delete(file)
+        Assert.Empty(CType(ldr.Names, List(Of String)))
     End Sub
 
     ' ---- the late-bound API the panel calls -----------------------------------------------------
