@@ -66,7 +66,7 @@ Partial Public Class FrmMain
 
 
                 If n = 3 AndAlso d.ResetInput = False Then
-                    ObjAcCmd.COMM_ADD_TREANG_AUTO(p(0), p(1), p(2), RedZEM)
+                    ObjAcCmd.COMM_ADD_TREANG_AUTO(p(0).Copy(True), p(1).Copy(True), p(2).Copy(True), RedZEM)
                     TRG = ttr.CreateTreang(p(0), p(1), p(2))
                 End If
                 Try
@@ -106,7 +106,7 @@ Partial Public Class FrmMain
                             Qq_2.MasterH = MzemPOINTtype.Red
                         End If
 
-                        ObjAcCmd.COMM_ADD_TREANG_AUTO(Qq_1, Qq_2, p(3), RedZEM)
+                        ObjAcCmd.COMM_ADD_TREANG_AUTO(Qq_1.Copy(True), Qq_2.Copy(True), p(3), RedZEM)
 
                         ' Two more triangles on edge Qq_1-Qq_2, each with a third vertex built
                         ' from Qq_2 but with the opposite MasterH, joining the Red and Blac copies
