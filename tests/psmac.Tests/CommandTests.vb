@@ -176,6 +176,20 @@ Public Class CommandTests
         Assert.Equal(2.25, Double.Parse(t.TextString.Replace(",", "."), Globalization.CultureInfo.InvariantCulture), 6)
     End Sub
 
+    ''' <summary>A pipe between two wells, as the collision report names its interval: from its own well to the next pipe's.</summary>
+    <Fact>
+    Public Sub Wells_CollisionReportNamesThePipeByItsWells()
+        Start()
+        Dim trs As Trassa = ActiveRoute()
+        For i As Integer = 0 To 1
+            trs.Trubs(i).dtColLeft = New DataColdec With {.Col_Number = "К" & (i + 1)}
+            trs.Trubs(i).LColVis = True
+            trs.Trubs(i).RColVis = True
+        Next
+        trs.Trubs(1).dtColRight = New DataColdec With {.Col_Number = "К3"}
+        Assert.Equal("К1 - К2", psm_commads.GetNameIntervalTrb(trs.Trubs(0)))
+    End Sub
+
     ' ---- route tables, reports, publishing ----------------------------------------------------
 
     <Fact>
@@ -238,6 +252,27 @@ Public Class CommandTests
         Assert.True(h.Run("PSM_TRS_TAB_V", "0,0", "200,0"))
         Dim tb As Table = Ents(h).OfType(Of Table)().Single(Function(t) t.Position.X = 200)
         Assert.Equal({"К1-К2", "К2-К3"}, Enumerable.Range(2, tb.NumRows - 3).Select(Function(r) tb.Cells(r, 0).TextString))
+    End Sub
+
+    ''' <summary>PSM_TRS_DELETE_ALL with the water mains chosen in its list: their axes go, the sewer's stays.</summary>
+    <Fact>
+    Public Sub DeleteRoutes_OnlyTheChosenTypeGoes()
+        Dim h As CadHost.Host = Start()
+        ActiveRoute().AXE.ID = AddPolyline(h, 0, 0, 30, 40, 30, 70)
+        Dim k1 As New Trassa
+        k1.TypeComm = "Бытовая канализация"
+        k1.AXE = New piket(40, 0)
+        k1.AXE.ID = AddPolyline(h, 40, 0, 40, 60)
+        CType(psm_Vars.PrTrasses, Trasses).Add(k1)
+        Using d As New Dialogs(Function(f)
+                                   Dim types As CheckedListBox = Dialogs.All(f).OfType(Of CheckedListBox)().FirstOrDefault()
+                                   If types Is Nothing Then Return Dialogs.Click(f, "Yes")
+                                   types.SelectedItem = "Водопровод"
+                                   Return Dialogs.Click(f, "Удалить решения")
+                               End Function)
+            Assert.True(h.Run("PSM_TRS_DELETE_ALL"))
+        End Using
+        Assert.Equal(k1.AXE.ID, Assert.Single(Ents(h).OfType(Of Polyline)()).Handle.ToString())
     End Sub
 
     ' ---- pickets and levels -------------------------------------------------------------------
@@ -341,6 +376,26 @@ Public Class CommandTests
         Finally
             frm.Close()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Triangles picked as the panel's "add triangles" button picks them: two level marks, then a
+    ''' mark of two levels (the top and the foot of a wall) with both levels taken, give two triangles.
+    ''' </summary>
+    <Fact>
+    Public Sub Triangles_TwoMarksAndATwoLevelMark_GiveTwoTriangles()
+        Dim h As CadHost.Host = Start()
+        Assert.True(h.Run("PSM_CONSOLE_PIKETS_BLK", "0,0", "100", "10,0", "101"))
+        psm_commads.COMM_PIKET_ADD_MODEL(psm_Vars.mggtPiketsAll, New piket(10, 10), 102, 101.5, False, 0)
+        Dim picks As New Queue(Of String)(psm_Vars.mggtPiketsAll.Cast(Of piket)().Select(Function(p) p.ID))
+        h.Input = Function() If(picks.Count > 0, picks.Dequeue(), Nothing)
+        psm_Vars.ForRed = False
+        psm_Vars.DefinTypeZem = False
+        psm_Vars.LastFixedValPiketH1orH1 = -1
+        Using d As New Dialogs(Function(f) Dialogs.Click(f, "Обе"))
+            psm_acad_Global.ObjAcCmd.COMM_DO_TRG(False)
+        End Using
+        Assert.Equal(2, psm_Vars.Treangles.Count)
     End Sub
 
     ' ---- vertical planning --------------------------------------------------------------------
