@@ -24,12 +24,7 @@ Namespace psm_Kernel
                 StdVal_SetHval(value, _val, True, True)
                 ' Setting Val updates medescrH in place, so a handler registered on it
                 ' is kept and runs when the height changes.
-                If medescrH Is Nothing Then
-                    medescrH = New descrH(_val, _typ)
-                Else
-                    medescrH.type = _typ
-                    medescrH.H = _val
-                End If
+                SetMedescrH()
 
             End Set
         End Property
@@ -45,14 +40,19 @@ Namespace psm_Kernel
                 _typ = value
                 ' Changing the type also updates medescrH in place, keeping any
                 ' registered handler.
-                If medescrH Is Nothing Then
-                    medescrH = New descrH(_val, _typ)
-                Else
-                    medescrH.type = _typ
-                    medescrH.H = _val
-                End If
+                SetMedescrH()
             End Set
         End Property
+
+        ''' <summary>Updates medescrH in place, or makes it when there is none yet.</summary>
+        Private Sub SetMedescrH()
+            If medescrH Is Nothing Then
+                medescrH = New descrH(_val, _typ)
+            Else
+                medescrH.type = _typ
+                medescrH.H = _val
+            End If
+        End Sub
 
         ''' <summary>
         ''' The order decides the source. Without Fmain_, LastEditComm is returned as is, even
