@@ -107,14 +107,7 @@ Partial Public Class Commander
         End Try
 
         'контроль
-        If IsNothing(sol) Then
-            acadnet_Primitive_Rotate(prof_Hid, angle, p)
-            acadnet_Primitive_Delete(line_Hid)
-            acadnet_Primitive_Delete(handProf)
-            Return False
-        End If
-
-        If IsNothing(sol1) Then
+        If IsNothing(sol) OrElse IsNothing(sol1) Then
             acadnet_Primitive_Rotate(prof_Hid, angle, p)
             acadnet_Primitive_Delete(line_Hid)
             acadnet_Primitive_Delete(handProf)
