@@ -176,10 +176,8 @@ Public Class FrmParamUklon
 
   Private Sub ControlInput(txt As TextBox, ByRef retVal As Double)
 
-    Dim sept As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
     Dim inputDbl As Double = 0
-    ' Both '.' and ',' are mapped to the culture separator, so "2.5" and "2,5" both read as 2.5.
-    Dim res As Boolean = Double.TryParse(txt.Text.Replace(".", sept).Replace(",", sept), inputDbl)
+    Dim res As Boolean = IsValidInput(txt, inputDbl)
 
     If res Then
       ' Signs are dropped, so "-2,5" is stored as 2.5.
@@ -195,10 +193,10 @@ Public Class FrmParamUklon
     End If
   End Sub
 
-  Private Function IsValidInput(txt As TextBox) As Boolean
+  Private Function IsValidInput(txt As TextBox, Optional ByRef value As Double = 0) As Boolean
     Dim sept As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
-    Dim d As Double
-    Return Double.TryParse(txt.Text.Replace(".", sept).Replace(",", sept), d)
+    ' Both '.' and ',' are mapped to the culture separator, so "2.5" and "2,5" both read as 2.5.
+    Return Double.TryParse(txt.Text.Replace(".", sept).Replace(",", sept), value)
   End Function
 
 #End Region
