@@ -62,8 +62,8 @@ Partial Public Class psm_commads
                                             ' When both connected routes are local, the connection
                                             ' only counts if the crossed utility belongs to one of
                                             ' those two routes.
-                                            If (tr1.RemoteSolution = False) And (tr2.RemoteSolution = False) Then
-                                                IsConn = ((trID = tr1.AXE.ID) Or (trID = tr2.AXE.ID))
+                                            If (tr1 Is Nothing OrElse tr1.RemoteSolution = False) And (tr2 Is Nothing OrElse tr2.RemoteSolution = False) Then
+                                                IsConn = ((tr1 IsNot Nothing AndAlso trID = tr1.AXE.ID) Or (tr2 IsNot Nothing AndAlso trID = tr2.AXE.ID))
                                             End If
                                         End If
                                     End If
@@ -160,6 +160,7 @@ Partial Public Class psm_commads
                 End Try
                 Dim objs As New List(Of ObjPoverh)
                 For j As Integer = 0 To psm_Vars.Poverhs.Count - 1
+                  Try
                     Dim objpvrh As ObjPoverh = psm_Vars.Poverhs(j).Copy
                     Dim bul As Boolean = Str_FindSubStr(objpvrh.Name, "Здание", True, 0)
                     Dim b As Boolean = Str_FindSubStr(objpvrh.Name, "Опора", True, 0)
@@ -180,7 +181,8 @@ Partial Public Class psm_commads
                             If seg.CrossLine(ms, ms.base, Crs, 0, True) = 0 Then
                                 ' Converts the plan crossing point into profile coordinates of the
                                 ' active route.
-                                Dim tore As piket = psm_Vars.ActiveTrassa.AXE.PlanToProfil(psm_Vars.ActiveTrassa.ms, 0, Nothing, Crs(0), Nothing, 0).Copy(True)
+                                Dim tore As piket = psm_Vars.ActiveTrassa.AXE.PlanToProfil(psm_Vars.ActiveTrassa.ms, 0, Nothing, Crs(0), Nothing, 0)
+                                If Not tore Is Nothing Then tore = tore.Copy(True)
                                 If Not tore Is Nothing Then
                                     Dim pkt As piket = psm_Vars.ActiveTrassa.Profil_GetPiketByX(tore.x, False)
                                     If Not (pkt Is Nothing) Then
@@ -241,7 +243,7 @@ Partial Public Class psm_commads
                                         ' The top mark is set 2 above ground. For example, ground
                                         ' at 120.00 gives a top of 122.00.
                                         pv.ProfPos = New piket(xp, Lptis.H1.H, New descrH(Lptis.H1.H + 2, "не определен"), HS, Nothing, Nothing, "", False)
-                                        pv.MyTruba = psm_Vars.ActiveTrassa.Trubs(i)
+                                        pv.MyTruba = tr
                                         psm_Vars.ActiveTrassa.Poverhes.Add(pv)
                                         Try
                                             With psm_Vars.ActiveTrassa.Poverhes
@@ -255,6 +257,8 @@ Partial Public Class psm_commads
                             End If
                         End If
                     End If
+                  Catch ex As Exception
+                  End Try
                 Next
             Catch ex As Exception
             End Try
