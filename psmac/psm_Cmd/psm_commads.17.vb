@@ -35,8 +35,8 @@ Partial Public Class psm_commads
     ''' third line, or Nothing if neither applies or explosion fails.
     ''' </summary>
     Public Shared Function visnoska_GetPntForVodoprovod(ByVal blk As BlockReference, ByVal index As Integer)
+        Dim arr As DBObjectCollection = New DBObjectCollection
         Try
-            Dim arr As DBObjectCollection = New DBObjectCollection
             blk.Explode(arr)
             Dim cnt As Integer = 0
             For Each en As Entity In arr
@@ -57,6 +57,10 @@ Partial Public Class psm_commads
             Return Nothing
         Catch er As Exception
             Return Nothing
+        Finally
+            For Each o As DBObject In arr
+                If o IsNot Nothing Then o.Dispose()
+            Next
         End Try
     End Function
     Public Shared Function COMM_READ_ALLPNT_NAME_FROMPLAN(ByVal ssv As SelectionSet) As arrPikets
