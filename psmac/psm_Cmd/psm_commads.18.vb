@@ -64,7 +64,7 @@ Partial Public Class psm_commads
                     End Try
                 End If
                 If (i = CommS.Count - 1) And CommS(i).RColVis Then
-                    Dim Suff As String = psm_Global.psm_Vars.ActiveTrassa.Suff & (nP + 1).ToString
+                    Dim Suff As String = psm_Global.psm_Vars.ActiveTrassa.Suff & nP.ToString
                     Dim Selp As piket = CommS(i).AXE.PlanSegment.base
                     Selp = New piket(Selp.x + 2, Selp.y + 2, Nothing)
                     Dim TextId As ObjectId = acadnet_add_text(Selp, Suff, 1, 0, "_PSM_C_NUM", TextHorizontalMode.TextLeft, TextVerticalMode.TextBottom)
@@ -427,6 +427,10 @@ Partial Public Class psm_commads
                                         LastPoint = New piket(DirectCast(obj, Line).StartPoint.X, DirectCast(obj, Line).StartPoint.Y, Nothing)
                                     End If
                                 End If
+                            Next
+
+                            For Each dbo As DBObject In ents
+                                dbo.Dispose()
                             Next
 
                             Dim TpM As New piket(pnt.X - LastPoint.x, pnt.Y - LastPoint.y, Nothing)
