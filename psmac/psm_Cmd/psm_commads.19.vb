@@ -392,6 +392,7 @@ cick23:
 
             If firstPick Then
                 p3 = GetPositionForPiket()
+                If p3 Is Nothing Then COMM_DELETE_POINT_MARKER() : Exit Sub
             Else
                 ' The end position of the previous pass is reused as this pass's start, so only
                 ' one new position is asked for.
@@ -400,6 +401,7 @@ cick23:
 
 
             Dim P As piket = GetPositionForPiket()
+            If P Is Nothing Then COMM_DELETE_POINT_MARKER() : Exit Sub
 
             my_sup_piket = New piket(P.x, P.y)
             Dim d1 = prPoints(0).H1.H
@@ -440,8 +442,6 @@ cick23:
                 COMM_ADD_TREANG_AUTO(sup_piket, prPoints(0), piket_border(0), MillType, True, 252, LineWeight.ByLayer)
             End If
 
-            COMM_ADD_TREANG_AUTO(piket_border(0), piket_border(1), piket_border(2), MillType, True, 254, LineWeight.ByLayer)
-            COMM_ADD_TREANG_AUTO(piket_border(1), piket_border(2), piket_border(3), MillType, True, 254, LineWeight.ByLayer)
             COMM_ADD_TREANG_AUTO(piket_border(0), piket_border(1), piket_border(2), MillType, True, 254, LineWeight.ByLayer)
             COMM_ADD_TREANG_AUTO(piket_border(1), piket_border(2), piket_border(3), MillType, True, 254, LineWeight.ByLayer)
 
