@@ -46,6 +46,7 @@ Namespace psm_Cmd
                     ' keyed on Col_Number through Noramlize_Zero_Digit with 5.
                     DataBaseColodec = DataBaseColodec.OrderBy(Function(x) Noramlize_Zero_Digit(x.Col_Number, 5)).ToList
 
+                    Dim muftDone As Boolean = False
                     For Each Ent In Ent_Tabs_Col
                         Dim nameTable = ""
 
@@ -80,11 +81,11 @@ Namespace psm_Cmd
                             Dim PLx As String = "0"
                             Dim PLy As String = "0"
                             If Dc._RightTrb IsNot Nothing Then
-                                PLx = Format("#.00", Math.Round(Dc._RightTrb.AXE.PlanSegment.x, 2)).Replace(".", ",")
-                                PLy = Format("#.00", Math.Round(Dc._RightTrb.AXE.PlanSegment.y, 2)).Replace(".", ",")
+                                PLx = Format(Math.Round(Dc._RightTrb.AXE.PlanSegment.x, 2), "#.00").Replace(".", ",")
+                                PLy = Format(Math.Round(Dc._RightTrb.AXE.PlanSegment.y, 2), "#.00").Replace(".", ",")
                             ElseIf Dc._LeftTrb IsNot Nothing Then
-                                PLx = Format("#.00", Math.Round(Dc._LeftTrb.AXE.PlanSegment.x, 2)).Replace(".", ",")
-                                PLy = Format("#.00", Math.Round(Dc._LeftTrb.AXE.PlanSegment.y, 2)).Replace(".", ",")
+                                PLx = Format(Math.Round(Dc._LeftTrb.AXE.PlanSegment.x, 2), "#.00").Replace(".", ",")
+                                PLy = Format(Math.Round(Dc._LeftTrb.AXE.PlanSegment.y, 2), "#.00").Replace(".", ",")
                             End If
 
                             ' A well is listed only when neither formatted coordinate equals "0";
@@ -128,10 +129,11 @@ Namespace psm_Cmd
 
                             Try
 
-                                ' This block sits inside the loop over Ent_Tabs_Col, so the
-                                ' coupling tables and the summary text are drawn once for every
+                                ' This block sits inside the loop over Ent_Tabs_Col; muftDone
+                                ' limits the coupling tables and the summary text to the first
                                 ' table in that list.
-                                If TablMuft IsNot Nothing Then
+                                If TablMuft IsNot Nothing AndAlso Not muftDone Then
+                                    muftDone = True
 
 
                                     Dim tmp_T = New List(Of String)
@@ -166,9 +168,9 @@ Namespace psm_Cmd
 
                                     For Each txt In hns
                                         Dim paz = txt.Split(vbTab)
-                                        ' The match is by substring over all of mL2, including the
-                                        ' rows the key loop skipped.
-                                        Dim findLst = mL2.FindAll(Function(x) x.Contains(txt))
+                                        ' The match is by the leading key fields over the rows the
+                                        ' key loop read.
+                                        Dim findLst = mL2.GetRange(2, mL2.Count - 3).FindAll(Function(x) x.StartsWith(txt & vbTab, StringComparison.Ordinal))
                                         If findLst Is Nothing Then Continue For
 
                                         Dim sum = 0.0
@@ -233,7 +235,7 @@ Namespace psm_Cmd
                             End Try
 
                         Catch ex As Exception
-
+                            MessageBox.Show("Ошибка в выводе ведомости координат: " & ex.Message)
                         End Try
 
                         If te IsNot Nothing Then
@@ -273,6 +275,7 @@ Namespace psm_Cmd
             Try
                 COMM_RELOAD_PROJAXE(True, True, True)
             Catch ex As System.Exception
+                MessageBox.Show("Ошибка загрузки осей трасс: " & ex.Message)
 
             End Try
 
@@ -433,11 +436,12 @@ Namespace psm_Cmd
                 Dim buf As String = IIf(asRed, psmSettings.wsBlkNames_RED, psmSettings.wsBlkNames)
 
 
-                ' The default block names are saved after buf was read, so this call still splits
-                ' the old empty value and the default applies only from the next call.
+                ' When the setting is empty, the default block names are saved and read back
+                ' into buf before it is split.
                 If psmSettings.wsBlkNames = "" And Not asRed Then
                     psmSettings.wsBlkNames = "PIKET;PSM_PIKET"
                     psmSettings.Save()
+                    buf = psmSettings.wsBlkNames
                 End If
 
                 pikets = buf.Split(";")
