@@ -144,7 +144,7 @@ Partial Public Class psm_commads
          Dim row_arr() As String = str_fr.Split(vbNewLine)
          ' From row 2, each triangle takes rows i, i+2 and i+4. Fields 1, 2 and 3 of a row are X,
          ' Y and height.
-         For i As Integer = 2 To str_fr.Length - 1 Step 2
+         For i As Integer = 2 To row_arr.Length - 5 Step 2
             Dim POS_PT0() As String = row_arr(i).Split(" ")
             Dim POS_PT1() As String = row_arr(i + 2).Split(" ")
             Dim POS_PT2() As String = row_arr(i + 4).Split(" ")
@@ -154,6 +154,7 @@ Partial Public Class psm_commads
             Call acadnet_add_Ellipse(RegPiket0, 0.2, 1, "", 1, "", "_PSM_GORIZONTALI", 0, 0)
             Call acadnet_add_Ellipse(RegPiket0.base, 0.2, 1, "", 1, "", "_PSM_GORIZONTALI", 0, 0)
             Call acadnet_add_Ellipse(RegPiket0.base.base, 0.2, 1, "", 1, "", "_PSM_GORIZONTALI", 0, 0)
+            kt += 1
 
          Next
       Catch ex As Exception
@@ -296,6 +297,7 @@ Partial Public Class psm_commads
          End If
       Next
 
+      Call SelSet_Dispose(ssvr)
       If count_remove = 0 Then psm_Msg_Box("Пересекаемых треугольников не обнаружено", MsgBoxStyle.OkOnly, "ПС Профиль")
 
 
