@@ -40,6 +40,12 @@ Partial Public Class psm_commads
             Exit Sub
         End If
 
+        If OnlyTrasses = True And for_ActiveTrassa = True And ActiveTrassaIndex = -1 Then
+            psm_Msg_Box("Проектируемая трасса не выбрана!" & vbCrLf &
+                        "Нужно выбрать проектируемую трассу из списка ваших решений!", MsgBoxStyle.OkOnly, "ПС Профиль")
+            Exit Sub
+        End If
+
         Dim lenGran As Double = psmSettings.TRG_LEN_GRAN
         Dim pntList As List(Of psm_Kernel.piket) = arrPik.FindAll(Function(x) x.Is_OK_H1_H2(True))
 
@@ -358,15 +364,21 @@ Partial Public Class psm_commads
     Public Shared Function getTextML(ByVal ml As Leader) As String
         Dim objs As New DBObjectCollection
         ml.Explode(objs)
-        For Each o As DBObject In objs
-            If TypeOf (o) Is DBText Then
-                Return CType(o, DBText).TextString
-            End If
+        Try
+            For Each o As DBObject In objs
+                If TypeOf (o) Is DBText Then
+                    Return CType(o, DBText).TextString
+                End If
 
-            If TypeOf (o) Is MText Then
-                Return CType(o, MText).Text
-            End If
-        Next
+                If TypeOf (o) Is MText Then
+                    Return CType(o, MText).Text
+                End If
+            Next
+        Finally
+            For Each d As DBObject In objs
+                d.Dispose()
+            Next
+        End Try
         Return ""
     End Function
 #End Region
