@@ -195,6 +195,7 @@ Partial Public Class psm_commads
             SelSet_Dispose(NumColSelect)
             Exit Sub
         End If
+        SelSet_Dispose(NumColSelect)
 
         ' указать номер колодца в ручную
 LABEL_SELECT_MANUALLY:
@@ -255,6 +256,7 @@ LBL_EXIT:
         Dim trss As Trasses = PrTrasses
         For i As Integer = 0 To trss.Count - 1
             Dim trs As Trassa = trss(i)
+            If trs Is Nothing OrElse trs.AXE Is Nothing Then Continue For
             trs.AXE.Reset()
             While trs.AXE.MoveNext
                 '' основных точек
@@ -289,6 +291,7 @@ LBL_EXIT:
         End If
 
         For Each trs As Trassa In PrTrasses
+            If trs Is Nothing OrElse trs.AXE Is Nothing Then Continue For
             ' Routes are matched by axis ID against H. ObjPlan only has to be present and not
             ' disposed.
             If trs.AXE.ID = H Then
