@@ -19,7 +19,7 @@ Namespace psm_Cmd
                     If Trim(aSLOYS(i)) <> "" Then
                         Dim resType = False
                         ' A blank type list loads nothing from any layer.
-                        If (psmSettings.wsacadTypes Is Nothing) = False Then resType = psmSettings.wsacadTypes.Trim.Length = 0
+                        If (psmSettings.wsacadTypes Is Nothing) = False Then resType = psmSettings.wsacadTypes.Trim.Length = 0 Else resType = True
                         If resType = False Then
                             ' The flags are computed once per layer, in the order circle, arc,
                             ' ellipse, point, polyline. The indices below depend on this order.
@@ -162,8 +162,8 @@ Namespace psm_Cmd
             If H <> "" Then
                 Dim doc As Document = Nothing
                 doc = acad_function_net.acadnet_document_Get()
-                Dim db As Database = doc.Database
                 If (doc Is Nothing) = False Then
+                    Dim db As Database = doc.Database
                     Using docLock As DocumentLock = doc.LockDocument()
                         Using Trans = db.TransactionManager.StartTransaction()
                             Try
@@ -303,15 +303,16 @@ Namespace psm_Cmd
                 LastEditPov = curPov
                 Dim fm As New FrmPovData
                 fm.ShowDialog()
+                fm.Dispose()
                 acad_function_net.acadnet_Poverh_SetXData(LastEditPov)
-                Poverhs.Add(LastEditPov)
+                If Not EditElemPov Then Poverhs.Add(LastEditPov)
                 If EditElemPov Then acad_function_net.acadnet_Primitive_SetColorByID(idEditElem, 7)
             Else
                 acad_function_net.acadnet_Poverh_SetXData(curPov)
                 Poverhs.Add(curPov)
             End If
 
-            If Not (Fmain_ Is Nothing) Then
+            If Not (Fmain_ Is Nothing) AndAlso Not EditElemPov Then
                 ' Each node is keyed by the element handle, which is also shown in its text.
                 Dim ci As TreeNode = CType(Fmain_.Forms_CreateOrGetRoot("POV", "Элементы на поверхности земли", "pov.bmp").Nodes.Add(curPov.AXE.ID, curPov.Name & "  [id=" & curPov.AXE.ID & "]"), TreeNode)
                 psm_User.functions.SetNodeImage(ci, "")
