@@ -119,7 +119,7 @@ Namespace psm_Cmd
                     Fmain_.Forms_CreateOrGetRoot("RED_PIKET", "Планируемые отметки", "Redpikets.bmp")
                     Fmain_.Forms_CreateOrGetRoot("RED_TREANGS", "Элементы план. поверхности", "Redtreangs.bmp")
                     Fmain_.Forms_CreateOrGetRoot("PIK_GEO", "Геологические скважины", "pikets.bmp")
-                    Fmain_.Forms_CreateOrGetRoot("EX_TREANGS", "Элементы на поверхности земли", "trgs_m.bmp")
+                    Fmain_.Forms_CreateOrGetRoot("POV", "Элементы на поверхности земли", "pov.bmp")
                     Fmain_.Forms_CreateOrGetRoot("TRG_GEO", "Геологические поверхности", "trgs_m.bmp")
                     Fmain_.Forms_CreateOrGetRoot("TRG_INJ", "Поверхности инженерной подготовки", "trgs_m.bmp")
                     psm_Vars.prog_load = New psm_Service_Progress(Fmain_.Progress, 9)
@@ -141,10 +141,10 @@ Namespace psm_Cmd
                         psm_Msg_Box("Ошибка 10: В загрузке существующих отметок с плана AutoCAD:" & vbNewLine & ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
                     End Try
                     If boolMode(3) = True Then RELOAD_POVERHN_TREE()
-                    ' This is cleared even when boolMode(2) is False. Designed networks then stay
-                    ' empty, and the node and index built later get nothing.
-                    psm_Vars.PrComms.Clear()
+                    ' This is cleared only when boolMode(2) is True, so designed networks are
+                    ' kept when their reload step is off.
                     If boolMode(2) = True Then
+                        psm_Vars.PrComms.Clear()
                         Fmain_.L_Spec.Text = "Пожалуйста, подождите, обновление проектируемых сетей"
                         ' Both network reloads fail silently and independently, so the server
                         ' solution is still loaded after a failure in the first call.
@@ -234,7 +234,7 @@ Namespace psm_Cmd
                 Fmain_.EditText_Node("EX_PIKET", "Существующие отметки", psm_Vars.pridefenPiketsAll.Count, psm_Vars.pridefenPiketsAll.CountErrPik)
                 Fmain_.EditText_Node("EX_TREANGS", "Элементы сущ. поверхности", psm_Vars.Treangles.Count)
                 Fmain_.EditText_Node("SHAPKY_KEY", "Шапки профильных таблиц", psm_Vars.Libs_Shaps.Count)
-                Fmain_.EditText_Node("SEC_KEY", "Поперечники проекта", psm_Vars.psm_lib.Secs.Count)
+                If psm_Vars.psm_lib IsNot Nothing Then Fmain_.EditText_Node("SEC_KEY", "Поперечники проекта", psm_Vars.psm_lib.Secs.Count)
                 Fmain_.EditText_Node("SEC_KEY_REMOTE", "Шаблоны поперечников", psm_Vars.psm_lib_remote.Secs.Count)
 
                 Fmain_.EditText_Node("RED_TREANGS", "Элементы план. поверхности", psm_Vars.RedTreangles.Count)
