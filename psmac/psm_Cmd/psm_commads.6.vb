@@ -62,7 +62,9 @@ Partial Public Class psm_commads
 #Region "Загрузка прокладок"
     Public Shared Sub COMM_SHOW_DB_CONSTRUCTOR(ByVal col As DataColdec)
 
-        Call CType(New milania.FrmLibConstr() With {.NetType = psm_Global.psm_Vars.ActiveTrassa.TypeComm, .data = col}, Form).ShowDialog()
+        Using dlg As Form = CType(New milania.FrmLibConstr() With {.NetType = psm_Global.psm_Vars.ActiveTrassa.TypeComm, .data = col}, Form)
+            Call dlg.ShowDialog()
+        End Using
 
     End Sub
 
@@ -116,12 +118,12 @@ Partial Public Class psm_commads
 
 #Region "Загрузка векторной основы"
     Public Shared Sub COMM_LOAD_VINOSKY()
+        Dim ArrSS(2) As Object
         Try
 
             psm_Global.psm_Vars.vPrPikets = Nothing
             ' Slots 0..2 are disposed by fixed index below, so a new selection needs a new slot
             ' and its own dispose.
-            Dim ArrSS(2) As Object
             Dim Arr(2) As Object
             ArrSS(0) = acadnet_primitive_Select("_PSM_VINOSKA", "INSERT", "", Nothing)
             ArrSS(1) = acadnet_primitive_Select("_PSM_NUMBER_COLODEC_TEXT", "TEXT", "", Nothing)
@@ -148,6 +150,9 @@ Partial Public Class psm_commads
         Catch ex As Exception
             ' Any error drops points gathered so far and leaves an empty list.
             psm_Global.psm_Vars.vPrPikets = New arrPikets
+            acad_function_net.SelSet_Dispose(ArrSS(0))
+            acad_function_net.SelSet_Dispose(ArrSS(1))
+            acad_function_net.SelSet_Dispose(ArrSS(2))
         End Try
     End Sub
 #End Region
