@@ -144,7 +144,7 @@ Namespace psm_Cmd
 
         Public Shared Function COMM_PUBLIC_TO_SERVER(ByRef trs As Trassa, ByVal PUB_FILE_NAME As String, ByVal ZAK As String, ByVal AUTOR As String, ByVal activeDWGFile As String, ByVal index As String, Optional ByVal WithErrMsg As Boolean = False) As Boolean
             Dim retVal As Boolean = False
-            If ZAK.ToUpper = "НЕ ВЫБРАН" Or ZAK = "" Then
+            If ZAK = "" OrElse ZAK.ToUpper = "НЕ ВЫБРАН" Then
                 COMM_PUBLIC_TO_SERVER = False
                 Exit Function
             End If
