@@ -378,6 +378,7 @@ Partial Public Class psm_commads
 
             Catch EXP As Exception
                 MessageBox.Show("Ошибка 133 : " & EXP.Message)
+                T.Dispose()
             End Try
 
         Next
@@ -411,6 +412,10 @@ Partial Public Class psm_commads
             ' Fix truncates toward zero and CInt rounds the minutes, so 12.5 gives 12°30'.
             Dim DegAng = CInt(Fix(ang))
             Dim Minute = CInt((ang - DegAng) * 60)
+            If Math.Abs(Minute) = 60 Then
+                DegAng += Math.Sign(Minute)
+                Minute = 0
+            End If
             StrAng = String.Format("{00:D}°{1:D}'", DegAng, Minute)
         End If
     End Function
@@ -526,6 +531,7 @@ Partial Public Class psm_commads
             errMsg = ""
             acad_function_net.acadnet_add_entity(CType(t.Clone(), Entity), errMsg, "")
         End If
+        t.Dispose()
 
     End Sub
 
