@@ -60,9 +60,9 @@ Partial Public Class psm_out
                 Ent.TransformBy(Rot)
                 tr.Commit()
             Catch exept As System.Exception
-                ' Any exception is caught and the transaction is still committed, so the caller
-                ' never sees a failure.
-                tr.Commit()
+                ' Any exception is passed on and the transaction is not committed, so the caller
+                ' sees the failure.
+                Throw
             End Try
         End Using
     End Sub
@@ -107,7 +107,7 @@ Partial Public Class psm_out
                 ent.TransformBy(scaleMatr)
                 tr.Commit()
             Catch exept As System.Exception
-                tr.Commit()
+                Throw
             End Try
         End Using
     End Sub
@@ -146,7 +146,7 @@ Partial Public Class psm_out
                 ent.TransformBy(scaleMatr)
                 tr.Commit()
             Catch exept As System.Exception
-                tr.Commit()
+                Throw
             End Try
         End Using
 
