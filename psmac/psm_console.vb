@@ -27,12 +27,12 @@ Public Class psm_console
     <CommandMethod("PSM_CONSOLE_LOAD_DATA")>
     Public Sub PSM_CONSOLE_RELOAD_ALL()
 
-        ' Errors from the reload are swallowed, so the command ends without a message.
+        ' Errors from the reload are reported to the user in a message box.
         Try
 
             Call COMM_RELOAD_ALL_DATA(False, False)
         Catch ex As Exception
-
+            System.Windows.Forms.MessageBox.Show(ex.Message)
         End Try
 
     End Sub
