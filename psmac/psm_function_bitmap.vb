@@ -22,9 +22,10 @@ Module psm_function_bitmap
     ''' </summary>
     Public Sub LOAD_FILE(ByVal FN As String)
         Try
-            Dim Bit As Bitmap = New Bitmap(FN)
+            Using Bit As Bitmap = New Bitmap(FN)
 
-            Call ScanLine(Bit)
+                Call ScanLine(Bit)
+            End Using
         Catch ex As Exception
             MsgBox("Ошибка при загрузке файла " & ex.Message)
 
@@ -219,6 +220,10 @@ Module psm_function_bitmap
                 If isP(c, P1, P2) Then
                     Dim B1 = c(tp1.X, tp1.Y) <> CType(BK, Color)
                     Dim B2 = c(tp2.X, tp2.Y) <> CType(BK, Color)
+                    If Not B1 AndAlso Not B2 Then
+                        R += 1
+                        Continue For
+                    End If
                     If R >= minR Then
                         For J1 = 1 To R - 1
                             Dim ER As piket = New piket(CInt(pStart.X + J1 * Math.Cos(i)), CInt(pStart.Y + J1 * Math.Sin(i)), Nothing, Nothing, Nothing, Nothing, "", False)
@@ -226,6 +231,7 @@ Module psm_function_bitmap
                         Next
                         acadnet_add_Line(P, P1, 1, -1, "0", "", Nothing, "")
                     End If
+                    Exit For
 
                 End If
             Next
