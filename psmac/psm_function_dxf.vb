@@ -11,6 +11,7 @@ Public Class psm_function_dxf
         Dim l1 As New Line(p1, p2)
         Dim l2 As Line = Nothing
         Dim altv As AbstractViewTable = Nothing
+        l1.Dispose()
         Return ""
     End Function
 
