@@ -103,7 +103,7 @@ Partial Public Class psm_out
             If trb.TpIzo.TypePosIzo.ToUpper = "сверху".ToUpper Then
                 ' Insulation on top starts at the pipe crown, which is the axis height plus the
                 ' project diameter converted from millimetres.
-                Dim dia = trb.GetProjectDia(False) / 1000
+                Dim dia = (trb.GetProjectDia(False) / 1000) * ms_k_y
                 Dim p As New piket(X1, Y1 + dia)
                 p.Add(New piket(X1, Y1 + dia + HP))
                 p.Add(New piket(X2, Y2 + dia + HP))
@@ -137,7 +137,7 @@ Partial Public Class psm_out
             ' The name comes from the clock so each call gets a new block definition. A repeated
             ' name would reuse the existing block and add more lines to it.
             Dim GridBlkName As String = "PSM_GRID_" & CStr(vr.Year) & "_" & CStr(vr.Month) & CStr(vr.Day) & "_" & _
-                CStr(vr.Hour) & "_" & CStr(DateAndTime.Now.Second) & "ms_" & CStr(DateAndTime.Now.Millisecond)
+                CStr(vr.Hour) & "_" & CStr(vr.Minute) & "_" & CStr(DateAndTime.Now.Second) & "ms_" & CStr(DateAndTime.Now.Millisecond)
             COMM_ADD_GRID(ents, p, W, H, "_PSM_GRID", GridBlkName, dbDoc)
         Catch ex As Exception
 
