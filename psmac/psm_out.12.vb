@@ -408,7 +408,7 @@ Partial Public Class psm_out
                         Dim pntTri As New piket(trs.ControlSPnt(i + 2).X, trs.ControlSPnt(i + 2).Y, Nothing, Nothing, Nothing, Nothing, "", False)
                         r_gnb = psm_User.functions.Calc_R_by_2Chords(pntOne, pntTwo, pntTri)
                         If r_gnb <> -1 Then
-                            trs.ControlSPnt(x_step).R_GNB = r_gnb
+                            trs.ControlSPnt(i).R_GNB = r_gnb
                         End If
                     Catch exCalc As Exception
 
