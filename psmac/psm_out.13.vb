@@ -58,7 +58,7 @@ Partial Public Class psm_out
             trb = trb.GetNextTrb
         End While
 
-        If Not trb.IsKamera Then
+        If Not trb Is Nothing AndAlso Not trb.IsKamera Then
             trb.func_Uklon()
             trbNext = trb.GetNextTrb
             If trbNext Is Nothing Then
@@ -70,6 +70,7 @@ Partial Public Class psm_out
             While Not trbNext Is Nothing
 
                 If Not trbNext.IsKamera Then
+                    If trb.IsKamera AndAlso StdVal_ToString(trb.func_Uklon(), psm_Vars.F_UKL) = StdVal_ToString(trbNext.func_Uklon(), psm_Vars.F_UKL) Then trb = trbNext
                     If Not StdVal_ToString(trb.func_Uklon(), psm_Vars.F_UKL) = StdVal_ToString(trbNext.func_Uklon(), psm_Vars.F_UKL) Then
                         ' PSM_DRAW_LEN_UKLON sets its trb1 argument (ByRef) to the pipe after the
                         ' group's end. After a chamber closes a group, trb can therefore be that
