@@ -388,7 +388,7 @@ Partial Public Class psm_out
             Dim strx As String = Format(HarPnts(i).x, fx)
 
             MaxStrY = Max(MaxStrY, stry.Length)
-            MaxStrZ = Max(MaxStrY, strx.Length)
+            MaxStrZ = Max(MaxStrZ, strx.Length)
 
         Next
 
@@ -561,8 +561,8 @@ Partial Public Class psm_out
             Dim strh As String = Format(HarPnts(i).H1.H, FmDIAMX)
 
             MaxStrY = Max(MaxStrY, stry.Length)
-            MaxStrZ = Max(MaxStrY, strx.Length)
-            MaxStrH = Max(MaxStrY, strh.Length)
+            MaxStrZ = Max(MaxStrZ, strx.Length)
+            MaxStrH = Max(MaxStrH, strh.Length)
         Next
 
 
