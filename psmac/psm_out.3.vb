@@ -199,7 +199,7 @@ Partial Public Class psm_out
                         Continue For
                     End If
                 End If
-                If Not isValidLenforMater(x1, x2, trs) Then
+                If isValidLenforMater(x1, x2, trs) Then
                     BIM_MODEL_OUT.Add_Local_Material(cmm.Mater, ic, x1, trs.SolutionName)
                 End If
                 If ncmm IsNot Nothing Then
