@@ -27,6 +27,7 @@ Partial Public Class psm_out
         Dim tmpdb As Database = HostApplicationServices.WorkingDatabase
         HostApplicationServices.WorkingDatabase = db
 
+        Try
         Using trans As Transaction = db.TransactionManager.StartTransaction()
             Dim bt As BlockTable
             Dim btr As BlockTableRecord
@@ -220,7 +221,7 @@ Partial Public Class psm_out
                                     trans.AddNewlyCreatedDBObject(mz, True)
                                     ' The block reference is replaced by its leaders; the extents
                                     ' above were taken from the block before it was exploded.
-                                    zentbase.Erase()
+                                    If Not zentbase.IsErased Then zentbase.Erase()
 
                                     imgA = New acad_ImageDataPrimitive
                                     imgA.Ent = acadnet_Primitive_GetByID(idMt, db)
@@ -245,8 +246,9 @@ Partial Public Class psm_out
             ' All entries are committed together in one transaction.
             trans.Commit()
         End Using
-
+        Finally
         HostApplicationServices.WorkingDatabase = tmpdb
+        End Try
 
     End Sub
 
@@ -331,7 +333,7 @@ Partial Public Class psm_out
     Public Shared Sub acadnet_primitive_SetAlignText_ByImg_2016(ByRef img As acad_ImageDataPrimitive, ByRef Ent As Entity)
         If Not TypeOf (Ent) Is DBText Then Exit Sub
         Ent.UpgradeOpen()
-        With CType(img.Ent, DBText)
+        With CType(Ent, DBText)
             .HorizontalMode = img.horModeText
             .VerticalMode = img.verModeText
             ' Aligned DBText is placed by AlignmentPoint, so it is pinned to Position to keep the
