@@ -23,8 +23,8 @@ Partial Public Class psm_out
             Dim ms As Double = trs.ms.x
             With col
 
-                ' Any exception ends drawing of this well with no message, and primitives already
-                ' added stay in ents.
+                ' Any exception ends drawing of this well with a line in the command line, and
+                ' primitives already added stay in ents.
                 Try
                     If Not trs.isBlockKabKanaliz Then
                         Dim Fl_psm_KOLODEC_PROPERTY As Boolean = Not IsNothing(.pleft) And Not IsNothing(.pRight) And Not IsNothing(.pDno)
@@ -182,7 +182,8 @@ Partial Public Class psm_out
                     End If
 
                 Catch ex As Exception
-
+                    Dim ed = acadnet_document_GetEditor()
+                    If ed IsNot Nothing Then ed.WriteMessage(vbLf & "Ошибка вывода колодца " & .Col_Number & ": " & ex.Message)
                 End Try
             End With
         End If
