@@ -266,7 +266,7 @@ Partial Public Class psm_out
                 listP1.Add(New psm_Kernel.piket(x1, trb.AXE.H1.H + d_k + offset(Shtrih)))
                 Dim img0_1 As acad_function_net.acad_ImageDataPrimitive = acad_function_net.acadnet_createImage_polyLine2d(listP1, True, False, _
                 "_PSM_STRIHOVKA_PESOK_V_GRUNTE", 0, 1, LineWeight.ByLayer)
-                acadnet_CreateImage_Hatch_obj("AR-SAND", "_PSM_STRIHOVKA_PESOK__V_GRUNTE", img0_1, 2, scl)
+                acadnet_CreateImage_Hatch_obj("AR-SAND", "_PSM_STRIHOVKA_PESOK_V_GRUNTE", img0_1, 2, scl)
                 ents.Add(img0_1)
             Next
         End If
