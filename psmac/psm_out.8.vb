@@ -191,8 +191,8 @@ Partial Public Class psm_out
 
                         ' X positions where the jacket band ends meet the pipe axis, taken inside
                         ' each well.
-                        Dim LObX As Double = trb.AXE.x + Rr + Futl.LX / 1000.0#
-                        Dim RobX As Double = trb.AXE.base.x - Lr - Futl.RX / 1000.0#
+                        Dim LObX As Double = trb.AXE.x + Lr + Futl.LX / 1000.0#
+                        Dim RobX As Double = trb.AXE.base.x - Rr - Futl.RX / 1000.0#
 
                         LHY_click_obr = (trb.AXE.pGetCurrentH(LObX, False).H1.H + hToAdd) * my
 
