@@ -164,8 +164,8 @@ Partial Public Class psm_out
     Public Shared Sub COMM_DRAW_SHAPKA(ByVal trs As obmevel.psm_knl.psm_Kernel.Trassa, ByRef ents As List(Of acad_function_net.acad_ImageDataPrimitive), ByVal flRight As Boolean, _
                                  ByVal WithTablShapka As Boolean, _
                                  ByVal SetWF As Boolean)
-        Dim mytrs As obmevel.psm_knl.psm_Kernel.Trassa = obmevel.psm_knl.psm_Global.psm_Vars.ActiveTrassa
-        Dim msy As Double = obmevel.psm_knl.psm_Global.psm_Vars.ActiveTrassa.ms.y
+        Dim mytrs As obmevel.psm_knl.psm_Kernel.Trassa = trs
+        Dim msy As Double = mytrs.ms.y
         Dim Lt As Double = mytrs.Get_Len_Full * mytrs.ms.x
         Dim shp As obmevel.psm_knl.psm_Kernel.Shap = mytrs.MyShapka
         Dim DxShap As Double = shp.Range.ClientRect().base.x - shp.Range.ClientRect().x
@@ -173,7 +173,7 @@ Partial Public Class psm_out
         ' On the right, the header starts 2 units past the background range. On the left, it ends
         ' 2 units before zero.
         Dim DxObj As Object = IIf(flRight = True, mytrs.RangeBlackGround.y + 2, -DxShap - 2)
-        Dim DyObj As Double = obmevel.psm_knl.psm_Global.psm_Vars.ActiveTrassa._UGor * msy - DyShap
+        Dim DyObj As Double = mytrs._UGor * msy - DyShap
         For i As Integer = 0 To shp.ImageObjs.Count - 1
             With shp.ImageObjs
                 If .Item(i).Name = "_LINE" Then
