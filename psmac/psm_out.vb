@@ -230,7 +230,12 @@ Partial Public Class psm_out
         Dim flag As Boolean = False
 
         Dim Db As New Database
-        Db.ReadDwgFile(DwgFileName, System.IO.FileShare.Read, False, Nothing)
+        Try
+            Db.ReadDwgFile(DwgFileName, System.IO.FileShare.Read, False, Nothing)
+        Catch
+            Db.Dispose()
+            Throw
+        End Try
 
         Dim myTrans As Transaction = Db.TransactionManager.StartTransaction()
 
@@ -254,7 +259,7 @@ Partial Public Class psm_out
                         Dim initPoint As New Piket(initPt.X, initPt.Y)
 
                         If blkLay <> "0" Then
-                            If SLayers.IndexOf(blkLay) <= 0 Then
+                            If SLayers.IndexOf(blkLay) < 0 Then
                                 Dim shp As New Shap(blkLay)
                                 Dim coll As DBObjectCollection = New DBObjectCollection
 
@@ -307,6 +312,7 @@ Partial Public Class psm_out
                                 If cnt_obj > 0 Then
                                     shp.Range = firstLine
                                     Libs_Shaps.Add(shp)
+                                    SLayers.Add(blkLay)
                                 End If
                             End If
                         End If
@@ -318,6 +324,8 @@ Partial Public Class psm_out
         Catch ex As System.Exception
             psm_Msg_Box("error load Shapky:" & vbCrLf & ex.Message,, "ПС Профиль")
             Return False
+        Finally
+            Db.Dispose()
         End Try
         Return flag
     End Function
