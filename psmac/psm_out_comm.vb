@@ -86,7 +86,7 @@ Partial Public Class psm_out
                         _name = ""
                     End If
                 Else
-                    _name = _piket_name & axeConnect
+                    If _name = "" Then _name = _piket_name & axeConnect
                 End If
                 Dim __xdtrb = ch.GetPrevTrb(1)
                 ' A pipe with LV_Trb gets the fixed two-bend suffix and skips the slope check
@@ -169,7 +169,7 @@ Partial Public Class psm_out
             ' The last pipe also gets a label at its end point, since no following pipe provides
             ' one.
             If i = trs.Trubs.Count - 1 Then
-                If _pik.base IsNot Nothing Then
+                If _pik IsNot Nothing AndAlso _pik.base IsNot Nothing Then
                     Dim trb = trs.Trubs(i)
                     Dim _name As String = Trassa_Generate_PiketName(trs, _pik.base, Nothing, False)
 
@@ -184,8 +184,8 @@ Partial Public Class psm_out
                             If _name_axe_ <> "" Then
                                 Dim mater As String = trb.Mater
 
-                                axeConnect = trb.Trassa_Troynik_String(draw_align, mater, c)
-                                _name = axeConnect
+                                axeConnect = trb.Trassa_Troynik_String(draw_align_conn, mater, c)
+                                _name = _name & axeConnect
                                 Dim _dist As Double = TryCast(trs.Trubs(i).AXE.base, psm_point2d).x * k
                                 Dim _pos As Double = a + posPiket.y
                                 Dim v2 As New piket(_dist + dist, _pos)
@@ -209,9 +209,9 @@ Partial Public Class psm_out
                     End If
                     If axeConnect <> "" And _razdel_plano IsNot Nothing Then
 
-                        ' For the last pipe the tee symbol is placed at the pipe's start x, while
-                        ' the label uses the end x.
-                        Dim v2 As New piket(TryCast(trs.Trubs(i).AXE, psm_point2d).x * k, a + _razdel_plano.y)
+                        ' For the last pipe the tee symbol is placed at the pipe's end x, like
+                        ' the label.
+                        Dim v2 As New piket(TryCast(trs.Trubs(i).AXE.base, psm_point2d).x * k, a + _razdel_plano.y)
                         ents.Add(acadnet_CreateImage_Troynik_GAZ(v2, angle, 0, "_PSM_TROYNIK"))
                     End If
                     Dim v As New piket(TryCast(trs.Trubs(i).AXE.base, psm_point2d).x * k - psm_Cmd.psm_commads.DEF_HTXT - psm_Cmd.psm_commads.DEF_HTXT / 5, trs._UGor + 0.4)
