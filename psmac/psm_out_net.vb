@@ -103,7 +103,7 @@ Partial Public Class psm_out
 
                     H_opory = trb_sec.Truba1.OPORA.oH / 1000
 
-                    Y0 = H_za.AXE.pGethProfil(New piket(X / 0.2)).h1.h - trb_sec.Truba1.DIST_AXE.Bottom / 1000
+                    Y0 = H_za.AXE.pGethProfil(New piket(X / Kvsdl)).h1.h - trb_sec.Truba1.DIST_AXE.Bottom / 1000
                 End If
             End If
 
@@ -208,7 +208,7 @@ Partial Public Class psm_out
         Dim X As Double = IIf(YL > YR, (x1 - dS) * kx, (x2 + dS) * kx)
         Dim K1 As Integer = CInt(Fix(dY / dH))
         For I As Integer = 0 To K1 - 1
-            Dim Y As Double = HColL + dH * I
+            Dim Y As Double = NZ + dH * I
             acad_function_net.acadnet_add_RectByCenterX(New piket(X, Y), 7, New piket(dS * 2, dH), , "_PSM_PROFIL_FBS_BLOCK")
             ' The last block is redrawn with a height that reaches up to HColR.
             If I = K1 - 1 Then
