@@ -126,6 +126,10 @@ Public Class WellTableTests
                               {"0", "200", "0"}(i), "-", "1", "1", "1", "1", "1", "-", "-", "-", "-"}, row)
             Next
             Assert.Equal({"3", "3", "3", "3", "3"}, Enumerable.Range(14, 5).Select(Function(j) t.Cells(8, j).TextString))
+            ' the coordinates table beside it: the middle well at its plan point, y under "X"
+            Dim tc As Table = Ents(h).OfType(Of Table)().Single(Function(x) x.Cells(0, 0).TextString = "Ведомость координат")
+            Dim r As Integer = Enumerable.Range(2, tc.Rows.Count - 2).First(Function(k) tc.Cells(k, 0).TextString = wells(1).Col_Number)
+            Assert.Equal({"40,00", "30,00"}, {tc.Cells(r, 1).TextString, tc.Cells(r, 2).TextString})
         Finally
             frm.Close()
         End Try
