@@ -185,4 +185,33 @@ Public Class ReloadAndPlanTests
         Assert.Equal({"X=10.00" & vbCrLf & "Y=0.00", "X=30.00" & vbCrLf & "Y=40.00"}, texts)
     End Sub
 
+    ''' <summary>
+    ''' Well numbers of a cable duct of two pipes with all wells shown, from 1 as the number
+    ''' dialog offers: 1 and 2 at the pipes' starts, 3 at the route's end.
+    ''' </summary>
+    <Fact>
+    Public Sub WellNumbers_OfACableDuct_RunOnToTheLastWell()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelOnGround(h)
+        Try
+            Dim trs As Trassa = NewRoute(h, "Т1", "Кабельная канализация", 0, 0, 30, 40, 30, 70)
+            AddPipes(trs, 98, 50, 30)
+            trs.SaveLocal_Data_Segments()
+            ChooseInTree(frm, trs.AXE.ID)
+            Dim xy() As Double = {0, 0, 30, 40, 30, 70}
+            For i As Integer = 0 To 1
+                Dim trb As Communic = psm_Vars.ActiveTrassa.Trubs(i)
+                trb.AXE.PlanSegment = psm_User.functions.MakeLine(New piket(xy(2 * i), xy(2 * i + 1)), New piket(xy(2 * i + 2), xy(2 * i + 3)))
+                trb.LColVis = True
+                trb.RColVis = True
+            Next
+            Using d As New Dialogs(Function(f) Dialogs.Type(f, "1"))
+                psm_ac.psm_Cmd.psm_commads.COMM_ADD_VINOSKA()
+            End Using
+            Assert.Equal({"1", "2", "3"}, Ents(h.Database, "_PSM_C_NUM").OfType(Of DBText)().Select(Function(t) t.TextString))
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
 End Class
