@@ -177,6 +177,33 @@ Public Class GoodInputTests
         End Try
     End Sub
 
+    ' ---- 4a. a surface boundary edited in place --------------------------------------------------
+
+    <Fact>
+    Public Sub SurfaceBoundary_EditedInPlace_StaysOneElement()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = StartPanel(h)
+        Try
+            psm_Vars.Poverhs.Clear()
+            Dim answers As New Queue(Of String)({"0,0", "10,0"})
+            h.Input = Function() If(answers.Count > 0, answers.Dequeue(), Nothing)
+            Using d As New Dialogs(Function(f) Dialogs.Click(f, "Принять"))
+                Ctl(Of ToolStripButton)(frm, "ToolStripButton9").PerformClick()
+            End Using
+            Dim id As String = Assert.Single(psm_Vars.Poverhs.Cast(Of ObjPoverh)()).AXE.ID
+            ' the edit button, the boundary picked, its data accepted again
+            answers = New Queue(Of String)({id})
+            Using d As New Dialogs(Function(f) Dialogs.Click(f, "Принять"))
+                Ctl(Of ToolStripButton)(frm, "ToolStripButton15").PerformClick()
+            End Using
+            h.Input = Nothing
+            Assert.Single(psm_Vars.Poverhs.Cast(Of ObjPoverh)())
+            Assert.Equal(1, Ctl(Of TreeView)(frm, "TreeData").Nodes("POV").Nodes.Count)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
     ' ---- 5. POS trench on a picked axis ----------------------------------------------------------
 
     <Fact>
