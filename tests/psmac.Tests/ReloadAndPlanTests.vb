@@ -75,6 +75,26 @@ Public Class ReloadAndPlanTests
     End Sub
 
     <Fact>
+    Public Sub Reload_WithTheNetworksStepOff_KeepsTheDesignedNetworks()
+        Dim file As String = SavedDrawingWithRoutes()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelLoaded(file, h, New List(Of String))
+        Dim mode As String = psm_Vars.psmSettings.RELOADMODE
+        Try
+            Assert.Equal(3, psm_Vars.PrComms.Count)
+            psm_Vars.psmSettings.RELOADMODE = "0110111" ' a selective reload without the designed networks
+            Using d As New Dialogs()
+                frm.commLoadFromAcad.PerformClick()
+            End Using
+            Assert.Equal(3, psm_Vars.PrComms.Count)
+        Finally
+            psm_Vars.psmSettings.RELOADMODE = mode
+            frm.Close()
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PlanOutput_OutlinesHeatNetworks()
         ' no heat network: nothing to outline, and no fill to send back
         Dim file As String = SavedDrawingWithRoutes()
