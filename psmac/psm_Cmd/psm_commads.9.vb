@@ -125,7 +125,7 @@ Namespace psm_Cmd
             Dim the_trs = psm_Vars.ActiveTrassa
             ' Returns False without publishing when no order is chosen, auto-update is off, or the
             ' main form is absent.
-            If the_trs.ZakName = "" Or the_trs.ZakName.ToUpper() = "НЕ ВЫБРАН" Then Return False
+            If the_trs.ZakName = "" OrElse the_trs.ZakName.ToUpper() = "НЕ ВЫБРАН" Then Return False
             If the_trs.AutoUpdate = "Не обновлять" Then Return False
             If Fmain_ Is Nothing Then Return False
 
