@@ -264,7 +264,7 @@ Partial Public Class FrmMain
     Private Sub ToolStripButton16_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton32.Click
         ' An empty order or one containing "НЕ ВЫБРАН" needs the first-start setup; import goes on
         ' only if that sets RESTART.
-        If Trim(CURR_PLAN_ZAKAZ) = "" Or CURR_PLAN_ZAKAZ.ToUpper.IndexOf("НЕ ВЫБРАН") <> -1 Then
+        If Trim(CURR_PLAN_ZAKAZ) = "" OrElse CURR_PLAN_ZAKAZ.ToUpper.IndexOf("НЕ ВЫБРАН") <> -1 Then
             Dim RESTART As Boolean = False
             Me.Visible = False
             If ObjAcCmd IsNot Nothing Then
