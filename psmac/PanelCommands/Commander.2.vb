@@ -108,6 +108,7 @@ Namespace PanelCommands
                     acad_function_net.acadnet_add_entity(CType(tab.Clone(), Teigha.DatabaseServices.Entity), strHand, "")
                 End If
             End If
+            tab.Dispose()
         End Sub
         <CommandMethod("PSM_TRS_LENS_REPORT")>
         Public Sub REPORT_LENS()
