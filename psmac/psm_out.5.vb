@@ -465,8 +465,9 @@ Partial Public Class psm_out
                 End If
                 trans.Commit()
             Catch ex As Exception
-                ' Commits on failure as well, so any change made before the exception is kept.
-                trans.Commit()
+                ' Any exception is passed on and the transaction is not committed, so the caller
+                ' sees the failure.
+                Throw
             End Try
         End Using
     End Sub
