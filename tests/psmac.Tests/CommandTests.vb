@@ -207,6 +207,23 @@ Public Class CommandTests
         Assert.Equal("ПК2", tb.Cells(3, 0).TextString)
     End Sub
 
+    ''' <summary>A turn of 39.996° shown in degrees and minutes: the minutes that round up to 60 carry into the degrees.</summary>
+    <Fact>
+    Public Sub RouteTable_AngleInMinutes_CarriesSixtyMinutesIntoTheDegree()
+        Dim h As CadHost.Host = Start()
+        Dim trs As Trassa = ActiveRoute()
+        trs.Trubs(1).AXE.PlanSegment.base.x = 60
+        trs.Trubs(1).AXE.PlanSegment.base.y = 47
+        Dim fmt As String = psm_Vars.psmSettings.Oforml__FormatAngel
+        psm_Vars.psmSettings.Oforml__FormatAngel = "Градусы и минуты"
+        Try
+            Assert.True(h.Run("PSM_TRS_TABL_NUM_X_Y_ANG_LEN", "100,100"))
+        Finally
+            psm_Vars.psmSettings.Oforml__FormatAngel = fmt
+        End Try
+        Assert.Equal("40°0'", Assert.Single(Ents(h).OfType(Of Table)()).Cells(2, 3).TextString)
+    End Sub
+
     <Fact>
     Public Sub RouteTable_ActiveRouteCoordinates_LabelledAtItsPoints()
         Dim h As CadHost.Host = Start()
