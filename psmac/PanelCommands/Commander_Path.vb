@@ -113,6 +113,7 @@ Partial Public Class Commander
     Public Shared Sub Append_Ents(ents As List(Of Entity), db As Database)
         Dim old_db As Database = HostApplicationServices.WorkingDatabase
         HostApplicationServices.WorkingDatabase = db
+        Try
         Using tr As Transaction = db.TransactionManager.StartTransaction()
             Dim bt AS BlockTable = tr.GetObject(db.BlockTableId, OpenMode.ForWrite)
             Dim btr AS BlockTableRecord = tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
@@ -123,7 +124,9 @@ Partial Public Class Commander
 
             tr.Commit()
         End Using
+        Finally
         HostApplicationServices.WorkingDatabase = old_db
+        End Try
     End Sub
     <CommandMethod("PSM_POLY_REMOVE")>
     Public Sub COMM_REMOVE_3DFACE()
