@@ -64,6 +64,37 @@ Public Class OutputTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The profile at a vertical scale of 1:50 (ms.y = 2), the first pipe insulated on top as the
+    ''' profile editor's menu adds it (150 mm): the layer starts at the axis plus the 200 mm pipe, both
+    ''' at the vertical scale.
+    ''' </summary>
+    <Fact>
+    Public Sub Profile_TopInsulationAtTheVerticalScale()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelWithRoute(h)
+        Try
+            psm_acad_Global.ObjAcCmd.COMM_IMPORT_SHAPKY(Path.Combine(psm_function_system.sys_GetAppPathWork(True), "RESOURCES", "acad_shapky.dwg"))
+            psm_acad_Global.ObjAcCmd.COMM_LOAD_SHAPKY_TREE()
+            Dim trb As Communic = psm_Vars.ActiveTrassa.Trubs(0)
+            psm_Vars.ActiveTrassa.masy = "50"
+            trb.TpIzo = New TeploIzo(trb.AXE.x, trb.AXE.base.x)
+            trb.TpIzo.TypePosIzo = "сверху"
+            psm_Vars.ActiveTrassa.SaveLocal_MainData()
+            psm_Vars.ActiveTrassa.SaveLocal_Data_Segments()
+            Using d As New Dialogs(Function(f) Dialogs.Click(f, "Вывести"))
+                frm.Tool_acadprofilOut.PerformButtonClick()
+            End Using
+            h.RunQueued()
+            Dim br As BlockReference = Assert.Single(Ents(h.Database).OfType(Of BlockReference)())
+            Dim izo As Polyline = Ents(h.Database, br.BlockTableRecord).OfType(Of Polyline)().Single(Function(p) p.Layer = "_PSM_TRASSA_TRUBA_NIZ" AndAlso p.Closed)
+            Assert.Equal((98 + 0.2) * 2, izo.GetPoint2dAt(0).Y, 6)
+            Assert.Equal((98 + 0.2 + 0.15) * 2, izo.GetPoint2dAt(1).Y, 6)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub Section_DrawnWithThePipesCircles()
         Dim h As CadHost.Host = Nothing
