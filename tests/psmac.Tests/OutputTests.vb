@@ -1,4 +1,4 @@
-Imports obmevel
+﻿Imports obmevel
 
 ''' <summary>
 ''' The program's central outputs as the main panel joins them: the panel opened behind the
@@ -90,6 +90,25 @@ Public Class OutputTests
             Dim izo As Polyline = Ents(h.Database, br.BlockTableRecord).OfType(Of Polyline)().Single(Function(p) p.Layer = "_PSM_TRASSA_TRUBA_NIZ" AndAlso p.Closed)
             Assert.Equal((98 + 0.2) * 2, izo.GetPoint2dAt(0).Y, 6)
             Assert.Equal((98 + 0.2 + 0.15) * 2, izo.GetPoint2dAt(1).Y, 6)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A header drawing whose two templates stand on one layer gives the header library that
+    ''' header once.
+    ''' </summary>
+    <Fact>
+    Public Sub Headers_TwoOnOneLayer_LoadedOnce()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelOnGround(h)
+        Try
+            Dim file As String = Path.Combine(Path.GetTempPath(), "psm_shapky_one_layer.dwg")
+            IO.File.WriteAllText(file, IO.File.ReadAllText(Path.Combine(psm_function_system.sys_GetAppPathWork(True), "RESOURCES", "acad_shapky.dwg")).
+                                 Replace("layer ""КАНАЛИЗАЦИЯ""", "layer ""ВОДОПРОВОД"""))
+            psm_acad_Global.ObjAcCmd.COMM_IMPORT_SHAPKY(file)
+            Assert.Equal({"ВОДОПРОВОД"}, psm_Vars.Libs_Shaps.Cast(Of Shap)().Select(Function(s) s.Name))
         Finally
             frm.Close()
         End Try
