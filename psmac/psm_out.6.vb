@@ -56,7 +56,7 @@ Partial Public Class psm_out
                             'Дно
                             Dim zz As Double = .cZazor / 1000
                             If .FixedDno = "Да" Then zz = 0
-                            If zz > 0 And ActiveTrassa.TypeComm <> "Водопровод" Then
+                            If zz > 0 And trs.TypeComm <> "Водопровод" Then
                                 Dim pline As New piket(.pDno.x, .pDno.y)
                                 ' dnoY drops the two middle bottom vertices by the clearance:
                                 ' 100.50 with zz 0.1 gives 100.40. The fill below starts from this
@@ -76,7 +76,7 @@ Partial Public Class psm_out
                             ents.Add(acadnet_createImage_polyLine2d(.pRight, False, False, "_PSM_TRASSA_COLODEC", .Color, 1, LineWeight.ByLineWeight, 0, 0, -1))
 
                             ' Дно
-                            If ActiveTrassa.TypeComm <> "Водопровод" Then
+                            If trs.TypeComm <> "Водопровод" Then
                                 Dim d As Double = 0.15
                                 Dim pline As New piket(.pDno.x, dnoY)
                                 pline.Add(New piket(.pDno.x, dnoY - d))
