@@ -125,8 +125,8 @@ Partial Public Class psm_out
             End If
 
 
-            Dim shap = ActiveTrassa.MyShapka
-            Dim H0 As Double = ActiveTrassa._UGor * Kvs - (shap.Range.base.y - shap.Range.y)
+            Dim shap = trs.MyShapka
+            Dim H0 As Double = trs._UGor * Kvs - (shap.Range.base.y - shap.Range.y)
             ' The level label has its own Try, so a failure here does not stop the support from
             ' being drawn.
             Try
