@@ -379,8 +379,8 @@ Partial Public Class psm_out
                                         vert2 = New piket(pp, iz.H1.H)
                                     End If
                                     ' A vdist of zero draws every gap. Otherwise the gap divided
-                                    ' by the active route's vertical scale must not exceed vdist.
-                                    If Math.Abs(TryCast(vert, psm_point2d).y - TryCast(vert2, psm_point2d).y) / TryCast(psm_Vars.ActiveTrassa.ms, psm_point2d).y <= vdist Or vdist = 0 Then
+                                    ' by the route's vertical scale must not exceed vdist.
+                                    If Math.Abs(TryCast(vert, psm_point2d).y - TryCast(vert2, psm_point2d).y) / TryCast(trs.ms, psm_point2d).y <= vdist Or vdist = 0 Then
                                         ' Heights are scaled to drawing units only after the
                                         ' distance test; x is already a profile position.
                                         DirectCast(vert, psm_point2d).y *= vscale
