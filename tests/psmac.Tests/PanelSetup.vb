@@ -1,4 +1,4 @@
-''' <summary>
+﻿''' <summary>
 ''' The set-up the psm_ac test classes share: the host, the main panel opened behind the licence
 ''' checks, existing ground of two triangles, a route added as the panel adds one, and the drawing's
 ''' entities and the panel's Friend members read back.
@@ -44,6 +44,14 @@ Module PanelSetup
     Function OpenPanelLoaded(ByVal file As String, ByRef h As CadHost.Host, ByVal seen As List(Of String)) As obmevel.FrmMain
         psm_Vars.PrTrasses.Clear()
         Dim frm As obmevel.FrmMain = OpenPanel(h, file)
+        AutoLoaded(frm, seen)
+
+        Ground()
+        Return frm
+    End Function
+
+    ''' <summary>The panel's auto-load timer run out, as it is once the panel is shown; the load's dialogs go to seen.</summary>
+    Sub AutoLoaded(ByVal frm As obmevel.FrmMain, ByVal seen As List(Of String))
         Using d As New Dialogs()
             Dim till As DateTime = Now.AddSeconds(20)
             Do While frm.TmrAutoLoad.Enabled And Now < till
@@ -52,14 +60,12 @@ Module PanelSetup
             seen.AddRange(d.Seen)
         End Using
         Assert.False(frm.TmrAutoLoad.Enabled)
-
-        Ground()
-        Return frm
-    End Function
+    End Sub
 
     ''' <summary>The panel started in a new host over existing ground of two triangles, with no project routes.</summary>
     Function OpenPanelOnGround(ByRef h As CadHost.Host) As obmevel.FrmMain
         Dim frm As obmevel.FrmMain = OpenPanel(h)
+        AutoLoaded(frm, New List(Of String))
         psm_Vars.PrTrasses.Clear()
         Ground()
         Return frm
