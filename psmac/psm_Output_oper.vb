@@ -48,22 +48,16 @@ Partial Public Class psm_out
 
         Dim tr As Transaction = Ent.Database.TransactionManager.StartTransaction()
         Using tr
-            Try
-                Dim Uz As Vector3d = Vector3d.ZAxis
-                Dim tPnt As New Point3d(CenT.x, CenT.y, 0)
-                ' Rotation is about the Z axis through the base point, so the entity turns in the
-                ' XY plane and the base point's Z is ignored.
-                Dim Rot As Matrix3d = Matrix3d.Rotation(Rad, Uz, tPnt)
-                ' Requires the entity to be open for read; this switches it to write before
-                ' transforming.
-                Ent.UpgradeOpen()
-                Ent.TransformBy(Rot)
-                tr.Commit()
-            Catch exept As System.Exception
-                ' Any exception is passed on and the transaction is not committed, so the caller
-                ' sees the failure.
-                Throw
-            End Try
+            Dim Uz As Vector3d = Vector3d.ZAxis
+            Dim tPnt As New Point3d(CenT.x, CenT.y, 0)
+            ' Rotation is about the Z axis through the base point, so the entity turns in the
+            ' XY plane and the base point's Z is ignored.
+            Dim Rot As Matrix3d = Matrix3d.Rotation(Rad, Uz, tPnt)
+            ' Requires the entity to be open for read; this switches it to write before
+            ' transforming.
+            Ent.UpgradeOpen()
+            Ent.TransformBy(Rot)
+            tr.Commit()
         End Using
     End Sub
 
@@ -98,17 +92,13 @@ Partial Public Class psm_out
         If scaleVal = 1 Then Exit Sub
         Dim tr As Transaction = ent.Database.TransactionManager.StartTransaction()
         Using tr
-            Try
-                ent.UpgradeOpen()
-                ' Scaling is about the origin, so position scales too. With scale 2, a point at
-                ' (10,5) moves to (20,10).
-                Dim tPnt As New Point3d(0, 0, 0)
-                Dim scaleMatr As Matrix3d = Matrix3d.Scaling(scaleVal, tPnt)
-                ent.TransformBy(scaleMatr)
-                tr.Commit()
-            Catch exept As System.Exception
-                Throw
-            End Try
+            ent.UpgradeOpen()
+            ' Scaling is about the origin, so position scales too. With scale 2, a point at
+            ' (10,5) moves to (20,10).
+            Dim tPnt As New Point3d(0, 0, 0)
+            Dim scaleMatr As Matrix3d = Matrix3d.Scaling(scaleVal, tPnt)
+            ent.TransformBy(scaleMatr)
+            tr.Commit()
         End Using
     End Sub
 
@@ -138,16 +128,12 @@ Partial Public Class psm_out
         ScaleVal = img.ScaleVal
         Dim tr As Transaction = img.Ent.Database.TransactionManager.StartTransaction()
         Using tr
-            Try
-                Dim ent As Entity = img.Ent
-                ent.UpgradeOpen()
-                Dim tPnt As New Point3d(0, 0, 0)
-                Dim scaleMatr As Matrix3d = Matrix3d.Scaling(ScaleVal, tPnt)
-                ent.TransformBy(scaleMatr)
-                tr.Commit()
-            Catch exept As System.Exception
-                Throw
-            End Try
+            Dim ent As Entity = img.Ent
+            ent.UpgradeOpen()
+            Dim tPnt As New Point3d(0, 0, 0)
+            Dim scaleMatr As Matrix3d = Matrix3d.Scaling(ScaleVal, tPnt)
+            ent.TransformBy(scaleMatr)
+            tr.Commit()
         End Using
 
     End Sub

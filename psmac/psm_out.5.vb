@@ -453,22 +453,16 @@ Partial Public Class psm_out
         Dim db As Database = img.Ent.Database
         Dim pnt As piket = img.MovePnt
         Using trans As Transaction = db.TransactionManager.StartTransaction()
-            Try
-                Dim t1 As Matrix3d = Matrix3d.Displacement(New Vector3d(pnt.x, pnt.y, 0))
-                img.Ent.UpgradeOpen()
-                Call img.Ent.TransformBy(t1)
-                If Not img.HatchEnt Is Nothing Then
-                    img.HatchEnt.UpgradeOpen()
-                    Call img.HatchEnt.TransformBy(t1)
-                    img.HatchEnt.PatternScale = img.HatchEnt.PatternScale
+            Dim t1 As Matrix3d = Matrix3d.Displacement(New Vector3d(pnt.x, pnt.y, 0))
+            img.Ent.UpgradeOpen()
+            Call img.Ent.TransformBy(t1)
+            If Not img.HatchEnt Is Nothing Then
+                img.HatchEnt.UpgradeOpen()
+                Call img.HatchEnt.TransformBy(t1)
+                img.HatchEnt.PatternScale = img.HatchEnt.PatternScale
 
-                End If
-                trans.Commit()
-            Catch ex As Exception
-                ' Any exception is passed on and the transaction is not committed, so the caller
-                ' sees the failure.
-                Throw
-            End Try
+            End If
+            trans.Commit()
         End Using
     End Sub
 
