@@ -140,9 +140,6 @@ Partial Public Class psm_commads
                     End If
                 End If
             Next
-            acad_function_net.SelSet_Dispose(ArrSS(0))
-            acad_function_net.SelSet_Dispose(ArrSS(1))
-            acad_function_net.SelSet_Dispose(ArrSS(2))
 
             ' After this line the list is never Nothing, even when all three selections are empty.
             If psm_Global.psm_Vars.vPrPikets Is Nothing Then psm_Global.psm_Vars.vPrPikets = New arrPikets
@@ -150,6 +147,7 @@ Partial Public Class psm_commads
         Catch ex As Exception
             ' Any error drops points gathered so far and leaves an empty list.
             psm_Global.psm_Vars.vPrPikets = New arrPikets
+        Finally
             acad_function_net.SelSet_Dispose(ArrSS(0))
             acad_function_net.SelSet_Dispose(ArrSS(1))
             acad_function_net.SelSet_Dispose(ArrSS(2))
