@@ -366,13 +366,7 @@ Partial Public Class psm_commads
         ml.Explode(objs)
         Try
             For Each o As DBObject In objs
-                If TypeOf (o) Is DBText Then
-                    Return CType(o, DBText).TextString
-                End If
-
-                If TypeOf (o) Is MText Then
-                    Return CType(o, MText).Text
-                End If
+                If TypeOf (o) Is DBText Or TypeOf (o) Is MText Then Return getText(CType(o, Entity))
             Next
         Finally
             For Each d As DBObject In objs
