@@ -37,7 +37,7 @@ Partial Public Class acad_function_net
 End Class
 
 ''' <summary>
-''' One selection criterion collected from a sample object (acad_function_net.23): object type for
+''' One selection criterion collected from a sample object (acad_function_net.IntersectionsAndImageData): object type for
 ''' the filter, layer, block name and the block's attribute tags. Kept in psm_Vars.Info_Objects.
 ''' </summary>
 Public Class Info_primitive
