@@ -352,8 +352,8 @@ Partial Public Class FrmMain
             PropObj.SelectedObject = ActiveSHT
             Exit Sub
         End If
-        ' The settings nodes (FrmMain.20.vb): "Общие" shows the program settings, a local node the
-        ' local settings set of its name.
+        ' The settings nodes (FrmMain.PropertyEditsAndAutoLoad.vb): "Общие" shows the program
+        ' settings, a local node the local settings set of its name.
         If node.Name = psm_constants.TREE_KEY_SETTING Then
             PropObj.SelectedObject = psm_Vars.psmSettings
             Exit Sub
