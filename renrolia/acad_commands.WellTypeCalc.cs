@@ -191,7 +191,7 @@ namespace renrolia
                             }else
                             {
                                 Pipe pipSingle = acad_Func.get_entByID(stru.get_ConnectedPipe(0)) as Pipe;
-                                tr_Diam = CalcAngel(stru, pipSingle as Pipe, pipSingle as Pipe);
+                                tr_Diam = CalcAngel(stru, pipSingle, pipSingle);
                                 int calcDiamF_pram = 300;
                                 // The 450 parameter is used only when the first surface point lies
                                 // above the second one.
@@ -216,13 +216,13 @@ namespace renrolia
                         string llsss = "";
                         // When ColsIndivid returns true, the type found so far is kept. With zero
                         // or three or more pipes, the type stays TYPE_INDIV unless set above.
-                        if(!ColsIndivid(pip1 as Pipe, pip2 as Pipe, stru, ref ret1, ref kol_ind, ref llsss))
+                        if(!ColsIndivid(pip1, pip2, stru, ref ret1, ref kol_ind, ref llsss))
                         {
                             if (EtTYPE_COD != TYPE_VD_08)
                             {
                                 int calcDiamF_pram = 300;
                                 if ((rPosition.Z * 1000) > (rPosition1.Z * 1000)) calcDiamF_pram = 450;
-                                tr_Diam = CalcAngel(stru, pip1 as Pipe, pip2 as Pipe);
+                                tr_Diam = CalcAngel(stru, pip1, pip2);
                                 EtTYPE_COD = SelectTypeCol_2(Hd, min_H, lotkDiam, osdRasialSize, ref txtGorl, ref minH, ref osdRadialSize, ref osdR, calcDiamF_pram);
                                 EtTYPE_COD = SelectTypeCol_2(Hd1, diamRad, lotkDiam, osdRasialSize, ref txtGorl1, ref minH1, ref osdRadialSize, ref osdR,100);
                             }
