@@ -159,13 +159,13 @@ namespace renrolia
         /// Колодец на две трубы индивидуальный, если трубы сходятся не по прямой и не под прямым
         /// углом (допуск 5 градусов). kol_ind - угол между трубами, градусы; ret1 - прямой проход.
         /// </summary>
-        public bool ColsIndivid(Pipe pip1, Pipe pip2, Structure stru, ref bool ret1, ref int kol_ind, ref string llsss)
+        public bool ColsIndivid(Pipe pip1, Pipe pip2, Structure stru, ref bool ret1, ref int kol_ind, ref string angText)
         {
             Point2d[] p = Get3HarPnt(stru, pip1, pip2);
             double ang = Math.Abs(MyAng(p[1], p[0]) - MyAng(p[1], p[2])) * 180 / Math.PI;
             if (ang > 180) ang = 360 - ang;
             kol_ind = (int)Math.Round(ang);
-            llsss = kol_ind.ToString();
+            angText = kol_ind.ToString();
             ret1 = Math.Abs(180 - ang) <= 5;
             return !ret1 && Math.Abs(90 - ang) > 5;
         }

@@ -120,14 +120,14 @@ namespace renrolia
                         llss += s;
                     int hT = 0;
                     int hC = 0;
-                    double zz = 9999;
+                    double coverRotDeg = 9999;
                     if(brr==null && vds2)
                     {
                         // In the VDS mode without a template, each well needs its own cover block
                         // from gj. A well with none is skipped here and is not added to the missing
                         // list. The sewer mode collects no covers and takes the surface at the well.
                         br = FindMyCover(stru, gj);
-                        if (br != null) zz = br.Rotation * 180 / Math.PI;
+                        if (br != null) coverRotDeg = br.Rotation * 180 / Math.PI;
                         else
                         {
                             continue;
@@ -213,10 +213,10 @@ namespace renrolia
                         bool ret1 = false;
                         Pipe pip1 = acad_Func.get_entByID(stru.get_ConnectedPipe(0)) as Pipe;
                         Pipe pip2 = acad_Func.get_entByID(stru.get_ConnectedPipe(1)) as Pipe;
-                        string llsss = "";
+                        string angText = "";
                         // When ColsIndivid returns true, the type found so far is kept. With zero
                         // or three or more pipes, the type stays TYPE_INDIV unless set above.
-                        if(!ColsIndivid(pip1, pip2, stru, ref ret1, ref kol_ind, ref llsss))
+                        if(!ColsIndivid(pip1, pip2, stru, ref ret1, ref kol_ind, ref angText))
                         {
                             if (EtTYPE_COD != TYPE_VD_08)
                             {
@@ -233,12 +233,12 @@ namespace renrolia
                         if (brr != null)
                         {
                             // The template cover is cloned onto the well and turned to the pipe
-                            // angle plus 180 degrees. zz is overwritten here, so the position file
+                            // angle plus 180 degrees. coverRotDeg is overwritten here, so the position file
                             // gets this angle.
                             br = (BlockReference)brr.Clone();
                             br.Position = stru.Position;
-                            zz = tr_Diam + 180; 
-                            double rad = zz*Math.PI / 180; 
+                            coverRotDeg = tr_Diam + 180; 
+                            double rad = coverRotDeg*Math.PI / 180; 
                             acadnet_Primitive_Rotate_blk(ref br, rad, stru.Position);
                             acad_Func.add_Ent(br);
                         }
@@ -424,7 +424,7 @@ namespace renrolia
                                 string.Format("{0:00000}", inLot_h * 1000 - osdRadialSize) + '\t' +
                                 string.Format("{0:00000}", osdR) + '\t' +
                                 string.Format("{0:00000}", rPosition.Z * 1000) + '\t' +
-                                string.Format("{0:00.0}", zz).Replace(".", ",") + '\t' +
+                                string.Format("{0:00.0}", coverRotDeg).Replace(".", ",") + '\t' +
                                 (ost1=="1"?"green":"asfalt")+ '\t' +
                                 string.Format("{0:00000}", rPosition1.Z * 1000)
                              );
@@ -496,8 +496,8 @@ namespace renrolia
 
 
 
-             string ssss = psm_folders.REVIT + "\\positions_test_01.txt";
-            if (vds2) ssss = psm_folders.REVIT + "\\positions_test_02.txt";
+             string posFile = psm_folders.REVIT + "\\positions_test_01.txt";
+            if (vds2) posFile = psm_folders.REVIT + "\\positions_test_02.txt";
 
             System.Text.StringBuilder csv = new System.Text.StringBuilder();
             // Lines start with the network and well names, so sorting groups them by network,
@@ -509,7 +509,7 @@ namespace renrolia
            });
             // Code page 1251 keeps the Cyrillic text readable for consumers expecting that
             // encoding.
-            System.IO.File.WriteAllText(ssss, csv.ToString(), System.Text.Encoding.GetEncoding(1251));
+            System.IO.File.WriteAllText(posFile, csv.ToString(), System.Text.Encoding.GetEncoding(1251));
 
 
 
