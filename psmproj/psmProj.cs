@@ -91,16 +91,16 @@ namespace psm_proj
                             // and 7.5 long, give one row with Count 20.
                             string MSpecif = c.Mater + '\t'+ c.ShowDiam(false);
                             InfoMaterials ims = specif.Find(x => x.name.ToUpper().Trim() == MSpecif.ToUpper().Trim());
-                            double dddd = trs0.LEN_T1_T2(c, c);
+                            double pipeLen = trs0.LEN_T1_T2(c, c);
                             if (ims == null)//добавить в спецификацию новый материал
                             {
                                 ims = new InfoMaterials(MSpecif, pos);
                                 pos++;
-                                ims.Count = dddd;
+                                ims.Count = pipeLen;
                                 specif.Add(ims);
                             }
                             else //увеличить количество материала в спецификации
-                                ims.Count += dddd;
+                                ims.Count += pipeLen;
                         }
                     }
                 }
@@ -154,8 +154,8 @@ namespace psm_proj
         public static int Get_Position_Profil_Specif_Mater(List<InfoMaterials> ims,string NameMater,double _x1,string _trsName)
         {
             InfoMaterials a = ims.Find(x => x.name == NameMater);
-            int ddd = a==null?-1:a.NumPos;
-            if (ddd != -1)
+            int numPos = a==null?-1:a.NumPos;
+            if (numPos != -1)
             {
                 LocationsPos rv = a.Locations.Find(x => x.x1 == _x1 && x.trsName == _trsName);
                 a.Report();
