@@ -309,8 +309,7 @@ acadnet_primitive_GetMtextLines(Autodesk.AutoCAD.DatabaseServices.MTextFragment 
 
                     // resTemp is never reset, so digits collected from an earlier part are kept.
                     // An empty string throws here, and the catch moves on to the next part.
-                    int res = Convert.ToInt32(resTemp);
-                    return res;
+                    return Convert.ToInt32(resTemp);
                 }
                 catch { }
             }
