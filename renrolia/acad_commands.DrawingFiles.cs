@@ -379,7 +379,7 @@ namespace renrolia
             List<Entity> figurs = new List<Entity>();
             MessageBox.Show("skva = "+Skvas.Count+'\n'+"txt = "+Nums.Count);
             foreach (Entity skvagina in Nums)            {
-                Point3d ppp=((skvagina as DBText).Position);
+                Point3d textPos=((skvagina as DBText).Position);
                 string nomer = (skvagina as DBText).TextString;
                 foreach (Entity ss in Skvas)
                 {
@@ -393,7 +393,7 @@ namespace renrolia
                            object obj = ((RXObject)ss).Clone();
                            if (obj != null)
                            {
-                               (obj as BlockReference).Position = ppp;
+                               (obj as BlockReference).Position = textPos;
                                figurs.Add(obj as Entity);
                            }
                        }

@@ -29,10 +29,10 @@ namespace renrolia
             {
                 layers.Add(s);
             }
-            var qq = get_pipes(true);
+            var pipes = get_pipes(true);
 
             List<string> layerZV = new List<string>();
-            foreach (var item in qq)
+            foreach (var item in pipes)
             {
                 Pipe v = item;
                 if (layers.IndexOf(v.NetworkName) == -1) continue;
