@@ -269,10 +269,10 @@ namespace renrolia
                                                             psm_Kernel.piket l31 = MakeLine(ip3, new psm_Kernel.piket(ip3.x + 10, ip3.y));
 
                                                             Point2d holo = new Point2d(ip3.x, ip3.y);
-                                                            double rrr1 = MyAng(holo, Pnt3dToPnt2d(mpoint));
-                                                            double rrr2 = MyAng(holo, new Point2d(cp2.x, cp2.y));
+                                                            double ang1 = MyAng(holo, Pnt3dToPnt2d(mpoint));
+                                                            double ang2 = MyAng(holo, new Point2d(cp2.x, cp2.y));
 
-                                                            double rrt = (rrr1) - (rrr2);
+                                                            double rotAng = (ang1) - (ang2);
 
                                                             // This swings the block about the trimmed end of
                                                             // pipe 2 by the angle from its free end to the point
@@ -280,7 +280,7 @@ namespace renrolia
                                                             // the free end on pipe 1's line. When the circle and
                                                             // line do not meet, the block stays where the move
                                                             // left it.
-                                                            acadnet_Primitive_Rotate_blk(ref bref, rrt, po2);
+                                                            acadnet_Primitive_Rotate_blk(ref bref, rotAng, po2);
                                                         }
                                                     }
 
