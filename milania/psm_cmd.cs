@@ -103,13 +103,13 @@ public static class psm_commands_inner
             MessageBox.Show("Нет данных трасс для копирования", Product_Marka);
             return null;
         }
-        if (((Trasses)psm_Global.psm_Vars.PrTrasses).Count == 0)
+        if (psm_Global.psm_Vars.PrTrasses.Count == 0)
         {
             MessageBox.Show("Нет данных трасс для копирования", Product_Marka);
             return null;
         }
-        ((Trasses)psm_Global.psm_Vars.PrTrasses).GET_DATABASE_COLODEC_ALL();
-        var ListDC = ((Trasses)psm_Global.psm_Vars.PrTrasses).SELECT_DATABASE_COLODEC("Дождевая канализация", chDK, chMg);
+        psm_Global.psm_Vars.PrTrasses.GET_DATABASE_COLODEC_ALL();
+        var ListDC = psm_Global.psm_Vars.PrTrasses.SELECT_DATABASE_COLODEC("Дождевая канализация", chDK, chMg);
         int rnd_I = 3;
         List<string> ls = new List<string>();
         if (ListDC != null)

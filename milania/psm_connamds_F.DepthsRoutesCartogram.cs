@@ -333,7 +333,7 @@ public partial class psm_connamds_F
 
     public void PSM_COL_DRAW_TEBLE(bool isDk, bool isMg)
     {
-        Trasses trs = (Trasses)psm_Global.psm_Vars.PrTrasses;
+        Trasses trs = psm_Global.psm_Vars.PrTrasses;
         trs.GET_DATABASE_COLODEC_ALL();
 
         List<DataColdec> ret = trs.SELECT_DATABASE_COLODEC("Дождевая канализация", isDk, isMg);
@@ -367,7 +367,7 @@ public partial class psm_connamds_F
     [CommandMethod("PSM_TRS_SET_HORIZ")]
     public void COMM_TRS_SET_UGOR()
     {
-        Trasses tr = (Trasses)obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses;
+        Trasses tr = obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses;
         if (tr == null)
             return;
 
@@ -388,7 +388,7 @@ public partial class psm_connamds_F
     [CommandMethod("PSM_TRS_SET_MATER_ALL")]
     public void COMM_TRS_SET_MATER_ALL()
     {
-        Trasses tr = (Trasses)obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses;
+        Trasses tr = obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses;
         if (tr == null)
             return;
 
@@ -410,7 +410,7 @@ public partial class psm_connamds_F
     [CommandMethod("PSM_TRS_SET_SCALE_X")]
     public void COMM_TRS_SET_SACLE_X_ALL()
     {
-        Trasses tr = (Trasses)obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses;
+        Trasses tr = obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses;
         if (tr == null)
             return;
 
@@ -451,7 +451,7 @@ public partial class psm_connamds_F
         // spreadsheet.
         string txt = "линейка" + '\t' + "бетон, м3" + '\t' + "щебень, м3" + '\t' + "сух. смесь, м3" + '\t' + "гидроизол., м2" + "\r\n";
 
-        Trasses tr = (Trasses)obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses;
+        Trasses tr = obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses;
         DataMareialLotok total = new DataMareialLotok();
 
         foreach(Trassa t in tr)
@@ -691,7 +691,7 @@ public partial class psm_connamds_F
     [CommandMethod("PSM_TRS_VDS_SET_DIA_COL")]
     public void COMM_TRS_VDS_SET_COL_DIA()
     {
-        Trasses tr = (Trasses)obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses;
+        Trasses tr = obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses;
         List<Trassa> tra = tr.FindByType("Дождевая канализация");
         // Trassas with peresLock "Да" are left untouched.
         tra = tra.FindAll(x => x.peresLock != "Да");

@@ -205,7 +205,7 @@ public partial class psm_connamds_F
             System.Runtime.Serialization.Formatters.Binary.BinaryFormatter formatter = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
             using (var fs = new System.IO.FileStream(fn, System.IO.FileMode.Create))
             {
-                var tr = (obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses as obmevel.psm_knl.psm_Kernel.Trasses)[0];
+                var tr = obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses[0];
                 formatter.Serialize(fs, tr.Trubs[0]);
             }
         }

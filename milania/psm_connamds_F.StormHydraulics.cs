@@ -442,7 +442,7 @@ public partial class psm_connamds_F
 
         [Autodesk.AutoCAD.Runtime.CommandMethod("PSM_TRS_VDS_SHEMA_DIA")]
         public void COMM_TRS_VDS_SHOW() {
-            Trasses trasses = (Trasses)psm_Vars.PrTrasses;
+            Trasses trasses = psm_Vars.PrTrasses;
             List<Trassa> trams = trasses.FindByType("Дождевая канализация");
             trams = trams.FindAll(x => x.peresLock != "Да");
             int n_mod = 1;
@@ -547,7 +547,7 @@ public partial class psm_connamds_F
             acad_Func.get_Ents_criteria_type_layer(buff.GetRXClass().DxfName, buff.Layer, ref ents);
             if(ents.Count == 0) return;
 
-            Trasses trasses = (Trasses)psm_Vars.PrTrasses;
+            Trasses trasses = psm_Vars.PrTrasses;
             List<Trassa> trams = trasses.FindByType("Дождевая канализация");
             int ii = 0;
             foreach (var tram in trams) {

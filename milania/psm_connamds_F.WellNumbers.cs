@@ -158,7 +158,7 @@ public partial class psm_connamds_F
             }
 
             
-            Trasses tr = (Trasses)psm_Vars.PrTrasses;
+            Trasses tr = psm_Vars.PrTrasses;
 
             double min_dr = psm_Vars.psmSettings.DopuskPlanLen;
             int idreplace = 0;
@@ -299,7 +299,7 @@ public partial class psm_connamds_F
             {
                 // With no route given, all routes from PrTrasses are numbered. The cast result may
                 // be null, hence the check below.
-                tr = (Trasses)psm_Vars.PrTrasses;
+                tr = psm_Vars.PrTrasses;
             }
 
             if (tr == null)
@@ -457,7 +457,7 @@ public partial class psm_connamds_F
     public void COMM_DARW_COL_TABL(string[] TYPE_NET)
     {
 
-        Trasses prtr = (Trasses)psm_Vars.PrTrasses;
+        Trasses prtr = psm_Vars.PrTrasses;
         if (prtr == null)
         {
             return;
@@ -558,7 +558,7 @@ public partial class psm_connamds_F
             return;
         }
 
-        foreach (Trassa item in (Trasses)psm_Vars.PrTrasses ?? new Trasses())
+        foreach (Trassa item in psm_Vars.PrTrasses ?? new Trasses())
         {
             // Only routes made of exactly one pipe are scaled.
             if (item.Trubs.Count != 1)

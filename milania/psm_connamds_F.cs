@@ -205,7 +205,7 @@ public partial class psm_connamds_F
 		{
 			// The form opens only when surveyed routes are loaded and non-empty.
 			if (psm_Global.psm_Vars.SvTrasses == null) return;
-			if (((Trasses)psm_Global.psm_Vars.SvTrasses).Count == 0) return;
+			if (psm_Global.psm_Vars.SvTrasses.Count == 0) return;
 
 			Frm_Remote_IDs frm = new Frm_Remote_IDs();
 			frm.Show();
@@ -568,7 +568,7 @@ public partial class psm_connamds_F
 		{
 			// True only when design routes are loaded and non-empty. Any failure yields false.
 			bool ok = psm_Vars.PrTrasses != null;
-			if (ok) ok = (psm_Vars.PrTrasses as Trasses).Count > 0;
+			if (ok) ok = psm_Vars.PrTrasses.Count > 0;
 			if (ShowErrMsg)                         
 				if (!ok)
 				MessageBox.Show("Ошибка 8: Проектируемые трассы не загружены в ПС Профиль");

@@ -170,7 +170,7 @@ namespace milania
 				return;
 			}
 			List<Trassa> tr_c = new List<Trassa>();
-			tr_c.AddRange((obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses as Trasses).ToList());
+			tr_c.AddRange(obmevel.psm_knl.psm_Global.psm_Vars.PrTrasses.ToList());
 			tr_c = tr_c.FindAll(x => x.TypeComm == "Дождевая канализация");
 			if (tr_c.Count == 0)
 			{

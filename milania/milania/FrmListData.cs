@@ -13,7 +13,7 @@ namespace milania
         public FrmListData()
         {
             InitializeComponent();
-            Trasses trs = (Trasses)psm_Global.psm_Vars.PrTrasses;
+            Trasses trs = psm_Global.psm_Vars.PrTrasses;
             if (trs == null) return;
             foreach (Trassa t in trs)
                 if (t != null && !L_types.Items.Contains(t.TypeComm)) L_types.Items.Add(t.TypeComm);

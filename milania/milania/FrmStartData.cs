@@ -73,7 +73,7 @@ namespace milania
         private void LOAD_TRS(string key)
         {
             var Trs_FromGlobal = new List<Trassa>();
-            Trs_FromGlobal.AddRange((psm_Vars.PrTrasses as Trasses).ToList());
+            Trs_FromGlobal.AddRange(psm_Vars.PrTrasses.ToList());
             if (key != "")
             {
                 // Case-insensitive substring match on SolutionName; an empty key shows all routes.
@@ -139,8 +139,8 @@ namespace milania
             var outTrs = new List<Trassa>();
 
             // Returns local project routes followed by server routes of the given TypeComm.
-            var Trs_FromGlobal = (psm_Vars.PrTrasses as Trasses).ToList();
-            var Trs_FromGlobal_Server = (psm_Vars.SvTrasses as Trasses).ToList();
+            var Trs_FromGlobal = psm_Vars.PrTrasses.ToList();
+            var Trs_FromGlobal_Server = psm_Vars.SvTrasses.ToList();
 
             List<Trassa> myTrs_in = Trs_FromGlobal.FindAll(x => x.TypeComm == type);
             List<Trassa> myTrs_in_server = Trs_FromGlobal_Server.FindAll(x => x.TypeComm == type);

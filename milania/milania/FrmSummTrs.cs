@@ -13,7 +13,7 @@ namespace milania
         public FrmSummTrs()
         {
             InitializeComponent();
-            Trasses trs = (Trasses)psm_Global.psm_Vars.PrTrasses;
+            Trasses trs = psm_Global.psm_Vars.PrTrasses;
             if (trs == null) return;
             foreach (Trassa t in trs)
                 L_trs.Items.Add(t.SolutionName + "\t" + t.TypeComm + "\t" + t.Trubs.Count.ToString());

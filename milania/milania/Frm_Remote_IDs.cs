@@ -13,7 +13,7 @@ namespace milania
         public Frm_Remote_IDs()
         {
             InitializeComponent();
-            foreach (Trassa t in (Trasses)psm_Global.psm_Vars.SvTrasses)
+            foreach (Trassa t in psm_Global.psm_Vars.SvTrasses)
                 L_ids.Items.Add(t.SolutionName + "\t" + t.AXE.ID);
         }
 

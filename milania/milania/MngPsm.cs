@@ -16,7 +16,7 @@ namespace milania
         {
             // Reset on each call, so it stays empty when there are no project routes.
             variants = new List<ConnectedTrassa>();
-            Trasses lst = (Trasses)psm_Vars.PrTrasses;
+            Trasses lst = psm_Vars.PrTrasses;
             if (lst == null)
                 return;
             foreach (Trassa t1 in lst)
