@@ -188,8 +188,8 @@ public partial class psm_connamds_F
     [CommandMethod("PSM_ZIP")]
     public void COMPRESS_PROPJECT()
     {
-        milania.psm_zip.Compress_TRGS(obmevel.psm_knl.psm_Global.psm_Vars.Treangles as obmevel.psm_knl.psm_Kernel.arrPikets, obmevel.psm_knl.psm_Global.psm_Vars.pridefenPiketsAll as obmevel.psm_knl.psm_Kernel.arrPikets, false, 14);
-        milania.psm_zip.Compress_TRGS_BIN(obmevel.psm_knl.psm_Global.psm_Vars.Treangles as obmevel.psm_knl.psm_Kernel.arrPikets, obmevel.psm_knl.psm_Global.psm_Vars.pridefenPiketsAll as obmevel.psm_knl.psm_Kernel.arrPikets, false);
+        milania.psm_zip.Compress_TRGS(obmevel.psm_knl.psm_Global.psm_Vars.Treangles, obmevel.psm_knl.psm_Global.psm_Vars.pridefenPiketsAll, false, 14);
+        milania.psm_zip.Compress_TRGS_BIN(obmevel.psm_knl.psm_Global.psm_Vars.Treangles, obmevel.psm_knl.psm_Global.psm_Vars.pridefenPiketsAll, false);
     }
 
     [CommandMethod("PSM_TO_SERVER")]
@@ -482,7 +482,7 @@ public partial class psm_connamds_F
             while (ens.MoveNext())
             {
                 //добавляем в список
-                Entity ent = t.GetObject((ObjectId)ens.Current, OpenMode.ForRead) as Entity;
+                Entity ent = t.GetObject(ens.Current, OpenMode.ForRead) as Entity;
                 if (ent is Polyline)
                 {
                     // Polylines with color index 192 are grouped by the color of their layer

@@ -124,7 +124,7 @@ namespace milania
                             name += (pov.Name + "{pov}");
                             foreach (var tg in pov.trgs)
                             {
-                                (obmevel.psm_knl.psm_Global.psm_Vars.Treangles as arrPikets).Add(tg);
+                                obmevel.psm_knl.psm_Global.psm_Vars.Treangles.Add(tg);
                             }
 
                         }

@@ -23,7 +23,7 @@ namespace milania
          {
             try
             {
-               obmevel.psm_knl.psm_Kernel.Communic MyTrb = (obmevel.psm_knl.psm_Kernel.Communic)MyPotok.Mytrb;
+               obmevel.psm_knl.psm_Kernel.Communic MyTrb = MyPotok.Mytrb;
                // Outer diameter less two walls, truncated: outer 315 and sw 18.7 give 277.6, shown
                // as 277.
                return (int)(MyTrb.GetProjectDia(false) - 2 * MyTrb.sw);
@@ -44,7 +44,7 @@ namespace milania
          {
             try
             {
-               obmevel.psm_knl.psm_Kernel.Communic MyTrb = (obmevel.psm_knl.psm_Kernel.Communic)MyPotok.Mytrb;
+               obmevel.psm_knl.psm_Kernel.Communic MyTrb = MyPotok.Mytrb;
                return MyTrb.GetProjectDia(false);
             }
             catch

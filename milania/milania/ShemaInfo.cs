@@ -26,7 +26,7 @@ namespace milania
          {
             try
             {
-               obmevel.psm_knl.psm_Kernel.Communic trb = (obmevel.psm_knl.psm_Kernel.Communic)MyShema.RemotePotok().Mytrb;
+               obmevel.psm_knl.psm_Kernel.Communic trb = MyShema.RemotePotok().Mytrb;
                // Outer diameter less two walls, truncated to whole millimetres.
                return (int)(trb.GetProjectDia(false) - 2 * trb.sw);
             }

@@ -21,11 +21,11 @@ namespace milania
         {
             Communic start = trs.Trubs[0];
             Communic end = trs.Trubs[trs.Trubs.Count - 1];
-            double dstart = (start as Communic).GetProjectDia(false) / 1000;
-            double dend = (end as Communic).GetProjectDia(false) / 1000;
+            double dstart = start.GetProjectDia(false) / 1000;
+            double dend = end.GetProjectDia(false) / 1000;
             double l = trs.Get_Len_Full();
-            psm_Kernel.Point3d pstart = new psm_Kernel.Point3d(0, (start as Communic).AXE.H1.H, dstart);
-            psm_Kernel.Point3d pend = new psm_Kernel.Point3d(l, (end as Communic).AXE.GetBase().H1.H, dend);
+            psm_Kernel.Point3d pstart = new psm_Kernel.Point3d(0, start.AXE.H1.H, dstart);
+            psm_Kernel.Point3d pend = new psm_Kernel.Point3d(l, end.AXE.GetBase().H1.H, dend);
             // Lns is shared static state, so two traces processed at once would overwrite each
             // other's segments.
             if (anc_analizer.Lns == null)
@@ -64,7 +64,7 @@ namespace milania
                     // offset stays 0.
                     if (x1 >= trb.AXE.x && x1 <= trb.AXE.GetBase().x)
                     {
-                        double zd1 = (trb as Communic).GetProjectDia(false) / 1000;
+                        double zd1 = trb.GetProjectDia(false) / 1000;
                         devtrbX1 = "trbX1 = " + trb.AXE.x + '\n' + "trbX2 = " + trb.AXE.x + '\n';
                         z1 = ln.vector * zd1;
                         break;
@@ -74,7 +74,7 @@ namespace milania
                 {
                     if (x2 >= trb.AXE.x && x2 <= trb.AXE.GetBase().x)
                     {
-                        double zd2 = (trb as Communic).GetProjectDia(false) / 1000;
+                        double zd2 = trb.GetProjectDia(false) / 1000;
                         devtrbX2 = "trbX3 = " + trb.AXE.x + '\n' + "trbX4 = " + trb.AXE.x + '\n';
                         z2 = ln.vector * zd2;
                         break;

@@ -229,8 +229,8 @@ public class c_psm_functions
         using (Transaction ts = db.TransactionManager.StartTransaction())
         {
             // получаем обьекты транзакции
-            Entity profileR = (Entity)ts.GetObject(idProf, OpenMode.ForRead /*только чтение*/) as Entity /*каст в сущность*/;
-            Curve axisCurve = (Curve)ts.GetObject(idAxis, OpenMode.ForRead) as Curve;
+            Entity profileR = (Entity)ts.GetObject(idProf, OpenMode.ForRead /*только чтение*/) /*каст в сущность*/;
+            Curve axisCurve = (Curve)ts.GetObject(idAxis, OpenMode.ForRead);
 
             RevolveOptionsBuilder optRevo = new RevolveOptionsBuilder();
             optRevo.CloseToAxis = false;
@@ -246,7 +246,7 @@ public class c_psm_functions
                                      StartAng, optRevo.ToRevolveOptions());
             try
             {
-            Entity profile_In  = (Entity)ts.GetObject(idProf_in, OpenMode.ForRead) as Entity;
+            Entity profile_In  = (Entity)ts.GetObject(idProf_in, OpenMode.ForRead);
             s3d2.CreateRevolvedSolid(profile_In, axisCurve.StartPoint,
                                      vector, Ang,
                                      StartAng, optRevo.ToRevolveOptions());

@@ -637,7 +637,7 @@ namespace milania
                 {
                     try
                     {
-                        DBObject acadObj = (DBObject)tr.GetObject(AtrBlock[j], OpenMode.ForRead);
+                        DBObject acadObj = tr.GetObject(AtrBlock[j], OpenMode.ForRead);
                         AttributeReference att=(AttributeReference)acadObj;
 
                         // Both separators end up as the culture separator, so "120.5" and "120,5"
