@@ -517,8 +517,7 @@ public partial class psm_connamds_F
                 AttributeReference attRef = tr.GetObject(id, OpenMode.ForRead) as AttributeReference;
                 if (attRef.Tag.ToUpper() == attName || attName == "")
                 {
-                    string ss = attRef.TextString;
-                    return ss;
+                    return attRef.TextString;
                 }
             }
             tr.Commit();

@@ -309,8 +309,7 @@ namespace milania
 
 
 			string block_name = "PSM_3D_VDS_LOTOK_450";
-			var curr_block = acad_Func.CREATE_BLOCK_ELEMENTS(ref all_st, block_name, new Point3d(0, 0, 0), 1d);
-			return curr_block;
+			return acad_Func.CREATE_BLOCK_ELEMENTS(ref all_st, block_name, new Point3d(0, 0, 0), 1d);
 
 		}
 		public static BlockReference create(double scale)

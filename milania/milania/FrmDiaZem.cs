@@ -601,8 +601,7 @@ namespace milania
                 mxY = Math.Max(mxY, pnts[i].Y);
 
             }
-            Rectangle rge = new Rectangle(mnX, mnY, Math.Abs(mxX - mnX), Math.Abs(mxY - mnY));
-            return rge;
+            return new Rectangle(mnX, mnY, Math.Abs(mxX - mnX), Math.Abs(mxY - mnY));
         }
         bool MinRange(Point[] pnts)
         {

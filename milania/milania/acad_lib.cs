@@ -20,8 +20,7 @@ namespace milania
             {
                 ObjectId pblkid = new ObjectId();
                 bool ret = acadnet_Blocks_AddByName_(BlkName, ref pblkid, false, ents);
-                BlockReference blref = acadnet_Create_BlockReference(pblkid, pos, 0, scale);
-                return blref;
+                return acadnet_Create_BlockReference(pblkid, pos, 0, scale);
             }
             catch { return null; }
         }

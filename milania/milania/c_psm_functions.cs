@@ -49,8 +49,7 @@ public class c_psm_functions
     {
         // The reference vector is the arbitrary perpendicular of the normal, so the angles are
         // measured from it and not from the arc's own X axis.
-        CircularArc3d ca3d = new CircularArc3d(arc.Center, arc.Normal,arc.Normal.GetPerpendicularVector(),arc.Radius, arc.StartAngle,arc.EndAngle);
-        return ca3d;
+        return new CircularArc3d(arc.Center, arc.Normal,arc.Normal.GetPerpendicularVector(),arc.Radius, arc.StartAngle,arc.EndAngle);
     }
 	public static Arc GetArcFromGeArc3d(CircularArc3d arc3d)
     {

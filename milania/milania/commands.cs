@@ -450,8 +450,7 @@ class pos_poper
     }
     public Autodesk.AutoCAD.DatabaseServices.Polyline LineZem()
     {
-       Autodesk.AutoCAD.DatabaseServices.Polyline line = new Autodesk.AutoCAD.DatabaseServices.Polyline();
-        return line;
+        return new Autodesk.AutoCAD.DatabaseServices.Polyline();
     }
 }
 }

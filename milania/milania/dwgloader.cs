@@ -157,8 +157,7 @@ namespace milania
         {
             try
             {
-                BlockReference prim = new BlockReference(new Point3d(0, 0, 0), new ObjectId());
-                return prim;
+                return new BlockReference(new Point3d(0, 0, 0), new ObjectId());
             }
             catch { return null; }
         }

@@ -72,8 +72,7 @@ namespace milevo
             // and so selects nothing.
             if (ent_scw is DBText) { ret_text = "TEXT"; }
             if (ent_scw is Autodesk.AutoCAD.DatabaseServices.BlockReference) { ret_text = "INSERT"; }
-            var select = psm_select(ret_text, ent_scw.Layer);
-            return select;
+            return psm_select(ret_text, ent_scw.Layer);
         }
         /// <summary>
         /// определим границы блока

@@ -62,22 +62,19 @@ namespace psm_ribbon
         // создать новую панель
         public static RibbonPanel СreatePanel(String NewID)
         {
-            var rp = new RibbonPanel { UID = NewID };
-            return rp;
+            return new RibbonPanel { UID = NewID };
         }
 
         // создать новый источник панели
         public static RibbonPanelSource СreatePanelSource(String title)
         {
-            var Src = new RibbonPanelSource() { Title = title };
-            return Src;
+            return new RibbonPanelSource() { Title = title };
         }
 
         // создать ряд кнопок
         public static RibbonRowPanel CreateRow()
         {
-            var rp = new RibbonRowPanel();
-            return rp;
+            return new RibbonRowPanel();
         }
 
         // Загрузка изображения

@@ -268,8 +268,7 @@ namespace milania.AutocadTestProject
                 Convert.ToDouble(matchers[0].Groups[1].Value.Replace(",", "."), System.Globalization.NumberFormatInfo.InvariantInfo);
             double media_height =
                 Convert.ToDouble(matchers[0].Groups[2].Value.Replace(",", "."), System.Globalization.NumberFormatInfo.InvariantInfo);
-            Point2d point = new Point2d(media_width, media_height);
-            return point;
+            return new Point2d(media_width, media_height);
         }
 
         public void PrintLayout(PlotSettings plot_settings, ObjectId layout_id, string layout_name, string filename = "")
