@@ -236,7 +236,7 @@ namespace milania
                 }
             }
 
-            return -9999;
+            return obmevel.psm_knl.psm_constants.ZErrVAl;
         }
 
         private void EXECUTE(SetInitDataCommunic setter)
@@ -319,7 +319,7 @@ namespace milania
                     {
                         double h_otm = find_vvod_in_MyMagistral_in_LEFT(ref tr, ref found, ref correctPt);
                         // -9999 is the "not found" value from find_vvod_in_MyMagistral_in_LEFT.
-                        if (h_otm != -9999)
+                        if (h_otm != obmevel.psm_knl.psm_constants.ZErrVAl)
                         {
                             tr.Trubs[0].AXE.H1.H = h_otm;
                         }
