@@ -462,10 +462,10 @@ public partial class psm_connamds_F
                 acad_Func.GET_BASSEIN_AREA(trm);
             }
 
-            string s_rrr = "";
+            string report = "";
             ManagerData_VDS.init_data();
             ManagerData_VDS.trss = trams;
-            ManagerData_VDS.Сalc(ref s_rrr, n_mod);
+            ManagerData_VDS.Сalc(ref report, n_mod);
             if(ManagerData_VDS.shems != null) {
                 // One form is kept and reused across calls; it is only created if it does not
                 // exist yet.

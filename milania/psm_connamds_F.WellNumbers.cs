@@ -427,13 +427,13 @@ public partial class psm_connamds_F
             }
             if (idreplace > 0)
             {
-                string trrrr = "";
+                string trs_msg = "";
                 if (atrs != null)
                 {
-                    trrrr = '\n' + "Обрботана трасса:" + atrs.SolutionName;
+                    trs_msg = '\n' + "Обрботана трасса:" + atrs.SolutionName;
                 }
                 MessageBox.Show("Присвоено номеров " + idreplace.ToString() + " из " + idtrrr.ToString() + " возможных." + '\n' +
-                    "Обработано " + ents.Count.ToString() + " мультивыносок." + trrrr);
+                    "Обработано " + ents.Count.ToString() + " мультивыносок." + trs_msg);
             }
             else
             {

@@ -349,9 +349,9 @@ public partial class psm_connamds_F
 
                             DBText txt1 = new DBText();
                             txt1.Height = 3.5;
-                            string sss = "S[" + flr1 + "] = ";
+                            string lbl_S = "S[" + flr1 + "] = ";
                             txt1.ColorIndex = 5;
-                            txt1.TextString = sss+ string.Format("{0:000}", S_tec);
+                            txt1.TextString = lbl_S+ string.Format("{0:000}", S_tec);
                             txt1.Position = pointS;
                             acad_Func.add_Ent(txt1);
                         }
@@ -460,10 +460,10 @@ public partial class psm_connamds_F
 
                                 DBText txt1 = new DBText();
                                 txt1.Height = 1;
-                                string sss = "S[" + floor + "] = ";
-                                if (flSection) { sss += " (>2)";  }
+                                string lbl_S = "S[" + floor + "] = ";
+                                if (flSection) { lbl_S += " (>2)";  }
                                 txt1.ColorIndex = 1;
-                                txt1.TextString = sss+ string.Format("{0:#0}", area);
+                                txt1.TextString = lbl_S+ string.Format("{0:#0}", area);
                                 txt1.Position = ptpl;
                                 acad_Func.add_Ent(txt1);
                             }

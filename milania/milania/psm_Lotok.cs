@@ -33,7 +33,7 @@ namespace milania
 
             int Len = 750;
             int heigth = 80;
-            int xxx = 5;
+            int cap_thick = 5;
 
 
 
@@ -76,9 +76,9 @@ namespace milania
             vertTubProf.SetBulgeAt(5, speedAng);
             vertTubProf.SetBulgeAt(6, speedAng);
 
-            // The path is cut short by xxx at each end, so it spans -745 to 745. The 5-thick end
+            // The path is cut short by cap_thick at each end, so it spans -745 to 745. The 5-thick end
             // caps added below bring the total back to 2 * 750.
-            Line ch1 = new Line(new Point3d(0, 0, -Len + xxx), new Point3d(0, 0, Len - xxx));
+            Line ch1 = new Line(new Point3d(0, 0, -Len + cap_thick), new Point3d(0, 0, Len - cap_thick));
             Solid3d vertTub = acad_lib.Sweep(ch1, vertTubProf);
 
 
@@ -99,16 +99,16 @@ namespace milania
             List<Point2d> AnlonaPt = new List<Point2d>();
 
             AnlonaPt.Add(new Point2d(transion_width / 2d, 0));
-            AnlonaPt.Add(new Point2d(transion_width / 2d, heigth + xxx));
-            AnlonaPt.Add(new Point2d(transion_width / 2d - formQ_in, heigth - formQ_in + xxx));
-            AnlonaPt.Add(new Point2d(0, heigth - formQ_in + xxx));
+            AnlonaPt.Add(new Point2d(transion_width / 2d, heigth + cap_thick));
+            AnlonaPt.Add(new Point2d(transion_width / 2d - formQ_in, heigth - formQ_in + cap_thick));
+            AnlonaPt.Add(new Point2d(0, heigth - formQ_in + cap_thick));
             AnlonaPt = acad_lib.add_Simetric_Pnts_ByY(AnlonaPt);
 
             Polyline vystPl = acad_lib.CreatePoly(vystPt);
             Polyline Anlona1 = acad_lib.CreatePoly(AnlonaPt);
             // The second section sits 5 higher both in elevation and in profile height, so the
             // ruled loft is a 5-thick cap.
-            Anlona1.Elevation = xxx;
+            Anlona1.Elevation = cap_thick;
 
 
             Solid3d AnlonaProf = acad_lib.Loft3d(vystPl, Anlona1);

@@ -376,8 +376,8 @@ namespace milania
                     // copied as "_A_B___x_f.dwg". Same-named files from different folders
                     // therefore do not collide.
                     string l = a.Replace(mpath, "").Replace("\\", "_");
-                    string ttt = tpath + l +"___"+ n;
-                    if (!File.Exists(ttt)) File.Copy(d1, ttt);
+                    string dst_file = tpath + l +"___"+ n;
+                    if (!File.Exists(dst_file)) File.Copy(d1, dst_file);
                 }
             }
         }
