@@ -309,7 +309,7 @@ public partial class psm_connamds_F
 
             double min_dr = psm_Vars.psmSettings.DopuskPlanLen;
             int idreplace = 0;
-            int idtrrr = 0;
+            int idpossible = 0;
             foreach (Trassa item in tr)
             {
                 if (item == null)
@@ -317,7 +317,7 @@ public partial class psm_connamds_F
                     continue;
                 }
                 // Each route counts one point per pipe plus its end point.
-                idtrrr += item.Trubs.Count + 1;
+                idpossible += item.Trubs.Count + 1;
                 foreach (Communic c in item.Trubs)
                 {
                     if (c.AXE == null)
@@ -432,7 +432,7 @@ public partial class psm_connamds_F
                 {
                     trs_msg = '\n' + "Обрботана трасса:" + atrs.SolutionName;
                 }
-                MessageBox.Show("Присвоено номеров " + idreplace.ToString() + " из " + idtrrr.ToString() + " возможных." + '\n' +
+                MessageBox.Show("Присвоено номеров " + idreplace.ToString() + " из " + idpossible.ToString() + " возможных." + '\n' +
                     "Обработано " + ents.Count.ToString() + " мультивыносок." + trs_msg);
             }
             else
