@@ -380,7 +380,7 @@ public partial class psm_connamds_F
                                 {
                                     // A leader whose text or position can't be read is given
                                     // colour index 1 (red in the AutoCAD palette) and skipped.
-                                    int idsss = acad_Func.SetColor_EntById(en.ObjectId, 1);
+                                    acad_Func.SetColor_EntById(en.ObjectId, 1);
                                 }
                             }
                         }
@@ -414,7 +414,7 @@ public partial class psm_connamds_F
                                     }
                                     catch
                                     {
-                                        int idsss = acad_Func.SetColor_EntById(en.ObjectId, 1);
+                                        acad_Func.SetColor_EntById(en.ObjectId, 1);
                                     }
                                 }
                             }
