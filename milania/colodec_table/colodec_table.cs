@@ -315,20 +315,20 @@ namespace colodec_table
         /// </summary>
         public TabShapka MOSVODOSTOK(List<DataColdec> cols = null, int maxConnect = 3)
         {
-            TabShapka wrong = new TabShapka("Мосводосток");
+            TabShapka shapka = new TabShapka("Мосводосток");
             // The well number column takes the first variant of the first catalog field, so it
             // depends on catalog order rather than on a name lookup.
-            TabHeader tabHeader = new TabHeader("№ колодца", 0, wrong, "-1", this.stdf[0].Variants[0], null);
-            TabHeader tabHeader1 = new TabHeader("Отметки, м", 0, wrong, "-1", null, null);
-            TabHeader tabHeader2 = new TabHeader("Планировки", 0, wrong, tabHeader1.ID, this.FindField("6.2"), null);
-            TabHeader tabHeader3 = new TabHeader("Низа перекрытия", 0, wrong, tabHeader1.ID, this.FindField("6.5"), null);
-            TabHeader tabHeader4 = new TabHeader("Заложения колодца", 0, wrong, tabHeader1.ID, this.FindField("6.6"), null);
-            TabHeader tabHeader5 = new TabHeader("Лотка трубы", 0, wrong, tabHeader1.ID, this.FindField("6.3"), null);
-            TabHeader tabHeader6 = new TabHeader("лотка присоед.", 0, wrong, tabHeader1.ID, null, null);
+            TabHeader tabHeader = new TabHeader("№ колодца", 0, shapka, "-1", this.stdf[0].Variants[0], null);
+            TabHeader tabHeader1 = new TabHeader("Отметки, м", 0, shapka, "-1", null, null);
+            TabHeader tabHeader2 = new TabHeader("Планировки", 0, shapka, tabHeader1.ID, this.FindField("6.2"), null);
+            TabHeader tabHeader3 = new TabHeader("Низа перекрытия", 0, shapka, tabHeader1.ID, this.FindField("6.5"), null);
+            TabHeader tabHeader4 = new TabHeader("Заложения колодца", 0, shapka, tabHeader1.ID, this.FindField("6.6"), null);
+            TabHeader tabHeader5 = new TabHeader("Лотка трубы", 0, shapka, tabHeader1.ID, this.FindField("6.3"), null);
+            TabHeader tabHeader6 = new TabHeader("лотка присоед.", 0, shapka, tabHeader1.ID, null, null);
             FieldData fieldData = this.FindField("6.4");
-            TabHeader lotkatrub3 = new TabHeader("1", 0, wrong, tabHeader6.ID, fieldData, null);
-            TabHeader lotkatrub2 = new TabHeader("2", 0, wrong, tabHeader6.ID, fieldData, null);
-            TabHeader lotkatrub1 = new TabHeader("3", 0, wrong, tabHeader6.ID, fieldData, null);
+            TabHeader lotkatrub3 = new TabHeader("1", 0, shapka, tabHeader6.ID, fieldData, null);
+            TabHeader lotkatrub2 = new TabHeader("2", 0, shapka, tabHeader6.ID, fieldData, null);
+            TabHeader lotkatrub1 = new TabHeader("3", 0, shapka, tabHeader6.ID, fieldData, null);
             tabHeader6.Add(ref lotkatrub3);
             if (maxConnect > 1) tabHeader6.Add(ref lotkatrub2);
             if (maxConnect > 2) tabHeader6.Add(ref lotkatrub1);
@@ -337,12 +337,12 @@ namespace colodec_table
             tabHeader1.Add(ref tabHeader4);
             tabHeader1.Add(ref tabHeader5);
             tabHeader1.Add(ref tabHeader6);
-            TabHeader tabHeader7 = new TabHeader("Диаметры, мм", 0, wrong, "-1", null, null);
-            TabHeader tabHeader8 = new TabHeader("осн. трубы", 0, wrong, tabHeader7.ID, this.FindField("5.2"), null);
+            TabHeader tabHeader7 = new TabHeader("Диаметры, мм", 0, shapka, "-1", null, null);
+            TabHeader tabHeader8 = new TabHeader("осн. трубы", 0, shapka, tabHeader7.ID, this.FindField("5.2"), null);
             FieldData fieldData1 = this.FindField("5.3");
-            TabHeader trubaPril = new TabHeader("1", 0, wrong, tabHeader7.ID, fieldData1, null);
-            TabHeader trubaPril2 = new TabHeader("2", 0, wrong, tabHeader7.ID, fieldData1, null);
-            TabHeader trubaPril3 = new TabHeader("3", 0, wrong, tabHeader7.ID, fieldData1, null);
+            TabHeader trubaPril = new TabHeader("1", 0, shapka, tabHeader7.ID, fieldData1, null);
+            TabHeader trubaPril2 = new TabHeader("2", 0, shapka, tabHeader7.ID, fieldData1, null);
+            TabHeader trubaPril3 = new TabHeader("3", 0, shapka, tabHeader7.ID, fieldData1, null);
             tabHeader7.Add(ref tabHeader8);
             tabHeader7.Add(ref trubaPril);
             if (maxConnect > 1) tabHeader7.Add(ref trubaPril2);
@@ -350,13 +350,13 @@ namespace colodec_table
             // Shared formatting for the tall header cells; its row height is written into the
             // height array during CellUnion.
             Formating hvisors = new Formating(7, true, 2.5);
-            TabHeader wdh1 = new TabHeader("Н колодца по профилю, м", 0, wrong, "-1", this.FindField("6.8"), hvisors);
-            TabHeader wdh = new TabHeader("Н заложения колодца, м", 0, wrong, "-1", this.FindField("6.7"), hvisors);
+            TabHeader wdh1 = new TabHeader("Н колодца по профилю, м", 0, shapka, "-1", this.FindField("6.8"), hvisors);
+            TabHeader wdh = new TabHeader("Н заложения колодца, м", 0, shapka, "-1", this.FindField("6.7"), hvisors);
             FieldData fieldData2 = this.FindField("6.9");
-            TabHeader tabHeader9 = new TabHeader("Н перепада, м", 0, wrong, "-1", null, null);
-            TabHeader hperepada = new TabHeader("Н1", 0, wrong, tabHeader9.ID, fieldData2, null);
-            TabHeader hperepada2 = new TabHeader("Н2", 0, wrong, tabHeader9.ID, fieldData2, null);
-            TabHeader hperepada3 = new TabHeader("Н3", 0, wrong, tabHeader9.ID, fieldData2, null);
+            TabHeader tabHeader9 = new TabHeader("Н перепада, м", 0, shapka, "-1", null, null);
+            TabHeader hperepada = new TabHeader("Н1", 0, shapka, tabHeader9.ID, fieldData2, null);
+            TabHeader hperepada2 = new TabHeader("Н2", 0, shapka, tabHeader9.ID, fieldData2, null);
+            TabHeader hperepada3 = new TabHeader("Н3", 0, shapka, tabHeader9.ID, fieldData2, null);
             tabHeader9.Add(ref hperepada);
             if (maxConnect > 1) tabHeader9.Add(ref hperepada2);
             if (maxConnect > 2) tabHeader9.Add(ref hperepada3);
@@ -364,41 +364,41 @@ namespace colodec_table
             FieldData fieldData4 = this.FindField("2.2");
             FieldData fieldData5 = this.FindField("5.1");
             FieldData fieldData6 = this.FindField("5.7");
-            TabHeader rabochKamera = new TabHeader("Рабочая камера", 0, wrong, "-1", null, null);
-            TabHeader dKamera = new TabHeader("Д, мм", 0, wrong, rabochKamera.ID, fieldData5, null);
-            TabHeader hKamera = new TabHeader("H, мм", 0, wrong, rabochKamera.ID, fieldData6, null);
+            TabHeader rabochKamera = new TabHeader("Рабочая камера", 0, shapka, "-1", null, null);
+            TabHeader dKamera = new TabHeader("Д, мм", 0, shapka, rabochKamera.ID, fieldData5, null);
+            TabHeader hKamera = new TabHeader("H, мм", 0, shapka, rabochKamera.ID, fieldData6, null);
             rabochKamera.Add(ref dKamera);
             rabochKamera.Add(ref hKamera);
-            wrong.EditDynamicCell(cols, fieldData3, 1, rabochKamera, hvisors);
+            shapka.EditDynamicCell(cols, fieldData3, 1, rabochKamera, hvisors);
             FieldData fieldData7 = this.FindField("5.9");
-            TabHeader uria = new TabHeader("H горловины, мм", 0, wrong, "-1", fieldData7, hvisors);
-            TabHeader tabHeader10 = new TabHeader("Кольца горловины", 0, wrong, "-1", null, null);
-            TabHeader ring_skoba = new TabHeader("Скобы, шт.", 0, wrong, tabHeader10.ID, fieldData3, hvisors);
+            TabHeader uria = new TabHeader("H горловины, мм", 0, shapka, "-1", fieldData7, hvisors);
+            TabHeader tabHeader10 = new TabHeader("Кольца горловины", 0, shapka, "-1", null, null);
+            TabHeader ring_skoba = new TabHeader("Скобы, шт.", 0, shapka, tabHeader10.ID, fieldData3, hvisors);
             tabHeader10.Add(ref ring_skoba);
-            wrong.EditDynamicCell(cols, fieldData3, 2, tabHeader10, hvisors);
-            TabHeader tabHeader12 = new TabHeader("Опорно-укрывные элементы", 0, wrong, "-1", null, null);
-            wrong.EditDynamicCell(cols, fieldData3, 3, tabHeader12, hvisors);
-            TabHeader tabHeader14 = new TabHeader("Обетонирование", 0, wrong, "-1", this.FindField("1.3"), hvisors);
-            TabHeader tabHeader15 = new TabHeader("Тип основания", 0, wrong, "-1", this.FindField("1.4"), hvisors);
-            TabHeader tabHeader16 = new TabHeader("Место установки люка", 0, wrong, "-1", this.FindField("1.5"), hvisors);
+            shapka.EditDynamicCell(cols, fieldData3, 2, tabHeader10, hvisors);
+            TabHeader tabHeader12 = new TabHeader("Опорно-укрывные элементы", 0, shapka, "-1", null, null);
+            shapka.EditDynamicCell(cols, fieldData3, 3, tabHeader12, hvisors);
+            TabHeader tabHeader14 = new TabHeader("Обетонирование", 0, shapka, "-1", this.FindField("1.3"), hvisors);
+            TabHeader tabHeader15 = new TabHeader("Тип основания", 0, shapka, "-1", this.FindField("1.4"), hvisors);
+            TabHeader tabHeader16 = new TabHeader("Место установки люка", 0, shapka, "-1", this.FindField("1.5"), hvisors);
             // The order of these Add calls sets the left-to-right order of the table columns.
-            wrong.root.Add(ref tabHeader);
-            wrong.root.Add(ref tabHeader1);
-            wrong.root.Add(ref tabHeader7);
-            wrong.root.Add(ref wdh1);
-            wrong.root.Add(ref wdh);
-            wrong.root.Add(ref tabHeader9);
-            wrong.root.Add(ref rabochKamera);
-            wrong.root.Add(ref uria);
-            wrong.root.Add(ref tabHeader10);
-            wrong.root.Add(ref tabHeader12);
-            wrong.root.Add(ref tabHeader14);
-            wrong.root.Add(ref tabHeader15);
-            wrong.root.Add(ref tabHeader16);
+            shapka.root.Add(ref tabHeader);
+            shapka.root.Add(ref tabHeader1);
+            shapka.root.Add(ref tabHeader7);
+            shapka.root.Add(ref wdh1);
+            shapka.root.Add(ref wdh);
+            shapka.root.Add(ref tabHeader9);
+            shapka.root.Add(ref rabochKamera);
+            shapka.root.Add(ref uria);
+            shapka.root.Add(ref tabHeader10);
+            shapka.root.Add(ref tabHeader12);
+            shapka.root.Add(ref tabHeader14);
+            shapka.root.Add(ref tabHeader15);
+            shapka.root.Add(ref tabHeader16);
             // Must run after the whole tree is built, because Rows and Cols are computed from the
             // final set of cells.
-            wrong.SetSize();
-            return wrong;
+            shapka.SetSize();
+            return shapka;
         }
     }
 }
