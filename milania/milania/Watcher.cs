@@ -191,8 +191,7 @@ namespace milania
                 {
                     foreach (double d in pravila.Params)
                     {
-                        double _d = d;
-                        wrt.Write(_d);
+                        wrt.Write(d);
                     }
                     wrt.Write((short)pravila.ListPr.Count);
                     foreach (PraviloUklonov p in pravila.ListPr)
