@@ -286,11 +286,11 @@ namespace milania
                                     pl.Closed = true; pl.ColorIndex = 1;
                                     acad_Func.add_Ent(pl);
 
-                                    ObjectId iidsf = acad_Func.add_Ent(ee);
-                                    acad_Func.acadnet_Hath_LoopsObj_ByID(iidsf, pl, HatchLoopTypes.External);
+                                    ObjectId hatchId = acad_Func.add_Ent(ee);
+                                    acad_Func.acadnet_Hath_LoopsObj_ByID(hatchId, pl, HatchLoopTypes.External);
 
-                                    ObjectId idfs1 = acad_Func.add_Ent(ee);
-                                    acad_Func.SetColor_EntById(idfs1, 6);
+                                    ObjectId hatchId2 = acad_Func.add_Ent(ee);
+                                    acad_Func.SetColor_EntById(hatchId2, 6);
                                 }
                                 else
                                   if (xc > xcent)
