@@ -94,14 +94,14 @@ namespace milania
             }
 
             var MyNodes = new List<TreeNode>();
-            TreeNode yeah;
+            TreeNode typeNode;
             foreach (string type in TypesComm)
             {
-                yeah = new TreeNode(type);
+                typeNode = new TreeNode(type);
                 // Each reload creates new, empty parameter sets for the groups, so values typed
                 // into the grid do not survive a filter change.
-                yeah.Tag = new SetInitDataCommunic(new Communic(), type);
-                MyNodes.Add(yeah);
+                typeNode.Tag = new SetInitDataCommunic(new Communic(), type);
+                MyNodes.Add(typeNode);
             }
 
             #region new code
@@ -293,18 +293,18 @@ namespace milania
                     trub.MyTrassa = tr;
                     trub.Mater = setter.Mater;
 
-                    var rob = new EditorCommunic(ref trub);
-                    rob.SETTER_DIA(setter.Dia);
+                    var editor = new EditorCommunic(ref trub);
+                    editor.SETTER_DIA(setter.Dia);
                     // A zero depth leaves the pipe as it is; Zal1 applies only to the first pipe
                     // and Zal2 only to the last.
                     if (setter.Zal1 != 0 && j == 0)
                     {
-                        rob.SET_ZAL_LEFT(setter.Zal1.ToString());
+                        editor.SET_ZAL_LEFT(setter.Zal1.ToString());
                     }
 
                     if (setter.Zal2 != 0 && j == tr.Trubs.Count - 1)
                     {
-                        rob.SET_ZAL_RIGHT(setter.Zal2.ToString());
+                        editor.SET_ZAL_RIGHT(setter.Zal2.ToString());
                         if (p2)
                         {
                             foundShtab++;

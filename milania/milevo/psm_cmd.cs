@@ -87,12 +87,12 @@ namespace milevo
             // With no polylines the caller gets MinValue back as the top.
             var top = double.MinValue;
             double right = double.MinValue;
-            var objeie = new DBObjectCollection();
+            var exploded = new DBObjectCollection();
             // Explode returns copies in world coordinates, and polylines are mapped back into
             // block-definition coordinates. Only polylines count toward the bounds, and texts are
             // read only for the wellhead value.
-            blk.Explode(objeie);
-            foreach (DBObject obj in objeie)
+            blk.Explode(exploded);
+            foreach (DBObject obj in exploded)
             {
                 if (obj is Autodesk.AutoCAD.DatabaseServices.Polyline)
                 {
