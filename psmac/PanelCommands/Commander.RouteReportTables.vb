@@ -404,7 +404,7 @@ Namespace PanelCommands
             Dim sHandle As String = ""
             Dim bFlag As Boolean = False
             If acad_function_net.acadnet_Primitive_GetUserEnt(sHandle, "Укажите линию вертикальной планировки", "", False, bFlag) Then
-                Dim linev3М As Teigha.DatabaseServices.Entity = acad_function_net.acadnet_Primitive_GetByHandle(sHandle, dbBase)
+                Dim linev3M As Teigha.DatabaseServices.Entity = acad_function_net.acadnet_Primitive_GetByHandle(sHandle, dbBase)
                 bFlag = False
                 If acad_function_net.acadnet_Primitive_GetUserEnt(sHandle, "Укажите 3М грань", "", False, bFlag) Then
                     Dim gran As Teigha.DatabaseServices.Entity = acad_function_net.acadnet_Primitive_GetByHandle(sHandle, dbBase)
@@ -421,7 +421,7 @@ Namespace PanelCommands
                                     ' The contour lines are taken as every lightweight polyline in
                                     ' model space on the same layer as the picked line. Every 3D
                                     ' face in model space is then tested against each of them.
-                                    If typeClassOBJ = "LWPOLYLINE" And ent.Layer = linev3М.Layer Then maincontur.Add(ent)
+                                    If typeClassOBJ = "LWPOLYLINE" And ent.Layer = linev3M.Layer Then maincontur.Add(ent)
                                     If typeClassOBJ = "3DFACE" Then grans.Add((ent))
                                 End If
                             Next
