@@ -215,7 +215,7 @@ Namespace PanelCommands
                         Dim lin As New Teigha.DatabaseServices.Line(New Teigha.Geometry.Point3d(pimid.X, pimid.Y, 0), New Teigha.Geometry.Point3d(pimid.base.X, pimid.base.Y, 0))
                         ' The Line exists only to find the segment midpoint and is never added to
                         ' the drawing. Z is flattened to 0.
-                        Dim pt3d As Teigha.Geometry.Point3d = CType(lin, Teigha.DatabaseServices.Curve).GetPointAtDist(lin.Length / 2)
+                        Dim pt3d As Teigha.Geometry.Point3d = lin.GetPointAtDist(lin.Length / 2)
                         ' Each label command writes to its own layer, so the length labels and the
                         ' material labels can be hidden or cleared separately.
                         acad_function_net.acadnet_add_text(New psm_Kernel.piket(pt3d.X, pt3d.Y, Nothing, Nothing, Nothing, Nothing, "", False), lenS, vert_Htxt, 0, "_PSM_TRS_LENS", TextHorizontalMode.TextCenter, TextVerticalMode.TextVerticalMid, 7)
@@ -236,7 +236,7 @@ Namespace PanelCommands
                         Dim lenS As String = trs.LEN_T1_T2(trb, trb).ToString
                         Dim pimid As psm_Kernel.piket = trb.AXE.PlanSegment
                         Dim lin As New Teigha.DatabaseServices.Line(New Teigha.Geometry.Point3d(pimid.X, pimid.Y, 0), New Teigha.Geometry.Point3d(pimid.base.X, pimid.base.Y, 0))
-                        Dim pt3d As Teigha.Geometry.Point3d = CType(lin, Teigha.DatabaseServices.Curve).GetPointAtDist(lin.Length / 2)
+                        Dim pt3d As Teigha.Geometry.Point3d = lin.GetPointAtDist(lin.Length / 2)
                         acad_function_net.acadnet_add_text(New psm_Kernel.piket(pt3d.X, pt3d.Y, Nothing, Nothing, Nothing, Nothing, "", False), trb.Mater & "(" & trb.ShowDiam(False) & ")", vert_Htxt, 0, "_PSM_TRS_MATER", TextHorizontalMode.TextCenter, TextVerticalMode.TextVerticalMid, 7)
                     Next
                 Next
