@@ -224,7 +224,7 @@ Namespace PanelCommands
             End If
         End Sub
         ''' <summary>
-        ''' команда выводит сущности труб по выбранным колодцам(смотри новая трасса) и Доборные
+        ''' подписи материала и диаметра труб текстом на чертеже (слой _PSM_TRS_MATER)
         ''' </summary>
         ''' <remarks></remarks>
         <CommandMethod("PSM_TRS_MATERIAL_TEXT_TO_PLAN")>
