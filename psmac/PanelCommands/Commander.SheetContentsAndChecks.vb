@@ -97,7 +97,7 @@ Partial Public Class Commander
                 If create_lst_1 IsNot Nothing AndAlso create_lst_1.Count > 0 Then
                     ' The original arc takes the colour of the picked line. An arc crossed by
                     ' several lines is recoloured each time with the same value.
-                    acadnet_Primitive_SetColor(CType(ar, DBObject).Handle.ToString, l1.ColorIndex, DWG, Nothing)
+                    acadnet_Primitive_SetColor(ar.Handle.ToString, l1.ColorIndex, DWG, Nothing)
                 End If
 
             Next
@@ -372,11 +372,11 @@ Partial Public Class Commander
                     ' This counts once per matching page text, so it is not a count of distinct
                     ' frames.
                     cnt_upd_txt = cnt_upd_txt + 1
-                    acadnet_primitive_SetLayer(CType(ent, DBObject).Handle.ToString, layer_for_search)
-                    acadnet_Primitive_SetColor(CType(ent, DBObject).Handle.ToString, tcam.ColorIndex, Nothing, Nothing)
+                    acadnet_primitive_SetLayer(ent.Handle.ToString, layer_for_search)
+                    acadnet_Primitive_SetColor(ent.Handle.ToString, tcam.ColorIndex, Nothing, Nothing)
 
                     ' This is a line weight of 0.40 mm.
-                    acadnet_primitive_SetLineWeight(CType(ent, DBObject).Handle.ToString, LineWeight.LineWeight040)
+                    acadnet_primitive_SetLineWeight(ent.Handle.ToString, LineWeight.LineWeight040)
 
                 End If
 
