@@ -80,10 +80,6 @@ Partial Public Class Commander
         Dim pik_insert As New piket(xMid, pnt.Y - upor_b.X * scale / 2 - 200 - d_new_trub / 2 + dy_s, Nothing, Nothing, Nothing, Nothing)
         Dim ent As Entity = Box_upor
         acadnet_Primitive_move_3D_byEnt(ent, pik_insert)
-        Box_upor = ent
-
-
-        ent = Box_upor
         psm_out.acadnet_Primitive_Rotate_ByRefEnt(ent, povorot, pikLevel)
 
         Box_upor = ent
