@@ -123,7 +123,7 @@ Namespace PanelCommands
 
                     ID_razresnaya_ENT = acadnet_add_entity(razrzeznaya22, Handle_razrezenaya, "")
 
-                    Dim TXT As New Polyline
+                    Dim profil_xomyt As New Polyline
 
                     Dim temp_d_txt_y = piket_x_h + D_38
                     ' Integer targets round the Double quotient to even, for example 110 / 7 =
@@ -152,21 +152,21 @@ Namespace PanelCommands
                     ' reverse of the listed order. With D = 300 and L_vch = 110, the offsets are
                     ' h_1 = 16, h_12 = h_13 = 47, h_2 = 8, h_3 = 39, h_4 = 31, x_1 = 12 and x_2 =
                     ' 25.
-                    TXT.AddVertexAt(0, New Point2d(piket_x_y, temp_d_txt_y), 0, 0, 0)
-                    TXT.AddVertexAt(0, New Point2d(piket_x_y, temp_d_txt_y + draft(PD)), 0, 0, 0)
-                    TXT.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1, temp_d_txt_y + draft(PD) + temp_txt_x_1), 0, 0, 0)
-                    TXT.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_12, temp_d_txt_y + draft(PD) + temp_txt_x_1 + temp_txt_x_2), 0, 0, 0)
-                    TXT.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_12 - temp_txt_h_13, temp_d_txt_y + draft(PD) + temp_txt_x_1 + temp_txt_x_2 + temp_txt_x_3), 0, 0, 0)
-                    TXT.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_12 - temp_txt_h_13, temp_d_txt_y + draft(PD)), 0, 0, 0)
+                    profil_xomyt.AddVertexAt(0, New Point2d(piket_x_y, temp_d_txt_y), 0, 0, 0)
+                    profil_xomyt.AddVertexAt(0, New Point2d(piket_x_y, temp_d_txt_y + draft(PD)), 0, 0, 0)
+                    profil_xomyt.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1, temp_d_txt_y + draft(PD) + temp_txt_x_1), 0, 0, 0)
+                    profil_xomyt.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_12, temp_d_txt_y + draft(PD) + temp_txt_x_1 + temp_txt_x_2), 0, 0, 0)
+                    profil_xomyt.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_12 - temp_txt_h_13, temp_d_txt_y + draft(PD) + temp_txt_x_1 + temp_txt_x_2 + temp_txt_x_3), 0, 0, 0)
+                    profil_xomyt.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_12 - temp_txt_h_13, temp_d_txt_y + draft(PD)), 0, 0, 0)
                     ' These points subtract temp_txt_h_13 twice where the point above subtracts
                     ' h_12 and h_13. They line up only while the two values are equal.
-                    TXT.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_13 - temp_txt_h_13 + temp_txt_h_2, temp_d_txt_y + draft(PD)), 0, 0, 0)
-                    TXT.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_13 - temp_txt_h_13 + temp_txt_h_2, temp_d_txt_y + draft(PD) + temp_txt_x_1), 0, 0, 0)
-                    TXT.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_13 - temp_txt_h_13 + temp_txt_h_2 + temp_txt_h_3, temp_d_txt_y + draft(PD) + temp_txt_x_1), 0, 0, 0)
-                    TXT.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_13 - temp_txt_h_13 + temp_txt_h_2 + temp_txt_h_3 + temp_txt_h_4, temp_d_txt_y), 0, 0, 0)
-                    TXT.Closed = True
-                    TXT.ColorIndex = color_Otvod
-                    Dim TXT_ID As ObjectId = acadnet_add_entity(TXT, Handle_razrezenaya, "")
+                    profil_xomyt.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_13 - temp_txt_h_13 + temp_txt_h_2, temp_d_txt_y + draft(PD)), 0, 0, 0)
+                    profil_xomyt.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_13 - temp_txt_h_13 + temp_txt_h_2, temp_d_txt_y + draft(PD) + temp_txt_x_1), 0, 0, 0)
+                    profil_xomyt.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_13 - temp_txt_h_13 + temp_txt_h_2 + temp_txt_h_3, temp_d_txt_y + draft(PD) + temp_txt_x_1), 0, 0, 0)
+                    profil_xomyt.AddVertexAt(0, New Point2d(piket_x_y - temp_txt_h_1 - temp_txt_h_13 - temp_txt_h_13 + temp_txt_h_2 + temp_txt_h_3 + temp_txt_h_4, temp_d_txt_y), 0, 0, 0)
+                    profil_xomyt.Closed = True
+                    profil_xomyt.ColorIndex = color_Otvod
+                    Dim profil_xomyt_ID As ObjectId = acadnet_add_entity(profil_xomyt, Handle_razrezenaya, "")
 
 
                     ' Handle_razrezenaya is handed to each acadnet_add_entity call, and each move
@@ -184,8 +184,8 @@ Namespace PanelCommands
 
                     ' The profile is revolved twice, starting at 0 and at π, and the halves are
                     ' united into one collar.
-                    temp_xomyt_1 = RevolveAroundAxis(TXT_ID, ID_razresnaya_ENT, Nothing, db, ang_1, ang_start_1, color_shaft)
-                    temp_xomyt_2 = RevolveAroundAxis(TXT_ID, ID_razresnaya_ENT, Nothing, db, ang_2, ang_start_2, color_shaft)
+                    temp_xomyt_1 = RevolveAroundAxis(profil_xomyt_ID, ID_razresnaya_ENT, Nothing, db, ang_1, ang_start_1, color_shaft)
+                    temp_xomyt_2 = RevolveAroundAxis(profil_xomyt_ID, ID_razresnaya_ENT, Nothing, db, ang_2, ang_start_2, color_shaft)
                     temp_xomyt_1.ColorIndex = color_Otvod
                     CType(temp_xomyt_1, Solid3d).BooleanOperation(BooleanOperationType.BoolUnite, CType(temp_xomyt_2, Solid3d))
 
@@ -196,8 +196,8 @@ Namespace PanelCommands
                     Dim temp_xomyt_3 As Entity
                     Dim temp_xomyt_4 As Entity
 
-                    temp_xomyt_3 = RevolveAroundAxis(TXT_ID, ID_razresnaya_ENT, Nothing, db, ang_1, ang_start_1, color_shaft)
-                    temp_xomyt_4 = RevolveAroundAxis(TXT_ID, ID_razresnaya_ENT, Nothing, db, ang_2, ang_start_2, color_shaft)
+                    temp_xomyt_3 = RevolveAroundAxis(profil_xomyt_ID, ID_razresnaya_ENT, Nothing, db, ang_1, ang_start_1, color_shaft)
+                    temp_xomyt_4 = RevolveAroundAxis(profil_xomyt_ID, ID_razresnaya_ENT, Nothing, db, ang_2, ang_start_2, color_shaft)
                     CType(temp_xomyt_3, Solid3d).BooleanOperation(BooleanOperationType.BoolUnite, CType(temp_xomyt_4, Solid3d))
                     temp_xomyt_3.ColorIndex = color_Otvod
 
@@ -321,7 +321,7 @@ Namespace PanelCommands
 
                     acadnet_Primitive_Delete_ByID(temp_ent_razrez.ObjectId, db)
 
-                    acadnet_Primitive_Delete_ByID(TXT_ID, db)
+                    acadnet_Primitive_Delete_ByID(profil_xomyt_ID, db)
                     acadnet_Primitive_Delete_ByID(ID_razresnaya_ENT, db)
 
                     acadnet_Primitive_Delete_ByID(razrazka_lineFtur, db)
