@@ -48,8 +48,8 @@ Namespace PanelCommands
             Dim color_shaft As Integer
             Dim color_Otvod As Integer
             Dim color_44 As Integer
-            Dim rang As Double
-            Dim ugol As Double
+            Dim half_w As Double
+            Dim half_h As Double
 
             color_shaft = 0
             color_Otvod = 5
@@ -297,12 +297,12 @@ Namespace PanelCommands
                     ' with the layer name and with the criteria passed to getEnts_criteria at the
                     ' end.
                     desH = "_ИКП_отвод_" & Rotate.ToString & "_Д_" & D(PD).ToString & "_ВЧШГ_" & Razrez_temp_30.ToString & "_" & draft(PD).ToString
-                    ' rang and ugol are half the width and height of the bend's extents. The frame
-                    ' is centred on X at the lower edge and sized 2·rang by 2·ugol.
-                    rang = (otvod_geom_ext_CLN.MaxPoint.X - otvod_geom_ext.MinPoint.X) / 2
-                    ugol = (otvod_geom_ext_CLN.MaxPoint.Y - otvod_geom_ext.MinPoint.Y) / 2
-                    Dim piket_desH As New piket(otvod_geom_ext.MinPoint.X + rang, otvod_geom_ext.MinPoint.Y, Nothing, Nothing, Nothing, Nothing, "", False)
-                    acadnet_add_RectByCenterX(piket_desH, 6, New piket(2 * rang, 2 * ugol, Nothing, Nothing, Nothing, Nothing, "", False), "", desH)
+                    ' half_w and half_h are half the width and height of the bend's extents. The frame
+                    ' is centred on X at the lower edge and sized 2·half_w by 2·half_h.
+                    half_w = (otvod_geom_ext_CLN.MaxPoint.X - otvod_geom_ext.MinPoint.X) / 2
+                    half_h = (otvod_geom_ext_CLN.MaxPoint.Y - otvod_geom_ext.MinPoint.Y) / 2
+                    Dim piket_desH As New piket(otvod_geom_ext.MinPoint.X + half_w, otvod_geom_ext.MinPoint.Y, Nothing, Nothing, Nothing, Nothing, "", False)
+                    acadnet_add_RectByCenterX(piket_desH, 6, New piket(2 * half_w, 2 * half_h, Nothing, Nothing, Nothing, Nothing, "", False), "", desH)
                     ' The next diameter starts twice the bend's height higher, so neither the
                     ' frames nor the solids overlap.
                     piket_x_h += 2 * Math.Abs(otvod_geom_ext_CLN.MaxPoint.Y - otvod_geom_ext.MinPoint.Y)
