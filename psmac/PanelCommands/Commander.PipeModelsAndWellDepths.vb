@@ -167,13 +167,13 @@ Partial Public Class Commander
     Sub psm_trs_3dpoly_01()
         For Each trc As Trassa In psm_Global.psm_Vars.PrTrasses
             For Each vtrb As Communic In trc.Trubs
-                Dim doc As DataColdec = vtrb.dtColLeft
-                If Not doc Is Nothing Then
+                Dim col_left As DataColdec = vtrb.dtColLeft
+                If Not col_left Is Nothing Then
 
                     Try
                         ' Depth is ground minus bottom at the well, e.g. 152.40 − 150.15 gives
                         ' "2.25". A missing height throws and that well is skipped.
-                        Dim glub As Double = doc.Hzem0.H1.H - doc.cDno
+                        Dim glub As Double = col_left.Hzem0.H1.H - col_left.cDno
 
                         acadnet_add_text(New piket(vtrb.AXE.PlanSegment.x, vtrb.AXE.PlanSegment.y, Nothing, Nothing, Nothing, Nothing, "", False), Format(glub, "0.00"), 1, 0, "_PMS_GLUBINA_COL_LOT", TextHorizontalMode.TextCenter, TextVerticalMode.TextBase, 6)
 
@@ -185,11 +185,11 @@ Partial Public Class Commander
                 ' The right well is labelled only for the last pipe, since each other right well
                 ' is the next pipe's left well.
                 If vtrb.GetNextTrb(1) Is Nothing Then
-                    Dim doc1 As DataColdec = vtrb.dtColRight
-                    If Not doc1 Is Nothing Then
+                    Dim col_right As DataColdec = vtrb.dtColRight
+                    If Not col_right Is Nothing Then
 
                         Try
-                            Dim glub As Double = doc1.Hzem0.H1.H - doc1.cDno
+                            Dim glub As Double = col_right.Hzem0.H1.H - col_right.cDno
 
                             acadnet_add_text(New piket(vtrb.AXE.PlanSegment.base.x, vtrb.AXE.PlanSegment.base.y, Nothing, Nothing, Nothing, Nothing, "", False), Format(glub, "0.00"), 1, 0, "_PMS_GLUBINA_COL_LOT", TextHorizontalMode.TextCenter, TextVerticalMode.TextBase, 6)
                         Catch ex As System.Exception
