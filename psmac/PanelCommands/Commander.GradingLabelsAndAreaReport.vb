@@ -332,12 +332,12 @@ Partial Public Class Commander
     End Sub
 
     Public Shared Sub psm_vertical_Rotate_text(ByVal pl As Polyline, ByVal OneObj As Boolean)
-        Dim db As Document = acadnet_document_Get()
+        Dim doc As Document = acadnet_document_Get()
 
         Dim arLayer() As String = {pl.Layer & SLOY_VERT_000, pl.Layer & SLOY_VERT_050, pl.Layer & SLOY_VERT_010}
         Dim HPlVert As String = pl.Handle.ToString
         For Each SLoy As String In arLayer
-            Dim SSet As SelectionSet = acadnet_primitive_Select(SLoy, "TEXT", "", db)
+            Dim SSet As SelectionSet = acadnet_primitive_Select(SLoy, "TEXT", "", doc)
             If SSet Is Nothing Then Continue For
 
             For Each ent As SelectedObject In SSet
