@@ -44,13 +44,13 @@ Partial Public Class Commander
     ' Min plus half the span equals the midpoint of p1 and p2.
     Dim pCent As New piket(Min(p1.x, p2.x) + length_ / 2, Min(p1.y, p2.y) + width_ / 2)
 
-    Dim len = Atan2(p2.y - p1.y, p2.x - p1.x)
-    Dim varRotation = len * 180 / PI
+    Dim ang = Atan2(p2.y - p1.y, p2.x - p1.x)
+    Dim varRotation = ang * 180 / PI
 
     Dim h As Double = 2
     Dim r = (h) / 2 + vert_Otstup
     ' The +PI/2 puts the text on the left of the direction from p1 to p2.
-    Dim pp As New piket(pCent.x + r * Cos(len + PI / 2), pCent.y + r * Sin(len + PI / 2))
+    Dim pp As New piket(pCent.x + r * Cos(ang + PI / 2), pCent.y + r * Sin(ang + PI / 2))
     Dim ll = "_PSM_DIAMETR"
 
     Dim id1 = acad_function_net.acadnet_add_text(pp, s, h, 0, ll, TextHorizontalMode.TextCenter, TextVerticalMode.TextVerticalMid, color)
