@@ -148,13 +148,13 @@ Partial Public Class Commander
                                         countRec += 1
                                         ' Both parts must convert to Integer. Labels whose parts
                                         ' do not are skipped.
-                                        Dim nt_str As Integer
                                         Dim kp_str As Integer
-                                        If Not Integer.TryParse(VNTP(0).Trim, nt_str) OrElse Not Integer.TryParse(VNTP(1).Trim, kp_str) Then Continue For
+                                        Dim nt_str As Integer
+                                        If Not Integer.TryParse(VNTP(0).Trim, kp_str) OrElse Not Integer.TryParse(VNTP(1).Trim, nt_str) Then Continue For
                                         ' kp_str_norm holds the number before the hyphen ("12"
                                         ' above). Tables are grouped by it.
-                                        Dim kp_str_norm As String = nt_str
-                                        Dim nt_str_norm As String = kp_str
+                                        Dim kp_str_norm As String = kp_str
+                                        Dim nt_str_norm As String = nt_str
 
                                         Dim newodt As GEO_TABLE = Nothing
                                         If oneTable.Count = 0 Then
