@@ -107,7 +107,7 @@ Partial Public Class Commander
     Public Shared Sub COMM_SET_PESOK()
         Dim cmd As String = InputBox("Слой песка", "ПС Профиль", "100").Trim
         If psm_sys.IsNumeric(cmd) = False Then Exit Sub
-        Dim Layer As Integer = cmd
+        Dim podsypka As Integer = cmd
         With psm_Vars.PrTrasses
             For i As Integer = 0 To .Count - 1
                 ' A failure on one route is reported, and the loop moves on to the next route.
@@ -118,7 +118,7 @@ Partial Public Class Commander
                     For j As Integer = 0 To .Item(i).Trubs.Count - 1
                         ' Every pipe of every route gets the same bedding value, overwriting
                         ' earlier per-pipe values.
-                        .Item(i).Trubs.Item(j).Podsypka = Layer
+                        .Item(i).Trubs.Item(j).Podsypka = podsypka
                     Next
                     acad_function_net.acadnet_Project_XRec_Save(.Item(i), False, False, False, False)
                 Catch ex As Exception
