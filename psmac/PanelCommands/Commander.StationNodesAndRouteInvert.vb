@@ -258,11 +258,11 @@ Partial Public Class Commander
     End Sub
     Public Shared Sub Add_val_to_text(ByVal a As Double, ByVal sformat As String, ByVal ForOtvod As Boolean)
         If Not Get_ActiveFile() Then Return
-        Dim Poly As Entity = Nothing : Dim sWidId As String = ""
+        Dim txtEnt As Entity = Nothing : Dim sWidId As String = ""
         If acadnet_Primitive_GetUserEnt(sWidId, "Укажите полилини") Then
-            Poly = acadnet_Primitive_GetByHandle(sWidId)
-            If TypeOf Poly Is DBText Then
-                Dim SS As SelectionSet = acadnet_primitive_Select(Poly.Layer, "TEXT")
+            txtEnt = acadnet_Primitive_GetByHandle(sWidId)
+            If TypeOf txtEnt Is DBText Then
+                Dim SS As SelectionSet = acadnet_primitive_Select(txtEnt.Layer, "TEXT")
                 If SS Is Nothing Then
                     psm_Msg_Box("Нет набора элементов",, "ПС Профиль")
                     Return
