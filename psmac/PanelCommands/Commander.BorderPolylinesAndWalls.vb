@@ -459,8 +459,8 @@ Partial Public Class Commander
         ' without trying the other texts.
         For Each ed As SelectedObject In tt
             dbt = acadnet_Primitive_GetByID(ed.ObjectId, Nothing, "", Nothing)
-            Dim pik_old = New Integer()
-            Dim pl2D As piket = acad_Primitive_Load_CoordPolyLine2D(pl.Handle.ToString, -1, pik_old, False, False, False, False, False)
+            Dim errCnt = New Integer()
+            Dim pl2D As piket = acad_Primitive_Load_CoordPolyLine2D(pl.Handle.ToString, -1, errCnt, False, False, False, False, False)
             Dim pt_ = New piket(dbt.Position.X, dbt.Position.Y)
             If Not pl2D Is Nothing And Not pt_ Is Nothing Then
                 If pl2D.InPolygon(pt_.x, pt_.y) = True Then
