@@ -59,7 +59,7 @@ Namespace PanelCommands
 
 
             Dim RISOWATX As String = acadnet_GetBoolYesNo("Рисовать рамки листов A4:")
-            Dim A_BOOLEAN As Double = 0
+            Dim tipLista As Double = 0
             Dim strTableHandle As String = ""
             Dim tblSpec As Table = Nothing
             ' The specification table is optional; when none is picked, only blocks are produced.
@@ -68,9 +68,9 @@ Namespace PanelCommands
             End If
             Dim rec_width As Double = 220
             If RISOWATX.ToUpper() = "ДА" Then
-                If A_BOOLEAN = 1 Then rec_width = 307
-                A_BOOLEAN = acadnet_getDistance("Укажите тип листа: 0-Книга, 1-Альбом")
-                If A_BOOLEAN = 1 Then rec_width = 307
+                If tipLista = 1 Then rec_width = 307
+                tipLista = acadnet_getDistance("Укажите тип листа: 0-Книга, 1-Альбом")
+                If tipLista = 1 Then rec_width = 307
             Else
                 ' Without sheet frames the user sets the row step; zero cancels, and a negative
                 ' step lays the row out to the left.
@@ -152,7 +152,7 @@ Namespace PanelCommands
                             ' The outer frame's x is 7.5 less than the inner one's. With widths
                             ' 210 and 185 centred on x, that leaves 20 on the left and 5 on the
                             ' right.
-                            If A_BOOLEAN = 0 Then
+                            If tipLista = 0 Then
                                 Call acadnet_add_RectByCenterX(New piket(CenterBlock.x - 7.5, CenterBlock.y - 111, Nothing, Nothing, Nothing, Nothing, "", False), 7, New piket(210, 297, Nothing, Nothing, Nothing, Nothing, "", False), "", "_psm_ramka_внешняя")
                                 Call acadnet_add_RectByCenterX(New piket(CenterBlock.x, CenterBlock.y - 106, Nothing, Nothing, Nothing, Nothing, "", False), 7, New piket(185, 287, Nothing, Nothing, Nothing, Nothing, "", False), "", "_psm_ramka_внутрення")
                                 Call acadnet_add_RectByCenterX(New piket(CenterBlock.x, CenterBlock.y - 106, Nothing, Nothing, Nothing, Nothing, "", False), 7, New piket(185, 55, Nothing, Nothing, Nothing, Nothing, "", False), "", "_psm_ramka_штамп")
