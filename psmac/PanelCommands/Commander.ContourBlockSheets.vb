@@ -478,8 +478,8 @@ Namespace PanelCommands
 
         End Sub
 
-#Region "СDEBUG"
-        ''''''''''''''''''СDEBUG''''ТЕСТ''''''''''''''''
+#Region "CDEBUG"
+        ''''''''''''''''''CDEBUG''''ТЕСТ''''''''''''''''
         <CommandMethod("PSM_TEST_ADD_TRG")>
         Public Shared Sub COMM_TEST_ADD_TRG()
 
