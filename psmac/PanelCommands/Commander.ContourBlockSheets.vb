@@ -386,7 +386,8 @@ Namespace PanelCommands
         Public Shared Sub PSM_LINE_TO_CIR()
 
 
-            ' Reference entity: its layer decides which lines are converted.
+            ' The entity picked after the active-file check is the reference: its layer decides
+            ' which lines are converted.
             If Not Get_ActiveFile() Then Exit Sub
 
             Dim str_1 = ""
