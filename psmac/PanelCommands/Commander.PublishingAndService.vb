@@ -385,7 +385,7 @@ Partial Public Class Commander
     <CommandMethod("PSM_LRED")>
     Public Sub COMM_SET_RED_LEVEL()
 
-        ObjAcCmd.COMM_STATISTIC_ADD(26)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_RED_ADD_PIK)
 
         Dim LastLayer As String = ""
         Dim LastRedLevel As Double = -1
@@ -399,7 +399,7 @@ Partial Public Class Commander
     <CommandMethod("PSM_RED_UP")>
     Public Shared Sub COMM_RED_UP()
 
-        ObjAcCmd.COMM_STATISTIC_ADD(26)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_RED_ADD_PIK)
 
         Dim LastLayer As String = ""
         Dim LastRedLevel As Double = -1
@@ -418,7 +418,7 @@ Partial Public Class Commander
     <CommandMethod("PSM_BLK_UP")>
     Public Shared Sub COMM_BLK_UP()
 
-        ObjAcCmd.COMM_STATISTIC_ADD(26)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_RED_ADD_PIK)
 
         Dim LastLayer As String = ""
         Dim LastRedLevel As Double = -1
