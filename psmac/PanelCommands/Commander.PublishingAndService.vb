@@ -463,10 +463,9 @@ Partial Public Class Commander
 
             Dim step_pol As Double = acadnet_getDistance("Интервал между отметками")
 
-            Dim step_polM As Double = 1.0
             Dim tgText As String = " существующих отметок "
 
-            psm_comms_Create_Pikets_polylines(psm_Vars.mggtPiketsAll, False, tgText, 7, Math.Abs(step_pol), Math.Abs(step_polM))
+            psm_comms_Create_Pikets_polylines(psm_Vars.mggtPiketsAll, False, tgText, 7, Math.Abs(step_pol), 1.0)
         Catch ex As Exception
 
             MsgBox("Ошибка 72 " & ex.Message)
