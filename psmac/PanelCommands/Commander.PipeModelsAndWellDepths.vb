@@ -282,8 +282,8 @@ Partial Public Class Commander
 
                 num += 1
 
-                Dim step_H As Double = 0
-                If num > 1 Then step_H = Abs(y_start - pred_H)
+                Dim perepad As Double = 0
+                If num > 1 Then perepad = Abs(y_start - pred_H)
 
                 pred_H = y_end ''Если вытянем труб по предыдущей трубе то - перепад
 
@@ -350,8 +350,6 @@ Partial Public Class Commander
                 End If
 
                 If vtrc.IsSamotek(False) Then
-                    Dim perepad As Double = step_H
-
                     ' The drop from the previous pipe is labelled at the joint, this pipe's start.
                     ' Drops of 1 m or more and drops from 0.5 m up to 1 m go to separate layers
                     ' and colours. Smaller drops get no label.
