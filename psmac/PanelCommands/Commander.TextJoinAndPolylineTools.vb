@@ -297,8 +297,6 @@ lnStart:
     ''' none.
     ''' </summary>
     Function Find_dblPnt(pl As Polyline) As Integer
-        Dim iFind As Integer = -1
-
         For lt As Integer = 0 To pl.NumberOfVertices - 2
             Dim ptx As Point2d = pl.GetPoint2dAt(lt)
             Dim pty As Point2d = pl.GetPoint2dAt(lt + 1)
@@ -306,7 +304,7 @@ lnStart:
                 Return lt
             End If
         Next
-        Return iFind
+        Return -1
     End Function
     <CommandMethod("PSM_SCALE")> Public Sub psm_scale()
         Dim ss As SelectionSet = acadnet_getSelectUserSet("Укажите 2d-полилинию", "LWPOLYLINE", "*")
