@@ -284,8 +284,7 @@ Partial Public Class Commander
             Dim LineSeg As piket = functions.MakeLine(New piket(pk1.x, pk1.y, Nothing, Nothing, Nothing, Nothing, "", False), New piket(pk2.x, pk2.y, Nothing, Nothing, Nothing, Nothing, "", False))
             ' Labels every segment of 15 or more when CanOutText gave -1. Otherwise it labels only
             ' the segment it chose.
-            Dim condition As Boolean = ((idxLenText = -1 And LineSeg.Len(Nothing) >= 15) Or (idxLenText >= 0 And idxLenText = j))
-            If condition Then
+            If ((idxLenText = -1 And LineSeg.Len(Nothing) >= 15) Or (idxLenText >= 0 And idxLenText = j)) Then
 
                 Dim difx As Double
                 Dim dify As Double
