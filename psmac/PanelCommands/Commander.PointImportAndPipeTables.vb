@@ -40,8 +40,7 @@ Partial Public Class Commander
 
                         If Not pkt Is Nothing Then
                             Dim H1 As Double = pkt.H1.H
-                            Dim H1Err As Double = HErrVAl()
-                            psm_Cmd.psm_commads.COMM_PIKET_ADD_MODEL(psm_Vars.mggtPiketsAll, pkt, H1, H1Err, False, 0.0, True, Nothing, "")
+                            psm_Cmd.psm_commads.COMM_PIKET_ADD_MODEL(psm_Vars.mggtPiketsAll, pkt, H1, HErrVAl(), False, 0.0, True, Nothing, "")
                         End If
                     End If
                 Next
