@@ -176,9 +176,7 @@ Partial Public Class Commander
 
                     Dim ps As New piket(pt.X, pt.Y, New descrH(pt.Z, "не определен"))
 
-                    Dim thk As Double = pt.Z
-                    Dim tlen As Double = 0
-                    psm_Cmd.psm_commads.COMM_PIKET_ADD_MODEL(arrpikL1, ps, thk, tlen, asred, 0, True, Nothing, "")
+                    psm_Cmd.psm_commads.COMM_PIKET_ADD_MODEL(arrpikL1, ps, pt.Z, 0, asred, 0, True, Nothing, "")
                     ' This relies on the add having appended the new piket at the end of arrpikL1.
                     acadnet_primitive_SetLayer(arrpikL1(arrpikL1.Count - 1).ID, PikSloy)
                     If Not pt_old Is Nothing AndAlso Not (ps Is Nothing) Then
