@@ -212,9 +212,9 @@ Partial Public Class Commander
                 resPLine3(i) = New Point3d(resPLine3(i).X, resPLine3(i).Y, resPLine3(i).Z - Hbord / 2)
             Next
         End If
-        Dim vblg As Double = 0.0
+        Dim polyLen As Double = 0.0
         Dim resID As ObjectId
-        milania.fnc.acadnet_primitive_Create3dPolyline(acadnet_document_GetDatabase(), resPLine3.ToArray(), vblg, resID, False)
+        milania.fnc.acadnet_primitive_Create3dPolyline(acadnet_document_GetDatabase(), resPLine3.ToArray(), polyLen, resID, False)
         ' Each result goes on its own layer named after the border handle.
         acadnet_primitive_SetLayerByID(resID, "_PSM_3D_POLY_" & pline.Handle.ToString, Nothing)
         psm_doroga_Create3dPolyLine = resID
