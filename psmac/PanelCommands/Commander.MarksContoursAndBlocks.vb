@@ -6,9 +6,8 @@ Namespace PanelCommands
 Partial Public Class Commander
 
   ''' <summary>
-  ''' Loads the stamps and settings the panel and the licence branches read, as FrmMain.PSM_INIT
-  ''' does, and takes the active drawing as the work document (PSM_SHOW_MAIN reads its name). It
-  ''' decides no licence branch.
+  ''' Loads the stamps and settings the panel and the licence branches read, and takes the active
+  ''' drawing as the work document (PSM_SHOW_MAIN reads its name).
   ''' </summary>
   Shared Sub APP_INIT()
     psm_Cmd.psm_commads._WorkDoc = acadnet_Document_GetActive()
