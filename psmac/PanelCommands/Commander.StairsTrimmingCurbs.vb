@@ -210,7 +210,7 @@ Partial Public Class Commander
     Function acadnet_polyline_podrezka(ByVal pl As Teigha.DatabaseServices.Polyline, ByVal pColl As Point3dCollection) _
         As DBObjectCollection
 
-        Return CType(pl, Curve).GetSplitCurves(pColl)
+        Return pl.GetSplitCurves(pColl)
     End Function
 
     <CommandMethod("PSM_SREZKA")>
@@ -257,7 +257,7 @@ Partial Public Class Commander
                     chx.Add(New Point3d(pls(0).x, pls(0).y, granica.Elevation))
                     chx.Add(New Point3d(pls(1).x, pls(1).y, granica.Elevation))
                     Try
-                        Dim collSplit As DBObjectCollection = CType(granica, Curve).GetSplitCurves(chx)
+                        Dim collSplit As DBObjectCollection = granica.GetSplitCurves(chx)
 
                         If Not (collSplit Is Nothing) Then
 
