@@ -76,14 +76,14 @@ Partial Public Class Trassa
         Dim fl_pol As Boolean = True
 
         Dim fl_lotok As Boolean = TypeComm = "Лотковый водосбор"
-        Dim fl_vodop As Boolean = TypeComm = "Теплосеть"
+        Dim fl_teplo As Boolean = TypeComm = "Теплосеть"
 
-        If TypeComm = "Водопровод" Or TypeComm = "Напорная канализация" Or fl_lotok Or fl_vodop Then
+        If TypeComm = "Водопровод" Or TypeComm = "Напорная канализация" Or fl_lotok Or fl_teplo Then
             fl_pol = trb.LColVis
             If flLastCol Then fl_pol = trb.RColVis
         End If
 
-        If IsSamotek() And (prevTrb Is Nothing Or flLastCol Or fl_lotok Or fl_vodop) Then
+        If IsSamotek() And (prevTrb Is Nothing Or flLastCol Or fl_lotok Or fl_teplo) Then
             fl_pol = trb.LColVis
             If flLastCol Then fl_pol = trb.RColVis
         End If
@@ -232,7 +232,7 @@ Partial Public Class Trassa
             ' cZazor (mm), and the new value stays in zd. Example: axis 100.0 and cZazor 200 give
             ' cDno 99.8.
             Try
-                If fl_vodop Then
+                If fl_teplo Then
                     zd.cDno = trb.AXE.H1.H
                     If flLastCol Then zd.cDno = trb.AXE.base.H1.H
                     zd.cDno = zd.cDno - zd.cZazor / 1000
@@ -247,7 +247,7 @@ Partial Public Class Trassa
 
             '============= отрисовка колодца ===============
 
-            If isBlockKabKanaliz() Or fl_vodop Then
+            If isBlockKabKanaliz() Or fl_teplo Then
                 ' This is the neck depth: ground minus bottom minus chamber height cH (mm).
                 ' Example: ground 102.0, cDno 99.8 and cH 1500 give 0.7 m.
                 Dim dlvspmag_vtrub = Hzem0.H1.H - zd.cDno - zd.cH / 1000
