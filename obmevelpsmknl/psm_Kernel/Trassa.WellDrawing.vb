@@ -316,15 +316,15 @@ Partial Public Class Trassa
 
                     '========================== конец вставки отрисовки колодца ===================== 
 
-                    Dim hHRISTIAN As Double
+                    Dim hPlitaPodDnom As Double
 
                     ' This is a 0.15 m slab under the bottom, 0.1 m wider than the well on each
                     ' side, drawn only when constructor mode is off.
-                    hHRISTIAN = 0.15
+                    hPlitaPodDnom = 0.15
                     If Not psm_acad_Global.Fmain_.colodec_constructor.Checked Then
                         Dim adddno = 0
                         If zd.FixedDno = "Да" Then adddno = 5
-                        psm_acad_Global.Fmain_._DrawFillRect(New piket(X1 * k, Dno - hHRISTIAN - prom_otstup), New piket(D1 + D2 + 0.2, hHRISTIAN), adddno, gr, 150, False, False)
+                        psm_acad_Global.Fmain_._DrawFillRect(New piket(X1 * k, Dno - hPlitaPodDnom - prom_otstup), New piket(D1 + D2 + 0.2, hPlitaPodDnom), adddno, gr, 150, False, False)
                     End If
                 End If
 
