@@ -267,24 +267,24 @@ Partial Public Class Trassa
     ''' </summary>
     Public Sub draw_gnb_control_trubka(trs As Trassa, posTrb As piket, gr As Graphics, dia As Integer)
         Try
-            Dim x_pos As Double
+            Dim y_niz As Double
             Dim y_pos As Double
             Dim MASH As Double = trs.ms.x
             Dim Koord_T As Double = posTrb.x
             y_pos = trs.GetRedZem(Koord_T)
             ' Where no ground height is found, the first relief line gives the height.
             If y_pos = HErrVAl() Then y_pos = trs.RelefLines.Item(0).pGetCurrentH(Koord_T * MASH, False).H1.H
-            ' x_pos holds a height, the lower end of the tube lines.
-            x_pos = posTrb.y
+            ' y_niz is the height of the lower end of the tube lines.
+            y_niz = posTrb.y
             Dim arr(1) As Double
             arr(0) = (Koord_T - dia / 2000) * MASH
             arr(1) = (Koord_T + dia / 2000) * MASH
 
             Dim pn As Pen = New Pen(Fore_BW_Color, 2)
             If Not Fmain_ Is Nothing Then
-                Fmain_._DrawLine(arr(0), y_pos, arr(0), x_pos, 0, gr, pn)
+                Fmain_._DrawLine(arr(0), y_pos, arr(0), y_niz, 0, gr, pn)
                 If dia > 0 Then
-                    Fmain_._DrawLine(arr(1), y_pos, arr(1), x_pos, 0, gr, pn)
+                    Fmain_._DrawLine(arr(1), y_pos, arr(1), y_niz, 0, gr, pn)
                 End If
 
                 ' Short brackets 0.1 wide open outward at the top of each tube line, between 0.1
