@@ -194,8 +194,6 @@ Partial Public Class Trassa
                             ypos = basePnt.Y - .Item(i).y * m * MASHy
                         End If
 
-                        Dim gnbTxtColor As Brush = Brushes.Blue
-
                         ' Colour turns red when the slope changes by more than GNB_USTAVKA at the
                         ' next point, e.g. 2.50 then 4.00 with a setting of 1 gives 1.5, so red.
                         ' The last segment has no next slope and keeps the colour of the previous
@@ -208,8 +206,7 @@ Partial Public Class Trassa
                                 GnbColor = Brushes.Blue
                             End If
                         End If
-                        If Not gnbTxtColor.Equals(GnbColor) Then gnbTxtColor = GnbColor
-                        gr.DrawString(Txt_, Fmain_.BF.Font, gnbTxtColor, xpos - koef * m_.Width, ypos + 3)
+                        gr.DrawString(Txt_, Fmain_.BF.Font, GnbColor, xpos - koef * m_.Width, ypos + 3)
 
                         '--- Вывод и рисование только радиусов
 
