@@ -217,7 +217,7 @@ namespace BackgroundProcess
 
         private void Set_Color_obj()
         {
-            obmevel.psm_knl.psm_User.functions.MyMethod(ref CurrObj);
+            obmevel.psm_knl.psm_User.functions.SetColor_ByHeight(ref CurrObj);
         }
 
         [CommandMethod("PsmRemontPiket")]

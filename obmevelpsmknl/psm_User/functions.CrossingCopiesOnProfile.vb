@@ -47,7 +47,7 @@ Partial Public Class functions
     ''' as the level colouring of the vertical planning does: colour (|trunc(z)| mod 255) + 1. A
     ''' face that cannot be read or written keeps its colour.
     ''' </summary>
-    Public Shared Sub MyMethod(ByRef obj As Object)
+    Public Shared Sub SetColor_ByHeight(ByRef obj As Object)
         If obj Is Nothing Then Return
         Try
             Dim z As Double = 0
