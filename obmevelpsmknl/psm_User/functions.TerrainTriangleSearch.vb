@@ -49,7 +49,7 @@ Namespace psm_User
             Dim MasTrgs As arrPikets
             Dim q As Integer
             Dim m As Integer
-            Dim qwe As Boolean
+            Dim FlNewTrg As Boolean
             Dim TrgID As String
 
             For i = minIndex.x To minIndex.base.x
@@ -71,7 +71,7 @@ Namespace psm_User
 
                             If MasTrgs Is Nothing = False Then
                                 For q = 0 To MasTrgs.Count - 1
-                                    qwe = True
+                                    FlNewTrg = True
 
                                     TrgID = MasTrgs.Item(q).ID_trg
                                     ' A triangle reached from several cells is added once, by its
@@ -79,19 +79,19 @@ Namespace psm_User
                                     For m = 0 To newArrTrg.Count - 1
 
                                         If FlAdd Then
-                                            qwe = (TrgID <> newArrTrg.Item(m).ID_trg)
+                                            FlNewTrg = (TrgID <> newArrTrg.Item(m).ID_trg)
                                         Else
                                             ' In drawing mode a candidate is kept only while each
                                             ' earlier entry differs by ID and
                                             ' COMM_ACAD_PRIMITIVE_ISEXIST holds for that earlier
                                             ' entry.
-                                            qwe = (TrgID <> newArrTrg.Item(m).ID_trg) And ObjAcCmd.COMM_ACAD_PRIMITIVE_ISEXIST(newArrTrg.Item(m).ID_trg)
+                                            FlNewTrg = (TrgID <> newArrTrg.Item(m).ID_trg) And ObjAcCmd.COMM_ACAD_PRIMITIVE_ISEXIST(newArrTrg.Item(m).ID_trg)
                                         End If
-                                        If qwe = False Then Exit For
+                                        If FlNewTrg = False Then Exit For
                                     Next
 
 
-                                    If qwe Then
+                                    If FlNewTrg Then
                                         Dim ea As Double
                                         Dim eb As Double
                                         Dim ec As Double
