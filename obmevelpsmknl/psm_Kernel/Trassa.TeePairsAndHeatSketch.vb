@@ -58,7 +58,7 @@ Partial Public Class Trassa
                 End With
             Next
         End With
-        ' дл€ найденных пересечений 
+        ' для найденных пересечений 
         If L_ParaTrnOtv.Count > 0 Then
             For j As Integer = 0 To L_ParaTrnOtv.Count - 1
                 ' Only pairs for which the master/slave pipe assignment succeeds go into
@@ -186,7 +186,7 @@ Partial Public Class Trassa
             'построение вертикальных по отводам
             clac_vertLine(trb)
 
-            'соедин€тельные вертикальные линии труб
+            'соединятельные вертикальные линии труб
             Dim p1_beg As New Point(trb_x_beg, trb_H_beg - trb_d_h), p2_beg As New Point(trb_x_beg, trb_H_beg + trb_d_h)
             Dim p1_end As New Point(trb_x_end, trb_H_end - trb_d_h), p2_end As New Point(trb_x_end, trb_H_end + trb_d_h)
             '================= новый код =======================
@@ -228,7 +228,7 @@ Partial Public Class Trassa
                             otmetkaUzl = (secobj.Niz + secobj.Verh + trb_d) / 1000
                         End If
                         If secobj Is Nothing = False Then
-                            'базова€ ось
+                            'базовая ось
                             Call Picture_Draw_Specif_Teploset(gr, trb_x_beg, trb_x_end, Plan0,
                                                        trb_d_d, basePnt, m, secobj, secobj, ALPHA, BETA,
                                                        trb.DHLeft, trb.DHRight, IsKanal, Axe0,
