@@ -191,8 +191,7 @@ Partial Public Class Trassa
     ''' </summary>
     Function OffX(ByVal p As Point, ByVal dx As Integer) As Point
         p.X += dx
-        Dim res As New Point(p.X, p.Y)
-        Return res
+        Return New Point(p.X, p.Y)
 
     End Function
 
