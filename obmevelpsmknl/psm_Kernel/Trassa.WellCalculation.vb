@@ -167,11 +167,9 @@ Partial Public Class Trassa
                                 ' 03042019
                                 If pVpad IsNot Nothing Then
                                     If pVpad.H1 IsNot Nothing Then
-                                        Dim ppVpad As Piket
-                                        ppVpad = pVpad
-                                        ppVpad.Name = "ASRED"
+                                        pVpad.Name = "ASRED"
                                         Try
-                                            dtCol.RZems.Add(ppVpad)
+                                            dtCol.RZems.Add(pVpad)
                                         Catch ex As Exception
                                         End Try
 
