@@ -42,7 +42,7 @@ Namespace Sec_Clsses
         End Sub
         Sub SaveLocalDisk()
             ' The statistic is recorded before writing, so it counts failed saves too.
-            psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(50)
+            psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(STAT_SEC_SAVE)
             Try
                 ' Written in code page 1251; a write error is shown to the user.
                 File.WriteAllText(FileName, _ToxmlString(), System.Text.Encoding.GetEncoding(1251))

@@ -181,7 +181,7 @@ Namespace psm_Kernel
         System.IO.File.WriteAllText(Me.FileSttName, Me._ToxmlString(), Encoding.GetEncoding(1251))
         ' Only counted after the write succeeds. An empty FileSttName makes the write throw, which
         ' ends in the message box.
-        ObjAcCmd.COMM_STATISTIC_ADD(51)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_SETTINGS_LOCAL_SAVE)
       Catch ex As Exception
         psm_Msg_Box("Ошибка записи данных в файл " & Me.FileSttName & "." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
       End Try
