@@ -110,14 +110,14 @@ Namespace psm_uni_Sec
                 Try
                     Call f_myTrb(Nothing)
                     If MySec.Log_Pov() Then
-                        Dim against As Integer = f_myTrb(Nothing).trbD(0, False) / 2
-                        Dim against1 As Integer = f_myTrb(Nothing).trbD(1, False) / 2
+                        Dim halfD0 As Integer = f_myTrb(Nothing).trbD(0, False) / 2
+                        Dim halfD1 As Integer = f_myTrb(Nothing).trbD(1, False) / 2
                         ' _myTrb has been linked by the f_myTrb calls just above.
                         With _myTrb.DIST_AXE
-                            .SetSize(.Left, .Top, .Right, value + against)
+                            .SetSize(.Left, .Top, .Right, value + halfD0)
                         End With
                         With _myTrb.DIST
-                            .SetSize(.Left, .Top, .Right, _myTrb.DIST_AXE.Bottom - against1)
+                            .SetSize(.Left, .Top, .Right, _myTrb.DIST_AXE.Bottom - halfD1)
                         End With
                     End If
                 Catch ex As Exception
