@@ -1303,12 +1303,12 @@ Lblre:
 
 
     Public Shared Function CURR_TIME_FOR_FILENAME() As String
-        Dim nice As DateTime = Now
+        Dim tNow As DateTime = Now
         ' Zero padding keeps the format yyyy_MM_dd_HH_mm_ss_fff fixed-width, so names sort by
         ' time.
-        CURR_TIME_FOR_FILENAME = nice.Year.ToString & "_" & String.Format("{0:00}", nice.Month) & "_" & String.Format("{0:00}", nice.Day) & "_" & _
-                                 String.Format("{0:00}", nice.Hour) & "_" & String.Format("{0:00}", nice.Minute) & "_" & _
-                                 String.Format("{0:00}", nice.Second) & "_" & String.Format("{0:000}", nice.Millisecond)
+        CURR_TIME_FOR_FILENAME = tNow.Year.ToString & "_" & String.Format("{0:00}", tNow.Month) & "_" & String.Format("{0:00}", tNow.Day) & "_" & _
+                                 String.Format("{0:00}", tNow.Hour) & "_" & String.Format("{0:00}", tNow.Minute) & "_" & _
+                                 String.Format("{0:00}", tNow.Second) & "_" & String.Format("{0:000}", tNow.Millisecond)
 
     End Function
 
