@@ -286,47 +286,47 @@ Partial Public Class functions
         PntS = Nothing
 
 
-        Dim tldr = psm_Vars.ActiveTrassa.Trubs
+        Dim trbs = psm_Vars.ActiveTrassa.Trubs
         ' Holds Count + 1 nodes: the route start, the start of each pipe, and the route end. At
-        ' least one pipe is required because tldr(0) is read.
-        ReDim PntS(tldr.Count)
+        ' least one pipe is required because trbs(0) is read.
+        ReDim PntS(trbs.Count)
 
-        PntS(0) = New piket(0, 0, New descrH(psm_Vars.ActiveTrassa.TrassaPiket.x, tldr(0).AXE.H1.type))
+        PntS(0) = New piket(0, 0, New descrH(psm_Vars.ActiveTrassa.TrassaPiket.x, trbs(0).AXE.H1.type))
 
-        For i = 1 To tldr.Count - 1
+        For i = 1 To trbs.Count - 1
             ' A pipe start with undefined height takes the end of the previous pipe.
-            If tldr(i).AXE.H1.H = psm_function_system.HErrVAl Then
-                PntS(i) = New piket(tldr(i - 1).AXE.base.x, 0, tldr(i - 1).AXE.base.H1)
+            If trbs(i).AXE.H1.H = psm_function_system.HErrVAl Then
+                PntS(i) = New piket(trbs(i - 1).AXE.base.x, 0, trbs(i - 1).AXE.base.H1)
             Else
-                PntS(i) = New piket(tldr(i).AXE.x, 0, tldr(i).AXE.H1)
+                PntS(i) = New piket(trbs(i).AXE.x, 0, trbs(i).AXE.H1)
             End If
         Next
-        PntS(tldr.Count) = New piket(tldr(tldr.Count - 1).AXE.base.x, 0, New descrH(psm_Vars.ActiveTrassa.TrassaPiket.y, tldr(0).AXE.base.H1.type))
+        PntS(trbs.Count) = New piket(trbs(trbs.Count - 1).AXE.base.x, 0, New descrH(psm_Vars.ActiveTrassa.TrassaPiket.y, trbs(0).AXE.base.H1.type))
 
 
         CorrectArrayH(PntS)
 
 
-        For i = 0 To tldr.Count - 1
+        For i = 0 To trbs.Count - 1
             ' A pipe joined to a neighbour takes the neighbour's height, so joined ends always
             ' match. Only free ends use the interpolated value.
-            If tldr(i).LV_Trb Is Nothing Then
-                tldr(i).AXE.H1.H = PntS(i).H1.H
+            If trbs(i).LV_Trb Is Nothing Then
+                trbs(i).AXE.H1.H = PntS(i).H1.H
             Else
-                tldr(i).AXE.H1.H = tldr(i).LV_Trb.AXE.base.H1.H
+                trbs(i).AXE.H1.H = trbs(i).LV_Trb.AXE.base.H1.H
 
             End If
 
-            If tldr(i).RV_Trb Is Nothing Then
-                tldr(i).AXE.base.H1.H = PntS(i + 1).H1.H
+            If trbs(i).RV_Trb Is Nothing Then
+                trbs(i).AXE.base.H1.H = PntS(i + 1).H1.H
             Else
-                tldr(i).AXE.base.H1.H = tldr(i).RV_Trb.AXE.H1.H
+                trbs(i).AXE.base.H1.H = trbs(i).RV_Trb.AXE.H1.H
 
             End If
 
         Next
 
-        tldr = Nothing
+        trbs = Nothing
 
     End Sub
 
@@ -336,32 +336,32 @@ Partial Public Class functions
         PntS = Nothing
 
 
-        Dim tldr = psm_Vars.ActiveTrassa.Trubs
+        Dim trbs = psm_Vars.ActiveTrassa.Trubs
         ' Two nodes per pipe: start at 2*i, end at 2*i+1.
-        ReDim PntS(tldr.Count * 2 - 1)
+        ReDim PntS(trbs.Count * 2 - 1)
 
-        PntS(0) = New piket(0, 0, New descrH(psm_Vars.ActiveTrassa.TrassaPiket.x, tldr(0).AXE.H1.type))
+        PntS(0) = New piket(0, 0, New descrH(psm_Vars.ActiveTrassa.TrassaPiket.x, trbs(0).AXE.H1.type))
 
-        For i As Integer = 0 To tldr.Count - 1
+        For i As Integer = 0 To trbs.Count - 1
 
 
-            If i = 0 Then PntS(2 * i + 1) = New piket(tldr(i).AXE.base.x, 0, tldr(i).AXE.base.H1)
-            If (i > 0) And (i < tldr.Count - 1) Then
-                PntS(2 * i) = New piket(tldr(i).AXE.x, 0, tldr(i).AXE.H1)
-                PntS(2 * i + 1) = New piket(tldr(i).AXE.base.x, 0, tldr(i).AXE.base.H1)
+            If i = 0 Then PntS(2 * i + 1) = New piket(trbs(i).AXE.base.x, 0, trbs(i).AXE.base.H1)
+            If (i > 0) And (i < trbs.Count - 1) Then
+                PntS(2 * i) = New piket(trbs(i).AXE.x, 0, trbs(i).AXE.H1)
+                PntS(2 * i + 1) = New piket(trbs(i).AXE.base.x, 0, trbs(i).AXE.base.H1)
                 ' An undefined start borrows the previous pipe's end, and an undefined end borrows
                 ' the next pipe's start. This keeps interpolation inside a pipe's own span.
-                If PntS(2 * i).H1.H = psm_function_system.HErrVAl Then PntS(2 * i) = New piket(tldr(i).AXE.x, 0, tldr(i - 1).AXE.base.H1)
-                If PntS(2 * i + 1).H1.H = psm_function_system.HErrVAl Then PntS(2 * i + 1) = New piket(tldr(i).AXE.base.x, 0, tldr(i + 1).AXE.H1)
+                If PntS(2 * i).H1.H = psm_function_system.HErrVAl Then PntS(2 * i) = New piket(trbs(i).AXE.x, 0, trbs(i - 1).AXE.base.H1)
+                If PntS(2 * i + 1).H1.H = psm_function_system.HErrVAl Then PntS(2 * i + 1) = New piket(trbs(i).AXE.base.x, 0, trbs(i + 1).AXE.H1)
             End If
 
-            If i = tldr.Count - 1 Then
-                PntS(2 * i) = New piket(tldr(i).AXE.x, 0, tldr(i).AXE.H1)
+            If i = trbs.Count - 1 Then
+                PntS(2 * i) = New piket(trbs(i).AXE.x, 0, trbs(i).AXE.H1)
                 If PntS(2 * i).H1.H = psm_function_system.HErrVAl Then
                     If i = 0 Then
-                        PntS(2 * i) = New piket(tldr(i).AXE.x, 0, New descrH(psm_Vars.ActiveTrassa.TrassaPiket.x, "не определен"))
+                        PntS(2 * i) = New piket(trbs(i).AXE.x, 0, New descrH(psm_Vars.ActiveTrassa.TrassaPiket.x, "не определен"))
                     Else
-                        PntS(2 * i) = New piket(tldr(i).AXE.x, 0, tldr(i - 1).AXE.base.H1)
+                        PntS(2 * i) = New piket(trbs(i).AXE.x, 0, trbs(i - 1).AXE.base.H1)
                     End If
 
                 End If
@@ -371,20 +371,20 @@ Partial Public Class functions
         Next
         ' The last slot always holds the route end height, replacing any value set in the loop for
         ' the last pipe.
-        PntS(PntS.Length - 1) = New piket(tldr(tldr.Count - 1).AXE.base.x, 0, New descrH(psm_Vars.ActiveTrassa.TrassaPiket.y, tldr(0).AXE.base.H1.type))
+        PntS(PntS.Length - 1) = New piket(trbs(trbs.Count - 1).AXE.base.x, 0, New descrH(psm_Vars.ActiveTrassa.TrassaPiket.y, trbs(0).AXE.base.H1.type))
 
 
         CorrectArrayH(PntS)
 
 
-        For i = 0 To tldr.Count - 1
+        For i = 0 To trbs.Count - 1
 
-            tldr(i).AXE.H1.H = PntS(2 * i).H1.H
-            tldr(i).AXE.base.H1.H = PntS(2 * i + 1).H1.H
+            trbs(i).AXE.H1.H = PntS(2 * i).H1.H
+            trbs(i).AXE.base.H1.H = PntS(2 * i + 1).H1.H
 
         Next
 
-        tldr = Nothing
+        trbs = Nothing
 
     End Sub
 
