@@ -44,18 +44,18 @@ Namespace psm_Kernel
                 ' The wall goes left of x1 when yxx1 is higher, otherwise right of x2. Only x is
                 ' scaled by kx.
                 Dim blockX As Double = IIf(yxx1 > yxx2, (x1 - h) * kx, (x2 + h) * kx)
-                Dim pm23 As New Pen(System.Drawing.Color.Black, 2)
+                Dim penBlock As New Pen(System.Drawing.Color.Black, 2)
                 For i = 0 To cnt% - 1
                     Dim blockY As Double = yx1 + hw * CDbl(i)
                     If Not Fmain_ Is Nothing Then
-                        Fmain_._DrawRect(New piket(blockX, blockY), New piket(h * 2, hw), 0, gr, pm23)
+                        Fmain_._DrawRect(New piket(blockX, blockY), New piket(h * 2, hw), 0, gr, penBlock)
                         ' The last block is redrawn to reach yx2.
                         If i = cnt% - 1 Then
-                            Fmain_._DrawRect(New piket(blockX, blockY), New piket(h * 2, yx2 - blockY), 0, gr, pm23)
+                            Fmain_._DrawRect(New piket(blockX, blockY), New piket(h * 2, yx2 - blockY), 0, gr, penBlock)
                         End If
                     End If
                 Next
-                pm23.Dispose()
+                penBlock.Dispose()
             End If
         End Sub
 
