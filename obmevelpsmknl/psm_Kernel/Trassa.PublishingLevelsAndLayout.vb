@@ -56,8 +56,7 @@ Partial Public Class Trassa : Inherits sys_filter_propertyBase
         Dim dwg_name As String = __GetOnlyNameActiveDocument.ToUpper
         Dim dwg_solname As String = dwg_name & ".PSL"
 
-        Dim PUBFILE As String = REMOTE_ZAK & "\PR_" & TIME_STAMP & index & "_" & dwg_solname
-        Return PUBFILE
+        Return REMOTE_ZAK & "\PR_" & TIME_STAMP & index & "_" & dwg_solname
     End Function
 
 
