@@ -33,7 +33,8 @@ Partial Public Class acad_function_outprofil
                     If psm_Global.psm_Vars.ActiveTrassa.OutShapka = "справа" Then
                     End If
                     psm_Global.psm_Vars.ActiveTrassa.AXE = acadnet_Primitive_Load_CoordPolyLine2D_FOR_TRASSA(psm_Global.psm_Vars.ActiveTrassa.AXE.ID, 0.01, countrepeat, True, False, "", Nothing)
-                    ' This exit and the one at 48 skip re-enabling Timer1 at 78.
+                    ' This exit and the one after COMM_CREATE_DOCUMENT_AND_ACTIVATE skip re-enabling
+                    ' Timer1 at the end of the method.
                     If (psm_Global.psm_Vars.ActiveTrassa.AXE Is Nothing) Then Exit Sub
                     obmevel.psm_knl.psm_acad_Global.Fmain_.L_Spec.Visible = True
                     psm_Global.psm_Vars.WAIT_CALC_PROFIL = True
@@ -47,7 +48,7 @@ Partial Public Class acad_function_outprofil
 
                     psm_Global.psm_Vars.CurrPrTrsColor = psm_Global.psm_Vars.ActiveTrassa.color
 
-                    ' The plan document is kept here and restored at 69, so the user is returned
+                    ' The plan document is kept here and restored after the regen, so the user is returned
                     ' to the plan after the profile drawing is built.
                     psm_Global.psm_Vars.PlanDoc = psm_Cmd.psm_commads._WorkDoc
                     If COMM_CREATE_DOCUMENT_AND_ACTIVATE() = False Then Exit Sub
@@ -125,7 +126,7 @@ Partial Public Class acad_function_outprofil
                 Dim lastlistpr As Integer = 0
                 dx = maxx - A3Width + 185
                 ' When the profile fits (dx <= 0), dx keeps this non-positive value and is still
-                ' applied at 141, so the frame moves left or shrinks by that amount.
+                ' applied by COMM_FORMATKA_SET_X, so the frame moves left or shrinks by that amount.
                 If dx > 0 Then
                     lastlistpr = Ceiling((maxx + (10 * Scale_out)) / A3Height)
                     If (psm_Global.psm_Vars.prof_Format = "A1") And (lastlistpr = 3) Then
@@ -202,8 +203,8 @@ Partial Public Class acad_function_outprofil
         ' Date text is two-digit month, a dot and the last two digits of the year (MM.YY).
         Dim dat As String = month & "." & year
 
-        ' Nothing or blank entries become "нет значения". That lets the colour test at 235 catch
-        ' them.
+        ' Nothing or blank entries become "нет значения". That lets the colour test on mtext.Contents
+        ' catch them.
         For i = 0 To stroka.Length - 1
             If stroka(i) Is Nothing Then
                 stroka(i) = "нет значения"

@@ -164,8 +164,8 @@ Partial Public Class psm_out
             Dim os_osnov_k As Double
             Dim os_ch_k As Double
             ' When a monolith thickness is set, its slab is drawn as two lines in the route colour
-            ' plus a hatched outline. The AR-CONC band at 172 covers the same thickness again from
-            ' the same top.
+            ' plus a hatched outline. The AR-CONC band drawn under kHmonolit > 0 covers the same
+            ' thickness again from the same top.
             If tbtSec.Osnovanie.hmonolit > 0 Then
                 l1k = l1 - (tbtSec.Fniz) / 1000
                 v1k = v1 - (tbtSec.Fniz) / 1000
