@@ -324,7 +324,6 @@ Partial Public Class acad_function_net
         Dim doc As Document = HostMgd.ApplicationServices.Application.DocumentManager.MdiActiveDocument
         Dim crv As Curve
         Dim btr As BlockTableRecord
-        Dim offDist As Double
         Dim offCurves As DBObjectCollection
         Using doc.LockDocument()
             Using tr As Transaction = doc.TransactionManager.StartTransaction()
@@ -333,8 +332,7 @@ Partial Public Class acad_function_net
                     btr = CType(tr.GetObject(crv.BlockId, OpenMode.ForWrite), BlockTableRecord)
                     If btr IsNot Nothing Then
                         Try
-                            offDist = offx
-                            offCurves = crv.GetOffsetCurves(offDist)
+                            offCurves = crv.GetOffsetCurves(offx)
                             For Each dbo As DBObject In offCurves
                                 Dim offCurve As Curve = CType(dbo, Curve)
                                 If offCurve IsNot Nothing Then
