@@ -243,9 +243,9 @@ Partial Public Class acad_function_net
                         ' error 2.
                         If Math.Round(lastlen, 2) > IgnoreLen Then
 
-                            Dim diam0 As Double = TmpPL.GetPoint2dAt(iterator).X
+                            Dim vertexX As Double = TmpPL.GetPoint2dAt(iterator).X
 
-                            If Virtual Then diam0 *= 5.0#
+                            If Virtual Then vertexX *= 5.0#
 
                             Try
                                 acadnet_primitive_LOAD_2D_POINTS_PL(TmpPL,
