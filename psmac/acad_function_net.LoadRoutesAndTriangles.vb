@@ -306,8 +306,8 @@ Partial Public Class acad_function_net
             If oEnt IsNot Nothing Then
 
                 acadnet_Layers_setLock_ByName(oEnt.Layer, False)
-                Dim countColors = 0
-                Dim trass = acadnet_Primitive_Load_CoordPolyLine2D_FOR_TRASSA(oH, 0.01, countColors, False, False, msgErr, db)
+                Dim retCodeErr = 0
+                Dim trass = acadnet_Primitive_Load_CoordPolyLine2D_FOR_TRASSA(oH, 0.01, retCodeErr, False, False, msgErr, db)
                 If trass Is Nothing Then
                     msgErr += vbCrLf
                     HasErr = True
