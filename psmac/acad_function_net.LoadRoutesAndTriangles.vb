@@ -411,11 +411,10 @@ Partial Public Class acad_function_net
     Public Shared Function acadnet_GetPoint(InfoMsg As String, Optional ErrMsg As String = "", Optional WithCommMarker As Boolean = False) As piket
         Dim pnt As piket = Nothing
         If COMM_PIKET_SET_POINT2D_FOR_PIKET(InfoMsg, pnt) Then
-            Dim pnt_cl = pnt
             If WithCommMarker Then
-                COMM_CREATE_POINT_MARKER(pnt_cl)
+                COMM_CREATE_POINT_MARKER(pnt)
             End If
-            Return pnt_cl
+            Return pnt
         Else
             If Not ErrMsg = "" Then psm_Msg_Box(ErrMsg, vbOKOnly, "ПС Профиль")
         End If
