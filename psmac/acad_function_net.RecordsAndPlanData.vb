@@ -459,7 +459,6 @@ Partial Public Class acad_function_net
             ' The upper-cased layer name must match an entry exactly, so the list entries must
             ' be upper case.
             If _LSEL.Items.IndexOf(Layer.ToUpper) <> -1 Then
-                Dim handle As String = piket
                 Dim dd As psm_Kernel.piket = Nothing
                 Dim addTriangle = False
                 If TypeOf ent Is Face Then
@@ -514,7 +513,7 @@ Partial Public Class acad_function_net
                         dd2.Add(dd.base.base.Copy(True))
                         ' The handle string filled by acadnet_Primitive_GetByID identifies the
                         ' source entity of the triangle.
-                        dd2.ID_trg = handle
+                        dd2.ID_trg = piket
                         Trgs.Add(dd2)
                     End If
 
