@@ -453,8 +453,8 @@ Partial Public Class acad_function_net
 
             End Try
 
-            Dim piket As String = ""
-            Dim ent As Entity = acadnet_Primitive_GetByID(selSet(i).ObjectId, Nothing, piket, Nothing)
+            Dim handle As String = ""
+            Dim ent As Entity = acadnet_Primitive_GetByID(selSet(i).ObjectId, Nothing, handle, Nothing)
             Dim Layer As String = ent.Layer
             ' The upper-cased layer name must match an entry exactly, so the list entries must
             ' be upper case.
@@ -513,7 +513,7 @@ Partial Public Class acad_function_net
                         dd2.Add(dd.base.base.Copy(True))
                         ' The handle string filled by acadnet_Primitive_GetByID identifies the
                         ' source entity of the triangle.
-                        dd2.ID_trg = piket
+                        dd2.ID_trg = handle
                         Trgs.Add(dd2)
                     End If
 
