@@ -493,18 +493,18 @@ Partial Public Class acad_function_net
             Dim DT As piket = trb.AXE.PlanSegment
 
             Dim L1, L2 As Double
-            Dim LeftColaiderThick As Integer = 0
-            Dim RightColliderThick As Integer = 0
+            Dim LeftColHalfDia As Integer = 0
+            Dim RightColHalfDia As Integer = 0
 
             L1 = DT.Len(p1)
             L2 = DT.Len(p2)
 
             If trb.LColVis AndAlso trb.dtColLeft IsNot Nothing Then
-                LeftColaiderThick = CInt(trb.dtColLeft.cDia / 2)
+                LeftColHalfDia = CInt(trb.dtColLeft.cDia / 2)
             End If
 
             If trb.RColVis AndAlso trb.dtColRight IsNot Nothing Then
-                RightColliderThick = CInt(trb.dtColRight.cDia / 2)
+                RightColHalfDia = CInt(trb.dtColRight.cDia / 2)
             End If
 
             ' Whichever picked point lies nearer the segment start becomes the left end, so
@@ -513,11 +513,11 @@ Partial Public Class acad_function_net
                 ' Offsets are stored in millimetres, less half of each visible collider
                 ' diameter. For example, with the segment start 2 m from p1 and a left cDia of
                 ' 400, LX = 2000 - 200 = 1800.
-                trb.prFut.LX = CInt(DT.Len(p1) * 1000) - LeftColaiderThick
-                trb.prFut.RX = CInt(DT.base.Len(p2) * 1000) - RightColliderThick
+                trb.prFut.LX = CInt(DT.Len(p1) * 1000) - LeftColHalfDia
+                trb.prFut.RX = CInt(DT.base.Len(p2) * 1000) - RightColHalfDia
             Else
-                trb.prFut.LX = CInt(DT.Len(p2) * 1000) - LeftColaiderThick
-                trb.prFut.RX = CInt(DT.base.Len(p1) * 1000) - RightColliderThick
+                trb.prFut.LX = CInt(DT.Len(p2) * 1000) - LeftColHalfDia
+                trb.prFut.RX = CInt(DT.base.Len(p1) * 1000) - RightColHalfDia
             End If
 
 
