@@ -280,7 +280,7 @@ Partial Public Class acad_function_net
         ' The Arc constructor takes its angles in radians.
         Dim acr As New Arc(pnt, r, stAng, endAng)
         acr.Layer = NameSloy
-        ' A colour that isChecked as black by isacadColorBlack is replaced by index 7, which shows
+        ' A colour that isacadColorBlack reports as black is replaced by index 7, which shows
         ' as black or white depending on the background.
         If isacadColorBlack(clr) Then
             acr.ColorIndex = 7
