@@ -279,7 +279,7 @@ Partial Public Class acad_function_net
 
             End Try
         End If
-        If WithAddStat Then psm_Cmd.psm_commads.COMM_STATISTIC_ADD(39)
+        If WithAddStat Then psm_Cmd.psm_commads.COMM_STATISTIC_ADD(PSTAT_TRS_SAVE)
 
         ' The edit mark is skipped only when AutoUpdate equals this exact text.
         If trs.AutoUpdate <> "Обновлять автоматически (при каждом изменении сети)" And WithAddHistory Then

@@ -199,7 +199,7 @@ Partial Public Class acad_function_outprofil
 
         If Not Fmain_ Is Nothing Then
 
-            COMM_STATISTIC_ADD(36)
+            COMM_STATISTIC_ADD(PSTAT_PROFIL_SENDTOACAD)
 
 
             COMM_RELOAD_PROJAXE(False, True, True)

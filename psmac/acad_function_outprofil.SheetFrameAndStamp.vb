@@ -24,7 +24,7 @@ Partial Public Class acad_function_outprofil
             psm_Cmd.psm_commads.DEF_HTXT = psm_Cmd.psm_commads.Get_acad_txtH()
             If trassa_Correct_sec(psm_Global.psm_Vars.ActiveTrassa, True) Then
 
-                psm_Cmd.psm_commads.COMM_STATISTIC_ADD(36)
+                psm_Cmd.psm_commads.COMM_STATISTIC_ADD(PSTAT_PROFIL_SENDTOACAD)
                 psm_Cmd.psm_commads.COMM_RELOAD_PROJAXE(False, True, True)
                 If (psm_Global.psm_Vars.ActiveTrassa.MyShapka Is Nothing) Then
                     psm_Msg_Box("Шапка профильной таблицы не выбрана!", vbOKOnly, "ПС Профиль")

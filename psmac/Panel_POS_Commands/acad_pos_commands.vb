@@ -1163,7 +1163,7 @@ nextelemLINE:
         End If
     End Sub
     Public Sub acadnet_pos_add_trassa(H As String, ByVal DefGrName As String, Optional ByVal drawnAxis As Boolean = False)
-        Call psm_ac.psm_Cmd.psm_commads.COMM_STATISTIC_ADD(2)
+        Call psm_ac.psm_Cmd.psm_commads.COMM_STATISTIC_ADD(STAT_SET_PRAXE)
 
         Dim tr As New Trassa
 

@@ -169,7 +169,7 @@ Partial Public Class psm_commads
 
    Public Shared Sub COMM_KONTUR()
 
-      COMM_STATISTIC_ADD(44)
+      COMM_STATISTIC_ADD(STAT_OUT_PLAN_KONTUR)
 
       Dim ss As SelectionSet = acadnet_primitive_Select("_PSM_PLAN_KONTUR", "LWPOLYLINE", "", Nothing)
       Dim ssh As SelectionSet = acadnet_primitive_Select("_PSM_PLAN_SOLID", "HATCH", "", Nothing)
