@@ -18,9 +18,8 @@ Partial Public Class psm_out
         Dim asbrvert As Double                        'Точка, с которой отрисовывается трасса.
         Dim lenzad As Double = 0.2                    'Длина задвижки
         Dim wid As Double = 0.2                       'Ширина задвижки
-        ' This holds a line weight, not a colour. The valve routines receive it as their
-        ' line-weight argument, with 0 as the colour.
-        Dim color As LineWeight = LineWeight.LineWeight030
+        ' The valve routines receive it as their line-weight argument, with 0 as the colour.
+        Dim lineWt As LineWeight = LineWeight.LineWeight030
 
         ' Each pass compares pipe ntr with pipe ntr + 1. With 0 or 1 pipe the loop does not run.
         For ntr As Integer = 0 To trs.Trubs.Count - 2  'Чтоб только для последней трубы не было.
@@ -57,7 +56,7 @@ Partial Public Class psm_out
                 '-----------------------------
                 sling_Pl_Plan.Add(New piket(kx + lenzad / 2, asbrizt + wid))
                 sling_Pl_Plan.Add(New piket(kx + lenzad / 2, asbrizt - wid))
-                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Pl_Plan, True, False, "_PSM_ELEMENT_NERAZ_SOED_PLAN", 0, 1, color, 0, 0, -1))
+                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Pl_Plan, True, False, "_PSM_ELEMENT_NERAZ_SOED_PLAN", 0, 1, lineWt, 0, 0, -1))
 
                 '========================================
                 'Профиль
@@ -76,7 +75,7 @@ Partial Public Class psm_out
                 '-----------------------------
                 sling_Pl_Profil.Add(New piket(kx + lenzad / 4, asbrvert + wid))
                 sling_Pl_Profil.Add(New piket(kx + lenzad / 4, asbrvert - wid))
-                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Pl_Profil, True, False, "_PSM_ELEMENT_NERAZ_SOED_PROFIL", 0, 1, color, 0, 0, -1))
+                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Pl_Profil, True, False, "_PSM_ELEMENT_NERAZ_SOED_PROFIL", 0, 1, lineWt, 0, 0, -1))
 
             ElseIf d1 <> d2 Then       'Переход с одного диаметра на другой
                 ' wid is shared across iterations and branches. It must be reset here because the
@@ -94,7 +93,7 @@ Partial Public Class psm_out
                 sling_Pl_Plan = New piket(kx - pw * lenzad, asbrizt + wid, Nothing, Nothing)
                 sling_Pl_Plan.Add(New piket(kx + pw * lenzad, asbrizt))
                 sling_Pl_Plan.Add(New piket(kx - pw * lenzad, asbrizt - wid))
-                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Pl_Plan, True, False, "_PSM_ELEMENT_PEREHOD_PLAN", 0, 1, color, 0, 0, -1))
+                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Pl_Plan, True, False, "_PSM_ELEMENT_PEREHOD_PLAN", 0, 1, lineWt, 0, 0, -1))
                 '========================================
                 'Профиль
                 '========================================
@@ -102,7 +101,7 @@ Partial Public Class psm_out
                 sling_Pl_Profil = New piket(kx - pw * lenzad / 2, asbrvert + wid, Nothing, Nothing)
                 sling_Pl_Profil.Add(New piket(kx + pw * lenzad / 2, asbrvert))
                 sling_Pl_Profil.Add(New piket(kx - pw * lenzad / 2, asbrvert - wid))
-                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Pl_Profil, True, False, "_PSM_ELEMENT_PEREHOD_PROFIL", 0, 1, color, 0, 0, -1))
+                ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Pl_Profil, True, False, "_PSM_ELEMENT_PEREHOD_PROFIL", 0, 1, lineWt, 0, 0, -1))
             End If
         Next ntr
         '****************************************************************************************
@@ -129,7 +128,7 @@ Partial Public Class psm_out
             sling_Pl_Plan.Add(New piket(kx, asbrizt + wid))
             sling_Pl_Plan.Add(New piket(kx, asbrizt - wid))
             sling_Pl_Plan.Add(New piket(kx - lenzad / 2, asbrizt - wid))
-            ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Pl_Plan, False, False, "_PSM_ZAGLUSHKA_PLAN", 0, 1, color, 0, 0, -1))
+            ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Pl_Plan, False, False, "_PSM_ZAGLUSHKA_PLAN", 0, 1, lineWt, 0, 0, -1))
             '*************************************
             '  Рисуем заглушку на профиле
             '*************************************
@@ -138,7 +137,7 @@ Partial Public Class psm_out
             sling_Prof_Plan.Add(New piket(kx, asbrprof + wid))
             sling_Prof_Plan.Add(New piket(kx, asbrprof - wid))
             sling_Prof_Plan.Add(New piket(kx - lenzad / 2, asbrprof - wid))
-            ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Prof_Plan, False, False, "_PSM_ZAGLUSHKA_PROFIL", 0, 1, color, 0, 0, -1))
+            ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Prof_Plan, False, False, "_PSM_ZAGLUSHKA_PROFIL", 0, 1, lineWt, 0, 0, -1))
 
         End If 'if isZagl then
         '****************************************************************************************
@@ -155,7 +154,7 @@ Partial Public Class psm_out
             sling_Pl_Plan.Add(New piket(kx, asbrizt + wid))
             sling_Pl_Plan.Add(New piket(kx, asbrizt - wid))
             sling_Pl_Plan.Add(New piket(kx + lenzad / 2, asbrizt - wid))
-            ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Pl_Plan, False, False, "_PSM_ZAGLUSHKA_PLAN", 0, 1, color, 0, 0, -1))
+            ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Pl_Plan, False, False, "_PSM_ZAGLUSHKA_PLAN", 0, 1, lineWt, 0, 0, -1))
             '*************************************
             '  Рисуем заглушку на профиле
             '*************************************
@@ -164,7 +163,7 @@ Partial Public Class psm_out
             sling_Prof_Plan.Add(New piket(kx, asbrprof + wid))
             sling_Prof_Plan.Add(New piket(kx, asbrprof - wid))
             sling_Prof_Plan.Add(New piket(kx + lenzad / 2, asbrprof - wid))
-            ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Prof_Plan, False, False, "_PSM_ZAGLUSHKA_PROFIL", 0, 1, color, 0, 0, -1))
+            ents.Add(acad_function_net.acadnet_createImage_polyLine2d(sling_Prof_Plan, False, False, "_PSM_ZAGLUSHKA_PROFIL", 0, 1, lineWt, 0, 0, -1))
         End If
 
 
@@ -191,7 +190,7 @@ Partial Public Class psm_out
                     '---------------------------------------------------
                     ents.Add(acadnet_Create_razv_plan_Zadvihzka(New piket(kx, asbrizt),
                                                                   New piket(lenzad, wid, New descrH(0.45, "не определен")),
-                                                                  "_PSM_ZADVIZHKA", 0, color))
+                                                                  "_PSM_ZADVIZHKA", 0, lineWt))
 
                     ' Any exception here, such as GetZem_Black_And_Red returning Nothing and
                     ' prof.H1 failing, is swallowed. The plan symbol already added stays, and only
@@ -209,7 +208,7 @@ Partial Public Class psm_out
                                                                   New piket(0.15, 0.25, New descrH(0.093, "не определен")),
                                                                   New piket(0.097, 0.091),
                                                                   New piket(0.18, 0.2),
-                                                                  "_PSM_ZADVIZHKA", 0, color))
+                                                                  "_PSM_ZADVIZHKA", 0, lineWt))
                     Catch ex As Exception
 
                     End Try
