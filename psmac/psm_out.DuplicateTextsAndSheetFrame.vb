@@ -244,7 +244,7 @@ Partial Public Class psm_out
             Dim MaxStr As Double = 0.0
             ' This starts at Int32.MaxValue so the first line sets the minimum. With no lines on
             ' psm_str_Y1, y and H2 keep their previous values.
-            Dim MaxStr1 As Double = 2147483647.0
+            Dim MaxStr1 As Double = Integer.MaxValue
             For i As Integer = 0 To selArr_Format.Count - 1
                 Dim l As Teigha.DatabaseServices.Line
                 l = acadnet_primitive_GetLine(selArr_Format.Item(i).ObjectId)
