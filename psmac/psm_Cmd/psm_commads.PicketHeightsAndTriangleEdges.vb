@@ -425,7 +425,7 @@ Partial Public Class psm_commads
     ''' Returns only trs.RemoteSolution.
     ''' </summary>
     Public Shared Function psm_isRemote(trs As Trassa, forActiveTrs As Boolean) As Boolean
-        ' определение того, добавляется ли участок трассы не полностью в "голове", а посередине объекта или в "ковец" его
+        ' возвращает признак RemoteSolution: выполнена ли проектируемая сеть на удаленном компьютере
         Return trs.RemoteSolution
     End Function
 
