@@ -307,7 +307,7 @@ Partial Public Class psm_commads
         Dim rH1 As descrH = New descrH(H1, "не определен")
         Dim rH2 As descrH = Nothing
         Dim crsize As Double = IIf(asAdd, 0.05, 0.2)
-        Dim xOffsetAtrib As Double = IIf(asRed, TSize, TSize)
+        Dim xOffsetAtrib As Double = TSize
         Dim bm As Integer = Nothing
 
         acadnet_blocks_GetByName(BName, bm)
