@@ -413,9 +413,7 @@ Namespace psm_Cmd
 
                     If psm_sys.isFileType(name, ".opsm") Then
 
-                        Dim typeL = 0
-
-                        LoadAsPnt(name, typeL)
+                        LoadAsPnt(name, 0)
 
                     End If
 

@@ -185,10 +185,9 @@ Partial Public Class psm_commads
     Public Shared Function LIST_FILE_SOLUTION() As List(Of String)
         Dim ListFiles As New List(Of String)
 
-        Dim fmfx = "*.PSL"
         ' Subfolders are searched too; Directory.GetFiles throws if the order folder does not
         ' exist.
-        Return System.IO.Directory.GetFiles(psm_Global.psm_Vars.psmSettings.ROOT_PUBLIC_SERVER + "\" + psm_Global.psm_Vars.CURR_PLAN_ZAKAZ, fmfx, System.IO.SearchOption.AllDirectories).ToList()
+        Return System.IO.Directory.GetFiles(psm_Global.psm_Vars.psmSettings.ROOT_PUBLIC_SERVER + "\" + psm_Global.psm_Vars.CURR_PLAN_ZAKAZ, "*.PSL", System.IO.SearchOption.AllDirectories).ToList()
 
 
     End Function
