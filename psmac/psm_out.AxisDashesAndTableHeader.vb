@@ -73,13 +73,12 @@ Partial Public Class psm_out
         '
         If sigments Is Nothing Then Return -1
         '
-        Dim ndx As Integer = -1
         For i As Integer = 0 To sigments.Count - 1
             If sigments(i).InLine(p) Then
                 Return i
             End If
         Next
-        Return ndx
+        Return -1
     End Function
     '
     Public Shared Sub COMM_ADD_RECTS_BY_AXE(ByVal sigms As List(Of obmevel.psm_knl.psm_Kernel.piket), _
