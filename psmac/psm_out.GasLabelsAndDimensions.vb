@@ -192,7 +192,6 @@ Partial Public Class psm_out
         Dim pn1 As Point3d = New Point3d(p1.x, p1.y, 0)
         Dim pn2 As Point3d = New Point3d(p2.x, p2.y, 0)
         Dim pn3 As Point3d = New Point3d(p3.x, p3.y, 0)
-        Dim ss As String = Nothing
 
         Dim pc As psm_Kernel.piket = psm_Kernel.piket.Center(p1, p2)
         ' With perp, the dimension line passes through the midpoint of p1 and p2 instead of the
@@ -200,7 +199,7 @@ Partial Public Class psm_out
         If perp Then pn3 = New Point3d(pc.x, pc.y, 0)
 
         Dim _idR As ObjectId = acadnet_Block_GetdimStyleByName_fromDatabase(stName, dbDoc)
-        res.Ent = New AlignedDimension(pn1, pn2, pn3, ss, _idR)
+        res.Ent = New AlignedDimension(pn1, pn2, pn3, Nothing, _idR)
         res.LayerName = Sloy
         Return res
     End Function

@@ -372,7 +372,7 @@ Partial Public Class psm_out
         Dim BIM_MODEL_PROJECT As Object = Nothing
         Try
             ' If this throws, the model stays Nothing and the table is still filled.
-            BIM_MODEL_PROJECT = PODGOTOVKA_MATERS({trs}.ToArray().ToList())
+            BIM_MODEL_PROJECT = PODGOTOVKA_MATERS({trs}.ToList())
         Catch ex As Exception
         End Try
         Try
