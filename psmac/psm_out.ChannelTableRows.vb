@@ -46,8 +46,8 @@ Partial Public Class psm_out
         Dim Y1 = NizShapka + KeyOut.y
         ' проставляем метку координаты 
         Dim _DEF_JUST_TXT As TextHorizontalMode = 4 'выравнивание
-        Dim _DEF_VERT_TXT_BOT As TextVerticalMode = 3
-        Dim _DEF_VERT_TXT As TextVerticalMode = 1
+        Dim _DEF_VERT_TXT_TOP As TextVerticalMode = 3
+        Dim _DEF_VERT_TXT_BOT As TextVerticalMode = 1
         Dim _DEF_LAUERWEIGHT As LineWeight = LineWeight.ByLayer
         ' A half row height makes the ticks span the full header row, centred on Y1.
         Dim H As Double = KeyOut.H2.H / 2
@@ -70,9 +70,9 @@ Partial Public Class psm_out
                                    New piket(x2 + sm, Y1 + H)}
 
             Dim Prims() As Object = {acadnet_CreateImage_Text(New piket(x1, Y1), KanalLeft, psm_commads.DEF_HTXT, KeyOut.Rotate, _DEF_JUST_TXT, _
-                                _DEF_VERT_TXT_BOT, 0, _DEF_LAUER, True, True), _
+                                _DEF_VERT_TXT_TOP, 0, _DEF_LAUER, True, True), _
                            acadnet_CreateImage_Text(New piket(x2, Y1), KanalRight, psm_commads.DEF_HTXT, KeyOut.Rotate, _DEF_JUST_TXT, _
-                                _DEF_VERT_TXT, 0, _DEF_LAUER, True, True), _
+                                _DEF_VERT_TXT_BOT, 0, _DEF_LAUER, True, True), _
                            acadnet_CreateImage_line(Pntx(0), Pntx(1), 0, _DEF_LAUERWEIGHT, _DEF_LAUER, "", Nothing), _
                            IIf(i = trs.Trubs.Count - 1, acadnet_CreateImage_line(Pntx(2), Pntx(3), 0, _DEF_LAUERWEIGHT, _DEF_LAUER, "", Nothing), Nothing)}
             For Each Prim As Object In Prims
