@@ -12,8 +12,8 @@ Partial Public Class psm_out
     Public Shared Sub OUT_ZAL_VERH(ByVal PosZal_ver As piket, ByVal trb As Communic, ByVal AsRed As Boolean, ByVal Hzem As piket, ByVal NizShapka As Double, ByRef ents As List(Of acad_ImageDataPrimitive), ByVal Xt As Double, ByVal _DEF_H_TXT As Double, ByVal right As Boolean)
         If PosZal_ver Is Nothing Then Exit Sub
         Dim _DEF_ANGL_TXT = Math.PI / 2
-        Dim _DEF_JUST_TXT As TextHorizontalMode = 4 'выравнивание
-        Dim _DEF_VERT_TXT As TextVerticalMode = 2
+        Dim _DEF_JUST_TXT As TextHorizontalMode = TextHorizontalMode.TextMid 'выравнивание
+        Dim _DEF_VERT_TXT As TextVerticalMode = TextVerticalMode.TextVerticalMid
         Dim _DEF_COLOR_TXT = trb.MyTrassa.color
         Dim seti As descrH = New descrH(functions.psm_GetVerhSeti(trb, right), "не определен")
         Dim znak = "не определен"
@@ -45,9 +45,9 @@ Partial Public Class psm_out
         Dim _DEF_LAUER As String = "_PSM_KANAL_OTMETKA_POLA"
         Dim Y1 = NizShapka + KeyOut.y
         ' проставляем метку координаты 
-        Dim _DEF_JUST_TXT As TextHorizontalMode = 4 'выравнивание
-        Dim _DEF_VERT_TXT_TOP As TextVerticalMode = 3
-        Dim _DEF_VERT_TXT_BOT As TextVerticalMode = 1
+        Dim _DEF_JUST_TXT As TextHorizontalMode = TextHorizontalMode.TextMid 'выравнивание
+        Dim _DEF_VERT_TXT_TOP As TextVerticalMode = TextVerticalMode.TextTop
+        Dim _DEF_VERT_TXT_BOT As TextVerticalMode = TextVerticalMode.TextBottom
         Dim _DEF_LAUERWEIGHT As LineWeight = LineWeight.ByLayer
         ' A half row height makes the ticks span the full header row, centred on Y1.
         Dim H As Double = KeyOut.H2.H / 2
@@ -150,8 +150,8 @@ Partial Public Class psm_out
                 ' SignUkl makes the diagonal from pnt1 to pnt3 rise for a positive slope and fall
                 ' for a negative one.
                 Dim SignUkl As Integer = IIf(CDbl(StrUklon) < 0, -1, 1)
-                Dim _DEF_ALIGN_TXT As TextHorizontalMode = 0 '0=влево 1=центр 2=вправо
-                Dim _DEF_ALIGN_TXT_BACK As TextHorizontalMode = 2
+                Dim _DEF_ALIGN_TXT As TextHorizontalMode = TextHorizontalMode.TextLeft '0=влево 1=центр 2=вправо
+                Dim _DEF_ALIGN_TXT_BACK As TextHorizontalMode = TextHorizontalMode.TextRight
                 Dim DEF_JUST_TXT1 = IIf(CDbl(StrUklon) < 0, _DEF_ALIGN_TXT_BACK, _DEF_ALIGN_TXT)
                 Dim DEF_JUST_TXT2 = IIf(CDbl(StrUklon) < 0, _DEF_ALIGN_TXT, _DEF_ALIGN_TXT_BACK)
                 Dim _DEF_VERT_TXT() As TextVerticalMode = {TextVerticalMode.TextBottom, TextVerticalMode.TextTop}
