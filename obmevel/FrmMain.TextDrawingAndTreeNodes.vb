@@ -51,9 +51,9 @@ Partial Public Class FrmMain
            ' tSize always gets the full measured size, before the Left adjustment changes tSize1.
            tSize = New piket(tSize1.Width, tSize1.Height)
            Dim tSize_ As New piket(tSize1.Width, tSize1.Height)
-           ' For unrotated Left text the half-width offset at 147 becomes 0, so the text starts
-           ' at px. The doubled height lifts it one full text height above py, and retWithTxt
-           ' returns 0.
+           ' For unrotated Left text the half-width offset in the unrotated g.DrawString calls
+           ' below becomes 0, so the text starts at px. The doubled height lifts it one full text
+           ' height above py, and retWithTxt returns 0.
            If Left And angel = 0 Then
                tSize1.Width = 0
                tSize1.Height = 2 * tSize1.Height
@@ -98,7 +98,7 @@ Partial Public Class FrmMain
                                tSize = New piket(sz.Width, sz.Height)
                                g.DrawString(parts(a), rfont, sBrush, px_, py_)
                                ' Parts are placed left to right from px_, py_ as their top-left
-                               ' corner, not centred as at 147.
+                               ' corner, not centred as in the unrotated g.DrawString calls below.
                                px_ += sz.Width
 
                            Next

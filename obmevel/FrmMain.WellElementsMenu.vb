@@ -16,7 +16,7 @@ Partial Public Class FrmMain
         ColodecMenu = Nothing
         Dim Colodec = Get_ActiveColodec()
         ' Execution continues after the message and the menu is still built. The only later use of
-        ' Colodec, at 113, checks it for Nothing.
+        ' Colodec, the K7 check state passed to mnu_Fill_items, checks it for Nothing.
         If Colodec Is Nothing Then
             MessageBox.Show("Нет элемента")
         End If
@@ -224,7 +224,7 @@ Partial Public Class FrmMain
                 ' many sizes share it.
                 Dim TypeElementArr As HashSet(Of String) = New HashSet(Of String)
 
-                ' Counting from 1 skips the first entry of the list, here and in the loop at 220,
+                ' Counting from 1 skips the first entry of the list, here and in the For j loop below,
                 ' so that entry never becomes a menu item.
                 For i = 1 To Golovina_list.Count - 1
                     TypeElementArr.Add(Golovina_list(i).TypeCol)
@@ -249,7 +249,7 @@ Partial Public Class FrmMain
                             ArrPos(count) = Golovina_list(j).GabaritCol.H1.H.ToString
                             ArrType_Poz(count) = 9
                             ' Sizes are divided by 10 before going into the parameter string,
-                            ' while the caption at 227 keeps the raw height. For example, x = 1000
+                            ' while the caption in ArrPos(count) keeps the raw height. For example, x = 1000
                             ' and H = 900 give the caption "900" and the parameters "100;90".
                             ArrParam(count) = (Golovina_list(j).GabaritCol.x / 10) & ";" & Golovina_list(j).GabaritCol.H1.H / 10
 
@@ -299,7 +299,7 @@ Partial Public Class FrmMain
 
             mnu_Colodec_PES.Tag = "0;7"
             ' This item has no submenu, so its Tag and click handler act on it directly.
-            ' CopyInsert at 321 shares the handler but has no Tag set.
+            ' mnu_Colodec_CopyInsert shares the handler but has no Tag set.
             AddHandler mnu_Colodec_PES.Click, AddressOf mnu_Catalog_Colodec_Click
             ColodecMenu.Items.Add(mnu_Colodec_PES)
             ColodecMenu.Items.Add(New ToolStripSeparator)
@@ -351,8 +351,9 @@ Partial Public Class FrmMain
                       "Все элементы"}
             Dim ArrType_FilterString_Rotate() As Integer = {8, 5, 9, 24, 19}
             Dim strHeaderFilter_Rotate As String = ""
-            ' These captions and parameter strings match the settings list at 325–332. Only the
-            ' type codes and the receiving menu differ, so change both lists together.
+            ' These captions and parameter strings match the settings list Arr_FilterString000
+            ' below. Only the type codes and the receiving menu differ, so change both lists
+            ' together.
             Dim ArrParam_FilterString_Rotate() As String = {"3;5", "9", "0;2;4;6;7;8", "1;11;12", "all"}
 
             mnu_Fill_items(mnu_Colodec_CopyModify, Arr_FilterString_Rotate, ArrType_FilterString_Rotate, Nothing, ArrParam_FilterString_Rotate, True)
