@@ -211,7 +211,7 @@ ResetMoveFlags:
         '
         Call TIMER_SET(False)
         '
-        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(58)
+        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(STAT_PLAN_OPORA_ADD)
         '
         Me.Hide()
         Dim op As ObjPoverh
@@ -346,7 +346,7 @@ ResetMoveFlags:
     Private Sub TbAdd_posTrassa_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TbposTrassa_Add.Click
         Call TIMER_SET(False)
         Me.Hide()
-        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(60)
+        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(STAT_PROFIL_SET_AXE_POS)
         Call psm_acad_Global.ObjAcCmd.COMM_ADD_POS_TRASSA()
         Me.Show()
         Call TIMER_SET(True)

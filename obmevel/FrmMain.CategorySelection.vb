@@ -204,7 +204,7 @@ LOOP_COMPARE:
 #Region "Начало Блок планов сетей "
 
     Private Sub mnuAddPlan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolFolders.Click, mnuAddPlan.Click
-        ObjAcCmd.COMM_STATISTIC_ADD(24)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_FILEPLAN_MAKE)
         Dim m_count As Integer = CInt(ObjAcfNet.acadnet_document_GetCount)
         ' A plan is built only into a drawing with no entities; otherwise the method stops after
         ' the message.

@@ -64,7 +64,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub PlanShow_Click_1(sender As Object, e As EventArgs) Handles planShow.Click
-        ObjAcCmd.COMM_STATISTIC_ADD(38)
+        ObjAcCmd.COMM_STATISTIC_ADD(PSTAT_SHOW_MAKET_PLAN)
 
         planShow.Checked = Not planShow.Checked
         PlanVisible(planShow.Checked)
@@ -180,7 +180,7 @@ Partial Public Class FrmMain
         ' True only for the button whose Tag equals 1.
         insertWithCol = mnu.Tag = 1
         BASE_COMM_PANEL_PROFIL_INIT(sender)
-        ObjAcCmd.COMM_STATISTIC_ADD(43)
+        ObjAcCmd.COMM_STATISTIC_ADD(PSTAT_PROFIL_INS_PNT)
 
         mnu.Checked = Not mnu.Checked
         If Not mnu.Checked And txtZal.ForeColor = Color.Red Then txtZal.ForeColor = Fore_BW_Color()

@@ -338,7 +338,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub ToolStripButton20_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolOutPlan.Click
-        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(44)
+        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(STAT_OUT_PLAN_KONTUR)
         Call psm_acad_Global.ObjAcCmd.COMM_KONTUR()
     End Sub
 #End Region
@@ -362,7 +362,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub mnuCopyTrs_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuCopyTrs.Click
-        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(48)
+        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(STAT_COPY_PROJECT_AXE)
         Dim PSEC = Nothing
         ' The default section of a heat network route is read before the copy and reload, then
         ' written onto the copy.

@@ -24,7 +24,7 @@ Partial Public Class FrmMain
         TmrRedraw.Enabled = False
         ' The redraw timer stays off and the form stays hidden for the whole pick loop. Both are
         ' restored only after the loop ends.
-        ObjAcCmd.COMM_STATISTIC_ADD(46)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_SET_HIDE_SLOY)
 
         Me.Visible = False
         ' Picks repeat, one hidden layer per pick, until the pick call returns False.
@@ -69,7 +69,7 @@ Partial Public Class FrmMain
         'Вкл| Выкл линейки
 
         BASE_COMM_PANEL_PROFIL_INIT(sender)
-        ObjAcCmd.COMM_STATISTIC_ADD(47)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_CALL_LINEYKA)
 
         OnLineyka = Not OnLineyka
         CType(sender, ToolStripButton).Checked = OnLineyka
@@ -78,7 +78,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub mnuCopySec_Click(sender As Object, e As EventArgs) Handles mnuCopySec.Click
-        ObjAcCmd.COMM_STATISTIC_ADD(49)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_SEC_COPY)
 
         Dim mnu As ToolStripMenuItem = CType(sender, ToolStripMenuItem)
         Dim [lib] = IIf(mnu.Tag = 0, psm_lib, psm_lib_remote)
@@ -103,7 +103,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub mnuCopSecTemp_Click(sender As Object, e As EventArgs) Handles mnuCopyAsMove.Click
-        ObjAcCmd.COMM_STATISTIC_ADD(49)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_SEC_COPY)
 
         ' Tag 0 moves sections from psm_lib to psm_lib_remote. Any other tag moves them the other
         ' way.

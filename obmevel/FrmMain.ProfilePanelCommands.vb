@@ -49,7 +49,7 @@ Partial Public Class FrmMain
             ActiveTrassa.AXE = ObjAcfNet.acadnet_Primitive_Load_CoordPolyLine2D_FOR_TRASSA(ActiveTrassa.AXE.ID, 0.01, ResCount, True, False, "")
         End If
 
-        ObjAcCmd.COMM_STATISTIC_ADD(32)
+        ObjAcCmd.COMM_STATISTIC_ADD(PSTAT_TRS_REFRESH)
 
         Refresh_Active_profil__(True, Hi)
 
@@ -128,7 +128,7 @@ Partial Public Class FrmMain
 
         FL_MILTI_SELECT = False
 
-        ObjAcCmd.COMM_STATISTIC_ADD(33)
+        ObjAcCmd.COMM_STATISTIC_ADD(PSTAT_MODE_SELECT)
 
         ' Entering user selection mode drops EditorObjs; leaving it also unlocks, and lock and
         ' point moves are enabled only in this mode.
@@ -233,7 +233,7 @@ Partial Public Class FrmMain
     Private Sub ToolStripButton8_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton8.Click
         TIMER_SET(False)
         ObjAcCmd.COMM_TRASSA_DEACTIVATE()
-        ObjAcCmd.COMM_STATISTIC_ADD(18)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_PIK_NEW)
         Me.Hide()
 
         Dim FORM_PIKET As New FrmCreatePiket
@@ -290,7 +290,7 @@ Partial Public Class FrmMain
         TIMER_SET(False)
         BASE_COMM_PANEL_PROFIL_INIT(sender)
 
-        ObjAcCmd.COMM_STATISTIC_ADD(35)
+        ObjAcCmd.COMM_STATISTIC_ADD(PSTAT_ADD_PLAN_PIKETPOINT)
         Dim FL_TTXT As MsgBoxResult
 
         Me.Hide()
@@ -332,7 +332,7 @@ Partial Public Class FrmMain
 
         BASE_COMM_PANEL_PROFIL_INIT(sender)
 
-        ObjAcCmd.COMM_STATISTIC_ADD(31)
+        ObjAcCmd.COMM_STATISTIC_ADD(PSTAT_TRS_ZAL)
 
 
         ' The decimal point is turned into a comma before parsing the depth text.
@@ -379,7 +379,7 @@ Partial Public Class FrmMain
 
     Private Sub tbRazr_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbRazr.Click
         BASE_COMM_PANEL_PROFIL_INIT(sender)
-        ObjAcCmd.COMM_STATISTIC_ADD(34)
+        ObjAcCmd.COMM_STATISTIC_ADD(PSTAT_MODE_VERT)
         tbRazr.Checked = Not tbRazr.Checked
     End Sub
 

@@ -273,7 +273,7 @@ Partial Public Class FrmMain
             _SetActiveTrassa(IdActive, PrTrasses, False)
             PropObj.SelectedObject = psm_User.functions.ActiveTrassaE()
 
-            ObjAcCmd.COMM_STATISTIC_ADD(32)
+            ObjAcCmd.COMM_STATISTIC_ADD(PSTAT_TRS_REFRESH)
 
             Refresh_Active_profil__(True, True)
             Picture_Draw_Fit_All(False)

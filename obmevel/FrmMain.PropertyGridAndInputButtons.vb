@@ -138,7 +138,7 @@ Partial Public Class FrmMain
     Private Sub Tbtn_deleteAllTrgs_Click(sender As Object, e As EventArgs) Handles Tbtn_deleteAllTrgs.Click
         ' The timer stays off while the drawing command runs and the list is scrolled.
         TIMER_SET(False)
-        ObjAcCmd.COMM_STATISTIC_ADD(5)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_TRG_DEL_ALLAUTO)
         ObjAcCmd.COMM_DELETE_ALL_TREANGS()
         ObjAcCmd.COMM_RELOAD_PROJAXE(False, True)
         Forms_SetLatsItems()
@@ -149,7 +149,7 @@ Partial Public Class FrmMain
     Private Sub addTrg3Points_ButtonClick(sender As Object, e As EventArgs) Handles addTrg3Points.ButtonClick
         TIMER_SET(False)
 
-        ObjAcCmd.COMM_STATISTIC_ADD(4)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_TRG_ADD)
 
         psm_Vars.flFisrstOperationWithAddTrg = False
         ForRed = False
@@ -177,7 +177,7 @@ Partial Public Class FrmMain
     Private Sub tb_addTreang_Click(sender As Object, e As EventArgs) Handles addTrgAndGrani.Click
         TIMER_SET(False)
 
-        ObjAcCmd.COMM_STATISTIC_ADD(4)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_TRG_ADD)
 
         psm_Vars.flFisrstOperationWithAddTrg = False
         ForRed = False
@@ -297,8 +297,8 @@ Partial Public Class FrmMain
 
         ' Tag 1 and 2 record statistics; any other tag still runs the command.
         Dim KeyRed As Object = CType(sender, Windows.Forms.ToolStripButton).tag
-        If KeyRed = 1 Then ObjAcCmd.COMM_STATISTIC_ADD(19)
-        If KeyRed = 2 Then ObjAcCmd.COMM_STATISTIC_ADD(20)
+        If KeyRed = 1 Then ObjAcCmd.COMM_STATISTIC_ADD(STAT_PIK_DOP)
+        If KeyRed = 2 Then ObjAcCmd.COMM_STATISTIC_ADD(STAT_TRG_DOP)
 
         Me.Hide()
         psm_Vars.LastFixedValPiketH1orH1 = -1
@@ -314,7 +314,7 @@ Partial Public Class FrmMain
     Private Sub tb_add_piket_red_Click(sender As Object, e As EventArgs) Handles tb_add_piket_red.Click
         TIMER_SET(False)
 
-        ObjAcCmd.COMM_STATISTIC_ADD(19)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_PIK_DOP)
 
         Me.Hide()
         psm_Vars.LastFixedValPiketH1orH1 = -1
@@ -348,11 +348,11 @@ Partial Public Class FrmMain
         TIMER_SET(False)
         Me.Hide()
         Dim kkey As Integer = CType(sender, Windows.Forms.ToolStripButton).tag
-        If kkey = 0 Then ObjAcCmd.COMM_STATISTIC_ADD(12)
-        If kkey = 1 Then ObjAcCmd.COMM_STATISTIC_ADD(13)
-        If kkey = 2 Then ObjAcCmd.COMM_STATISTIC_ADD(15)
-        If kkey = 3 Then ObjAcCmd.COMM_STATISTIC_ADD(14)
-        If kkey = 4 Then ObjAcCmd.COMM_STATISTIC_ADD(62)
+        If kkey = 0 Then ObjAcCmd.COMM_STATISTIC_ADD(STAT_POV_ADD_ZABOR)
+        If kkey = 1 Then ObjAcCmd.COMM_STATISTIC_ADD(STAT_POV_ADD_DORGA)
+        If kkey = 2 Then ObjAcCmd.COMM_STATISTIC_ADD(STAT_POV_ADD_HOME)
+        If kkey = 3 Then ObjAcCmd.COMM_STATISTIC_ADD(STAT_POV_ADD_RELSA)
+        If kkey = 4 Then ObjAcCmd.COMM_STATISTIC_ADD(STAT_POV_ADD_KOTLOVAN)
 
         ' Tested before each call. The point marker is removed after every surface except type 2.
         Do While ObjAcCmd.COMM_ADD_POVERH(kkey, False)

@@ -12,7 +12,7 @@ Partial Public Class FrmMain
 
 #Region "TEMP TRG"
     Private Function SetGroupeData() As Boolean
-        ObjAcCmd.COMM_STATISTIC_ADD(25)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_RED_LINE)
         Dim Html As String = ""
         Dim Hsize As Double = -1
         Dim IsInverted As Boolean = False
@@ -65,7 +65,7 @@ Partial Public Class FrmMain
     ''' line's points, so the next call joins on from it.
     ''' </summary>
     Private Function SetGroupeDataAdd(ByRef piks1 As arrPikets) As Boolean
-        ObjAcCmd.COMM_STATISTIC_ADD(25)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_RED_LINE)
         Dim Html As String = ""
         Dim Hsize As Double = -1
         Dim IsInverted As Boolean = False
@@ -184,7 +184,7 @@ Partial Public Class FrmMain
     End Sub
     Private Sub tb_red_pikets_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tb_red_pikets.Click
         TIMER_SET(False)
-        ObjAcCmd.COMM_STATISTIC_ADD(26)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_RED_ADD_PIK)
         Me.Visible = False
         Dim Html As String = ""
         Dim Hsize As Double = -1

@@ -165,7 +165,7 @@ Partial Public Class FrmMain
 
 
         BASE_COMM_PANEL_PROFIL_INIT(sender)
-        ObjAcCmd.COMM_STATISTIC_ADD(56)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_EXCOMMS_DELETE)
 
         Dim res As MsgBoxResult = psm_Msg_Box("Удалить участок сети?" _
             , MsgBoxStyle.YesNo, "ПС Профиль")
@@ -198,7 +198,7 @@ Partial Public Class FrmMain
         reload_blk.Click, reload_red.Click, reload_pr.Click, reload_ex.Click, reload_dor.Click, reload_all.Click, reload_txtH.Click
 
 
-        ObjAcCmd.COMM_STATISTIC_ADD(0)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_RELOAD_ALL)
 
         DirectCast(sender, ToolStripMenuItem).Checked = Not DirectCast(sender, ToolStripMenuItem).Checked
 

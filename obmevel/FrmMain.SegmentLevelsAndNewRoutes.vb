@@ -52,7 +52,7 @@ Partial Public Class FrmMain
     Private Sub comm_Truba_String(ByVal sender As System.Object, ByVal Shelyga As Boolean)
 
         BASE_COMM_PANEL_PROFIL_INIT(sender)
-        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(29)
+        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(PSTAT_UKL_LOC)
         Dim NSEL As Integer = 0, ind(1) As Integer
         ' -1 marks an unset slot. After the NSEL = 2 check both slots are filled, with the lower
         ' index first because the loop runs upward.
@@ -81,7 +81,7 @@ Partial Public Class FrmMain
 
     Private Sub Tb_UpDownTrassa_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tb_UpDown_Trassa.Click
 
-        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(28)
+        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(PSTAT_UKL_ALL)
 
         FL_USER_SELECT = False
 
@@ -110,7 +110,7 @@ Partial Public Class FrmMain
     Private Sub tb_EditZal_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tb_EditZal.Click
         BASE_COMM_PANEL_PROFIL_INIT(sender)
 
-        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(30)
+        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(PSTAT_TRS_UP_DWN)
 
         ' Dots become commas before conversion, so "0.5" and "0,5" reach _CDBL in the same form.
         Dim L As Double = psm_sys._CDBL(Replace(Me.txtZal.Text, ".", ","))
@@ -228,7 +228,7 @@ Partial Public Class FrmMain
 
         Call Me.TIMER_SET(False)
 
-        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(2)
+        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(STAT_SET_PRAXE)
         Me.Hide()
 
 ' Routes are added one after another until COMM_ADD_TRASSES_AXE returns False. The form stays
@@ -256,7 +256,7 @@ Again_Add_Trasse:
 
         Call Me.TIMER_SET(False)
 
-        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(2)
+        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(STAT_SET_PRAXE)
         Me.Hide()
 
         Dim FL_Add_Trasses As Boolean = False
@@ -273,7 +273,7 @@ Again_Add_Trasse:
     Private Sub ToolStripButton10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles toolAlpha.Click
         Call Me.TIMER_SET(False)
 
-        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(22)
+        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(STAT_TEXT_CORRECT)
 
         psm_acad_Global.ObjAcCmd.COMM_SERVICE_TEXT_REPLACE()
 
@@ -309,7 +309,7 @@ Again_Add_Trasse:
 
 
     Private Sub ToolStripButton13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton26.Click
-        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(40)
+        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(STAT_SHOW_ABOUT)
         Dim a As New FrmAbout
         a.ShowDialog()
 
@@ -317,7 +317,7 @@ Again_Add_Trasse:
     End Sub
 
     Private Sub ToolStripButton14_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolAddSec.Click
-        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(21)
+        Call psm_acad_Global.ObjAcCmd.COMM_STATISTIC_ADD(STAT_SEC_ADD)
 
         ' Proposes the next number, e.g. 3 sections give "Сечение 4".
         Dim nm As Integer = IIf(psm_Global.psm_Vars.psm_lib.Secs.Count = 0, 1, psm_Global.psm_Vars.psm_lib.Secs.Count + 1)

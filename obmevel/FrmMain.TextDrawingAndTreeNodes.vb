@@ -216,7 +216,7 @@ Partial Public Class FrmMain
        TIMER_SET(False)
 
        ResetCountTest()
-       ObjAcCmd.COMM_STATISTIC_ADD(0)
+       ObjAcCmd.COMM_STATISTIC_ADD(STAT_RELOAD_ALL)
 
        Try
 

@@ -14,9 +14,9 @@ Partial Public Class FrmMain
         Dim RedZEM As Boolean
 
         If Pcount = 3 Then
-            ObjAcCmd.COMM_STATISTIC_ADD(52)
+            ObjAcCmd.COMM_STATISTIC_ADD(STAT_ADD_3_PIKET_1_TRG)
         Else
-            ObjAcCmd.COMM_STATISTIC_ADD(53)
+            ObjAcCmd.COMM_STATISTIC_ADD(STAT_ADD_4_PIKET_2_TRG)
         End If
         Dim d As New FrmCreatePiket
         Dim TRG As piket = Nothing
@@ -176,7 +176,7 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub psmLoadShap_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuLoadShap.Click
-        ObjAcCmd.COMM_STATISTIC_ADD(23)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_SHAP_LOAD)
         Dim A As System.Windows.Forms.DialogResult
         ' DiaOpen is shared with the XML import, so the filter is set on every use.
         DiaOpen.Filter = "(Файлы рисунков AutoCAD)|*.dwg"
@@ -232,7 +232,7 @@ Partial Public Class FrmMain
         Dim strPath As String
         Dim ttr As Trassa
         Dim Nm_tr As String
-        ObjAcCmd.COMM_STATISTIC_ADD(55)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_TRASSA_ADD_FROM_FILE)
         DiaOpen.Filter = "(Файлы решений профилей)|*.xml"
         DiaOpen.Multiselect = True
 

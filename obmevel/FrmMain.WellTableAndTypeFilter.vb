@@ -128,7 +128,7 @@ Partial Public Class FrmMain
         ' The timer is stopped while the drawing command runs and restarted after the lists are
         ' refreshed.
         TIMER_SET(False)
-        ObjAcCmd.COMM_STATISTIC_ADD(16)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_PIK_SET_H1)
         ObjAcCmd.COMM_SET_OTMETKA_H(False)
         Forms_SetLatsItems()
         TIMER_SET(True)
@@ -136,7 +136,7 @@ Partial Public Class FrmMain
 
     Private Sub tb_set_piketH2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tb_set_piketH2.Click
         TIMER_SET(False)
-        ObjAcCmd.COMM_STATISTIC_ADD(17)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_PIK_SET_H2)
         ObjAcCmd.COMM_SET_OTMETKA_H(False, True)
         Forms_SetLatsItems()
         TIMER_SET(True)
@@ -144,7 +144,7 @@ Partial Public Class FrmMain
 
     Private Sub ToolStripButton20_Click_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripButton20.Click
         TIMER_SET(False)
-        ObjAcCmd.COMM_STATISTIC_ADD(16)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_PIK_SET_H1)
         ObjAcCmd.COMM_SET_OTMETKA_H(True)
         Forms_SetLatsItems()
         TIMER_SET(True)
@@ -152,7 +152,7 @@ Partial Public Class FrmMain
 
     Private Sub ToolStripButton21_Click_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripButton21.Click
         TIMER_SET(False)
-        ObjAcCmd.COMM_STATISTIC_ADD(17)
+        ObjAcCmd.COMM_STATISTIC_ADD(STAT_PIK_SET_H2)
         ObjAcCmd.COMM_SET_OTMETKA_H(True, True)
         Forms_SetLatsItems()
         TIMER_SET(True)
