@@ -223,8 +223,8 @@ Partial Public Class FrmMain
                 psm_Msg_Box("Один из зависимых участков защищен от записи!", MsgBoxStyle.OkOnly, "ПС Профиль")
                 Exit Sub
             End If
-            Dim SoseedTrobL As Communic = psm_Vars.ActiveTrassa.Trubs(ind_pnt + 1).GetNextTrb(1)
-            If SoseedTrobL IsNot Nothing AndAlso SoseedTrobL.isLock Then
+            Dim SoseedTrobR As Communic = psm_Vars.ActiveTrassa.Trubs(ind_pnt + 1).GetNextTrb(1)
+            If SoseedTrobR IsNot Nothing AndAlso SoseedTrobR.isLock Then
                 psm_Msg_Box("Один из зависимых участков защищен от записи!", MsgBoxStyle.OkOnly, "ПС Профиль")
                 Exit Sub
             End If
