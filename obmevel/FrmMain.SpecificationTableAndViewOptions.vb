@@ -22,7 +22,7 @@ Partial Public Class FrmMain
         ' _Spec keeps the original Count. dt.Count is replaced by CountPik when that is non-zero,
         ' so column 7 shows the picket count and column 8 the original count.
         Dim _Count As String, _Spec As Double
-        Dim old_Count As String
+        Dim specRow As String
 
         If Spec.Count > 0 Then
             For Each dt As SpecifData In Spec
@@ -36,11 +36,11 @@ Partial Public Class FrmMain
                 If CntTrb Then _Count = _Count & "/" & dt.CountUnit.ToString
                 ' Builds 11 tab-separated fields. The network type goes last, at index 10, where
                 ' the grouped fill reads it.
-                old_Count = CType(Num.ToString & vbTab & dt.Name & vbTab & dt.Izd_Type & vbTab & dt.Izd_Code & vbTab &
+                specRow = CType(Num.ToString & vbTab & dt.Name & vbTab & dt.Izd_Type & vbTab & dt.Izd_Code & vbTab &
                        dt.Izd_Zavod & vbTab & dt.Ed_Izm & vbTab & _Count & vbTab &
                        Format(_Spec, FormatEd).Replace(".", ",") & vbTab &
                        IIf(dt.Massa = 0, "", dt.Massa.ToString) & Chr(9) & dt.Primech & Chr(9) & trsType, String)
-                s.Add(old_Count)
+                s.Add(specRow)
                 ' Num is ByRef, so numbering continues across successive calls.
                 Num += 1
             Next
