@@ -232,7 +232,7 @@ Partial Public Class FrmMain
 
             ' Taken before the swap: the tree is reloaded and reselected only when the route was
             ' neither first nor last.
-            Dim blockUpdate = (trs.ListIndex > 0) And (trs.ListIndex < psm_Vars.PrTrasses.Count - 1)
+            Dim reloadTree = (trs.ListIndex > 0) And (trs.ListIndex < psm_Vars.PrTrasses.Count - 1)
 
             Try
                 If Vec = -1 And (trs.ListIndex > 0) Then
@@ -243,7 +243,7 @@ Partial Public Class FrmMain
                     UpdIndexesTrasses(trs, False)
                 End If
 
-                If blockUpdate Then
+                If reloadTree Then
                     ObjAcCmd.COMM_RELOAD_TRASSES_TREE_ITEMS(dTree.SelectedNode.Parent)
                     Dim vnode As TreeNode = GetNodeByIDTrassa(dTree.SelectedNode.Parent, trs.AXE.ID)
                     If vnode IsNot Nothing Then dTree.SelectedNode = vnode
