@@ -296,15 +296,15 @@ Partial Public Class FrmMain
         TIMER_SET(False)
 
         ' Tag 1 and 2 record statistics; any other tag still runs the command.
-        Dim KeyRed As Object = CType(sender, Windows.Forms.ToolStripButton).tag
-        If KeyRed = 1 Then ObjAcCmd.COMM_STATISTIC_ADD(STAT_PIK_DOP)
-        If KeyRed = 2 Then ObjAcCmd.COMM_STATISTIC_ADD(STAT_TRG_DOP)
+        Dim pikMode As Object = CType(sender, Windows.Forms.ToolStripButton).tag
+        If pikMode = 1 Then ObjAcCmd.COMM_STATISTIC_ADD(STAT_PIK_DOP)
+        If pikMode = 2 Then ObjAcCmd.COMM_STATISTIC_ADD(STAT_TRG_DOP)
 
         Me.Hide()
         psm_Vars.LastFixedValPiketH1orH1 = -1
         Dim res As Object
         Do
-            res = ObjAcCmd.COMM_ADD_PIKETS(KeyRed, False)
+            res = ObjAcCmd.COMM_ADD_PIKETS(pikMode, False)
         Loop While res
         Me.Show()
 
