@@ -39,10 +39,10 @@ Partial Public Class FrmMain
 
         Dim dt As psm_uni_Sec.psm_Universal_Sec = sec
 
-        'Коэф. умножения для увеличения точности коорд. и размера труб, т.к. необх. точнее, но int
-        Dim ku_i2 As Integer = 24
+        'Число кругов по каждой стороне сетки кабельной линии (сетка 24 x 24)
+        Dim kolKrug As Integer = 24
 
-        'увеличение радиуса трубы для увеличения точности 
+        'радиус круга сетки кабельной линии
         Dim r1# = 0.1
 
         Dim y%
@@ -53,8 +53,8 @@ Partial Public Class FrmMain
 
             ' Cable lines draw only a 24 x 24 grid of circles, 576 in all, of radius 0.1 with
             ' centres 0.2 apart, so neighbours touch. The grid spans 0 to 4.6 on both axes.
-            For i As Integer = 0 To ku_i2 - 1
-                For y = 0 To ku_i2 - 1
+            For i As Integer = 0 To kolKrug - 1
+                For y = 0 To kolKrug - 1
                     _DrawEllipce(New psm_Kernel.piket(i * 2 * r1, y * 2 * r1, Nothing, Nothing, Nothing, Nothing, ""), r1, r1, 0, gr, 1, 0, False, 0, False)
                 Next
             Next
