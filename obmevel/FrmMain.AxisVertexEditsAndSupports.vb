@@ -451,9 +451,9 @@ ResetMoveFlags:
     End Sub
     Private Sub WizLoad_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles WizLoad.Click
         Call Me.Hide()
-        Dim del = New FrmWizData()
-        del.ShowDialog()
-        del.Dispose()
+        Dim frmWiz = New FrmWizData()
+        frmWiz.ShowDialog()
+        frmWiz.Dispose()
         Call Me.Show()
         '
     End Sub
