@@ -126,28 +126,23 @@ Partial Public Class FrmMain
                 For i = 0 To .Count - 1
                     ' Locked segments are left out of both the shift and the neighbour update.
                     If .Item(i).Selected And (.Item(i).isLock = False) Then
-                        Dim km1 As psm_kernel.piket
                         If i = 0 Then
-                            km1 = psm_Global.psm_Vars.ActiveTrassa.TrassaPiket
-                            km1.x += L
+                            psm_Global.psm_Vars.ActiveTrassa.TrassaPiket.x += L
                         End If
                         If i = psm_Global.psm_Vars.ActiveTrassa.Trubs.Count - 1 Then
-                            km1 = psm_Global.psm_Vars.ActiveTrassa.TrassaPiket
-                            km1.y += L
+                            psm_Global.psm_Vars.ActiveTrassa.TrassaPiket.y += L
                         End If
 
                         ' Each end is shifted only when CanEditPrev or CanEditNext allows it.
                         If psm_user.functions.CanEditPrev(.Item(i)) Then
                             With .Item(i)
-                                Dim km11 = .AXE.H1
-                                km11.H += L
+                                .AXE.H1.H += L
                             End With
                         End If
 
                         If psm_user.functions.CanEditNext(.Item(i)) Then
                             With .Item(i)
-                                Dim km11 = .AXE.base.H1
-                                km11.H += L
+                                .AXE.base.H1.H += L
                             End With
                         End If
 
