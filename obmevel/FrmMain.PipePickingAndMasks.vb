@@ -326,28 +326,23 @@ Partial Public Class FrmMain
     End Function
     'возвращает Треугольник
     Private Function Picture_Geo_ActiveTrg(ByVal realPnt As piket) As piket
-        Dim tr As piket = Nothing
-        If realPnt Is Nothing Then Return tr
+        If realPnt Is Nothing Then Return Nothing
         'проверим, вдруг курсор мыши вне локального диапазона czLocalRange
         Dim pntLocal As piket = functions.index_getLocalRect_ForPiket(realPnt)
 
-        Dim eTrg As piket
         If Not pntLocal Is Nothing Then
             Try
                 If Not LocalRange(pntLocal.x, pntLocal.y) Is Nothing Then
                     Dim Rect As LocalRect = LocalRange(pntLocal.x, pntLocal.y)
                     For i As Integer = 0 To Rect.eTrg.Count - 1
                         If Rect.eTrg.Item(i).InTreang(realPnt) Then
-                            eTrg = Rect.eTrg.Item(i)
-                            tr = eTrg
-                            Return tr
+                            Return Rect.eTrg.Item(i)
                         End If
                     Next
                     Rect = Nothing
                 End If
             Catch ex As Exception
-                eTrg = Nothing
-                Return eTrg
+                Return Nothing
             End Try
         End If
 
