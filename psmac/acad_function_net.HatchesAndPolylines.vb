@@ -153,23 +153,14 @@ Partial Public Class acad_function_net
 
                     entH.SetHatchPattern(HatchPatternType.PreDefined, Hname)
                     entH.UpgradeOpen()
-                    ' Each loop is appended in its own Try; a failing boundary is passed on to the
-                    ' outer Catch.
-                    Try
-                        If Not IDColl_Outer Is Nothing Then
-                            entH.AppendLoop(HatchLoopTypes.Default, IDColl_Outer)
-                        End If
-                    Catch ex As System.Exception
-                        Throw
-                    End Try
+                    ' A failing boundary ends in the Catch below.
+                    If Not IDColl_Outer Is Nothing Then
+                        entH.AppendLoop(HatchLoopTypes.Default, IDColl_Outer)
+                    End If
 
-                    Try
-                        If Not IDColl_Inner Is Nothing Then
-                            entH.AppendLoop(HatchLoopTypes.Default, IDColl_Inner)
-                        End If
-                    Catch ex As System.Exception
-                        Throw
-                    End Try
+                    If Not IDColl_Inner Is Nothing Then
+                        entH.AppendLoop(HatchLoopTypes.Default, IDColl_Inner)
+                    End If
 
                     entH.EvaluateHatch(True)
                 Catch ex As System.Exception

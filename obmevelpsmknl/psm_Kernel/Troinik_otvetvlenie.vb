@@ -14,14 +14,7 @@ Public Class Troinik_otvetvlenie
     <XmlIgnore()> Private _AXE As piket
 
     Sub Save()
-        Try
-
-
-            ObjAcfPPU.acadnet_PPU_Troinik_SetXdata(Me)
-        Catch ex As Exception
-            Throw
-
-        End Try
+        ObjAcfPPU.acadnet_PPU_Troinik_SetXdata(Me)
     End Sub
     <Browsable(False)> Public Property AXE() As piket
         Get
