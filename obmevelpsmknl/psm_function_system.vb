@@ -591,8 +591,6 @@ Public Class psm_function_system
     Public Shared Function sys_Lib_Load() As Libs
         Dim loadLib As New Libs
         Try
-            Using fs = New FileStream(loadLib.FileName, FileMode.Open, FileAccess.Read)
-            End Using
             Dim txt As String = System.IO.File.ReadAllText(loadLib.FileName, System.Text.Encoding.GetEncoding(1251))
             loadLib = Libs.FromXmlString(txt)
         Catch ex As Exception
