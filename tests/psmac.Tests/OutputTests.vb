@@ -1,4 +1,4 @@
-﻿Imports obmevel
+Imports obmevel
 
 ''' <summary>
 ''' The program's central outputs as the main panel joins them: the panel opened behind the

@@ -1,4 +1,4 @@
-﻿''' <summary>
+''' <summary>
 ''' The set-up the psm_ac test classes share: the host, the main panel opened behind the licence
 ''' checks, existing ground of two triangles, a route added as the panel adds one, and the drawing's
 ''' entities and the panel's Friend members read back.
