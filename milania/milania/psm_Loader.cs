@@ -978,7 +978,7 @@ namespace milania
 
             if (asTextLoad)
             {
-                for (int i = 0; i < 1; i++)
+                for (int i = 0; i < 2; i++)
                 {
                     Find_H_Text(BufferPik[i], BufferTxt[i],(i>0),ref tt);
                 }
@@ -986,7 +986,7 @@ namespace milania
 
             //добавляем объекты на чертеже для визуализации результата
 
-            for (int i = 0; i < 1; i++)
+            for (int i = 0; i < 2; i++)
             {
                 add_Ents_for_piket(
                     ref BufferPik[i],
