@@ -172,9 +172,8 @@ namespace milania
                 //если трасса не равна текущей и тип коммуникации соответствует переданному типу
                 if (tr.AXE != null && tr.TypeComm == vvod.TypeComm)
                 {
-                    // Server routes are checked even when they share the AXE ID, so a route saved
-                    // both locally and on the server can still be found.
-                    if (tr.RemoteSolution || tr.AXE.ID != vvod.AXE.ID)
+                    // A route with vvod's AXE ID is vvod itself, its server copy included.
+                    if (tr.AXE.ID != vvod.AXE.ID)
                     {
                         piket old_base = null;
                         vvod.AXE.Reset();

@@ -53,5 +53,47 @@ namespace milania.Tests
             Assert.Equal(2, Ents(h).OfType<Line>().Count(l => l.Layer == s.wsVector));
             Assert.NotNull(Ents(h).Single(e => e.Handle.ToString() == red).XData);
         }
+
+        /// <summary>A route of the network type on the axis through the points, its pipes from height h1 to h2.</summary>
+        static Trassa Route(string id, double h1, double h2, bool remote, params double[] xy)
+        {
+            piket axe = new piket(xy[0], xy[1]);
+            for (int i = 2; i < xy.Length; i += 2) axe.Add(new piket(xy[i], xy[i + 1]));
+            axe.ID = id;
+            Trassa tr = new Trassa(h1, h2, axe);
+            tr.TypeComm = "Водопровод";
+            tr.RemoteSolution = remote;
+            return tr;
+        }
+
+        /// <summary>
+        /// A branch published to the server as well: its server copy starts where the branch does,
+        /// but the height to take is the one of the other user's main line through that point.
+        /// </summary>
+        [Fact]
+        public void StartData_BranchTakesMainLineHeightNotItsServerCopy()
+        {
+            Host h = Start();
+            string axis = Add(h, Pl(0, 0, 0, 5));
+            Trassa branch = Route(axis, 50, 49, false, 0, 0, 0, 5);
+            Trasses local = new Trasses();
+            local.Add(branch);
+            psm_Vars.PrTrasses = local;
+            psm_Vars.SvTrasses.Add(Route(axis, 50, 49, true, 0, 0, 0, 5));
+            psm_Vars.SvTrasses.Add(Route("FFFF", 100, 98, true, -10, 0, 0, 0, 10, 0));
+            int found = 0, moved = 0;
+            double h1;
+            try
+            {
+                using (FrmStartData f = new FrmStartData())
+                    h1 = f.find_vvod_in_MyMagistral_in_LEFT(ref branch, ref found, ref moved);
+            }
+            finally
+            {
+                psm_Vars.SvTrasses.Clear();
+            }
+            Assert.Equal(99, h1, 6);
+            Assert.Equal(1, found);
+        }
     }
 }
