@@ -402,8 +402,8 @@ namespace renrolia
                         string komp = "ПК-20";
                         double inLot_h = lotH;
                         double calc_lh = 0.540;
-                        if (EtTYPE_COD ==  TYPE_KL_20) inLot_h = lotH - calc_lh + lotkDiam / 1000;
-                        if (EtTYPE_COD == TYPE_KL_15) inLot_h = lotH - calc_lh + lotkDiam / 1000;
+                        if (EtTYPE_COD ==  TYPE_KL_20) inLot_h = lotH - calc_lh + lotkDiam / 1000.0;
+                        if (EtTYPE_COD == TYPE_KL_15) inLot_h = lotH - calc_lh + lotkDiam / 1000.0;
                         if (EtTYPE_COD == TYPE_KL_15) komp = "ПК-15";
                         if (EtTYPE_COD == TYPE_VG_15) komp = "ПК-15";
                         if (EtTYPE_COD == TYPE_VG_15) inLot_h = lotH - 0.400 ;

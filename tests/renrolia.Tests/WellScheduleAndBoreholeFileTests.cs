@@ -115,6 +115,33 @@ namespace renrolia.Tests
             finally { AppDomain.Unload(domain); }
         }
 
+        /// <summary>A storm well К-1 on one pipe (tray 98.35) with its cover block on the covers' layer: the hatch
+        /// (colour 82) under the surface 101, the grate (colour 5) under the surface 102.</summary>
+        static readonly string Storm =
+            Well(20, "К-1", 0, 0, "#30") + Pipe(30, "0 0 98.5", "30 0 98.2") +
+            "object 40 Autodesk.Civil.DatabaseServices.TinSurface\n ownerId #8\n points [(0 0 101) (2 0 102)]\n" +
+            "object 50 DBText\n ownerId #8\n position (1 1 0)\n textString \"К-1\"\n" +
+            "object 60 BlockTableRecord\n ownerId #1\n name \"COVER\"\n" +
+            "object 61 Circle\n ownerId #60\n center (0 0 0)\n radius 0.3\n color {ColorMethod=ByAci index=82}\n" +
+            "object 62 Circle\n ownerId #60\n center (2 0 0)\n radius 0.3\n color {ColorMethod=ByAci index=5}\n" +
+            "object 70 BlockReference\n ownerId #8\n layer \"_psm_colodec_vds_type_02\"\n position (0 0 0)\n blockTableRecord #60\n";
+
+        [Fact]
+        public void Storm_well_KL_20_exports_the_chamber_bottom_from_the_tray_raised_by_the_pipe_radius()
+        {
+            var session = Start(Storm, out string dir, out var domain);
+            try
+            {
+                // no template cover: the covers of the layer; the grate 3.65 m over the tray makes it КЛ-20
+                Assert.Null(session.Run("PSM_CIVIL_VDS_COL_TYPE", "", "40", "50"));
+                string[] row = Assert.Single(File.ReadAllLines(Path.Combine(dir, "positions_test_02.txt"), System.Text.Encoding.GetEncoding(1251))).Split('\t');
+                Assert.Equal("КЛ-20", row[2]);
+                // tray 98.35 - 0.54 + radius 0.15
+                Assert.Equal("97960", row[10]);
+            }
+            finally { AppDomain.Unload(domain); }
+        }
+
         [Fact]
         public void Typical_well_blocks_placed_twice_keep_one_copy_of_the_template_turned_as_the_2D_block()
         {
