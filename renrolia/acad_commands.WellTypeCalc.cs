@@ -197,10 +197,10 @@ namespace renrolia
                                 // above the second one.
                                 if((rPosition.Z*1000) > (rPosition1.Z * 1000)) calcDiamF_pram = 450;
                                 EtTYPE_COD = SelectTypeCol_2(Hd, min_H, lotkDiam, osdRasialSize, ref txtGorl, ref minH, ref osdRadialSize, ref osdR, calcDiamF_pram);
-                                // The second call's result replaces the type from the first call.
-                                // The first call matters only for what it writes into txtGorl,
-                                // minH and the shared ref outputs.
-                                EtTYPE_COD = SelectTypeCol_2(Hd1, diamRad, lotkDiam, osdRasialSize, ref txtGorl1, ref minH1, ref osdRadialSize, ref osdR, 100);
+                                // In the two-point mode the second call, by the grate point, replaces
+                                // the type from the first call. A one-point run has no grate point
+                                // (hC stays 0) and keeps the type by the depth at the well.
+                                if (vds2) EtTYPE_COD = SelectTypeCol_2(Hd1, diamRad, lotkDiam, osdRasialSize, ref txtGorl1, ref minH1, ref osdRadialSize, ref osdR, 100);
                             }
 
                         }
@@ -224,7 +224,7 @@ namespace renrolia
                                 if ((rPosition.Z * 1000) > (rPosition1.Z * 1000)) calcDiamF_pram = 450;
                                 tr_Diam = CalcAngel(stru, pip1, pip2);
                                 EtTYPE_COD = SelectTypeCol_2(Hd, min_H, lotkDiam, osdRasialSize, ref txtGorl, ref minH, ref osdRadialSize, ref osdR, calcDiamF_pram);
-                                EtTYPE_COD = SelectTypeCol_2(Hd1, diamRad, lotkDiam, osdRasialSize, ref txtGorl1, ref minH1, ref osdRadialSize, ref osdR,100);
+                                if (vds2) EtTYPE_COD = SelectTypeCol_2(Hd1, diamRad, lotkDiam, osdRasialSize, ref txtGorl1, ref minH1, ref osdRadialSize, ref osdR,100);
                             }
                         }
                     }

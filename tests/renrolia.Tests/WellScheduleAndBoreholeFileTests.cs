@@ -115,6 +115,23 @@ namespace renrolia.Tests
             finally { AppDomain.Unload(domain); }
         }
 
+        [Fact]
+        public void Sewer_well_deep_enough_for_the_chamber_is_KL_15_by_its_depth_with_nothing_cut_off()
+        {
+            var session = Start(Well(20, "К-1", 0, 0, "#30") + Pipe(30, "0 0 98.5", "30 0 98.2") +
+                "object 40 Autodesk.Civil.DatabaseServices.TinSurface\n ownerId #8\n points [(0 0 102)]\n", out _, out var domain);
+            try
+            {
+                // the tray 3.65 m under the surface: the working chamber fits under the neck
+                Assert.Null(session.Run("PSM_CIVIL_KAN_COL_TYPE", "40"));
+                string row = session.Clipboard().Split('\n').Single(r => r.StartsWith("К1\tК-001\t"));
+                Assert.StartsWith("К1\tК-001\t||\tКЛ-15\t", row);
+                // "ЗВ, мм", the part of the well cut off
+                Assert.EndsWith("\t00000", row);
+            }
+            finally { AppDomain.Unload(domain); }
+        }
+
         /// <summary>A storm well К-1 on one pipe (tray 98.35) with its cover block on the covers' layer: the hatch
         /// (colour 82) under the surface 101, the grate (colour 5) under the surface 102.</summary>
         static readonly string Storm =
