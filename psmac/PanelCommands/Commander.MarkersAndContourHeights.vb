@@ -160,19 +160,19 @@ Partial Public Class Commander
         Dim firma As String = FrmStd.Firma.Text
 
         ' Row i of color and w belongs to Sel_net(i), and entry obi belongs to Sel_obj(obi).
-        Dim d_TEXT() As Integer = {7, 4, 5, 7, 5, 7}
-        Dim d_OSYS() As Integer = {7, 4, 24, 7, 24, 7}
-        Dim d_TRUB() As Integer = {7, 4, 40, 7, 40, 7}
-        Dim d_FUT() As Integer = {7, 4, 3, 7, 3, 7}
-        Dim d_KOLOD() As Integer = {7, 4, 34, 7, 34, 7}
-        Dim d_VYNOSKA() As Integer = {7, 4, 114, 7, 114, 7}
+        Dim d_TEXT() As Integer = {7, 4, 5, 7, 5, 7, 7, 7}
+        Dim d_OSYS() As Integer = {7, 4, 24, 7, 24, 7, 7, 7}
+        Dim d_TRUB() As Integer = {7, 4, 40, 7, 40, 7, 7, 7}
+        Dim d_FUT() As Integer = {7, 4, 3, 7, 3, 7, 7, 7}
+        Dim d_KOLOD() As Integer = {7, 4, 34, 7, 34, 7, 7, 7}
+        Dim d_VYNOSKA() As Integer = {7, 4, 114, 7, 114, 7, 7, 7}
 
-        Dim w_TEXT() As Integer = {5, 5, 40, 5, 5, 5}
-        Dim w_OSYS() As Integer = {5, 5, 40, 5, 5, 5}
-        Dim w_TRUB() As Integer = {5, 5, 40, 5, 5, 5}
-        Dim w_FUT() As Integer = {5, 5, 40, 5, 5, 5}
-        Dim w_KOLOD() As Integer = {5, 5, 40, 5, 5, 5}
-        Dim w_VYNOSKA() As Integer = {5, 5, 40, 5, 5, 5}
+        Dim w_TEXT() As Integer = {5, 5, 40, 5, 5, 5, 5, 5}
+        Dim w_OSYS() As Integer = {5, 5, 40, 5, 5, 5, 5, 5}
+        Dim w_TRUB() As Integer = {5, 5, 40, 5, 5, 5, 5, 5}
+        Dim w_FUT() As Integer = {5, 5, 40, 5, 5, 5, 5, 5}
+        Dim w_KOLOD() As Integer = {5, 5, 40, 5, 5, 5, 5, 5}
+        Dim w_VYNOSKA() As Integer = {5, 5, 40, 5, 5, 5, 5, 5}
 
         Dim color(0 To 5)() As Integer
         color(0) = d_TEXT

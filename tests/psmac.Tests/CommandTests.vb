@@ -431,6 +431,39 @@ Public Class CommandTests
 
     ' ---- drawing, text and layer utilities ----------------------------------------------------
 
+    ''' <summary>PSM_STD with these networks and object kinds checked on its form: its "firm_network_kind" layers, name => {colour, weight}.</summary>
+    Private Shared Function StdLayers(ByVal h As CadHost.Host, ByVal firma As String, ByVal nets() As String, ByVal kinds() As String) As Dictionary(Of String, Integer())
+        Using d As New Dialogs(Function(f)
+                                   Dialogs.All(f).OfType(Of TextBox)().Single().Text = firma
+                                   For Each lb As CheckedListBox In Dialogs.All(f).OfType(Of CheckedListBox)()
+                                       For i As Integer = 0 To lb.Items.Count - 1
+                                           lb.SetItemChecked(i, nets.Contains(CStr(lb.Items(i))) OrElse kinds.Contains(CStr(lb.Items(i))))
+                                       Next
+                                   Next
+                                   Return Dialogs.Click(f, "Создать слои")
+                               End Function)
+            Assert.True(h.Run("PSM_STD"))
+        End Using
+        Dim r As New Dictionary(Of String, Integer())
+        Using tr As Transaction = h.Database.TransactionManager.StartTransaction()
+            For Each id As ObjectId In CType(tr.GetObject(h.Database.LayerTableId, OpenMode.ForRead), LayerTable)
+                Dim l As LayerTableRecord = CType(tr.GetObject(id, OpenMode.ForRead), LayerTableRecord)
+                If l.Name.Contains("_") Then r(l.Name) = {l.Color.ColorIndex, CInt(l.LineWeight)}
+            Next
+        End Using
+        Return r
+    End Function
+
+    ''' <summary>PSM_STD with all eight object kinds checked makes a layer for each, the dimensions and numbers too.</summary>
+    <Fact>
+    Public Sub Layers_Standard_AllEightObjectKinds()
+        Dim h As CadHost.Host = Start()
+        Dim kinds() As String = {"ТЕКСТ", "ОСЬ", "ТРУБА", "ФУТЛЯР", "КОЛОДЕЦ", "ВЫНОСКА", "РАЗМЕРЫ", "НОМЕРА"}
+        Dim made As Dictionary(Of String, Integer()) = StdLayers(h, "АБВ", {"НВ"}, kinds)
+        Assert.Equal(kinds.Select(Function(k) "АБВ_НВ_" & k).OrderBy(Function(n) n), made.Keys.OrderBy(Function(n) n))
+        Assert.Equal({5, 40}, made("АБВ_НВ_ТРУБА"))
+    End Sub
+
     <Fact>
     Public Sub Drawing_LineToPolyline_KeepsLayerAndColour()
         Dim h As CadHost.Host = Start()
