@@ -190,8 +190,10 @@ Partial Public Class Commander
         w(4) = w_KOLOD
         w(5) = w_VYNOSKA
 
-        For i As Integer = 0 To FrmStd.SEL_NET.Count - 1
-            For obi As Integer = 0 To FrmStd.SEL_OBJ.Count - 1
+        For i As Integer = 0 To Sel_net.Length - 1
+            If Not FrmStd.SEL_NET.Contains(Sel_net(i)) Then Continue For
+            For obi As Integer = 0 To Sel_obj.Length - 1
+                If Not FrmStd.SEL_OBJ.Contains(Sel_obj(obi)) Then Continue For
                 ' Layer names join firma, network and object with "_". For example, firma "ABC"
                 ' gives "ABC_К1_ТРУБА".
                 acad_function_net.acadnet_add_layer_STD(firma & "_" & Sel_net(i) & "_" & Sel_obj(obi), w(i)(obi), color(i)(obi))
