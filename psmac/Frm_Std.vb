@@ -13,6 +13,8 @@ Public Class Frm_Std
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+        SEL_NET.Clear()
+        SEL_OBJ.Clear()
         For i As Integer = 0 To Nets.CheckedIndices.Count - 1
             SEL_NET.Add(Nets.Items(Nets.CheckedIndices(i)))
         Next
@@ -21,8 +23,8 @@ Public Class Frm_Std
             SEL_OBJ.Add(Objects.Items(Objects.CheckedIndices(i)))
         Next
 
-        ' Hide keeps the form and its lists available to the caller; checked items are only
-        ' appended here, so the lists are never cleared.
+        ' Hide keeps the form and its lists available to the caller; the lists hold the items
+        ' checked at this click only.
         Me.Hide()
     End Sub
 

@@ -464,6 +464,18 @@ Public Class CommandTests
         Assert.Equal({5, 40}, made("АБВ_НВ_ТРУБА"))
     End Sub
 
+    ''' <summary>PSM_STD run twice: each run makes the layers of the networks and kinds checked that time, in their own colours.</summary>
+    <Fact>
+    Public Sub Layers_Standard_OnlyTheCheckedOnes_RunAfterRun()
+        Dim h As CadHost.Host = Start()
+        Dim made As Dictionary(Of String, Integer()) = StdLayers(h, "АБВ", {"К2"}, {"ТРУБА"})
+        Assert.Equal({"АБВ_К2_ТРУБА"}, made.Keys)
+        Assert.Equal({40, 40}, made("АБВ_К2_ТРУБА"))
+        made = StdLayers(h, "ГДЕ", {"НК"}, {"КОЛОДЕЦ"})
+        Assert.Equal({"АБВ_К2_ТРУБА", "ГДЕ_НК_КОЛОДЕЦ"}, made.Keys.OrderBy(Function(n) n))
+        Assert.Equal({34, 5}, made("ГДЕ_НК_КОЛОДЕЦ"))
+    End Sub
+
     <Fact>
     Public Sub Drawing_LineToPolyline_KeepsLayerAndColour()
         Dim h As CadHost.Host = Start()
