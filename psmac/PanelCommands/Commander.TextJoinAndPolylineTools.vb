@@ -204,6 +204,9 @@ lnStart:
 
                 If bIs Then
                     Dim sNewTrs As Trassa = Nothing
+                    ' A route is named by the layer of its axis, so the axis goes onto the layer
+                    ' of the unique name.
+                    If acadnet_add_Layer(strTrsName) Then acadnet_primitive_SetLayer(itm.trsHandle, strTrsName)
                     LOAD_AXE_PR_TRASSA(itm.trsHandle, Nothing, sNewTrs)
                     ' The name is recorded so a later entry on the same layer gets a suffix.
                     ExistsStrTrsNames.Add(strTrsName)

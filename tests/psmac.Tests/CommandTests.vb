@@ -344,6 +344,25 @@ Public Class CommandTests
         End Try
     End Sub
 
+    ''' <summary>PSM_TRS_FROM_3D on two 3D polylines of one layer: the second route takes the layer's name with "_(копия)".</summary>
+    <Fact>
+    Public Sub Routes_From3dPolylinesOfOneLayer_NamesKeptApart()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As obmevel.FrmMain = OpenPanelOnGround(h)
+        Try
+            Dim picks As New List(Of String)
+            For Each x As Double In {0, 20}
+                picks.Add(Add(h, New Polyline3d(Poly3dType.SimplePoly, New Point3dCollection({New Point3d(x, 0, 100), New Point3d(x, 30, 99)}), False), "Т"))
+            Next
+            Using d As New Dialogs()
+                Assert.True(h.Run("PSM_TRS_FROM_3D", String.Join(" ", picks)))
+            End Using
+            Assert.Equal({"Т", "Т_(копия)"}, CType(psm_Vars.PrTrasses, Trasses).Cast(Of Trassa)().Select(Function(t) t.SolutionName).OrderBy(Function(n) n))
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
     ' ---- surface triangles, 3DFACE, contours --------------------------------------------------
 
     <Fact>
