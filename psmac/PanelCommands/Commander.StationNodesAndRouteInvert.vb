@@ -325,13 +325,17 @@ Partial Public Class Commander
     Public Shared Sub Trassa_invert(ByVal pl As Polyline, ByVal id As ObjectId)
         Dim cnt As Integer = pl.NumberOfVertices
         Dim newV As New List(Of Point2d)
+        Dim newB As New List(Of Double)
         ' Vertices are collected in reverse before any edit, because writing them back in place
-        ' would overwrite positions not yet read.
+        ' would overwrite positions not yet read. Each segment is then run the other way, so its
+        ' bulge goes negated to its new start vertex.
         For i As Integer = cnt - 1 To 0 Step -1
             newV.Add(pl.GetPoint2dAt(i))
+            newB.Add(-pl.GetBulgeAt((i + cnt - 1) Mod cnt))
         Next
         For i As Integer = 0 To newV.Count - 1
             acadnet_primitive_EditVertex2D_ToPolyLine(i, newV(i), id)
+            acadnet_primitive_setBulgeByID(id, i, newB(i))
         Next
         ' The route's pipe data is reversed after the geometry, so both follow the new direction.
         Dim trs As Trassa = GetTrassaByObjPlan(pl, pl.Handle.ToString)

@@ -510,6 +510,17 @@ Public Class CommandTests
         Assert.Single(Ents(h).OfType(Of Line)()) ' the source line stays
     End Sub
 
+    ''' <summary>PSM_INVERT on a polyline of an arc and a straight: the arc keeps its place, drawn the other way.</summary>
+    <Fact>
+    Public Sub Drawing_InvertPolylineWithAnArc_KeepsTheArc()
+        Dim h As CadHost.Host = Start()
+        Dim p As Polyline = Pl(False, 0, 0, 10, 0, 20, 0)
+        p.SetBulgeAt(0, 1)
+        Assert.True(h.Run("PSM_INVERT", Add(h, p)))
+        Assert.Equal(New Point2d(20, 0), p.GetPoint2dAt(0))
+        Assert.Equal({0.0, -1.0, 0.0}, {p.GetBulgeAt(0), p.GetBulgeAt(1), p.GetBulgeAt(2)})
+    End Sub
+
     ''' <summary>PSM_IB: the blocks of the resource drawing that the cartogram and the panel's leaders insert.</summary>
     <Fact>
     Public Sub Drawing_ImportBlocks_BringsTheResourceBlocks()
