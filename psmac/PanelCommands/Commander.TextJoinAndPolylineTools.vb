@@ -291,6 +291,7 @@ lnStart:
             Next
 
 
+            lstIntegers.Reverse() ' the last first, as each removal shifts the vertices after it
             acadnet_primitive_RemoveVertexFromPolyLine_1(lstIntegers, en.ObjectId)
 
         Next

@@ -521,6 +521,15 @@ Public Class CommandTests
         Assert.Equal({0.0, -1.0, 0.0}, {p.GetBulgeAt(0), p.GetBulgeAt(1), p.GetBulgeAt(2)})
     End Sub
 
+    ''' <summary>PSM_REMOVE_PNT on a polyline with three doubled vertices: one of each pair goes, the other vertices stay.</summary>
+    <Fact>
+    Public Sub Drawing_RemoveDoubledVertices_OneOfEachPair()
+        Dim h As CadHost.Host = Start()
+        Dim p As Polyline = Pl(False, 0, 0, 0.05, 0, 5, 0, 5.05, 0, 10, 0, 10.05, 0, 15, 0, 20, 0)
+        Assert.True(h.Run("PSM_REMOVE_PNT", Add(h, p)))
+        Assert.Equal({0.05, 5.05, 10.05, 15, 20}, Enumerable.Range(0, p.NumberOfVertices).Select(Function(i) p.GetPoint2dAt(i).X))
+    End Sub
+
     ''' <summary>PSM_IB: the blocks of the resource drawing that the cartogram and the panel's leaders insert.</summary>
     <Fact>
     Public Sub Drawing_ImportBlocks_BringsTheResourceBlocks()
