@@ -183,7 +183,7 @@ Partial Public Class psm_commads
                     nSygTrup = PanelCommands.Commander.IsMyCoordSigm(SIGMS, resPoint1)
 
                     If nSygTrup <> -1 Then
-                        acad_add_plan_opora(pov, resPoint1, nSygTrup, SIGMS, curOpN, False)
+                        acad_add_plan_opora(pov.Copy, resPoint1, nSygTrup, SIGMS, curOpN, False)
                     End If
 
                     ' The number still advances when a support is skipped off the axis. With
@@ -194,7 +194,7 @@ Partial Public Class psm_commads
                 Next
 
             Else
-                acad_add_plan_opora(pov, resPoint1, nSygTrup, SIGMS, curOpN, True)
+                acad_add_plan_opora(pov.Copy, resPoint1, nSygTrup, SIGMS, curOpN, True)
 
             End If
             '™™™™™™™™™™™™™™™™™™™™™™™™™™™™™™™™

@@ -234,4 +234,36 @@ Public Class ReloadAndPlanTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Supports on a route of 100 m: a series of three every 10 m on from the point at 10 m,
+    ''' numbered from 1, then one more by itself at 70 m. Each is an entry of its own, with its
+    ''' number and its outline.
+    ''' </summary>
+    <Fact>
+    Public Sub Supports_InASeriesAndOneByOne_EachKeepItsNumberAndOutline()
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelOnGround(h)
+        Try
+            psm_Vars.Poverhs.Clear()
+            Dim trs As Trassa = NewRoute(h, "Н1", "Водопровод", 0, 0, 100, 0)
+            Dim answers As New Queue(Of String)({"10,0", "70,0"})
+            h.Input = Function() If(answers.Count > 0, answers.Dequeue(), Nothing)
+            Dim pov As New ObjPoverh("Опора", 1200, 600, "")
+            pov.opStartNum = 1
+            pov.opDist = 10000
+            pov.opCountCreate = 3
+            Assert.True(psm_ac.psm_Cmd.psm_commads.COMM_ADD_OPORA(trs, pov))
+            pov.opDist = 0
+            Assert.True(psm_ac.psm_Cmd.psm_commads.COMM_ADD_OPORA(trs, pov))
+            h.Input = Nothing
+            Dim ops As List(Of ObjPoverh) = psm_Vars.Poverhs.Cast(Of ObjPoverh)().ToList()
+            Assert.Equal({"оп1", "оп2", "оп3", "оп1"}, ops.Select(Function(o) o.opNum))
+            ' the outline's first corner is 0.3 m before the support's point
+            Assert.Equal({20.0, 30, 40, 70}, ops.Select(Function(o) Math.Round(o.AXE.x + 0.3, 6)))
+            Assert.Equal(4, ops.Select(Function(o) o.AXE.ID).Distinct().Count())
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
 End Class
