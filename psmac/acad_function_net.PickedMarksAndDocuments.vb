@@ -341,10 +341,11 @@ SETH1:
         Try
             Dim dm As DocumentCollection = HostMgd.ApplicationServices.Application.DocumentManager
             ' FILEDIA 0 makes _NEW read the template name from the command line. The trailing
-            ' space acts as Enter.
+            ' space acts as Enter. FILEDIA 1 is queued after _NEW, so it is restored once _NEW has
+            ' run.
             HostMgd.ApplicationServices.Application.SetSystemVariable("FILEDIA", 0)
             dm.MdiActiveDocument.SendStringToExecute("_NEW " & TemplFileName & " ", True, False, False)
-            HostMgd.ApplicationServices.Application.SetSystemVariable("FILEDIA", 1)
+            dm.MdiActiveDocument.SendStringToExecute("FILEDIA 1 ", True, False, False)
 
             ' SendStringToExecute only queues the command, so the new document does not exist yet.
             ' The result is always Nothing.

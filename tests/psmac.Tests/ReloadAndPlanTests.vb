@@ -266,4 +266,24 @@ Public Class ReloadAndPlanTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A new drawing from the profile template: the queued _NEW runs while FILEDIA is still 0, so it
+    ''' takes the template from the command line; FILEDIA is 1 again once it has run.
+    ''' </summary>
+    <Fact>
+    Public Sub NewDrawingFromTemplate_NewRunsWithTheFileDialogOff()
+        Dim h As CadHost.Host = NewHost()
+        Dim plan As Autodesk.AutoCAD.ApplicationServices.Document = h.ActiveDocument
+        Dim template As String = Path.Combine(psm_function_system.sys_GetAppPathWork(True), "RESOURCES", "psm_profil.dwg")
+        Try
+            psm_ac.acad_function_net.acadnet_document_add_and_activate(template)
+            Assert.Equal(0, CInt(Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("FILEDIA")))
+            h.RunQueued()
+            Assert.Equal(1, CInt(Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("FILEDIA")))
+            Assert.NotSame(plan, h.ActiveDocument)
+        Finally
+            Autodesk.AutoCAD.ApplicationServices.Application.SetSystemVariable("FILEDIA", 1)
+        End Try
+    End Sub
+
 End Class
