@@ -521,12 +521,13 @@ Partial Public Class acad_function_net
         End Using
         Return ID
     End Function
-    Public Shared Sub acadnet_XRecord_defaultSec_load(ByVal trs As Trassa)
+    Public Shared Sub acadnet_XRecord_defaultSec_load(ByVal trs As Trassa, Optional ByVal db As Database = Nothing)
         If trs.TypeComm = "Теплосеть" Then
             ' For example, an axis ID of 5 gives the dictionary name "PSM_DIC_DEF_SEC_5". Only
             ' heating network routes ("Теплосеть") load this.
             Dim sscName As String = "PSM_DIC_DEF_SEC_" & trs.AXE.ID
-            Dim db As Database = acadnet_document_GetDatabase()
+            ' A Nothing db means the active drawing.
+            If db Is Nothing Then db = acadnet_document_GetDatabase()
             Using pLock As HostMgd.ApplicationServices.DocumentLock = acadnet_document_Get().LockDocument()
                 Using tr As Transaction = db.TransactionManager.StartTransaction
                     Dim namedObjDict As DBDictionary = tr.GetObject(db.NamedObjectsDictionaryId, OpenMode.ForRead, False)

@@ -271,7 +271,7 @@ Partial Public Class acad_function_net
                         End Try
                     End If
                     ' Runs only on the success path, after every stored field is applied.
-                    acadnet_XRecord_defaultSec_load(_tr)
+                    acadnet_XRecord_defaultSec_load(_tr, db)
                     Return True
                 Catch ex As Exception
                     ' Any failure outside an inner Try lands here and returns False, but fields

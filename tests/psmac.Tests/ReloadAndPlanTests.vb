@@ -182,6 +182,25 @@ Public Class ReloadAndPlanTests
     End Sub
 
     ''' <summary>
+    ''' The solutions of a saved drawing read while another drawing is active: the heat network
+    ''' comes with its default section from the file.
+    ''' </summary>
+    <Fact>
+    Public Sub SolutionsFromDwgFile_BringTheirDefaultSection()
+        Dim file As String = SavedDrawingWithRoutes(True)
+        Dim h As CadHost.Host = Nothing
+        Dim frm As FrmMain = OpenPanelOnGround(h)
+        Try
+            Dim trss As List(Of Trassa) = psm_ac.psm_Cmd.psm_commads.COMM_LOAD_SOLUTION_FROM_DWG(file).Cast(Of Trassa)().ToList()
+            Assert.Equal({"В1", "К1"}, trss.Select(Function(t) t.SolutionName).OrderBy(Function(n) n))
+            Assert.Equal("ТС 2x219", trss.Single(Function(t) t.SolutionName = "В1").prdefSec?.Name)
+        Finally
+            frm.Close()
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' PSM_MLEADER_XY_REPLACE on the two coordinate leaders that PSM_TRS_COORD_XY puts at the ends of a route the
     ''' panel adds, in a drawing saved and opened again: each is replaced by a leader whose lines and axis names are
     ''' swapped (the code splits the text at the CR, so the new text starts with the LF; Trim leaves it out).
