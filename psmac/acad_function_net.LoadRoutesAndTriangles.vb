@@ -315,8 +315,11 @@ Partial Public Class acad_function_net
 
                 Dim trsNET = New Trassa(0, 0, trass)
                 If trsNET IsNot Nothing AndAlso trsNET.AXE IsNot Nothing Then
-                    ' SolutionName reads the axis layer from acad_Db (the active drawing when Nothing).
+                    ' SolutionName reads the axis layer from acad_Db (the active drawing when Nothing). A
+                    ' route of another drawing keeps its layer's name, as that database is closed after
+                    ' the load.
                     trsNET.acad_Db = db
+                    If db IsNot Nothing Then trsNET.acadSloy = oEnt.Layer
                     If acadnet_Trassa_GetXdata(trsNET, "", db) Then
                         ' A network without a stored list index takes its position in colT.
                         If trsNET.ListIndex = -1 Then

@@ -192,6 +192,8 @@ Namespace psm_Cmd
                 rTrss = acad_Load_Trasses_FromPrimitive(False, False, acDd)
             Catch ex As Exception
                 Return Nothing
+            Finally
+                acDd.Dispose()
             End Try
 
             Return rTrss

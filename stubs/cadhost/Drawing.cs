@@ -119,7 +119,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
             btr.MarkErased();
         }
 
-        public void Dispose() { }
+        /// <summary>True once disposed; the content stays readable here.</summary>
+        public bool IsDisposed { get; private set; }
+        public void Dispose() { IsDisposed = true; }
     }
 
     /// <summary>A container of owned ids, which gives up an id whose creation is rolled back.</summary>

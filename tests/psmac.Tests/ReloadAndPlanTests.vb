@@ -183,10 +183,10 @@ Public Class ReloadAndPlanTests
 
     ''' <summary>
     ''' The solutions of a saved drawing read while another drawing is active: the heat network
-    ''' comes with its default section from the file.
+    ''' comes with its default section from the file, and the file's database is closed once read.
     ''' </summary>
     <Fact>
-    Public Sub SolutionsFromDwgFile_BringTheirDefaultSection()
+    Public Sub SolutionsFromDwgFile_BringTheirDefaultSection_AndTheFileIsClosed()
         Dim file As String = SavedDrawingWithRoutes(True)
         Dim h As CadHost.Host = Nothing
         Dim frm As FrmMain = OpenPanelOnGround(h)
@@ -194,6 +194,7 @@ Public Class ReloadAndPlanTests
             Dim trss As List(Of Trassa) = psm_ac.psm_Cmd.psm_commads.COMM_LOAD_SOLUTION_FROM_DWG(file).Cast(Of Trassa)().ToList()
             Assert.Equal({"В1", "К1"}, trss.Select(Function(t) t.SolutionName).OrderBy(Function(n) n))
             Assert.Equal("ТС 2x219", trss.Single(Function(t) t.SolutionName = "В1").prdefSec?.Name)
+            Assert.All(trss, Sub(t) Assert.True(CType(t.acad_Db, Database).IsDisposed))
         Finally
             frm.Close()
             IO.File.Delete(file)
