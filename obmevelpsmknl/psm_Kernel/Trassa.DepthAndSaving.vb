@@ -279,7 +279,7 @@ Namespace psm_Kernel
         ''' </summary>
         Public Function Bin_To_Trassa(ByVal fn As String) As Trassa 'Дсериализация обьекта трассы
             Try
-                Dim desial As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter 'создаём десериализатор
+                Dim desial As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter With {.Binder = New TrassaBinder} 'создаём десериализатор
                 Dim trsFromBin As Trassa = Nothing
                 Using FS As New System.IO.FileStream(fn, IO.FileMode.Open) 'Открываем поток
                     trsFromBin = DirectCast(desial.Deserialize(FS), Trassa) 'десериализуем объект
@@ -290,6 +290,56 @@ Namespace psm_Kernel
                 Return Nothing
             End Try
         End Function
+
+        ''' <summary>
+        ''' Types a route file may hold: the route, the kernel types its fields reach (with their
+        ''' serializable subclasses) and the framework types those fields name. Any other type
+        ''' stops the reading. Names are compared without assembly versions.
+        ''' </summary>
+        Private NotInheritable Class TrassaBinder
+            Inherits System.Runtime.Serialization.SerializationBinder
+
+            Private Shared ReadOnly Allowed As Dictionary(Of String, Type) = RouteTypes()
+
+            Private Shared Function Plain(ByVal typeName As String) As String
+                Return System.Text.RegularExpressions.Regex.Replace(typeName, ", (Version|Culture|PublicKeyToken)=[^,\]]*", "")
+            End Function
+
+            Private Shared Function RouteTypes() As Dictionary(Of String, Type)
+                Dim own As Reflection.Assembly = GetType(Trassa).Assembly
+                Dim res As New Dictionary(Of String, Type)
+                ' A pipe section keeps its support in a field of type Object.
+                Dim todo As New Stack(Of Type)({GetType(Trassa), GetType(psm_uni_Sec.TrbOpora)})
+                While todo.Count > 0
+                    Dim t As Type = todo.Pop()
+                    If t.FullName Is Nothing OrElse t.IsPrimitive OrElse t Is GetType(String) OrElse res.ContainsKey(Plain(t.FullName)) Then Continue While
+                    res.Add(Plain(t.FullName), t)
+                    If t.IsArray Then todo.Push(t.GetElementType())
+                    For Each a As Type In t.GetGenericArguments()
+                        todo.Push(a)
+                    Next
+                    ' A delegate type is named by its field only; its instances are not admitted.
+                    If t.Assembly IsNot own OrElse t.IsSubclassOf(GetType([Delegate])) Then Continue While
+                    For Each d As Type In own.GetTypes()
+                        If d.IsSerializable AndAlso t.IsAssignableFrom(d) Then todo.Push(d)
+                    Next
+                    Dim b As Type = t
+                    While b IsNot Nothing
+                        For Each f As Reflection.FieldInfo In b.GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.DeclaredOnly)
+                            If Not f.IsNotSerialized Then todo.Push(f.FieldType)
+                        Next
+                        b = b.BaseType
+                    End While
+                End While
+                Return res
+            End Function
+
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+                Dim t As Type = Nothing
+                If Allowed.TryGetValue(Plain(typeName), t) Then Return t
+                Throw New System.Runtime.Serialization.SerializationException("Недопустимый тип: " & typeName)
+            End Function
+        End Class
 
 
         Function FromXmlString(ByVal xmlStr As String) As Trassa

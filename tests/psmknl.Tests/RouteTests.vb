@@ -114,6 +114,18 @@ Public Class RouteTests
     End Sub
 
     <Fact>
+    Public Sub Route_binary_file_holding_a_type_no_route_holds_is_refused()
+        Dim fn As String = TempName(".bin")
+        Dim trs As Trassa = SmallRoute()
+        trs.acad_Db = New Version(1, 0)
+        trs.Trassa_To_Bin(fn)
+        Using d As New Dialogs()
+            Assert.Null(trs.Bin_To_Trassa(fn))
+            Assert.Contains("System.Version", Assert.Single(d.Seen))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Broken_route_file_gives_nothing()
         Dim fn As String = TempName(".PSL")
         File.WriteAllText(fn, "not a route")
