@@ -75,6 +75,8 @@ Namespace psm_Kernel
     Sub New(ByRef Obj As Communic)
         ' Keeps the reference, so every edit goes straight to the segment.
         EditObj = Obj
+        _PRSEC = GetNameSec()
+        _PRSEC_ALL = GetNameSec()
     End Sub
 
     <ComponentModel.Description("Толщина стенки трубы, в миллиметрах."), ComponentModel.DisplayName("Стенка трубы"),
@@ -836,8 +838,8 @@ Namespace psm_Kernel
             EditObj.TpIzo = value
         End Set
     End Property
-    Dim _PRSEC As String = GetNameSec()
-    Dim _PRSEC_ALL As String = GetNameSec()
+    Dim _PRSEC As String
+    Dim _PRSEC_ALL As String
     Private Function GetNameSec() As String
         Try
             Return EditObj.prSecEn.Name

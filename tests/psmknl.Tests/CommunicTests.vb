@@ -60,6 +60,17 @@ Public Class CommunicTests
     End Sub
 
     <Fact>
+    Public Sub Segment_editor_shows_the_current_section()
+        Dim trs As Trassa = Route()
+        trs.prdefSec = New psm_uni_Sec.psm_Universal_Sec("Грунт")
+        trs.Trubs(0).prSecEn = New psm_uni_Sec.psm_Universal_Sec("С1")
+        Dim ed As New EditorCommunic(trs.Trubs(0))
+        Assert.Equal({"С1", "С1"}, {ed.PR_SEC_LOCAL_LIST, ed.PR_SEC_ALL_LIST})
+        ' Without a section of its own the segment shows the route's one.
+        Assert.Equal("Грунт", New EditorCommunic(trs.Trubs(1)).PR_SEC_LOCAL_LIST)
+    End Sub
+
+    <Fact>
     Public Sub Slab_offset_that_would_cross_the_other_edge_keeps_the_old_one()
         Dim p As New Plit(0, 40)
         p.LoadPX12(Route().Trubs(0))
