@@ -36,8 +36,10 @@ Namespace psm_Kernel
 
         End Get
         Set(ByVal value As String)
-            If CBool(isValidVals(value, " ", EditObj.dists)) Then
+            Dim vals As List(Of Integer) = Nothing
+            If CBool(isValidVals(value, " ", vals)) Then
                 EditObj.sDists = value
+                EditObj.dists = vals
             End If
         End Set
     End Property

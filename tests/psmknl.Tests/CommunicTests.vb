@@ -71,6 +71,16 @@ Public Class CommunicTests
     End Sub
 
     <Fact>
+    Public Sub Distances_without_a_number_keep_the_old_ones()
+        Dim trb As Communic = Route().Trubs(0)
+        Dim ed As New EditorCommunic(trb)
+        ed.DistTrb = "350 500"
+        ed.DistTrb = "abc"
+        Assert.Equal("350 500", ed.DistTrb)
+        Assert.Equal({350, 500}, trb.dists)
+    End Sub
+
+    <Fact>
     Public Sub Slab_offset_that_would_cross_the_other_edge_keeps_the_old_one()
         Dim p As New Plit(0, 40)
         p.LoadPX12(Route().Trubs(0))
