@@ -267,11 +267,11 @@ Partial Public Class Trassa
                 Dim SpaceFlag As Boolean = True
                 ' No spacers are drawn when the spacer pitch is longer than the pipe length left
                 ' between the casing end offsets.
-                If .prFut.LenSpace / 1000 > (.Dist - (.prFut.LX + .prFut.RX) / 1000) Then
+                If futlar.LenSpace / 1000 > (.Dist - (futlar.LX + futlar.RX) / 1000) Then
                     SpaceFlag = False
                 End If
-                Dim lenSpace As Double = .prFut.LenSpace / 1000 * kx
-                Dim lenSpaceKey As Double = .prFut.LenSpace / 1000
+                Dim lenSpace As Double = futlar.LenSpace / 1000 * kx
+                Dim lenSpaceKey As Double = futlar.LenSpace / 1000
 
                 If lenSpace > 0 And SpaceFlag Then
                     ' The Double-to-Integer conversion rounds to nearest, with ties to even. For
@@ -292,7 +292,7 @@ Partial Public Class Trassa
                         For sp As Integer = 0 To Cnt - 1
                             ' The x for each spacer is worked out again in model units so that its
                             ' height follows the pipe elevation at that spot.
-                            Dim xSp As Double = .AXE.x + RightLen + futlar.LX / 1000 + sp * .prFut.LenSpace / 1000 + sdxKey
+                            Dim xSp As Double = .AXE.x + RightLen + futlar.LX / 1000 + sp * futlar.LenSpace / 1000 + sdxKey
                             Dim ySp As Double = .AXE.pGetCurrentH(xSp, False).H1.H * m * ky
 
                             Dim spaceP1 As Point = New Point(sdx + sp * lenSpace, basePnt.Y - ySp - df - ddy)

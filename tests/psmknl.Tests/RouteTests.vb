@@ -202,6 +202,32 @@ Public Class RouteTests
         Assert.Equal(100.0, trs.Trubs(0).dtColLeft.Hzem0.H1.H, 6)
     End Sub
 
+    ''' <summary>The first pipe of a gas main (0..50 m) drawn at 10 px a metre, its axis about 15 px down.</summary>
+    Private Shared Function DrawCasing(ByVal trs As Trassa, ByVal withBeton As Boolean) As Bitmap
+        Dim bmp As New Bitmap(600, 40)
+        Using gr As Graphics = Graphics.FromImage(bmp)
+            trs.Draw_futlar(trs.Trubs(0), 0, 1, 10, 10, gr, New Point(0, 1000), 0, 500, 0, 0, Pens.Black, withBeton)
+        End Using
+        Return bmp
+    End Function
+
+    ''' <summary>The columns of the picture that hold a pixel of this colour.</summary>
+    Private Shared Function Columns(ByVal bmp As Bitmap, ByVal c As Color) As List(Of Integer)
+        Return Enumerable.Range(0, bmp.Width).Where(Function(x) Enumerable.Range(0, bmp.Height).Any(Function(y) bmp.GetPixel(x, y).ToArgb() = c.ToArgb())).ToList()
+    End Function
+
+    <Fact>
+    Public Sub Concrete_jacket_of_a_steel_pipe_without_a_casing_is_drawn()
+        Dim trs As Trassa = SmallRoute()
+        trs.TypeComm = "Газопровод"
+        trs.Trubs(0).prFut = Nothing
+        trs.Trubs(0).prOboyma = New psmFutlar(400)
+        Using bmp As Bitmap = DrawCasing(trs, True)
+            Assert.Contains(250, Columns(bmp, Color.Black))
+            Assert.Empty(Columns(bmp, Color.Orange))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub POS_sections_of_a_small_route()
         Dim trs As Trassa = SmallRoute()
