@@ -286,7 +286,7 @@ Partial Public Class Trassa
                         Dim spacelenKey As Double = (Cnt - 1) * lenSpaceKey
                         ' Centres the spacer row in the span. With 4 spacers at 100 px, the row
                         ' covers 300 px and starts 25 px in from a 350 px span.
-                        Dim sdx As Double = xt1 + (p1 - spacelen) / 2
+                        Dim sdx As Double = xxt1 + (p1 - spacelen) / 2
                         Dim sdxKey As Double = (pp1 - spacelenKey) / 2
 
                         For sp As Integer = 0 To Cnt - 1

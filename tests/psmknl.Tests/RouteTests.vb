@@ -229,6 +229,22 @@ Public Class RouteTests
     End Sub
 
     <Fact>
+    Public Sub Casing_spacers_are_centred_in_the_casing()
+        Dim trs As Trassa = SmallRoute()
+        trs.TypeComm = "Газопровод"
+        psm_Vars.ActiveTrassa = trs
+        ' The casing runs from 5 m to the pipe's end at 50 m, a spacer every 10 m.
+        trs.Trubs(0).prFut = New psmFutlar(325) With {.LX = 5000, .LenSpace = 10000}
+        Using bmp As Bitmap = DrawCasing(trs, False)
+            ' Four spacers span 30 m of the 45 m casing, from 12.5 m: at 125..425 px.
+            Dim spacers As List(Of Integer) = Columns(bmp, Color.Orange)
+            Assert.InRange(spacers.Min(), 123, 126)
+            Assert.InRange(spacers.Max(), 424, 427)
+            Assert.Contains(225, spacers)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub POS_sections_of_a_small_route()
         Dim trs As Trassa = SmallRoute()
         trs.prdefSec = New psm_uni_Sec.psm_Universal_Sec("Грунт")
