@@ -92,6 +92,7 @@ Namespace psm_Kernel
             If sum_index > 0 Then
 
                 Dim r4 As pos_VData = pos.V_LOC
+                r4._H_SR = sum / sum_index
                 pos.SetV_LOC(r4)
 
             End If

@@ -265,5 +265,11 @@ Public Class RouteTests
         Dim u As POS_UCHASTOK = trs.pos_uch(0)
         Assert.Equal(sections(0).x2 - sections(0).x1, u.KREPL.LenUch, 6)
         Assert.True(u._pos_v._V_VG > 0)
+
+        ' The mean depth of a section is worked out again along its pipe: the ground at 100 m over
+        ' the trench bottom of the first pipe, from 98.3 m down to 97.8 m.
+        u._pos_v._H_SR = 0
+        trs.POS_CALC_H_SR(u)
+        Assert.Equal(1.95, u.V_LOC.SR_H, 6)
     End Sub
 End Class
