@@ -81,15 +81,15 @@ Public Class FrmCreatePiket
     End Sub
     Private Sub txtH1_TextChanged(sender As Object, e As EventArgs) Handles txtH1.TextChanged
         Dim err As Boolean = StdVal_SetHval(txtH1.Text, h1, False, False)
-        ' The button follows only the field edited last; it needs a True result from the parse
-        ' call, a value above BAD_VAL and non-blank text.
+        ' The button needs a True result from the parse call, a value above BAD_VAL and non-blank
+        ' text; the second height may stay unset, but an edit of it keeps the first one checked.
         Me.Button1.Enabled = (h1 > psmSettings.BAD_VAL) And (Trim(txtH1.Text) <> "") And err
         ' Must run after Enabled is set, since the colour is read from it.
         IndicateError(sender)
     End Sub
     Private Sub txtH2_TextChanged(sender As Object, e As EventArgs) Handles txtH2.TextChanged
         Dim err As Boolean = StdVal_SetHval(txtH2.Text, h2, False, False)
-        Me.Button1.Enabled = (h2 > psmSettings.BAD_VAL) And (Trim(txtH2.Text) <> "") And err
+        Me.Button1.Enabled = (h2 > psmSettings.BAD_VAL) And (Trim(txtH2.Text) <> "") And err And (h1 > psmSettings.BAD_VAL)
         IndicateError(sender)
     End Sub
     Private Sub txtRot_TextChanged(sender As Object, e As EventArgs) Handles txtRot.TextChanged

@@ -167,6 +167,25 @@ Public Class PanelTests
         End Try
     End Sub
 
+    ''' <summary>A bad first level keeps the level dialog's button off when a good second level is typed after it.</summary>
+    <Fact>
+    Public Sub LevelDialog_BadFirstLevelKeepsButtonOff()
+        Dim host As CadHost.Host = NewHost("psm_ac")
+        Dim frm As FrmMain = StartPanel()
+        Try
+            Using f As New FrmCreatePiket With {.CurrentPik = New piket(5, 5)}
+                Dim ok As Button = CType(f.Controls.Find("Button1", True)(0), Button)
+                CType(f.Controls.Find("txtH1", True)(0), TextBox).Text = "1OO"
+                CType(f.Controls.Find("txtH2", True)(0), TextBox).Text = "100.50"
+                Assert.False(ok.Enabled)
+                CType(f.Controls.Find("txtH1", True)(0), TextBox).Text = "100"
+                Assert.True(ok.Enabled)
+            End Using
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Planned ground by lines: three picked lines of 2, 4 and 2 points, each joined to the one before
     ''' by triangles, two less than the points of both; every triangle has three corners.
