@@ -156,7 +156,7 @@ Partial Public Class FrmMain
 
             If psm_Vars.ActiveTrassa IsNot Nothing Then
                 Dim showSol3dWarn As Boolean = False
-                showSol3dWarn = (psm_Vars.ActiveTrassa.AutoUpdate <> "Обновлять автоматически (при каждом изменении сети)" Or
+                showSol3dWarn = (psm_Vars.ActiveTrassa.AutoUpdate <> "Обновлять автоматически (при каждом изменении сети)" And
                                   psm_Vars.ActiveTrassa.AutoUpdate <> "Обновлять по команде с панели") And psm_Vars.ActiveTrassa.ZakName <> "" And psm_Vars.ActiveTrassa.flLastEdit <> ""
                 sol3dWarn.Visible = showSol3dWarn And psm_Vars.ActiveTrassaIndex <> -1
 
@@ -422,7 +422,7 @@ Partial Public Class FrmMain
 
             If psm_Vars.ActiveTrassa IsNot Nothing Then
                 Dim showSol3dWarn As Boolean = False
-                showSol3dWarn = (psm_Vars.ActiveTrassa.AutoUpdate <> "Обновлять автоматически (при каждом изменении сети)" Or
+                showSol3dWarn = (psm_Vars.ActiveTrassa.AutoUpdate <> "Обновлять автоматически (при каждом изменении сети)" And
                                   psm_Vars.ActiveTrassa.AutoUpdate <> "Обновлять по команде с панели") And psm_Vars.ActiveTrassa.ZakName <> "" And psm_Vars.ActiveTrassa.flLastEdit <> ""
                 sol3dWarn.Visible = showSol3dWarn And psm_Vars.ActiveTrassaIndex <> -1
 

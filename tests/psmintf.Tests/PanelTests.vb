@@ -71,6 +71,28 @@ Public Class PanelTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The warning of a route of an order edited since it was published, as the redraw timer shows
+    ''' it: not for a route updated on the server at each change, shown for one never updated.
+    ''' </summary>
+    <Fact>
+    Public Sub EditedRouteWarning_FollowsTheUpdateMode()
+        Dim frm As FrmMain = OpenPanelWithRoute()
+        Try
+            Dim trs As Trassa = psm_Vars.ActiveTrassa
+            trs.ZakName = "Заказ 1"
+            trs.flLastEdit = "изм."
+            trs.AutoUpdate = psm_constants.UPD_AUTO_
+            Call_(frm, "TmrRedraw_Tick", frm, EventArgs.Empty)
+            Assert.False(frm.sol3dWarn.Visible)
+            trs.AutoUpdate = psm_constants.UPD_NO
+            Call_(frm, "TmrRedraw_Tick", frm, EventArgs.Empty)
+            Assert.True(frm.sol3dWarn.Visible)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
     ''' <summary>Group profile output: the routes checked in FrmGrProfil come back to the panel as one group.</summary>
     <Fact>
     Public Sub GroupProfileDialog_ReturnsCheckedRoutes()
