@@ -262,12 +262,11 @@ Public Class FrmWizData
             SelectParamBlackZem = GET_RESULT_PARAMS(EXT_PIK, ResData)
         End If
         If NN = 1 Then
-            ' The planned-level summary is appended after the existing-level one and shown on the
-            ' final step.
-            SelectParamBlackZem &= GET_RESULT_PARAMS(RED_PIK, Red_ResData)
+            ' The planned-level summary follows the existing-level one, which stays as step 0 left
+            ' it, and is shown on the final step.
             Dim T1 = "В раздел ""Управление загрузкой данных ""настроек программы "" Профиль""" & vbCrLf _
                 & "будут добавлены данные:" & vbCrLf & _
-                SelectParamBlackZem
+                SelectParamBlackZem & GET_RESULT_PARAMS(RED_PIK, Red_ResData)
             ResultData.Text = T1
         End If
         ' The button reads "OK" only on the last step, so there Next saves the settings instead of
@@ -277,9 +276,9 @@ Public Class FrmWizData
         Else
             NN += 1
             SET_LABELS(NN)
-            ' The grid is cleared only after GET_RESULT_PARAMS has read the checked rows for this
-            ' step, so that order must stay.
-            Grid_LoadImage.Rows.Clear()
+            ' The grid is cleared for step 1 only after GET_RESULT_PARAMS has read the checked rows
+            ' of step 0, so that order must stay; the final step keeps the rows of step 1 for Back.
+            If NN = 1 Then Grid_LoadImage.Rows.Clear()
 
             Presents.Visible = False
         End If
@@ -290,8 +289,8 @@ Public Class FrmWizData
         SET_LABELS(NN)
 
         If NN = 0 Then
-            ' Going back to step 0 refills the grid from the last pick. Step 1 is not refilled and
-            ' stays empty.
+            ' Going back to step 0 refills the grid from the last pick. Step 1 is not refilled; it
+            ' keeps its rows.
             psm_acad_Global.ObjAcCmd.COMM_WIZARD_FILL_TABLE_DATA(Grid_LoadImage)
         End If
     End Sub

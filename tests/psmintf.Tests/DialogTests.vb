@@ -69,6 +69,27 @@ Public Class DialogTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The data wizard: a step back from its last step to the planned levels and Next again keep
+    ''' the planned levels checked there, summed up once.
+    ''' </summary>
+    <Fact>
+    Public Sub DataWizard_BackFromLastStep_KeepsPlannedLevels()
+        Using f As New FrmWizData
+            f.Show()
+            Dim grid As DataGridView = Ctl(Of DataGridView)(f, "Grid_LoadImage")
+            grid.Rows.Add(True, "INSERT", "ОТМ", "PIK", "PIK", "H1", "4")
+            Ctl(Of Button)(f, "bNext").PerformClick()
+            grid.Rows.Add(True, "INSERT", "ПЛАН", "RED", "RED", "H", "2")
+            Ctl(Of Button)(f, "bNext").PerformClick()
+            Dim shown As String = Ctl(Of TextBox)(f, "ResultData").Text
+            Assert.Contains("Слои отметок: ПЛАН", shown)
+            Ctl(Of Button)(f, "bBack").PerformClick()
+            Ctl(Of Button)(f, "bNext").PerformClick()
+            Assert.Equal(shown, Ctl(Of TextBox)(f, "ResultData").Text)
+        End Using
+    End Sub
+
     ''' <summary>Profile output: the sheet dialog sets cancel / to-file for the output that follows.</summary>
     <Fact>
     Public Sub SheetDialog_SetsOutputFlags()
