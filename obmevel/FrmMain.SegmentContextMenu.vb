@@ -399,7 +399,7 @@ Partial Public Class FrmMain
         Else
             psm_Vars.trbEdit.Dia_project = d
             psm_Vars.trbEdit.Mater = str_matrial
-            If IsNumeric(sw) Then psm_Vars.trbEdit.sw = sw
+            If IsNumeric(sw) Then psm_Vars.trbEdit.sw = _CDBL(sw)
 
         End If
         ' Saved after whichever branch ran.

@@ -93,6 +93,26 @@ Public Class PanelTests
         End Try
     End Sub
 
+    ''' <summary>A catalogue diameter with a wall of 3.5 mm chosen for a pipe on a Russian system: the wall is 3.5.</summary>
+    <Fact>
+    Public Sub CatalogueDiameter_KeepsAFractionalWall()
+        Dim frm As FrmMain = OpenPanelWithRoute()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ru-RU")
+            Dim cat As New ToolStripMenuItem("Ст.тр.(ГОСТ 10704-91)")
+            Dim dia As New ToolStripMenuItem("57х3.5") With {.Tag = ""}
+            cat.DropDownItems.Add(dia)
+            psm_Vars.trbEdit = psm_Vars.ActiveTrassa.Trubs(0)
+            Call_(frm, "mnu_Set_dia_click", dia, EventArgs.Empty)
+            Assert.Equal(57, psm_Vars.trbEdit.Dia_project)
+            Assert.Equal(3.5, psm_Vars.trbEdit.sw)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            frm.Close()
+        End Try
+    End Sub
+
     ''' <summary>Group profile output: the routes checked in FrmGrProfil come back to the panel as one group.</summary>
     <Fact>
     Public Sub GroupProfileDialog_ReturnsCheckedRoutes()
