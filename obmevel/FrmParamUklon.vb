@@ -79,7 +79,7 @@ Public Class FrmParamUklon
       Tp4.Text = vals(3).ToString
 
     Catch ex As Exception
-
+      psm_Msg_Box("Не могу загрузить правила уклонов:" & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "ПС Профиль")
     End Try
   End Sub
   Private Function GET_ITEM_LP(_name As String) As PraviloUklonov
