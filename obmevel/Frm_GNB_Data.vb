@@ -182,12 +182,12 @@ Public Class Frm_GNB_Data
     End Sub
 
     ''' <summary>
-    ''' This returns True unless reading the clipboard throws, so an empty clipboard still passes.
+    ''' This returns True only when the clipboard holds text that can be read.
     ''' </summary>
     Public Function IsStatusBuffer() As Boolean
         Try
             Dim f As String = Clipboard.GetText()
-
+            If f = "" Then Return False
         Catch ex As Exception
             Return False
         End Try

@@ -113,6 +113,28 @@ Public Class PanelTests
         End Try
     End Sub
 
+    ''' <summary>The bore log pasted over with no text on the clipboard: the log and its table stay; with text: the log is replaced.</summary>
+    <Fact>
+    Public Sub BoreLog_PasteOverWithEmptyClipboard_KeepsTheLog()
+        Dim frm As FrmMain = OpenPanelWithRoute()
+        Try
+            Dim bore As New GNB_Data("Прокол1") With {.Data = New List(Of Double) From {1.5, -2}, .DataZem = New List(Of Integer) From {120, 130}}
+            psm_Vars.ActiveTrassa.gnb_Datas = New List(Of GNB_Data) From {bore}
+            Clipboard.Clear()
+            Using f As New Frm_GNB_Data
+                f.Show()
+                CType(f.Controls.Find("Button3", True)(0), Button).PerformClick()
+                Assert.Equal({1.5, -2}, bore.Data)
+                Assert.Equal(2, CType(f.Controls.Find("GridGNB", True)(0), DataGridView).Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow))
+                Clipboard.SetText("0,5" & vbTab & "140" & vbCrLf)
+                CType(f.Controls.Find("Button3", True)(0), Button).PerformClick()
+                Assert.Equal({0.5}, bore.Data)
+            End Using
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
     ''' <summary>Group profile output: the routes checked in FrmGrProfil come back to the panel as one group.</summary>
     <Fact>
     Public Sub GroupProfileDialog_ReturnsCheckedRoutes()
