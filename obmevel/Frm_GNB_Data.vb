@@ -101,7 +101,7 @@ Public Class Frm_GNB_Data
                 If i = a.Length - 1 AndAlso pp = "" Then Exit For
 
                 If IsNumeric(pp) Then
-                    data1.Add(pp)
+                    data1.Add(_CDBL(pp))
                     ' A lone number is a slope with no depth, and -9999 marks the missing depth.
                     ' For example, "1,5" becomes slope 1.5 with depth -9999.
                     dataZal.Add(-9999)
@@ -112,9 +112,9 @@ Public Class Frm_GNB_Data
                     Try
                         Dim ss() As String = (pp.Split(ControlChars.Tab))
                         If IsNumeric(ss(0).Trim) And IsNumeric(ss(1).Trim) Then
-                            data1.Add(CDbl(ss(0).Trim))
+                            data1.Add(_CDBL(ss(0).Trim))
                             ' The depth is stored as a whole number, so "12,6" becomes 13.
-                            dataZal.Add(CInt(CDbl(ss(1).Trim)))
+                            dataZal.Add(CInt(_CDBL(ss(1).Trim)))
                             Exit Try
 
                         Else

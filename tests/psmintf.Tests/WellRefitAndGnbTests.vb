@@ -166,6 +166,31 @@ Public Class WellRefitAndGnbTests
         End Try
     End Sub
 
+    ''' <summary>The bore log pasted on a Russian system: slopes with a decimal comma, alone or with a depth, are taken.</summary>
+    <Fact>
+    Public Sub BoreLog_PasteOnARussianSystem_TakesFractionalSlopes()
+        Dim frm As FrmMain = OpenPanelWithWells()
+        Dim seen As New List(Of String)
+        Dim tmr As Timer = AnswerDialogs(seen)
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ru-RU")
+            Dim bore As New GNB_Data("Прокол1")
+            psm_Vars.ActiveTrassa.gnb_Datas = New List(Of GNB_Data) From {bore}
+            Using f As New Frm_GNB_Data
+                f.Show()
+                f.Fill_ActivePFromString("0,5" & vbTab & "140" & vbCrLf & "-1,5" & vbCrLf, False)
+            End Using
+            Assert.Empty(seen)
+            Assert.Equal({0.5, -1.5}, bore.Data)
+            Assert.Equal({140, -9999}, bore.DataZem)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            tmr.Stop()
+            frm.Close()
+        End Try
+    End Sub
+
     ''' <summary>
     ''' A new GNB route added as the panel adds a route and chosen in the tree; PSM_TRS_GET_PROFIL
     ''' lays its control points from a drilling path drawn in profile every rod (10 m). Chosen
