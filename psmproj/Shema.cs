@@ -25,16 +25,15 @@ namespace psm_proj
 
 
         /// <summary>
-        /// Same rotation as psmElementGraphics.RotatePnt, about PntBase; the fields of pnt are
-        /// shifted in place.
+        /// Same rotation as psmElementGraphics.RotatePnt, about PntBase; pnt itself is left as it is.
         /// </summary>
         public static piket RotatePnt(double rad, piket PntBase, piket pnt)
         {
-            pnt.x = pnt.x - PntBase.x;
-            pnt.y = pnt.y - PntBase.y;
+            double dx = pnt.x - PntBase.x;
+            double dy = pnt.y - PntBase.y;
 
-            double xx1 = pnt.x * Math.Cos(rad) + pnt.y * Math.Sin(rad);
-            double yy1 = pnt.y * Math.Cos(rad) - pnt.x * Math.Sin(rad);
+            double xx1 = dx * Math.Cos(rad) + dy * Math.Sin(rad);
+            double yy1 = dy * Math.Cos(rad) - dx * Math.Sin(rad);
             xx1 = xx1 + PntBase.x;
             yy1 = yy1 + PntBase.y;
             return new piket(xx1, yy1);

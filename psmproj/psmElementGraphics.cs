@@ -52,15 +52,15 @@ namespace psm_proj
    
         /// <summary>
         /// Rotates pnt about Parent.pos by rad; positive angles turn clockwise with y up. The
-        /// passed point's fields are shifted in place.
+        /// passed point is left as it is.
         /// </summary>
         public piket RotatePnt(double rad, piket pnt)
         {
-            pnt.x = pnt.x - Parent.pos.x;
-            pnt.y = pnt.y - Parent.pos.y;
+            double dx = pnt.x - Parent.pos.x;
+            double dy = pnt.y - Parent.pos.y;
 
-            double xx1 = pnt.x * Math.Cos(rad) + pnt.y * Math.Sin(rad);
-            double yy1 = pnt.y * Math.Cos(rad) - pnt.x * Math.Sin(rad);
+            double xx1 = dx * Math.Cos(rad) + dy * Math.Sin(rad);
+            double yy1 = dy * Math.Cos(rad) - dx * Math.Sin(rad);
             xx1 = xx1 + Parent.pos.x;
             yy1 = yy1 + Parent.pos.y;
             return new piket(xx1, yy1);
