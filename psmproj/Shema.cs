@@ -77,8 +77,8 @@ namespace psm_proj
         }
 
         /// <summary>
-        /// Returns the deviation from straight between two segments, in degrees: collinear pipes
-        /// give about 0, a right angle gives 90. The shared point decides which ends are the base
+        /// Returns the angle between two segments at their shared point, in degrees: collinear pipes
+        /// give about 180, a right angle gives 90. The shared point decides which ends are the base
         /// and far points.
         /// </summary>
         public static double Angel(piket p1, piket p2, ref piket Vector)
@@ -105,8 +105,8 @@ namespace psm_proj
 
 
             
-            // Vector is the same object as bp, so the later Add calls also change bp before the
-            // angle is taken.
+            // Vector is bp itself: the Add calls chain bp, fp1 and fp2 for the caller, and the angle
+            // reads only their positions.
             Vector = bp;
             Vector.Add(fp1);
             Vector.Add(fp2);
@@ -176,6 +176,7 @@ namespace psm_proj
                            if (trb.GetNextTrb(1) == null)
                                 {
                                     psmNode nEn = GetNodeByPOS(p.GetBase(), ref asNew);
+                                    nEn.Conns.cAdd(trb);
                                     AddConn(ref nEn, ref trassas, trass.AXE.ID);
                                     if (asNew) nodes.Add(nEn);
                                 }
@@ -258,7 +259,7 @@ namespace psm_proj
                     {
                         // For a near-straight junction the spool is turned along the chord between
                         // the two crossings and centred on its midpoint.
-                        dAngele = 180*(Math.Atan2(minPoint.Y - maxPoint.Y, maxPoint.X - minPoint.X)) / Math.PI;
+                        dAngele = 180*(Math.Atan2(intPnt[0].Y - intPnt[1].Y, intPnt[1].X - intPnt[0].X)) / Math.PI;
                         
                         nodePnt = new Point3d(minPoint.X + (maxPoint.X - minPoint.X) / 2, minPoint.Y + (maxPoint.Y - minPoint.Y) / 2, 0);
                         

@@ -4,6 +4,7 @@ using System.IO;
 using System.IO.Compression;
 using System.Runtime.Serialization.Formatters.Binary;
 using System.Text;
+using obmevel.psm_knl.psm_Global;
 using obmevel.psm_knl.psm_Kernel;
 using psm_proj;
 using psm_u_data;
@@ -119,6 +120,37 @@ namespace psmproj.Tests
             Assert.Contains("cell7", cell.id);
             var route = Assert.IsType<Trassa>(Assert.Single(cell.PrSolutions()));
             Assert.Equal("Сеть К1", route.GrName);
+        }
+
+        // a water route of two pipes running straight from (0,10) down to (20,-10)
+        static Trassa WaterRoute()
+        {
+            var tr = new Trassa(0, 0, new piket(0, 0)) { TypeComm = "Водопровод" };
+            for (int x = 0; x < 20; x += 10)
+            {
+                var c = new Communic(new piket(x, 10 - x), "") { MyTrassa = tr };
+                c.AXE.PlanSegment = new piket(x, 10 - x);
+                c.AXE.PlanSegment.Add(new piket(x + 10, -x));
+                tr.Trubs.Add(c);
+            }
+            psm_Vars.PrTrasses = new Trasses { tr };
+            Shema.nodes = null;
+            Shema.Calc();
+            return tr;
+        }
+
+        [Fact]
+        public void Water_nodes_hold_their_pipes_and_a_straight_joint_gets_a_spool_along_the_line()
+        {
+            Trassa tr = WaterRoute();
+            Assert.Equal(new[] { 1, 2, 1 }, Shema.nodes.ConvertAll(n => n.Conns.Count));
+            Assert.Same(tr.Trubs[1], Shema.nodes[2].Conns[0]);
+
+            psmNode joint = Shema.nodes[1];
+            Shema.clacNode(joint);
+            // the spool's ends lie on the pipes' line x + y = 10
+            foreach (piket p in joint.StartElem.ElemImage.drawPnt)
+                Assert.Equal(10, p.x + p.y, 6);
         }
     }
 }
