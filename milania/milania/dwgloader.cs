@@ -171,9 +171,11 @@ namespace milania
             acadnet_Blocks_AddByName(BlkName);
             //сдвиг к центру
             Point2d centerPoint = new Point2d(ext2d.MinPoint.X + (ext2d.MaxPoint.X - ext2d.MinPoint.X) / 2, ext2d.MinPoint.Y + (ext2d.MaxPoint.Y - ext2d.MinPoint.Y) / 2);
+            // The entities come closed (GetAllEnt's transaction has ended): each is opened again to be cloned.
+            using (Transaction acTrans = lst[0].Database.TransactionManager.StartTransaction())
             foreach (var ent in lst)
             {
-                Entity ent2 = (Entity)ent.Clone();
+                Entity ent2 = (Entity)acTrans.GetObject(ent.ObjectId, OpenMode.ForRead).Clone();
                 acadnet_Primitive_move_3D_byEnt(ref ent2, new Point3d(centerPoint.X, centerPoint.Y, 0));
             }
             return;
