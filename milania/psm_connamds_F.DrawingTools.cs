@@ -445,11 +445,11 @@ public partial class psm_connamds_F
                 if (lt.Has(name))
                 {
                     DBObject obj = t.GetObject(lt[name], OpenMode.ForRead);
-                    // The layer record is opened for write inside a transaction that is committed
-                    // and disposed before it is returned.
-                    LayerTableRecord ltr_internal = (LayerTableRecord)t.GetObject(obj.Id, OpenMode.ForWrite);
+                    // The record is opened for read and upgraded; a copy is returned, as the record
+                    // itself is closed when the transaction ends.
+                    LayerTableRecord ltr_internal = (LayerTableRecord)t.GetObject(obj.Id, OpenMode.ForRead);
                     ltr_internal.UpgradeOpen();
-                    ltr = ltr_internal;
+                    ltr = (LayerTableRecord)ltr_internal.Clone();
                 }
                 t.Commit();
             }
@@ -499,7 +499,8 @@ public partial class psm_connamds_F
                     {
                         cls.Add(ent.Color);
                     }
-                    ents.Add(ent);
+                    // A copy is kept: the entity is closed when the transaction ends.
+                    ents.Add((Entity)ent.Clone());
                 }
             }
         }
