@@ -3,7 +3,8 @@ Public Class Frm_GNB_Data
 
 
     Private Sub GetData(ByVal p As List(Of psm_knl.psm_Kernel.GNB_Data))
-        Me.gdata = p
+        ' The form edits copies of the route's bores, which reach the route only through OK.
+        If p IsNot Nothing Then Me.gdata = p.Select(Function(g) New psm_knl.psm_Kernel.GNB_Data(g.Name) With {.Data = g.Data, .DataZem = g.DataZem}).ToList()
     End Sub
 
 

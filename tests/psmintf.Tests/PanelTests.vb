@@ -128,7 +128,8 @@ Public Class PanelTests
                 Assert.Equal(2, CType(f.Controls.Find("GridGNB", True)(0), DataGridView).Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow))
                 Clipboard.SetText("0,5" & vbTab & "140" & vbCrLf)
                 CType(f.Controls.Find("Button3", True)(0), Button).PerformClick()
-                Assert.Equal({0.5}, bore.Data)
+                CType(f.Controls.Find("Button2", True)(0), Button).PerformClick() ' OK
+                Assert.Equal({0.5}, psm_Vars.ActiveTrassa.gnb_Datas(0).Data)
             End Using
         Finally
             frm.Close()

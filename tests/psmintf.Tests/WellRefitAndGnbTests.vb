@@ -180,10 +180,11 @@ Public Class WellRefitAndGnbTests
             Using f As New Frm_GNB_Data
                 f.Show()
                 f.Fill_ActivePFromString("0,5" & vbTab & "140" & vbCrLf & "-1,5" & vbCrLf, False)
+                CType(f.Controls.Find("Button2", True)(0), Button).PerformClick() ' OK
             End Using
             Assert.Empty(seen)
-            Assert.Equal({0.5, -1.5}, bore.Data)
-            Assert.Equal({140, -9999}, bore.DataZem)
+            Assert.Equal({0.5, -1.5}, psm_Vars.ActiveTrassa.gnb_Datas(0).Data)
+            Assert.Equal({140, -9999}, psm_Vars.ActiveTrassa.gnb_Datas(0).DataZem)
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = culture
             tmr.Stop()

@@ -1,0 +1,68 @@
+''' <summary>
+''' Jobs of the panel opened behind the licence checks (FIRST_START, LOAD_DB, PSM_SHOW_MAIN) on the
+''' host stand-in: a failed publication, the wheel with no settings, the bore logs cancelled and the
+''' formats menu.
+''' </summary>
+<Collection("panel")>
+Public Class PanelMendTests
+
+    ''' <summary>Closes the modal dialogs the job opens on the test thread, noting each one's text in seen.</summary>
+    Private Shared Function NoteDialogs(ByVal seen As List(Of String)) As Timer
+        Dim tmr As New Timer With {.Interval = 30}
+        AddHandler tmr.Tick, Sub()
+                                 For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                     If Not f.Modal OrElse Not f.Visible Then Continue For
+                                     Dim fi As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                                     seen.Add(If(fi Is Nothing, f.Text, CStr(fi.GetValue(f))))
+                                     f.Close()
+                                 Next
+                             End Sub
+        tmr.Start()
+        Return tmr
+    End Function
+
+    ''' <summary>The panel with a water main of two pipes active.</summary>
+    Private Shared Function OpenPanelWithRoute() As FrmMain
+        Dim host As CadHost.Host = NewHost("psm_ac")
+        Dim frm As FrmMain = StartPanel()
+        psm_Vars.PrTrasses.Clear()
+        Ground()
+        Dim trs As Trassa = WaterMain(AddPolyline(host, 0, 0, 30, 40, 30, 70))
+        trs.Trubs.Clear()
+        AddPipes(trs, 98, 50, 30)
+        Activate(frm, trs)
+        Return frm
+    End Function
+
+    ''' <summary>A bore added and a log pasted, then cancelled: the route's logs stay; the same through OK: they are taken.</summary>
+    <Fact>
+    Public Sub BoreLogs_CancelKeepsTheRoutes_OkTakesThem()
+        Dim frm As FrmMain = OpenPanelWithRoute()
+        Try
+            Dim bore As New GNB_Data("Прокол1") With {.Data = New List(Of Double) From {1.5}, .DataZem = New List(Of Integer) From {120}}
+            Dim logs As New List(Of GNB_Data) From {bore}
+            psm_Vars.ActiveTrassa.gnb_Datas = logs
+            For Each button As String In {"Button1", "Button2"}
+                Using f As New Frm_GNB_Data
+                    f.Show()
+                    CType(f.Controls.Find("ToolStrip1", True)(0), ToolStrip).Items("bAdd").PerformClick()
+                    Clipboard.SetText("0.5" & vbTab & "140" & vbCrLf)
+                    CType(f.Controls.Find("Button3", True)(0), Button).PerformClick()
+                    CType(f.Controls.Find(button, True)(0), Button).PerformClick()
+                End Using
+                If button = "Button1" Then
+                    Assert.Same(logs, psm_Vars.ActiveTrassa.gnb_Datas)
+                    Assert.Single(logs)
+                    Assert.Equal({1.5}, bore.Data)
+                    Assert.Equal({120}, bore.DataZem)
+                End If
+            Next
+            Assert.Equal({"Прокол1", "Прокол2"}, psm_Vars.ActiveTrassa.gnb_Datas.Select(Function(g) g.Name))
+            Assert.Equal({0.5}, psm_Vars.ActiveTrassa.gnb_Datas(0).Data)
+            Assert.Equal({140}, psm_Vars.ActiveTrassa.gnb_Datas(0).DataZem)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+End Class
