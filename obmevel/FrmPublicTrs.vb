@@ -192,10 +192,12 @@ Public Class FrmPublicTrs
 
             Dim DName As Object = __WorkDoc.Name
 
-            ObjAcCmd.COMM_PUBLIC_TO_SERVER(ActiveTrassa, PUB_FILE_NAME, LOCAL_ZAK, LOCAL_AUTOR, DName, "_")
+            If Not ObjAcCmd.COMM_PUBLIC_TO_SERVER(ActiveTrassa, PUB_FILE_NAME, LOCAL_ZAK, LOCAL_AUTOR, DName, "_") Then
+                MessageBox.Show("Не могу опубликовать данные.", "ПС Профиль", MessageBoxButtons.OK)
+            End If
 
         Catch ex As Exception
-
+            MessageBox.Show("Не могу опубликовать данные. " & ex.Message, "ПС Профиль", MessageBoxButtons.OK)
         End Try
 
     End Sub

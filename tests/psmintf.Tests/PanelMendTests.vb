@@ -34,6 +34,37 @@ Public Class PanelMendTests
         Return frm
     End Function
 
+    ''' <summary>A publication whose server folder cannot be made (a file stands in its path): the user is told.</summary>
+    <Fact>
+    Public Sub Publish_FolderCannotBeMade_IsReported()
+        Dim frm As FrmMain = OpenPanelWithRoute()
+        Dim seen As New List(Of String)
+        Dim tmr As Timer = NoteDialogs(seen)
+        Dim root As String = psm_Vars.psmSettings.ROOT_PUBLIC_SERVER
+        Dim blocker As String = Path.GetTempFileName()
+        Try
+            psm_Vars.psmSettings.ROOT_PUBLIC_SERVER = blocker & "\PUBLIC"
+            Using f As New FrmPublicTrs
+                f.Show()
+                CType(f.Controls.Find("ModeInput", True)(0), RadioButton).Checked = True
+                CType(f.Controls.Find("ZakNew", True)(0), TextBox).Text = "Заказ 1"
+                CType(f.Controls.Find("txtUser", True)(0), TextBox).Text = "Иванов И.И."
+                Dim send As Button = CType(f.Controls.Find("bSend", True)(0), Button)
+                Dim till As DateTime = Now.AddSeconds(5)
+                While Not send.Enabled AndAlso Now < till
+                    Application.DoEvents()
+                End While
+                send.PerformClick()
+            End Using
+            Assert.Contains(seen, Function(s) s.StartsWith("Не могу опубликовать данные."))
+        Finally
+            psm_Vars.psmSettings.ROOT_PUBLIC_SERVER = root
+            File.Delete(blocker)
+            tmr.Stop()
+            frm.Close()
+        End Try
+    End Sub
+
     ''' <summary>A bore added and a log pasted, then cancelled: the route's logs stay; the same through OK: they are taken.</summary>
     <Fact>
     Public Sub BoreLogs_CancelKeepsTheRoutes_OkTakesThem()
