@@ -354,13 +354,17 @@ Partial Public Class FrmMain
             If gkfnt_MIP IsNot Nothing Then gkfnt_MIP.Dispose()
 
 
-            Dim hptxt As Double
+            Dim hptxt As Double = gHtxt
             Try
                 ' CDbl follows the current culture, so the text is tried with a dot first, then
-                ' with a comma. If both fail, the exception leaves the handler.
+                ' with a comma. If both fail or the settings are not loaded, the panel's own text
+                ' height gHtxt is kept, so new fonts replace the disposed ones.
                 hptxt = CDbl((psm_Global.psm_Vars.psmSettings.acadHtxt).Replace(",", "."))
             Catch ex As Exception
-                hptxt = CDbl((psm_Global.psm_Vars.psmSettings.acadHtxt).Replace(".", ","))
+                Try
+                    hptxt = CDbl((psm_Global.psm_Vars.psmSettings.acadHtxt).Replace(".", ","))
+                Catch
+                End Try
             End Try
 
             Try

@@ -65,6 +65,25 @@ Public Class PanelMendTests
         End Try
     End Sub
 
+    ''' <summary>The wheel over the profile while the settings are not loaded: no error, and the profile's fonts stay usable.</summary>
+    <Fact>
+    Public Sub Wheel_WithoutSettings_KeepsFontsUsable()
+        Dim frm As FrmMain = OpenPanelWithRoute()
+        Dim setts As Settings = psm_Vars.psmSettings
+        Try
+            frm.bPlan.Visible = False
+            psm_Vars.psmSettings = Nothing
+            GetType(Control).GetMethod("OnMouseWheel", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(frm, {New MouseEventArgs(MouseButtons.None, 0, 10, 10, -120)})
+            Using g As Graphics = frm.pBox.CreateGraphics()
+                Assert.True(g.MeasureString("1", frm.gkfnt).Width > 0)
+                Assert.True(g.MeasureString("1", frm.gkfnt_MIP).Width > 0)
+            End Using
+        Finally
+            psm_Vars.psmSettings = setts
+            frm.Close()
+        End Try
+    End Sub
+
     ''' <summary>A bore added and a log pasted, then cancelled: the route's logs stay; the same through OK: they are taken.</summary>
     <Fact>
     Public Sub BoreLogs_CancelKeepsTheRoutes_OkTakesThem()
