@@ -192,7 +192,9 @@ Partial Public Class FrmMain
         ' 3..4, A4 2..3.
         Dim arrs() As Integer = {3, 9, 3, 7, 3, 5, 3, 4, 2, 3}
         With BtnFormats
-            ' Built from A4 down to A0, so A4 is listed first.
+            ' Rebuilt on every click, so the formats are listed once. Built from A4 down to A0, so
+            ' A4 is listed first.
+            .DropDownItems.Clear()
             For jj As Integer = 4 To 0 Step -1
                 Dim nmk As String = "A" + jj.ToString
                 Dim ff1 As Integer = arrs(2 * jj)

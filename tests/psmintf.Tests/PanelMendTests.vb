@@ -115,4 +115,19 @@ Public Class PanelMendTests
         End Try
     End Sub
 
+    ''' <summary>The formats button clicked twice: its menu holds the five formats once.</summary>
+    <Fact>
+    Public Sub FormatsButton_ClickedTwice_ListsEachFormatOnce()
+        Dim frm As FrmMain = OpenPanelWithRoute()
+        Try
+            Dim btn As ToolStripSplitButton = CType(GetType(FrmMain).GetProperty("BtnFormats", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm), ToolStripSplitButton)
+            btn.PerformClick()
+            btn.PerformClick()
+            Assert.Equal({"A4", "A3", "A2", "A1", "A0"}, btn.DropDownItems.Cast(Of ToolStripItem)().Select(Function(i) i.Text))
+            Assert.Equal(7, CType(btn.DropDownItems(4), ToolStripMenuItem).DropDownItems.Count)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
 End Class
