@@ -370,8 +370,8 @@ Partial Public Class Trassa
 
                     Dim ppol1 As New piket(xt1 + ldx, b1x - Df2, Nothing, Nothing, Nothing, Nothing, "")
                     ppol1.Add(New piket(xt1 + ldx, b1x + Df2, Nothing, Nothing, Nothing, Nothing, ""))
-                    ppol1.Add(New piket(xt2 - rdx, b1y - Df2, Nothing, Nothing, Nothing, Nothing, ""))
                     ppol1.Add(New piket(xt2 - rdx, b1y + Df2, Nothing, Nothing, Nothing, Nothing, ""))
+                    ppol1.Add(New piket(xt2 - rdx, b1y - Df2, Nothing, Nothing, Nothing, Nothing, ""))
                     If Not Fmain_ Is Nothing Then
                         Fmain_._DrawStrihovkaPolygon(ppol1, System.Drawing.Drawing2D.HatchStyle.BackwardDiagonal, gr, 0, False, False)
                     End If

@@ -228,6 +228,37 @@ Public Class RouteTests
         End Using
     End Sub
 
+    ''' <summary>Takes the hatched outlines a drawing hands to the main panel.</summary>
+    Public Class HatchRecorder
+        Public Polygons As New List(Of piket)
+        Public Sub _DrawStrihovkaPolygon(ByVal points As piket, ByVal hs As Drawing2D.HatchStyle, ByVal gr As Graphics, ByVal clr As Integer, ByVal forplan As Boolean, ByVal forsec As Boolean)
+            Polygons.Add(points)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub Concrete_jacket_of_a_plastic_pipe_is_hatched_as_one_band()
+        Dim trs As Trassa = SmallRoute()
+        trs.TypeComm = "Бытовая канализация"
+        trs.Trubs(0).prOboyma = New psmFutlar(400)
+        Dim rec As New HatchRecorder
+        psm_acad_Global.Fmain_ = rec
+        Try
+            DrawCasing(trs, True).Dispose()
+        Finally
+            psm_acad_Global.Fmain_ = Nothing
+        End Try
+        ' Shoelace area of the outline: 500 px along the pipe by the 0.4 m jacket; a bowtie gives 0.
+        Dim area As Double = 0
+        Dim p As piket = rec.Polygons.Single()
+        Do While p IsNot Nothing
+            Dim q As piket = If(p.base, rec.Polygons(0))
+            area += (p.x * q.y - q.x * p.y) / 2
+            p = p.base
+        Loop
+        Assert.Equal(200.0, Math.Abs(area), 3)
+    End Sub
+
     <Fact>
     Public Sub Casing_spacers_are_centred_in_the_casing()
         Dim trs As Trassa = SmallRoute()
