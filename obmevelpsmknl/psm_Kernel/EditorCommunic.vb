@@ -57,16 +57,17 @@ Namespace psm_Kernel
         Try
             Dim ss = s.Split(sep)
             ' Non-numeric tokens are dropped silently, so "800 x 500" yields 800 and 500 and is
-            ' accepted. Text is accepted when at least one number is found.
+            ' accepted. Text is accepted when at least one number is found. A fractional distance
+            ' is rounded to whole millimetres, as the segment reads its text.
             For Each ns As String In ss
                 If IsNumeric(ns) Then
-                    vals.Add(Integer.Parse(ns))
+                    vals.Add(CInt(_CDBL(ns)))
                 End If
             Next
             Return vals.Count > 0
         Catch ex As Exception
             If IsNumeric(s.Trim) Then
-                vals.Add(Integer.Parse(s.Trim))
+                vals.Add(CInt(_CDBL(s.Trim)))
                 Return vals.Count > 0
             Else
                 Return False

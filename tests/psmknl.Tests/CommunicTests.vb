@@ -81,6 +81,15 @@ Public Class CommunicTests
     End Sub
 
     <Fact>
+    Public Sub Fractional_distance_is_taken_in_whole_millimetres()
+        Dim trb As Communic = Route().Trubs(0)
+        Dim ed As New EditorCommunic(trb)
+        ed.DistTrb = "350.6"
+        Assert.Equal("350.6", ed.DistTrb)
+        Assert.Equal({351}, trb.dists)
+    End Sub
+
+    <Fact>
     Public Sub Slab_offset_that_would_cross_the_other_edge_keeps_the_old_one()
         Dim p As New Plit(0, 40)
         p.LoadPX12(Route().Trubs(0))
