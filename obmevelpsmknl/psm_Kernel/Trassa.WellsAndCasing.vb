@@ -368,10 +368,12 @@ Partial Public Class Trassa
                     Dim b1y As Double = .AXE.pGetCurrentH(.AXE.base.x - leftlen - futlar.RX / 1000, False).H1.H * ky
                     Dim Df2 As Double = futlar.GetDF / 2000
 
-                    Dim ppol1 As New piket(xt1 + ldx, b1x - Df2, Nothing, Nothing, Nothing, Nothing, "")
-                    ppol1.Add(New piket(xt1 + ldx, b1x + Df2, Nothing, Nothing, Nothing, Nothing, ""))
-                    ppol1.Add(New piket(xt2 - rdx, b1y + Df2, Nothing, Nothing, Nothing, Nothing, ""))
-                    ppol1.Add(New piket(xt2 - rdx, b1y - Df2, Nothing, Nothing, Nothing, Nothing, ""))
+                    ' The hatch takes the profile's coordinates, as the steel pipe's one does: the
+                    ' outline's ends in pixels are taken back from basePnt at m pixels a unit.
+                    Dim ppol1 As New piket((xt1 + ldx - basePnt.X) / m, b1x - Df2, Nothing, Nothing, Nothing, Nothing, "")
+                    ppol1.Add(New piket((xt1 + ldx - basePnt.X) / m, b1x + Df2, Nothing, Nothing, Nothing, Nothing, ""))
+                    ppol1.Add(New piket((xt2 - rdx - basePnt.X) / m, b1y + Df2, Nothing, Nothing, Nothing, Nothing, ""))
+                    ppol1.Add(New piket((xt2 - rdx - basePnt.X) / m, b1y - Df2, Nothing, Nothing, Nothing, Nothing, ""))
                     If Not Fmain_ Is Nothing Then
                         Fmain_._DrawStrihovkaPolygon(ppol1, System.Drawing.Drawing2D.HatchStyle.BackwardDiagonal, gr, 0, False, False)
                     End If

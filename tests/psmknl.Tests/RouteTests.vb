@@ -236,10 +236,10 @@ Public Class RouteTests
         End Sub
     End Class
 
-    <Fact>
-    Public Sub Concrete_jacket_of_a_plastic_pipe_is_hatched_as_one_band()
+    ''' <summary>The corners of the first hatch of a 400 mm concrete jacket on the first pipe of a route of this type.</summary>
+    Private Shared Function JacketHatch(ByVal type As String) As List(Of piket)
         Dim trs As Trassa = SmallRoute()
-        trs.TypeComm = "Бытовая канализация"
+        trs.TypeComm = type
         trs.Trubs(0).prOboyma = New psmFutlar(400)
         Dim rec As New HatchRecorder
         psm_acad_Global.Fmain_ = rec
@@ -248,15 +248,33 @@ Public Class RouteTests
         Finally
             psm_acad_Global.Fmain_ = Nothing
         End Try
-        ' Shoelace area of the outline: 500 px along the pipe by the 0.4 m jacket; a bowtie gives 0.
-        Dim area As Double = 0
-        Dim p As piket = rec.Polygons.Single()
+        Dim pts As New List(Of piket)
+        Dim p As piket = rec.Polygons(0)
         Do While p IsNot Nothing
-            Dim q As piket = If(p.base, rec.Polygons(0))
-            area += (p.x * q.y - q.x * p.y) / 2
+            pts.Add(p)
             p = p.base
         Loop
-        Assert.Equal(200.0, Math.Abs(area), 3)
+        Return pts
+    End Function
+
+    <Fact>
+    Public Sub Concrete_jacket_of_a_plastic_pipe_is_hatched_as_one_band()
+        Dim pts As List(Of piket) = JacketHatch("Бытовая канализация")
+        ' Shoelace area of the outline: its length by the 0.4 m jacket; a bowtie gives 0.
+        Dim area As Double = 0
+        For i As Integer = 0 To pts.Count - 1
+            Dim q As piket = pts((i + 1) Mod pts.Count)
+            area += (pts(i).x * q.y - q.x * pts(i).y) / 2
+        Next
+        Assert.Equal((pts.Max(Function(c) c.x) - pts.Min(Function(c) c.x)) * 0.4, Math.Abs(area), 3)
+    End Sub
+
+    <Fact>
+    Public Sub Concrete_jacket_of_a_plastic_pipe_is_hatched_where_a_steel_ones_is()
+        Dim steel As List(Of piket) = JacketHatch("Газопровод")
+        Dim plastic As List(Of piket) = JacketHatch("Бытовая канализация")
+        Assert.Equal(steel.Min(Function(c) c.x), plastic.Min(Function(c) c.x), 6)
+        Assert.Equal(steel.Max(Function(c) c.x), plastic.Max(Function(c) c.x), 6)
     End Sub
 
     <Fact>
