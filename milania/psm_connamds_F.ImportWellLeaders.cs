@@ -107,17 +107,20 @@ using milania;
         public void comm_pasword_ts_project()
         {
             // Pipes are grouped by the name of the object from GetSecObj, so each name is listed
-            // once.
+            // once, with the numbers of its pipes, each as "n-n", joined by ", ". A pipe without a
+            // section keeps its number and is not listed.
             Dictionary<string, string> trss = new Dictionary<string, string>();
-            int i = 1;
+            int i = 0;
             foreach (Trassa trs in psm_Vars.PrTrasses)
             {
                 foreach (Communic trb in trs.Trubs)
                 {
+                    i++;
                     var t = trb.GetSecObj();
+                    if (t == null) continue;
                     if (trss.Keys.Contains(t.Name))
                     {
-                        trss[t.Name] += i.ToString() + "-" + i.ToString();
+                        trss[t.Name] += ", " + i.ToString() + "-" + i.ToString();
                     }
                     else
                     {
