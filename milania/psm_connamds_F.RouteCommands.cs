@@ -886,18 +886,18 @@ using milania;
           public void comm_pasword_ts_project()
           {
               Dictionary<string, string> secs = new Dictionary<string, string>();
-              int numer = 1;
+              int numer = 0;
               foreach (Trassa tr in psm_Global.psm_Vars.PrTrasses)
               {
 
                   foreach (Communic elem in tr.Trubs)
                   {
+                      numer++;
                       obmevel.psm_knl.psm_uni_Sec.psm_Universal_Sec sec = elem.GetSecObj();
+                      if (sec == null) continue; // a pipe without a section is not listed
                       if (secs.Keys.Contains<string>(sec.Name))
                       {
-                          // Each further pipe of a section appends another "n-n" with no
-                          // separator, and n stays 1 for every pipe.
-                          secs[sec.Name] = secs[sec.Name] + numer.ToString() + "-" + numer.ToString();
+                          secs[sec.Name] = secs[sec.Name] + ", " + numer.ToString() + "-" + numer.ToString();
                       }
                       else
                       { secs.Add(sec.Name, numer.ToString() + "-" + numer.ToString()); }
