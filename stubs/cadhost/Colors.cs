@@ -30,6 +30,11 @@ namespace Autodesk.AutoCAD.Colors
         public byte Green => rgb.G;
         public byte Blue => rgb.B;
         public override string ToString() => ColorMethod == ColorMethod.ByColor ? rgb.R + "," + rgb.G + "," + rgb.B : index.ToString();
+        /// <summary>Colours are equal by method, index and RGB, as the host compares them.</summary>
+        public override bool Equals(object o) => o is Color c && c.ColorMethod == ColorMethod && c.index == index && c.rgb.ToArgb() == rgb.ToArgb();
+        public override int GetHashCode() => index ^ rgb.ToArgb();
+        public static bool operator ==(Color a, Color b) => a is null ? b is null : a.Equals(b);
+        public static bool operator !=(Color a, Color b) => !(a == b);
 
         /// <summary>RGB of a palette index: 1-9 the named colours, 10-249 24 hues in 5 shades (full and pale),
         /// 250-255 greys; 0 and 256 (by block, by layer) show white.</summary>

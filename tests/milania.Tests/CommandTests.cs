@@ -277,6 +277,25 @@ namespace milania.Tests
         }
 
         [Fact]
+        public void AreaSumColor_OneRowPerColour_Colour192ByItsLayer()
+        {
+            Host h = Start();
+            int[] colours = { 1, 192, 1, 7 };
+            double[] sides = { 2, 1, 3, 2 };
+            for (int i = 0; i < 4; i++)
+            {
+                double x = 10 * i, d = sides[i];
+                Polyline pl = Pl(x, 0, x + d, 0, x + d, d, x, d);
+                pl.Closed = true;
+                pl.ColorIndex = colours[i];
+                Add(h, pl, "0");
+            }
+            Assert.True(h.Run("PSM_AREA_SUM_COLOR", "0,-10"));
+            // colour 1: 4 + 9; the layer's colour 7: 1 + 4
+            Assert.Equal(new[] { "013", "005" }, Ents(h).OfType<DBText>().Select(t => t.TextString));
+        }
+
+        [Fact]
         public void Weed_ThinsPolylineAndErasesOriginal()
         {
             Host h = Start();
