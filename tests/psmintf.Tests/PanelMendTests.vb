@@ -6,21 +6,6 @@
 <Collection("panel")>
 Public Class PanelMendTests
 
-    ''' <summary>Closes the modal dialogs the job opens on the test thread, noting each one's text in seen.</summary>
-    Private Shared Function NoteDialogs(ByVal seen As List(Of String)) As Timer
-        Dim tmr As New Timer With {.Interval = 30}
-        AddHandler tmr.Tick, Sub()
-                                 For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                     If Not f.Modal OrElse Not f.Visible Then Continue For
-                                     Dim fi As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                                     seen.Add(If(fi Is Nothing, f.Text, CStr(fi.GetValue(f))))
-                                     f.Close()
-                                 Next
-                             End Sub
-        tmr.Start()
-        Return tmr
-    End Function
-
     ''' <summary>The panel with a water main of two pipes active.</summary>
     Private Shared Function OpenPanelWithRoute() As FrmMain
         Dim host As CadHost.Host = NewHost("psm_ac")
@@ -39,7 +24,7 @@ Public Class PanelMendTests
     Public Sub Publish_FolderCannotBeMade_IsReported()
         Dim frm As FrmMain = OpenPanelWithRoute()
         Dim seen As New List(Of String)
-        Dim tmr As Timer = NoteDialogs(seen)
+        Dim tmr As Timer = WellRefitAndGnbTests.AnswerDialogs(seen)
         Dim root As String = psm_Vars.psmSettings.ROOT_PUBLIC_SERVER
         Dim blocker As String = Path.GetTempFileName()
         Try
@@ -56,7 +41,7 @@ Public Class PanelMendTests
                 End While
                 send.PerformClick()
             End Using
-            Assert.Contains(seen, Function(s) s.StartsWith("Не могу опубликовать данные."))
+            Assert.Contains(seen, Function(s) s.Contains("Не могу опубликовать данные."))
         Finally
             psm_Vars.psmSettings.ROOT_PUBLIC_SERVER = root
             File.Delete(blocker)

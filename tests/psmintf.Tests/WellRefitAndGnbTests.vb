@@ -14,7 +14,7 @@ Public Class WellRefitAndGnbTests
     ''' Answers the modal dialogs the panel opens on the test thread, by a timer of that thread: each
     ''' is noted in seen (type, caption and message) and accepted, or closed when it has no accept button.
     ''' </summary>
-    Private Shared Function AnswerDialogs(ByVal seen As List(Of String)) As Timer
+    Friend Shared Function AnswerDialogs(ByVal seen As List(Of String)) As Timer
         Dim tmr As New Timer With {.Interval = 30}
         AddHandler tmr.Tick, Sub()
                                  For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
