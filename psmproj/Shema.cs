@@ -25,7 +25,7 @@ namespace psm_proj
 
 
         /// <summary>
-        /// Same rotation as psmElementGraphics.RotatePnt, about PntBase; pnt itself is left as it is.
+        /// Rotates pnt about PntBase by rad, clockwise with y up; pnt itself is left as it is.
         /// </summary>
         public static piket RotatePnt(double rad, piket PntBase, piket pnt)
         {

@@ -51,19 +51,12 @@ namespace psm_proj
 
    
         /// <summary>
-        /// Rotates pnt about Parent.pos by rad; positive angles turn clockwise with y up. The
-        /// passed point is left as it is.
+        /// Rotates pnt about Parent.pos by rad, as Shema.RotatePnt does; positive angles turn
+        /// clockwise with y up. The passed point is left as it is.
         /// </summary>
         public piket RotatePnt(double rad, piket pnt)
         {
-            double dx = pnt.x - Parent.pos.x;
-            double dy = pnt.y - Parent.pos.y;
-
-            double xx1 = dx * Math.Cos(rad) + dy * Math.Sin(rad);
-            double yy1 = dy * Math.Cos(rad) - dx * Math.Sin(rad);
-            xx1 = xx1 + Parent.pos.x;
-            yy1 = yy1 + Parent.pos.y;
-            return new piket(xx1, yy1);
+            return Shema.RotatePnt(rad, Parent.pos, pnt);
         }
 
         public void RotateEle()
