@@ -8,11 +8,9 @@ Public Class PanelMendTests
 
     ''' <summary>The panel with a water main of two pipes active.</summary>
     Private Shared Function OpenPanelWithRoute() As FrmMain
-        Dim host As CadHost.Host = NewHost("psm_ac")
-        Dim frm As FrmMain = StartPanel()
-        psm_Vars.PrTrasses.Clear()
-        Ground()
-        Dim trs As Trassa = WaterMain(AddPolyline(host, 0, 0, 30, 40, 30, 70))
+        Dim axeId As String = Nothing
+        Dim frm As FrmMain = WellRefitAndGnbTests.OpenPanel(NewHost("psm_ac"), axeId)
+        Dim trs As Trassa = WaterMain(axeId)
         trs.Trubs.Clear()
         AddPipes(trs, 98, 50, 30)
         Activate(frm, trs)

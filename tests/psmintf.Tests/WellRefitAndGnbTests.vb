@@ -45,7 +45,7 @@ Public Class WellRefitAndGnbTests
     ''' The panel opened behind the licence checks over existing ground of two triangles (100 to
     ''' 101 m); the plan axis of three points is added to the drawing and returned in axeId.
     ''' </summary>
-    Private Shared Function OpenPanel(ByVal host As CadHost.Host, ByRef axeId As String) As FrmMain
+    Friend Shared Function OpenPanel(ByVal host As CadHost.Host, ByRef axeId As String) As FrmMain
         Dim frm As FrmMain = StartPanel()
         psm_Vars.PrTrasses.Clear()
         Ground()
